@@ -1,0 +1,7 @@
+namespace Controllers.Geolocalizacion
+{
+    internal interface IGeolocalizacion
+    {
+        string f_str_crearUbicacionUsuario(string p_str_request);
+    }
+}

@@ -1,0 +1,10 @@
+namespace Controllers.Servicios.FENROFEN
+{
+    public interface ISEMGER
+    {
+        /// <summary>
+        /// Takes no arguments, so callers cannot choose which OTs get generated.
+        /// </summary>
+        string f_str_generarOTsMensuales();
+    }
+}
