@@ -4,7 +4,7 @@ Imports System.Web.HttpContext
 Imports Microsoft.Practices.EnterpriseLibrary.Data.Sql
 Imports Microsoft.Practices.EnterpriseLibrary.Common
 Imports Microsoft.Practices.EnterpriseLibrary.Data
-Namespace capadatos.fenvovel_datos
+Namespace capadatos.samm_datos
     ''' <remarks>Clase que presenta los métodos para manipular la tabla alq_detalleLiquidacion en la base de datos</remarks>
     <System.Serializable()> _
     Public Class alq_detalleLiquidacion

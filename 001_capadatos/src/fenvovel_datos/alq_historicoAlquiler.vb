@@ -5,7 +5,7 @@ Imports Microsoft.Practices.EnterpriseLibrary.Common
 Imports System.Data.Common
 Imports System.Security.Cryptography
 
-Namespace capadatos.fenvovel_datos
+Namespace capadatos.samm_datos
     ''' <summary>
     ''' The public a_ fields hold the values callers edit, and the private m_ fields keep the values
     ''' as loaded. f_strActualizar sends only fields whose a_ value differs from its m_ value.

@@ -3,7 +3,7 @@ Imports Microsoft.Practices.EnterpriseLibrary.Data
 Imports Microsoft.Practices.EnterpriseLibrary.Data.Sql
 
 
-Namespace capadatos.fenvovel_datos
+Namespace capadatos.samm_datos
 
 <Serializable()> _
 Public Class alq_tipoTarifa

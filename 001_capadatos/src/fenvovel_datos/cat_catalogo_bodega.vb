@@ -1,6 +1,6 @@
 Imports Microsoft.Practices.EnterpriseLibrary.Data
 
-Namespace capadatos.fenvovel_datos
+Namespace capadatos.samm_datos
 <System.Serializable()> _
 Public Class cat_catalogo_bodega
     ''' <summary>

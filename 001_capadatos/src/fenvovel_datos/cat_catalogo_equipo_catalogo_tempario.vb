@@ -1,7 +1,7 @@
 Imports capadatos.fenvovel_datos
 Imports System.Data.Common
 Imports System.Data.SqlClient
-Namespace capadatos.fenvovel_datos
+Namespace capadatos.samm_datos
 ''' <summary>
 ''' Data access for one link between an equipment catalog entry and a labor-time catalog entry.
 ''' Public a_ fields hold the values to save; private m_ fields hold the values as loaded, so

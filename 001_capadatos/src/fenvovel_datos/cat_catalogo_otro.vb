@@ -1,7 +1,7 @@
 Imports System.Data.SqlClient
 Imports Microsoft.Practices.EnterpriseLibrary.Data
 
-Namespace capadatos.fenvovel_datos
+Namespace capadatos.samm_datos
 
     ''' <summary>
     ''' Each persisted field has a public a_ value that callers edit and a private m_ copy of the

@@ -5,7 +5,7 @@ Imports System.Data
 Imports System.Data.SqlClient
 Imports Microsoft.Practices.EnterpriseLibrary.Data
 
-Namespace capadatos.fenvovel_datos
+Namespace capadatos.samm_datos
 ''' <summary>
 ''' Spare-part entry of the catalogue, extending cat_catalogo with warranty, brand, weight and the
 ''' vigente flag. Instance methods use the connection built in the constructor, and shared methods

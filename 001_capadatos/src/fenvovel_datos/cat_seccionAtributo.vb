@@ -2,7 +2,7 @@ Imports Microsoft.Practices.EnterpriseLibrary.Data
 Imports Microsoft.Practices.EnterpriseLibrary.Data.Sql
 Imports System.Data.SqlClient
 Imports System.Data.Common
-Namespace capadatos.fenvovel_datos
+Namespace capadatos.samm_datos
     ''' <summary>
     ''' Each database column has a public a_ field the caller edits and a private m_ field holding
     ''' the value last loaded. f_strActualizar compares the two to decide which columns to send.

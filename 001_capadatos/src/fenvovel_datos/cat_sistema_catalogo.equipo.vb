@@ -9,7 +9,7 @@ Imports Microsoft.Practices.EnterpriseLibrary.Common
 Imports System.Web
 #End Region
 
-Namespace capadatos.fenvovel_datos
+Namespace capadatos.samm_datos
     ''' <summary>
     ''' Public a_ fields are the working values. Private m_ fields hold the values as last loaded,
     ''' and f_strActualizar compares the two.

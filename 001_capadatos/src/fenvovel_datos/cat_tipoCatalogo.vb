@@ -4,7 +4,7 @@ Imports Microsoft.Practices.EnterpriseLibrary.Data.Sql
 Imports System.Data.Common
 Imports System.Data.SqlClient
 
-Namespace capadatos.fenvovel_datos
+Namespace capadatos.samm_datos
 ''' <summary>
 ''' 	Clase de cat_tipoCatalogo  
 ''' </summary>

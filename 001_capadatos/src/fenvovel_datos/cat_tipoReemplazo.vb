@@ -3,7 +3,7 @@ Imports System.Data
 Imports Microsoft.Practices.EnterpriseLibrary.Data
 Imports System.Data.SqlClient
 Imports System.Data.Common
-Namespace capadatos.fenvovel_datos
+Namespace capadatos.samm_datos
 ''' <summary>
 ''' Data access for one replacement type. The public a_ fields hold editable values and the private
 ''' m_ fields hold the values as loaded, so updates can send only what changed.

@@ -1,7 +1,7 @@
 Imports Microsoft.Practices.EnterpriseLibrary.Data
 Imports System.Data.SqlClient
 
-Namespace capadatos.fenvovel_datos
+Namespace capadatos.samm_datos
 
     ''' <summary>
     ''' Public a_ fields hold the values callers edit, and the private m_ fields hold the values as

@@ -2,7 +2,7 @@ Imports Microsoft.Practices.EnterpriseLibrary.Data
 Imports Microsoft.Practices.EnterpriseLibrary.Data.Sql
 Imports System.Data.Common
 Imports System.Data.SqlClient
-Namespace capadatos.fenvovel_datos
+Namespace capadatos.samm_datos
     <System.Serializable()>
     Public Class cnt_contratoDetalleVisita
         ''' <summary>

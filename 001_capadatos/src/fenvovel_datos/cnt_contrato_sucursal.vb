@@ -1,5 +1,5 @@
 Imports System.Web
-Namespace capadatos.fenvovel_datos
+Namespace capadatos.samm_datos
 ''' <summary>
 ''' Data-access object for one contract-to-branch link. The public a_ fields hold the values to
 ''' write, and the private m_ fields keep the values as loaded so that f_strActualizar can send only

@@ -5,7 +5,7 @@ Imports Microsoft.VisualBasic
 Imports Microsoft.Practices.EnterpriseLibrary.Data
 Imports System.Data.Common
 
-Namespace capadatos.fenvovel_datos
+Namespace capadatos.samm_datos
 <Serializable()> _
 Public Class cnt_contrato_tipoServicio
     Public a_int_id As Integer = 0

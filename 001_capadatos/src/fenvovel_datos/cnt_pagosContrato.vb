@@ -12,7 +12,7 @@ Imports Microsoft.Practices.EnterpriseLibrary.Common.Utility
 
 
 
-Namespace capadatos.fenvovel_datos
+Namespace capadatos.samm_datos
 <Serializable()>
 Public Class cnt_pagosContrato
     Public a_int_id As Integer = 0

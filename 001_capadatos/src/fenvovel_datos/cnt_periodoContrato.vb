@@ -2,7 +2,7 @@ Imports Microsoft.Practices.EnterpriseLibrary.Data
 Imports System.Data.Common
 Imports System.Data.SqlClient
 
-Namespace capadatos.fenvovel_datos
+Namespace capadatos.samm_datos
 ''' <summary>
 ''' Data access for one contract period. The a_ fields are the editable values. The m_ fields keep
 ''' the values as loaded, so that an update can tell which columns changed.

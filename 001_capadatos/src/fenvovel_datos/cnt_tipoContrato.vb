@@ -1,7 +1,7 @@
 Imports System.Data.Common
 Imports Microsoft.Practices.EnterpriseLibrary.Data
 
-Namespace capadatos.fenvovel_datos
+Namespace capadatos.samm_datos
     ''' <summary>
     ''' Public a_ fields hold the values callers edit; private m_ fields keep the values as loaded.
     ''' f_strActualizar compares the two and sends only the fields that differ.

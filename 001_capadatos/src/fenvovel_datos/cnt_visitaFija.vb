@@ -1,7 +1,7 @@
 Imports System.Data.Common
 Imports Microsoft.Practices.EnterpriseLibrary.Data
 
-Namespace capadatos.fenvovel_datos
+Namespace capadatos.samm_datos
 
     ''' <summary>
     ''' Data record for one fixed visit. The public a_ fields hold the editable values, and the

@@ -2,7 +2,7 @@ Imports System.Data.SqlClient
 Imports Microsoft.Practices.EnterpriseLibrary.Data.Sql
 Imports Microsoft.Practices.EnterpriseLibrary.Data
 
-Namespace capadatos.fenvovel_datos
+Namespace capadatos.samm_datos
 	<Serializable()>
 	Public Class dis_estadoEvento
 

@@ -5,7 +5,7 @@ Imports Microsoft.Practices.EnterpriseLibrary.Data
 Imports Microsoft.Practices.EnterpriseLibrary.Data.Sql
 Imports System.Data.SqlClient
 
-Namespace capadatos.fenvovel_datos
+Namespace capadatos.samm_datos
 ''' <summary>
 ''' Data access for the pairing of a site (obra) with a machine (equipo) and its expected average;
 ''' all reads and writes go through stored procedures.

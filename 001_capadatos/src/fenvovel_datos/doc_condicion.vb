@@ -6,7 +6,7 @@ Imports Microsoft.Practices.EnterpriseLibrary.Configuration
 Imports System.Data.SqlClient
 Imports System.Data.Common
 
-Namespace capadatos.fenvovel_datos
+Namespace capadatos.samm_datos
 <Serializable()> _
 Public Class doc_condicion
 #Region " CONEXIÓN "

@@ -1,7 +1,7 @@
 Imports System.Data.Common
 Imports Microsoft.Practices.EnterpriseLibrary.Data
 
-Namespace capadatos.fenvovel_datos
+Namespace capadatos.samm_datos
     ''' <summary>
     ''' Data object for one document. The public a_ fields are the working values, and the protected
     ''' m_ fields keep the values as loaded, so updates send only what changed. Shared members open

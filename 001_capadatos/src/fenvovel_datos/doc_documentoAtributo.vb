@@ -1,7 +1,7 @@
 Imports System.Data
 Imports System.Data.SqlTypes
 Imports System.Data.SqlClient
-Namespace capadatos.fenvovel_datos
+Namespace capadatos.samm_datos
 <Serializable()> _
 Public Class doc_documentoAtributo
 #Region "Datos"

@@ -5,7 +5,7 @@ Imports System.Data.SqlTypes
 Imports System.Data.SqlClient
 Imports System.Data
 
-Namespace capadatos.fenvovel_datos
+Namespace capadatos.samm_datos
     ''' <summary>
     ''' Data-access object for one comment or reminder row. The public a_ fields hold the values the
     ''' caller edits. The private m_ fields keep the values as they were loaded, and f_strActualizar

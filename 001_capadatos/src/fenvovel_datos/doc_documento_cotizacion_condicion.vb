@@ -1,7 +1,7 @@
 Imports System.Data.Common
 Imports Microsoft.Practices.EnterpriseLibrary.Data
 
-Namespace capadatos.fenvovel_datos
+Namespace capadatos.samm_datos
 ''' <summary>
 ''' Record of one link between a quotation and a condition. The a_ fields are the values callers
 ''' edit. The m_ fields keep the values read by the loading constructor, so f_strActualizar can send

@@ -2,7 +2,7 @@ Imports capaDatos
 Imports Microsoft.Practices.EnterpriseLibrary.Data
 
 
-Namespace capadatos.fenvovel_datos
+Namespace capadatos.samm_datos
 
 
     ''' <summary>

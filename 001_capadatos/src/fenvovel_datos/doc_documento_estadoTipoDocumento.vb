@@ -1,6 +1,6 @@
 Imports Microsoft.Practices.EnterpriseLibrary.Data
 
-Namespace capadatos.fenvovel_datos
+Namespace capadatos.samm_datos
 ''' <summary>
 ''' Public a_ fields hold the values callers edit. Private m_ fields keep the values as read from
 ''' the database, so f_strActualizar can tell which fields changed. The write methods report errors

@@ -1,7 +1,7 @@
 Imports System.Data.SqlClient
 Imports Microsoft.Practices.EnterpriseLibrary.Data
 Imports System.Data.Common 'Necesario para trabajar con Transacciones
-Namespace capadatos.fenvovel_datos
+Namespace capadatos.samm_datos
 ''' <summary>
 ''' Data-access object for one link between a work-order document and a checklist test. The public
 ''' a_ fields hold the editable values and the private m_ fields hold the values last read from the

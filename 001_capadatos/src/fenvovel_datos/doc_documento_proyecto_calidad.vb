@@ -3,7 +3,7 @@ Imports System
 Imports System.Data
 Imports System.Data.Sql
 Imports System.Data.SqlClient
-Namespace capadatos.fenvovel_datos
+Namespace capadatos.samm_datos
 ''' <summary>
 ''' Data-access class for links between a project document and a quality criterion. The public a_
 ''' fields hold the editable values. The private m_ fields hold the values as last loaded, so

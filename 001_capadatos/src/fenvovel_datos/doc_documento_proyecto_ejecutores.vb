@@ -1,7 +1,7 @@
 Imports System.Data.Common
 Imports Microsoft.Practices.EnterpriseLibrary.Data
 
-Namespace capadatos.fenvovel_datos
+Namespace capadatos.samm_datos
   ''' <summary>
   ''' Public a_ fields hold the editable values and the matching m_ fields hold the values as
   ''' loaded, which f_strActualizar compares to find changed fields. m_db is not serialized, so a

@@ -3,7 +3,7 @@ Imports Microsoft.Practices.EnterpriseLibrary.Data
 Imports System.Security.Cryptography
 Imports System.Data.SqlClient
 
-Namespace capadatos.fenvovel_datos
+Namespace capadatos.samm_datos
 ''' <summary>
 ''' Clase que gestiona logica de los datos para la tabla doc_documento_proyecto_entregable Entregable del proceso del documento
 ''' </summary>

@@ -3,7 +3,7 @@ Imports System.Data.SqlClient
 Imports Microsoft.Practices.EnterpriseLibrary.Data
 Imports System.Data.Common
 
-Namespace capadatos.fenvovel_datos
+Namespace capadatos.samm_datos
 ''' <summary>
 ''' The a_ fields are the editable values. The m_ fields keep the values read from the database, so
 ''' f_strActualizar can tell which columns changed.

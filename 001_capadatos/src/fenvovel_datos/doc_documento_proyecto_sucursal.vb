@@ -2,7 +2,7 @@ Imports System.Data.Common
 Imports Microsoft.Practices.EnterpriseLibrary.Data
 Imports System.Data.SqlClient
 Imports capadatos.conexion
-Namespace capadatos.fenvovel_datos
+Namespace capadatos.samm_datos
 <Serializable()>
 Public Class doc_documento_proyecto_sucursal
     ''' <summary>

@@ -2,7 +2,7 @@ Imports System.Data.SqlClient
 Imports System.Data.Common
 Imports Microsoft.Practices.EnterpriseLibrary.Data
 
-Namespace capadatos.fenvovel_datos
+Namespace capadatos.samm_datos
 ''' <summary>
 ''' Each public a_ field holds the current value and its private m_ twin holds the value as read
 ''' from the database. f_strActualizar compares the two to decide which parameters to send.

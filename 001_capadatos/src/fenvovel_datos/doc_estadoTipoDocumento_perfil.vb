@@ -3,7 +3,7 @@ Imports capadatos
 Imports System.Data.Common
 Imports Microsoft.Practices.EnterpriseLibrary.Data
 
-Namespace capadatos.fenvovel_datos
+Namespace capadatos.samm_datos
 ''' <summary>
 ''' Link between one document-type status and one profile. Public a_ fields hold the values to
 ''' write; the matching private m_ fields hold the values last read by the id constructor, and
@@ -500,7 +500,7 @@ Public Class doc_estadoTipoDocumento_perfil
             Try
                 ' Read through a separate connection, before and outside the transaction. Filter
                 ' example: "[id_estadoTipoDocumento]=12".
-                Dim lc_dtbHijos As DataTable = capadatos.fenvovel_datos.doc_estadoTipoDocumento_perfil.f_dttdoc_estadoTipoDocumento_perfiles("[id_estadoTipoDocumento]=" + CStr(p_int_idestadoTipoDocumento), "", "id,[id_perfil],active", p_str_eid)
+                Dim lc_dtbHijos As DataTable = capadatos.samm_datos.doc_estadoTipoDocumento_perfil.f_dttdoc_estadoTipoDocumento_perfiles("[id_estadoTipoDocumento]=" + CStr(p_int_idestadoTipoDocumento), "", "id,[id_perfil],active", p_str_eid)
                 ' Every existing link is deactivated first, so profiles missing from perfil() end
                 ' up inactive.
                 Me.a_bol_active = False
@@ -568,7 +568,7 @@ Public Class doc_estadoTipoDocumento_perfil
             Try
                 ' Read outside the transaction, through its own connection. Filter example:
                 ' "[id_perfil]=4".
-                Dim lc_dtbHijos As DataTable = capadatos.fenvovel_datos.doc_estadoTipoDocumento_perfil.f_dttdoc_estadoTipoDocumento_perfiles("[id_perfil]=" + CStr(p_int_idperfil), "", "id,[id_estadoTipoDocumento],active", p_str_eid)
+                Dim lc_dtbHijos As DataTable = capadatos.samm_datos.doc_estadoTipoDocumento_perfil.f_dttdoc_estadoTipoDocumento_perfiles("[id_perfil]=" + CStr(p_int_idperfil), "", "id,[id_estadoTipoDocumento],active", p_str_eid)
                 Me.a_bol_active = False
                 'Desactivar todos los hijos
                 For Each drw As DataRow In lc_dtbHijos.Rows

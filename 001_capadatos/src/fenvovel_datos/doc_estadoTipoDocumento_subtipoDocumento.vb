@@ -2,7 +2,7 @@ Imports System.Web
 Imports Microsoft.Practices.EnterpriseLibrary.Data
 Imports System.Data.Common
 
-Namespace capadatos.fenvovel_datos
+Namespace capadatos.samm_datos
 	<Serializable()> _
 	Public Class doc_estadoTipoDocumento_subtipoDocumento
 

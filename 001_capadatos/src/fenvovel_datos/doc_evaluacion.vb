@@ -8,7 +8,7 @@ Imports Microsoft.Practices.EnterpriseLibrary.Data.Sql
 Imports Microsoft.Practices.EnterpriseLibrary.Data.SqlCe
 Imports System.Data.Common
 
-Namespace capadatos.fenvovel_datos
+Namespace capadatos.samm_datos
     <Serializable()>
     Public Class doc_evaluacion
         '--------------------------------------------------------

@@ -1,6 +1,6 @@
 Imports Microsoft.Practices.EnterpriseLibrary.Data
 Imports System.Data.SqlClient
-Namespace capadatos.fenvovel_datos
+Namespace capadatos.samm_datos
 <Serializable()> _
 Public Class doc_incoterm
 

@@ -1,7 +1,7 @@
 Imports System.Data.SqlClient
 Imports Microsoft.Practices.EnterpriseLibrary.Data
 
-Namespace capadatos.fenvovel_datos
+Namespace capadatos.samm_datos
 ''' <summary>
 ''' Data-access record for one document line item. Each stored field exists twice. The public a_
 ''' copy is what callers edit, and the private m_ copy holds the value as read by the loading

@@ -4,7 +4,7 @@ Imports Microsoft.Practices.EnterpriseLibrary.Data
 Imports System.Data.SqlClient
 Imports capadatos
 
-Namespace capadatos.fenvovel_datos
+Namespace capadatos.samm_datos
 
     <Serializable()>
     Public Class doc_medioSolicitud

@@ -1,5 +1,5 @@
 Imports System.Data.SqlClient
-Namespace capadatos.fenvovel_datos
+Namespace capadatos.samm_datos
 ''' <summary>
 ''' Marked serializable, but the database handle below is excluded from serialization, so a
 ''' deserialized instance has no handle until one is created again.

@@ -3,7 +3,7 @@ Imports System.Data.Common
 Imports System.Data.SqlClient
 
 
-Namespace capadatos.fenvovel_datos
+Namespace capadatos.samm_datos
     ''' <summary>
     ''' Serializable data object for one document option. The public a_ fields are what callers
     ''' edit, and the private m_ fields keep the values as last loaded. The database handle is not

@@ -8,7 +8,7 @@ Imports System.Data
 Imports System.Data.SqlClient
 Imports System.Data.Common
 
-Namespace capadatos.fenvovel_datos
+Namespace capadatos.samm_datos
     ''' <summary>
     ''' Data-access object for one answer option. Public a_ fields are the editable values, and the
     ''' private m_ fields snapshot what was loaded.

@@ -2,7 +2,7 @@ Imports capadatos.utilidades_datos
 Imports capadatos.utilidades_datos.conexion
 Imports Microsoft.Practices.EnterpriseLibrary.Data
 
-Namespace capadatos.fenvovel_datos
+Namespace capadatos.samm_datos
     ''' <summary>
     ''' Data access for one pending item of a document. Each instance holds one record, and all
     ''' reads and writes go through stored procedures.

@@ -4,7 +4,7 @@ Imports Microsoft.Practices.EnterpriseLibrary.Common
 Imports System.Data.Common
 Imports System.Data.SqlClient
 
-Namespace capadatos.fenvovel_datos
+Namespace capadatos.samm_datos
     <Serializable()>
     Public Class doc_prioridadSubtipoDocumento
 

@@ -3,7 +3,7 @@ Imports System.Data.SqlClient
 Imports System.Web
 Imports Microsoft.Practices.EnterpriseLibrary.Data
 
-Namespace capadatos.fenvovel_datos
+Namespace capadatos.samm_datos
 ''' <summary>
 ''' Data-access entity for one document subtype. Public a_ fields hold the editable values and
 ''' private m_ fields hold the values as loaded. All database work goes through stored procedures

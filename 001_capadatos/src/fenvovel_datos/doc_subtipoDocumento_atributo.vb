@@ -2,7 +2,7 @@ Imports System.Data.Common
 Imports Microsoft.Practices.EnterpriseLibrary.Data
 Imports Microsoft.Practices.EnterpriseLibrary.Data.Sql
 Imports System.Data.SqlClient
-Namespace capadatos.fenvovel_datos
+Namespace capadatos.samm_datos
 
 ''' <summary>
 ''' One link between a document subtype and an attribute. Shared members read links and change

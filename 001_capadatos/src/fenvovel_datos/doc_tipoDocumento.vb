@@ -2,7 +2,7 @@ Imports Microsoft.Practices.EnterpriseLibrary.Data
 Imports System.Data
 Imports System.Data.Common
 Imports System.Data.SqlClient
-Namespace capadatos.fenvovel_datos
+Namespace capadatos.samm_datos
 ''' <summary>
 ''' Data access for one document-type record. The a_ fields are the editable values. The m_ fields
 ''' keep what was last read by the loading constructor, and f_strActualizar compares the two to

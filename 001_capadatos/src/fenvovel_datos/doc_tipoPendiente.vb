@@ -4,7 +4,7 @@ Imports System.Data.Common
 Imports System.Data.SqlClient
 Imports System.Data.SqlTypes
 
-Namespace capadatos.fenvovel_datos
+Namespace capadatos.samm_datos
 ''' <summary>
 ''' Each editable public a_ field has a private m_ twin holding the value as loaded, so
 ''' f_strActualizar can send only what changed.

@@ -5,7 +5,7 @@ Imports System.Data.Common
 Imports System.Data.SqlClient
 
 
-Namespace capadatos.fenvovel_datos
+Namespace capadatos.samm_datos
 <Serializable()> _
 Public Class equ_certificadoConfiguracion
     Public a_int_id As Integer = 0

@@ -4,7 +4,7 @@ Imports System.Data.SqlClient
 Imports System.Data.Common
 Imports System.Reflection 'libreria para leer los métodos y propiedades
 
-Namespace capadatos.fenvovel_datos
+Namespace capadatos.samm_datos
 <Serializable()>
 Partial Class equ_detalleAlquiler
 

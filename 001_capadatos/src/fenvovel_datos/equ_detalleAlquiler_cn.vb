@@ -3,7 +3,7 @@ Imports System.Data.Common
 Imports Microsoft.Practices.EnterpriseLibrary.Data
 Imports System.Data.SqlClient
 
-Namespace capadatos.fenvovel_datos
+Namespace capadatos.samm_datos
 Partial Class equ_detalleAlquiler
 
 #Region "Propiedades"

@@ -3,7 +3,7 @@ Imports System.Data.Common
 Imports System.Data.SqlClient
 Imports System.Text.Encoding
 Imports Microsoft.Practices.EnterpriseLibrary.Data
-Namespace capadatos.fenvovel_datos
+Namespace capadatos.samm_datos
 ''' <summary>
 ''' Serializable data-access object for one rental payment detail line. Each field has a public a_
 ''' copy that callers edit and a private m_ copy that holds the value as loaded. Updates compare the

@@ -1,5 +1,5 @@
 Imports System.Web
-Namespace capadatos.fenvovel_datos
+Namespace capadatos.samm_datos
 <Serializable> _
     Public Class equ_equipo_itemDocumento
     '----------------------------------------------

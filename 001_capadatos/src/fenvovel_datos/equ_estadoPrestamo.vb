@@ -2,7 +2,7 @@ Imports System.Data.Common
 Imports Microsoft.Practices.EnterpriseLibrary.Data
 Imports System.Data.SqlClient
 
-Namespace capadatos.fenvovel_datos
+Namespace capadatos.samm_datos
 ''' <summary>
 ''' Each editable a_ field has an m_ twin holding the value as loaded. f_strActualizar compares the
 ''' pairs to decide which columns to send, so code that sets m_ fields changes what an update

@@ -5,7 +5,7 @@ Imports Microsoft.Practices.EnterpriseLibrary.Data
 Imports System.Data.SqlClient
 Imports System.Web
 
-Namespace capadatos.fenvovel_datos
+Namespace capadatos.samm_datos
 ''' <summary>
 ''' The a_ fields are the editable values and the m_ fields hold what was last read from the
 ''' database. f_strActualizar compares the two.

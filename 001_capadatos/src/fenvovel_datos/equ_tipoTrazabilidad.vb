@@ -1,5 +1,5 @@
 Imports System.Data.SqlClient
-Namespace capadatos.fenvovel_datos
+Namespace capadatos.samm_datos
 ''' <summary>
 ''' Data access for one traceability type. Each call runs one stored procedure, and the write
 ''' methods take an optional transaction.

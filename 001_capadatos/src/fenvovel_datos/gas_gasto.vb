@@ -9,7 +9,7 @@ Imports Microsoft.Practices.EnterpriseLibrary.Data
 Imports Microsoft.Practices.EnterpriseLibrary.Data.Sql
 Imports System.Data.Common
 
-Namespace capadatos.fenvovel_datos
+Namespace capadatos.samm_datos
     ''' <summary>
     ''' Each editable value is kept twice: a public a_ field that callers change, and a private m_
     ''' copy of the value as loaded. f_strActualizar compares the two to decide what to send.

@@ -3,7 +3,7 @@ Imports Microsoft.Practices.EnterpriseLibrary.Data
 Imports Microsoft.Practices.EnterpriseLibrary.Data.SqlClient
 Imports System.Data.Common
 
-Namespace capadatos.fenvovel_datos
+Namespace capadatos.samm_datos
     <Serializable()>
     Public Class gen_bodega
 

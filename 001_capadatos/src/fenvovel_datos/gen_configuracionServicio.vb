@@ -7,7 +7,7 @@ Imports Microsoft.Practices.EnterpriseLibrary.Data.Sql
 Imports System.Web
 Imports System.Web.Security
 
-Namespace capadatos.fenvovel_datos
+Namespace capadatos.samm_datos
 <Serializable()> _
 Public Class gen_configuracionServicio
     ''' <summary>

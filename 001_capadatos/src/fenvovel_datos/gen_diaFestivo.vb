@@ -4,7 +4,7 @@ Imports Microsoft.Practices.EnterpriseLibrary.Data
 Imports System.Data
 Imports System.Data.Common
 Imports System.Data.SqlClient
-Namespace capadatos.fenvovel_datos
+Namespace capadatos.samm_datos
 ''' <summary>
 ''' One holiday record. The a_ fields are the values the caller edits. The m_ fields keep the last
 ''' loaded values so f_strActualizar can send only what changed. m_db is not serialized, so after

@@ -1,7 +1,7 @@
 Imports Microsoft.Practices.EnterpriseLibrary.Data
 Imports capadatos
 
-Namespace capadatos.fenvovel_datos
+Namespace capadatos.samm_datos
 ''' <summary>
 ''' Only f_strInsertar rebuilds m_db when it is Nothing. After deserialization the other instance
 ''' methods use m_db exactly as it stands.

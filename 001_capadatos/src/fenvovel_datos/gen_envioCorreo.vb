@@ -5,7 +5,7 @@ Imports Microsoft.Practices.EnterpriseLibrary.Data
 Imports System.Data
 Imports System.Data.SqlClient
 
-Namespace capadatos.fenvovel_datos
+Namespace capadatos.samm_datos
 
     ''' <summary>
     ''' Data object for one e-mail dispatch setting. The public a_ fields hold the editable values.

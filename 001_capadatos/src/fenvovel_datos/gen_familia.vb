@@ -3,7 +3,7 @@ Imports Microsoft.Practices.EnterpriseLibrary.Data
 Imports System.Data.SqlClient
 
 
-Namespace capadatos.fenvovel_datos
+Namespace capadatos.samm_datos
 ''' <summary>
 ''' Data-access record for one family row. Each public a_ field has a private m_ twin that holds the
 ''' value last read from the database. Updates compare the two so that only edited fields are sent.

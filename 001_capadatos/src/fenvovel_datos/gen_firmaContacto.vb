@@ -3,7 +3,7 @@ Imports Microsoft.Practices.EnterpriseLibrary.Data.Sql
 Imports System.Data
 Imports Microsoft.Practices.EnterpriseLibrary.Data
 
-Namespace capadatos.fenvovel_datos
+Namespace capadatos.samm_datos
 ''' <summary>
 ''' The class is Serializable, but the database object is excluded and must be recreated.
 ''' </summary>

@@ -3,7 +3,7 @@ Imports Microsoft.Practices.EnterpriseLibrary.Data
 
 Imports Microsoft.Practices.EnterpriseLibrary.Data.Sql
 
-Namespace capadatos.fenvovel_datos
+Namespace capadatos.samm_datos
 
     ''' <summary>
     ''' Holds one tax record. Each a_ field is the editable value and the matching m_ field is a

@@ -3,7 +3,7 @@ Imports Microsoft.Practices.EnterpriseLibrary.Data
 Imports System.Data
 Imports System.Data.SqlClient
 Imports System.Data.Common
-Namespace capadatos.fenvovel_datos
+Namespace capadatos.samm_datos
 <Serializable()>
 Public Class gen_localizacion_itemDocumento
     ''' <summary>

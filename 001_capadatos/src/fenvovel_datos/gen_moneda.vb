@@ -6,7 +6,7 @@ Imports Microsoft.Practices.EnterpriseLibrary.Data
 Imports System.Data.Common
 Imports Microsoft.Practices.EnterpriseLibrary.Data.Sql
 
-Namespace capadatos.fenvovel_datos
+Namespace capadatos.samm_datos
 ''' <summary>
 ''' Serializable data object for one currency record. The public a_ fields hold the values callers
 ''' edit. The private m_ fields hold the values last read from the database and serve as the

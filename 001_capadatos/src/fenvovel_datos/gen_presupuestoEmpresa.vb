@@ -1,6 +1,6 @@
 Imports Microsoft.Practices.EnterpriseLibrary.Data
 Imports Microsoft.Practices.EnterpriseLibrary.Data.Sql
-Namespace capadatos.fenvovel_datos
+Namespace capadatos.samm_datos
 <Serializable()>
 Public Class gen_presupuestoEmpresa
 

@@ -5,7 +5,7 @@ Imports System.Web
 Imports System.Web.HttpContext
 Imports System.Data
 Imports Microsoft.Practices.EnterpriseLibrary.Data
-Namespace capadatos.fenvovel_datos
+Namespace capadatos.samm_datos
 
 
     <Serializable()> _

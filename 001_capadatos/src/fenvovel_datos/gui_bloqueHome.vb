@@ -2,7 +2,7 @@ Imports Microsoft.Practices.EnterpriseLibrary.Data
 Imports capadatos.conexion
 Imports capadatos.utilitarios
 
-Namespace capadatos.fenvovel_datos
+Namespace capadatos.samm_datos
   ''' <summary>
   ''' Data access for one home-screen block. The public a_ fields hold the values being edited. The
   ''' private m_ fields hold the values as last loaded by id, and f_strActualizar compares the two

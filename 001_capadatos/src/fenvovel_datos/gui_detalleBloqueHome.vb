@@ -4,7 +4,7 @@ Imports System.Data
 Imports System.Data.SqlClient
 Imports System.Data.Common
 
-Namespace capadatos.fenvovel_datos
+Namespace capadatos.samm_datos
     ''' <summary>
     ''' Data-layer record for a home-page block detail. The public a_ fields hold editable values
     ''' and the private m_ fields hold the values as last loaded. f_strActualizar compares the two

@@ -1,7 +1,7 @@
 Imports Microsoft.Practices.EnterpriseLibrary.Data
 Imports System.Data.Common
 Imports System.Data.SqlClient
-Namespace capadatos.fenvovel_datos
+Namespace capadatos.samm_datos
     ''' <summary>
     ''' Data-access object for one default-text record. The public a_ fields are the editable
     ''' values. The private m_ fields keep the values as loaded, and f_strActualizar compares the

@@ -1,7 +1,7 @@
 Imports System.Data.SqlClient
 Imports Microsoft.Practices.EnterpriseLibrary.Data
 
-Namespace capadatos.fenvovel_datos
+Namespace capadatos.samm_datos
 <Serializable()> _
 Public Class gui_tipoFuncionalidad
     Public a_int_id As Integer = Nothing

@@ -1,7 +1,7 @@
 Imports System.Data.Common
 Imports Microsoft.Practices.EnterpriseLibrary.Data
 
-Namespace capadatos.fenvovel_datos
+Namespace capadatos.samm_datos
 ''' <summary>
 ''' Each field exists twice. The public a_ field is the working value callers edit, and the private
 ''' m_ field keeps the value as last read from the database. f_strActualizar compares the two to

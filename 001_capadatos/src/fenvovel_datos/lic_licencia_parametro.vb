@@ -2,7 +2,7 @@ Imports System.Data.SqlClient
 Imports System.Data.Common
 Imports Microsoft.Practices.EnterpriseLibrary.Data
 Imports Microsoft.Practices.EnterpriseLibrary.Data.Sql
-Namespace capadatos.fenvovel_datos
+Namespace capadatos.samm_datos
     ''' <summary>
     ''' Each column has a public a_ field holding the value to write and a private m_ copy of the
     ''' value last loaded, which f_strActualizar compares against. Write methods return an empty

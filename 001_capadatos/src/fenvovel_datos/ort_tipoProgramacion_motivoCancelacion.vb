@@ -5,7 +5,7 @@ Imports System.Data.Common
 Imports Microsoft.Practices.EnterpriseLibrary.Data
 Imports capadatos.fenvovel_datos
 
-Namespace capadatos.fenvovel_datos
+Namespace capadatos.samm_datos
 ''' <summary>
 ''' Link between a scheduling type and a cancellation reason. The a_ fields hold the editable
 ''' values. The m_ fields keep the values as loaded, and f_strActualizar compares the two so it

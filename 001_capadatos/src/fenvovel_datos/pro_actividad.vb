@@ -1,7 +1,7 @@
 Imports Microsoft.Practices.EnterpriseLibrary.Data
 Imports System.Data.Common
 
-Namespace capadatos.fenvovel_datos
+Namespace capadatos.samm_datos
 ''' <summary>
 ''' Each table column has a public a_ field that callers edit and a private m_ copy holding the
 ''' value as loaded. Writes compare the two. The class is marked serializable, but the database

@@ -4,7 +4,7 @@ Imports Microsoft.Practices.EnterpriseLibrary.Common
 Imports Microsoft.Practices.EnterpriseLibrary.Data
 Imports Microsoft.Practices.EnterpriseLibrary.Data.Sql
 
-Namespace capadatos.fenvovel_datos
+Namespace capadatos.samm_datos
     <Serializable()> Public Class pro_actividad_calidad
 
         ''' <summary>

@@ -6,7 +6,7 @@ Imports System.Web.HttpContext
 Imports Microsoft.VisualBasic.FileIO.FileSystem
 
 
-Namespace capadatos.fenvovel_datos
+Namespace capadatos.samm_datos
   <Serializable()> _
   Public Class pro_actividad_factorexito
     '@Clase bases

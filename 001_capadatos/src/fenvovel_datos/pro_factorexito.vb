@@ -1,7 +1,7 @@
 Imports System.Data.Common
 Imports Microsoft.Practices.EnterpriseLibrary.Data
 
-Namespace capadatos.fenvovel_datos
+Namespace capadatos.samm_datos
 <Serializable()> _
 Public Class pro_factorexito
 #Region "attributes"

@@ -1,7 +1,7 @@
 Imports System.Data.SqlTypes
 Imports System.Data.Common
 
-Namespace capadatos.fenvovel_datos
+Namespace capadatos.samm_datos
 <Serializable()>
 Public Class pro_horarioProyecto
 

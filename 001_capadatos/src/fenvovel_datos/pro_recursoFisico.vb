@@ -6,7 +6,7 @@ Imports System.Data.Common
 Imports System.Data.SqlClient
 
 
-Namespace capadatos.fenvovel_datos
+Namespace capadatos.samm_datos
   <Serializable()>
 Public Class pro_recursoFisico
 #Region "Atributos"

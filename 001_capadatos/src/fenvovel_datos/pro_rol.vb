@@ -1,7 +1,7 @@
 Imports System.Data.Common
 Imports Microsoft.Practices.EnterpriseLibrary.Data
 #Region "pro_rol"
-Namespace capadatos.fenvovel_datos
+Namespace capadatos.samm_datos
 ''' <summary>
 ''' m_db is not serialized, so after deserialization it is Nothing; only f_strInsertar recreates it.
 ''' </summary>

@@ -2,7 +2,7 @@ Imports capadatos.conexion
 Imports Microsoft.Practices.EnterpriseLibrary.Data
 Imports System.Data.Common
 
-Namespace capadatos.fenvovel_datos
+Namespace capadatos.samm_datos
 ''' <summary>
 ''' Each public a_ field is the editable value. The matching private m_ field holds the value as it
 ''' was read from the database, and f_strActualizar compares the two to build its command.

@@ -1,7 +1,7 @@
 Imports Microsoft.Practices.EnterpriseLibrary.Data
 Imports System.Data.Common
 Imports System.Data.SqlClient
-Namespace capadatos.fenvovel_datos
+Namespace capadatos.samm_datos
 ''' <summary>
 ''' Data access for one report category. The public a_ fields hold the values callers edit. The
 ''' private m_ fields hold the values as loaded, so an update can send only the fields that changed.

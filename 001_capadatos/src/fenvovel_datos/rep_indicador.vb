@@ -1,5 +1,5 @@
 Imports Microsoft.Practices.EnterpriseLibrary.Data
-Namespace capadatos.fenvovel_datos
+Namespace capadatos.samm_datos
 ''' <summary>
 ''' Data access for one report indicator. Each editable column has a public a_ field that callers
 ''' change and a private m_ copy that holds the loaded value; the update sends only the columns

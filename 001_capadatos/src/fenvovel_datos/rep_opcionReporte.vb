@@ -4,7 +4,7 @@ Imports Microsoft.Practices.EnterpriseLibrary.Data
 Imports System.Data.SqlClient
 Imports System.Web
 
-Namespace capadatos.fenvovel_datos
+Namespace capadatos.samm_datos
 ''' <summary>
 ''' Serializable so instances can be stored, for example in session state. The database handle is
 ''' excluded and has to be recreated after deserialization.

@@ -1,7 +1,7 @@
 Imports System.Data.Common
 Imports System.Data.SqlClient
 
-Namespace capadatos.fenvovel_datos
+Namespace capadatos.samm_datos
 
     ''' <summary>
     ''' Public a_ fields hold the editable values. The private m_ fields keep the values as loaded,

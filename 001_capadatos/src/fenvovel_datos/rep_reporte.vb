@@ -2,7 +2,7 @@ Imports System.Data.SqlClient
 Imports Microsoft.Practices.EnterpriseLibrary.Data
 Imports capadatos
 
-Namespace capadatos.fenvovel_datos
+Namespace capadatos.samm_datos
 
 
     ''' <summary>

@@ -4,7 +4,7 @@ Imports Microsoft.Practices.EnterpriseLibrary.Common
 Imports System.Data.Odbc
 Imports System.Data.Sql
 
-Namespace capadatos.fenvovel_datos
+Namespace capadatos.samm_datos
   ''' <summary>
   ''' Data access for one seg_perfil row. Public a_ fields hold the editable values, and the private
   ''' m_ fields keep the values as loaded so updates send only what changed. Every database call

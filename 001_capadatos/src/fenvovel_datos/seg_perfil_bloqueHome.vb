@@ -1,6 +1,6 @@
 Imports Microsoft.Practices.EnterpriseLibrary.Data
 
-Namespace capadatos.fenvovel_datos
+Namespace capadatos.samm_datos
 ''' <summary>
 ''' Serializable link between one profile and one home-page block. The public a_ fields hold the
 ''' values being edited. The private m_ fields hold the values as loaded, and f_strActualizar

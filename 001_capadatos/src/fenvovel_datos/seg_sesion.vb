@@ -4,7 +4,7 @@ Imports Microsoft.Practices.EnterpriseLibrary.Data.Sql
 Imports System.Data.SqlClient
 Imports System.Data.Common
 
-Namespace capadatos.fenvovel_datos
+Namespace capadatos.samm_datos
 
     ''' <summary>
     ''' Data access for one seg_sesion record. The a_ fields hold the current values. The m_ fields

@@ -3,7 +3,7 @@ Imports System.Data.Common
 Imports Microsoft.Practices.EnterpriseLibrary.Data
 Imports System.Data.SqlClient
 
-Namespace capadatos.fenvovel_datos
+Namespace capadatos.samm_datos
 ''' <summary>
 ''' Data-layer record for one user. Public a_ fields hold the editable values, and private m_ fields
 ''' hold the values as loaded, which f_strActualizar compares against. The database handle is kept

@@ -3,7 +3,7 @@ Imports System.Data.SqlClient
 Imports System.Data
 Imports System.Data.Common
 
-Namespace capadatos.fenvovel_datos
+Namespace capadatos.samm_datos
 
     ''' <summary>
     ''' Serializable data object for one field mapping. The public a_ fields are the values callers

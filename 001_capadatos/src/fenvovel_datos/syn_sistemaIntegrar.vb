@@ -2,7 +2,7 @@ Imports Microsoft.Practices.EnterpriseLibrary.Data
 Imports System.Data.Common
 Imports System.Data.SqlClient
 
-Namespace capadatos.fenvovel_datos
+Namespace capadatos.samm_datos
 
 
     ''' <summary>

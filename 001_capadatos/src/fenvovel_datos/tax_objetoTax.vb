@@ -1,6 +1,6 @@
 Imports Microsoft.Practices.EnterpriseLibrary.Data
 
-Namespace capadatos.fenvovel_datos
+Namespace capadatos.samm_datos
     ''' <summary> Clase Objeto tax_objetoTax </summary>    
     <Serializable()> _
     Public Class tax_objetoTax

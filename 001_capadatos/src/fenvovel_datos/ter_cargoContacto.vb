@@ -5,7 +5,7 @@ Imports Microsoft.Practices.EnterpriseLibrary.Common
 Imports Microsoft.Practices.EnterpriseLibrary.Data
 Imports Microsoft.Practices.EnterpriseLibrary.Data.Sql
 
-Namespace capadatos.fenvovel_datos
+Namespace capadatos.samm_datos
 ''' <summary>
 ''' Holds two copies of each field. Callers edit the public a_ fields, while the private m_ fields
 ''' keep the values read at load so f_strActualizar can detect changes.

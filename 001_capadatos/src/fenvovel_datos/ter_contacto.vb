@@ -1,5 +1,5 @@
 Imports System.Data.Common
-Namespace capadatos.fenvovel_datos
+Namespace capadatos.samm_datos
 	''' <summary>
 	''' Serializable so instances can be stored or passed between layers. The database object is
 	''' excluded and must be rebuilt after deserialization.

@@ -8,7 +8,7 @@ Imports Microsoft.Practices.EnterpriseLibrary.Data.Sql
 Imports Microsoft.Practices.EnterpriseLibrary.Common
 
 
-Namespace capadatos.fenvovel_datos
+Namespace capadatos.samm_datos
     ''' <summary>
     ''' Keeps one contact–branch link. The public a_ fields are the values callers edit. The private
     ''' m_ fields keep the values as loaded, so updates can tell which columns changed.

@@ -1,4 +1,4 @@
-Namespace capadatos.fenvovel_datos
+Namespace capadatos.samm_datos
 <Serializable()> _
 Public Class ter_sector
 

@@ -3,7 +3,7 @@ Imports System.Data.SqlClient
 Imports System.Data.Common
 
 
-Namespace capadatos.fenvovel_datos
+Namespace capadatos.samm_datos
 
 <Serializable()> _
 Public Class ter_sucursal_listaprecio

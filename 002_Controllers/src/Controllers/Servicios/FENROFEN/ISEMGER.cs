@@ -9,6 +9,9 @@ namespace Controllers.Servicios.FENROFEN
     {
         #region METODOS PUBLICOS
 
+        /// <summary>
+        /// Takes no arguments, so callers cannot choose which OTs get generated.
+        /// </summary>
         string f_str_generarOTsMensuales();
 
         #endregion

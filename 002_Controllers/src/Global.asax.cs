@@ -1,0 +1,23 @@
+using System.Web;
+using System.Web.Http;
+using SAMMAPI.App_Start;
+
+namespace SAMMAPI
+{
+    /// <summary>
+    /// Aplicacion web del API: registra la configuracion de Web API al iniciar.
+    /// </summary>
+    public class Global : HttpApplication
+    {
+        /// <summary>Encabezado de autorizacion ("esquema token") de la ultima peticion autenticada.</summary>
+        public static string g_str_token = "";
+
+        /// <summary>Id de la ultima peticion registrada por los servicios de Click.</summary>
+        public static int g_int_idPeticion = 0;
+
+        protected void Application_Start()
+        {
+            GlobalConfiguration.Configure(WebApiConfig.Register);
+        }
+    }
+}

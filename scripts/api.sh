@@ -1,0 +1,41 @@
+#!/bin/bash
+# Builds and starts the API under Mono's ASP.NET host (xsp4) on 127.0.0.1:$SAMM_PORT, with the
+# database (scripts/db.sh) behind it; "stop" stops both.
+#   bash scripts/api.sh start|stop
+set -e
+top=$(cd "$(dirname "$0")/.." && pwd)
+run=${SAMM_RUN:-/tmp/samm-run}
+port=${SAMM_PORT:-18080}
+site=$top/002_Controllers/src
+mkdir -p "$run"
+
+stop_api() {
+  if [ -f "$run/api.pid" ]; then
+    kill "$(cat "$run/api.pid")" 2>/dev/null || true
+    rm -f "$run/api.pid"
+  fi
+}
+
+case "${1:-start}" in
+  start)
+    stop_api
+    dotnet build "$site/SAMMAPI.csproj" -nologo -v q -clp:ErrorsOnly
+    bash "$top/scripts/db.sh" start
+    [ -f "$run/xsp4fix/xsp4.exe" ] || bash "$top/stubs/xsp4fix/build.sh" "$run/xsp4fix" >/dev/null
+    mkdir -p "$run/sitio"
+    cd "$site"
+    MONO_PATH="$run/xsp4fix" MONO_IOMAP=all nohup mono "$run/xsp4fix/xsp4.exe" --nonstop \
+      --address 127.0.0.1 --port "$port" --root "$site" >"$run/api.log" 2>&1 </dev/null &
+    echo $! >"$run/api.pid"
+    for _ in $(seq 1 300); do
+      kill -0 "$(cat "$run/api.pid")" 2>/dev/null || { cat "$run/api.log"; exit 1; }
+      curl -s -o /dev/null "http://127.0.0.1:$port/" && { echo "API on http://127.0.0.1:$port/ (log $run/api.log)"; exit 0; }
+      sleep 0.1
+    done
+    echo "the API did not answer"; exit 1
+    ;;
+  stop)
+    stop_api
+    bash "$top/scripts/db.sh" stop
+    ;;
+esac
