@@ -12,6 +12,7 @@ namespace Controllers.Miscelanea
         string m_str_eid { get; set; }
         string m_str_uid { get; set; }
         JObject f_job_armarRespuesta(string p_str_codigo, string p_str_descripcion, int p_int_id);
+        JObject f_job_armarRespuesta(string respuesta, string mensaje);
         JObject f_job_dataRowToJObject(DataRow p_dtr_registro);
         string GetUserIP();
         string f_str_obtenerVersionSammapi();

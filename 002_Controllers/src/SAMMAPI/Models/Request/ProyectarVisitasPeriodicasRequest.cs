@@ -1,0 +1,6 @@
+namespace SAMMAPI.Models.Request
+{
+    public class ProyectarVisitasPeriodicasRequest
+    {
+    }
+}
