@@ -239,7 +239,7 @@ namespace Controllers
                 var token = auth.Substring("Bearer ".Length).Trim();
                 var nuevoToken = TokenGenerator.RenovarTokenJwt(token);
                 
-                return Ok(new SAMMAPI.Models.DTO.o<string>(nuevoToken));
+                return Ok(new SAMMAPI.Models.DTO.BaseResponse<string>(nuevoToken));
             }
             catch (Exception)
             {

@@ -5,7 +5,7 @@ using Newtonsoft.Json.Linq;
 namespace samcore
 {
     /// <summary>Application-wide settings and texts: general parameters, text resources, version.</summary>
-    public static class Aplicacion
+    public static partial class Aplicacion
     {
         /// <summary>Value of the general parameter (gen_config) of a module; "" when it is not set.</summary>
         public static string f_str_parametroGeneral(string p_str_config, string p_str_modulo, string p_str_eid)

@@ -45,7 +45,7 @@ namespace Controllers.Inventario
                     DataTable l_dtt_registro_existe = a_consultaBD.f_dtt_datosXtabla("cat_catalogo", "codigoInventario = '"
                                                                         + l_job_repuestoConsultado.SelectToken("codigoInventario").ToString().Replace("'", "''")
                                                     + "'", "id", m_str_eid);
-                    cat_catalogo_repuesto l_obj_grid_detalle = new cat_catalogo_repuesto();
+                    cat_catalogo_repuesto l_obj_grid_detalle = new cat_catalogo_repuesto(m_int_idUsuario);
                     if (l_dtt_registro_existe.Rows.Count == 0)
                     {
                         l_str_retorno = l_catalogo.f_str_agregarRepuesto(l_job_repuestoConsultado, ref l_obj_grid_detalle);
@@ -86,7 +86,7 @@ namespace Controllers.Inventario
                 {
                     samcore.ICatalogo l_catalogo = FabricaCatalogo.f_obj_crearcata(m_int_idUsuario, m_str_eid, m_str_uid);
 
-                    cat_catalogo_repuesto l_obj_grid_detalle = new cat_catalogo_repuesto();
+                    cat_catalogo_repuesto l_obj_grid_detalle = new cat_catalogo_repuesto(m_int_idUsuario);
                     l_str_retorno = l_catalogo.f_str_actualizarRepuesto(l_job_repuestoConsultado, ref l_obj_grid_detalle);
 
                     if (l_str_retorno == "")
@@ -126,7 +126,7 @@ namespace Controllers.Inventario
                     DataTable l_dtt_registro_existe = a_consultaBD.f_dtt_datosXtabla("cat_catalogo", "codigoInventario = '"
                                                                         + l_job_equipoConsultado.SelectToken("codigoInventario").ToString().Replace("'", "''")
                                                     + "'", "id", m_str_eid);
-                    cat_catalogo_equipo l_obj_grid_detalle = new cat_catalogo_equipo();
+                    cat_catalogo_equipo l_obj_grid_detalle = new cat_catalogo_equipo(m_int_idUsuario);
                     if (l_dtt_registro_existe.Rows.Count == 0)
                     {
                         l_str_retorno = l_catalogo.f_str_agregarEquipo(l_job_equipoConsultado, ref l_obj_grid_detalle);
@@ -168,7 +168,7 @@ namespace Controllers.Inventario
                 {
                     samcore.ICatalogo l_catalogo = FabricaCatalogo.f_obj_crearcata(m_int_idUsuario, m_str_eid, m_str_uid);
 
-                    cat_catalogo_equipo l_obj_grid_detalle = new cat_catalogo_equipo();
+                    cat_catalogo_equipo l_obj_grid_detalle = new cat_catalogo_equipo(m_int_idUsuario);
                     l_str_retorno = l_catalogo.f_str_actualizarEquipo(l_job_equipoConsultado, ref l_obj_grid_detalle);
 
                     if (l_str_retorno == "")
@@ -207,7 +207,7 @@ namespace Controllers.Inventario
                     DataTable l_dtt_registro_existe = a_consultaBD.f_dtt_datosXtabla("cat_catalogo", "codigoInventario = '"
                                                                         + l_job_actividadConsultado.SelectToken("codigoInventario").ToString().Replace("'", "''")
                                                     + "'", "id", m_str_eid);
-                    cat_catalogo_actividad l_obj_grid_detalle = new cat_catalogo_actividad();
+                    cat_catalogo_actividad l_obj_grid_detalle = new cat_catalogo_actividad(m_int_idUsuario);
                     if (l_dtt_registro_existe.Rows.Count == 0)
                     {
                         l_str_retorno = l_catalogo.f_str_agregarActividad(l_job_actividadConsultado, ref l_obj_grid_detalle);
@@ -249,7 +249,7 @@ namespace Controllers.Inventario
                 {
                     samcore.ICatalogo l_catalogo = FabricaCatalogo.f_obj_crearcata(m_int_idUsuario, m_str_eid, m_str_uid);
 
-                    cat_catalogo_actividad l_obj_grid_detalle = new cat_catalogo_actividad();
+                    cat_catalogo_actividad l_obj_grid_detalle = new cat_catalogo_actividad(m_int_idUsuario);
                     l_str_retorno = l_catalogo.f_str_actualizarActividad(l_job_actividadConsultado, ref l_obj_grid_detalle);
 
                     if (l_str_retorno == "")
@@ -287,7 +287,7 @@ namespace Controllers.Inventario
                     DataTable l_dtt_registro_existe = a_consultaBD.f_dtt_datosXtabla("cat_catalogo", "codigoInventario = '"
                                                                         + l_job_temparioConsultado.SelectToken("codigoInventario").ToString().Replace("'", "''")
                                                     + "'", "id", m_str_eid);
-                    cat_catalogo_tempario l_obj_grid_detalle = new cat_catalogo_tempario();
+                    cat_catalogo_tempario l_obj_grid_detalle = new cat_catalogo_tempario(m_int_idUsuario);
                     if (l_dtt_registro_existe.Rows.Count == 0)
                     {
                         l_str_retorno = l_catalogo.f_str_agregarTempario(l_job_temparioConsultado, ref l_obj_grid_detalle);
@@ -329,7 +329,7 @@ namespace Controllers.Inventario
                 {
                     samcore.ICatalogo l_catalogo = FabricaCatalogo.f_obj_crearcata(m_int_idUsuario, m_str_eid, m_str_uid);
 
-                    cat_catalogo_tempario l_obj_grid_detalle = new cat_catalogo_tempario();
+                    cat_catalogo_tempario l_obj_grid_detalle = new cat_catalogo_tempario(m_int_idUsuario);
                     l_str_retorno = l_catalogo.f_str_actualizarTempario(l_job_temparioConsultado, ref l_obj_grid_detalle);
 
                     if (l_str_retorno == "")
@@ -447,7 +447,7 @@ namespace Controllers.Inventario
                     DataTable l_dtt_registro_existe = a_consultaBD.f_dtt_datosXtabla("cat_catalogo", "codigoInventario = '"
                                                                         + l_job_otroConsultado.SelectToken("codigoInventario").ToString().Replace("'", "''")
                                                     + "'", "id", m_str_eid);
-                    cat_catalogo_otro l_obj_grid_detalle = new cat_catalogo_otro();
+                    cat_catalogo_otro l_obj_grid_detalle = new cat_catalogo_otro(m_int_idUsuario);
                     if (l_dtt_registro_existe.Rows.Count == 0)
                     {
                         l_str_retorno = l_catalogo.f_str_agregarOtro(l_job_otroConsultado, ref l_obj_grid_detalle);
@@ -489,7 +489,7 @@ namespace Controllers.Inventario
                 {
                     samcore.ICatalogo l_catalogo = FabricaCatalogo.f_obj_crearcata(m_int_idUsuario, m_str_eid, m_str_uid);
 
-                    cat_catalogo_otro l_obj_grid_detalle = new cat_catalogo_otro();
+                    cat_catalogo_otro l_obj_grid_detalle = new cat_catalogo_otro(m_int_idUsuario);
                     l_str_retorno = l_catalogo.f_str_actualizarOtro(l_job_otroConsultado, ref l_obj_grid_detalle);
 
                     if (l_str_retorno == "")
@@ -527,7 +527,7 @@ namespace Controllers.Inventario
 
                 samcore.IBodega l_bodega = FabricaBodega.f_obj_obtenerBodega(m_int_idUsuario, m_str_eid, m_str_uid);
 
-                cat_catalogo_bodega l_obj_cat_catalogo_bodega = new cat_catalogo_bodega();
+                cat_catalogo_bodega l_obj_cat_catalogo_bodega = new cat_catalogo_bodega(m_int_idUsuario);
                 l_str_retorno = l_bodega.f_str_agregarInventario(l_job_bodegaConsultada, ref l_obj_cat_catalogo_bodega);
 
                 if (l_str_retorno == "")

@@ -4,7 +4,6 @@ namespace Controllers.Maestros
     using System.Data;
     using SAMMAPI.Models.Response;
     using Controllers.Miscelanea;
-    using SAMMAPI.Permisos;
     using System.Web.Http;
     using Controllers.Seguridad;
     using System.Web;
@@ -14,7 +13,7 @@ namespace Controllers.Maestros
     using samm_logica;
     using System.IdentityModel.Tokens.Jwt;
     using samcore;
-    using static capadatos.samm_datos;
+    using capadatos.samm_datos;
 
     public class ter: Iter
     {

@@ -83,7 +83,7 @@ namespace Controllers.Mantenimiento
                 int int_id = (int)id;
                 try
                 {
-                    var visitafija = new cnt_visitaFija(int_id: int_id, int_idUsuario: m_int_idUsuario);
+                    var visitafija = new cnt_visitaFija(p_id: int_id, p_int_idUsuarioModifico: m_int_idUsuario);
 
                     // A visit that already has a work order is not recreated; its existing order
                     // is returned with an "info|" prefix instead of "ok|".
@@ -136,8 +136,8 @@ namespace Controllers.Mantenimiento
                         {
                             // Used only to name the contract in the error; Rows[0] assumes the
                             // contract equipment row exists.
-                            var dtt_contratoEquipo = cnt_contratoEquipo.f_dttcnt_contratoEquipos("id = " + visitafija.a_int_id_contratoEquipo, ordenxcxp: "",
-                                tsql_campos: "top 1 cnt_contrato_contrato", m_str_eid);
+                            var dtt_contratoEquipo = cnt_contratoEquipo.f_dttcnt_contratoEquipos("id = " + visitafija.a_int_id_contratoEquipo, p_str_orden: "",
+                                p_str_campos: "top 1 cnt_contrato_contrato", m_str_eid);
                             throw new ApplicationException(string.Format("error|No es valido crear la OT para el contrato {0}: id_visita = ",
                                                                dtt_contratoEquipo.Rows[0]["cnt_contrato_contrato"]) +
                                                            visitafija.a_int_id);
@@ -145,8 +145,8 @@ namespace Controllers.Mantenimiento
                     }
                     else
                     {
-                        var doc_ot = new doc_documento(int_id: visitafija.a_int_id_documento_ot,
-                            int_idUsuario: m_int_idUsuario);
+                        var doc_ot = new doc_documento(p_id: visitafija.a_int_id_documento_ot,
+                            p_int_idUsuarioModifico: m_int_idUsuario);
                         jar_respuestas.Add(a_miscelanea.f_job_armarRespuesta(
                             doc_ot.a_str_prefijo + " - " + doc_ot.a_int_documento_numero,
                             "info|" + visitafija.a_int_id, doc_ot.a_int_id));
@@ -237,8 +237,8 @@ namespace Controllers.Mantenimiento
             }
             else
             {
-                var dtt_contratoEquipo = cnt_contratoEquipo.f_dttcnt_contratoEquipos("id = " + p_obj_visitaFija.a_int_id_contratoEquipo, ordenxcxp: "",
-                    tsql_campos: "top 1 cnt_contrato_contrato", m_str_eid);
+                var dtt_contratoEquipo = cnt_contratoEquipo.f_dttcnt_contratoEquipos("id = " + p_obj_visitaFija.a_int_id_contratoEquipo, p_str_orden: "",
+                    p_str_campos: "top 1 cnt_contrato_contrato", m_str_eid);
                 throw new ApplicationException(string.Format("error|No es valido crear la OT para el contrato {0}: id_visita = ",
                                    dtt_contratoEquipo.Rows[0]["cnt_contrato_contrato"]) +
                                p_obj_visitaFija.a_int_id);
@@ -308,9 +308,9 @@ namespace Controllers.Mantenimiento
                     // An order shared by several visits appears once per visit in this list.
                     var ots = view.ToTable().Select().Select(row => row["id_ot"].ToString()).ToArray();
                     cnt_visitaFija.f_str_agruparOtsXSol(
-                        int_id_ots: obj_sol.a_int_id,
-                        str_ids_ots: string.Join(", ", ots) ?? "",
-                        int_idUsuario: m_int_idUsuario);
+                        p_int_idSol: obj_sol.a_int_id,
+                        p_str_ots: string.Join(", ", ots) ?? "",
+                        p_int_idUsuario: m_int_idUsuario);
                 }
             }
 
@@ -323,7 +323,7 @@ namespace Controllers.Mantenimiento
             string respuestaDetalles = "";
             // When the stored-procedure flag is "1", contract items are not inserted from visits;
             // each order is planned by s_planearOT instead.
-            var habilitarProcesoAutomatico = Aplicacion.f_str_parametroGeneral("planearOTpreventivaConSP", "cnt", m_str_eid) == "1";
+            var habilitarProcesoAutomatico = samcore.Aplicacion.f_str_parametroGeneral("planearOTpreventivaConSP", "cnt", m_str_eid) == "1";
 
             if (!habilitarProcesoAutomatico)
             {
@@ -391,7 +391,7 @@ namespace Controllers.Mantenimiento
                         : jobj_contrato.SelectToken(campo).ToString();
 
                     capadatos.samm_datos.cnt_contrato obj_contrato = null;
-                    IContrato contrato = FabricaContrato.f_obj_obtenerContrato(m_int_idUsuario, m_str_eid, m_str_uid);
+                    samcore.IContrato contrato = FabricaContrato.f_obj_obtenerContrato(m_int_idUsuario, m_str_eid, m_str_uid);
 
                     // Single quotes are doubled because the value is embedded in a SQL literal.
                     var dtt_contrato_id = a_consultaBD.f_dtt_datosXtabla("cnt_contrato",

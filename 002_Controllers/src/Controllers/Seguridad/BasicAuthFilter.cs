@@ -60,7 +60,7 @@ namespace Controllers.Seguridad {
                 if (usuario.Rows.Count == 0)
                     return false;
 
-                samcore.IUsuario l_obj_usuario = samcore.FabricaUsuario.f_obtenerUsuario();
+                samcore.IUsuarioCore l_obj_usuario = samcore.FabricaUsuario.f_obtenerUsuario();
                 samcore.est_VariablesAutenticacion l_est_modelo = l_obj_usuario.f_est_validarUsuario(basicAuthenticationIdentity.Name, basicAuthenticationIdentity.Password, l_str_eid, usuario.Rows[0]["clave"].ToString());
 
                 if (l_est_modelo.bln_autenticado)
@@ -93,7 +93,7 @@ namespace Controllers.Seguridad {
                 return;
             }
 
-            ILogin request = new LoginRequest()
+            var request = new Models.LoginRequest()
             {
                 Username = dtt_usuario.Rows[0]["usuario"].ToString(),
                 Password = string.Empty

@@ -7,10 +7,8 @@ using System.Data;
 using capadatos.samm_datos;
 using System.Configuration;
 using SAMMAPI.Models;
-using samcore.Servicios;
 using AngleSharp.Dom;
 using System.Net.Http;
-using SAMMAPI.ModelosCFDI;
 using System.Web;
 namespace Controllers.Seguridad {
     public class Usuario : IUsuario {
@@ -42,11 +40,11 @@ namespace Controllers.Seguridad {
             {
                 var identity = System.Threading.Thread.CurrentPrincipal.Identity;
                 var basicAuthenticationIdentity = identity as BasicAuthenticationIdentity;
-                dtt_usuario = seg_sesion.f_dttseg_sesiones($"sesion='{samcore.MiscelaneaBD.f_str_AsegurarSQL(basicAuthenticationIdentity.Password, false)}'", "", "eid");
+                dtt_usuario = seg_sesion.f_dttseg_sesiones($"sesion='{samcore.MiscelaneaBD.f_str_AsegurarSQL(basicAuthenticationIdentity.Password, false)}'", "", "eid", "");
             }
             else
             {
-                dtt_usuario = seg_usuario.f_dttseg_usuarios($"usuario='{samcore.MiscelaneaBD.f_str_AsegurarSQL(str_valor, false)}'", "", "eid");
+                dtt_usuario = seg_usuario.f_dttseg_usuarios($"usuario='{samcore.MiscelaneaBD.f_str_AsegurarSQL(str_valor, false)}'", "", "eid", "");
             }
 
             if (dtt_usuario.Rows.Count == 0)
@@ -69,10 +67,10 @@ namespace Controllers.Seguridad {
             if (str_valor.StartsWith("token@")) {
                 var l_identity = System.Threading.Thread.CurrentPrincipal.Identity;
                 var basicAuthenticationIdentity = l_identity as BasicAuthenticationIdentity;
-                dtt_usuario = seg_sesion.f_dttseg_sesiones($"sesion='{samcore.MiscelaneaBD.f_str_AsegurarSQL(basicAuthenticationIdentity.Password, false)}'", "", "id_usuario_creo id");
+                dtt_usuario = seg_sesion.f_dttseg_sesiones($"sesion='{samcore.MiscelaneaBD.f_str_AsegurarSQL(basicAuthenticationIdentity.Password, false)}'", "", "id_usuario_creo id", "");
             }
             else {
-                dtt_usuario = seg_usuario.f_dttseg_usuarios($"usuario='{samcore.MiscelaneaBD.f_str_AsegurarSQL(str_valor, false)}'", "", "id");
+                dtt_usuario = seg_usuario.f_dttseg_usuarios($"usuario='{samcore.MiscelaneaBD.f_str_AsegurarSQL(str_valor, false)}'", "", "id", "");
             }
 
             if (dtt_usuario.Rows.Count == 0)
@@ -96,7 +94,7 @@ namespace Controllers.Seguridad {
             var _loc_obet = JObject.Parse(p_str_request);
             JArray _loc_arrayAuxiliar = new JArray();
             JArray _loc_datos = JArray.Parse(_loc_obet.SelectToken("seg_usuario").ToString());
-            samcore.IUsuario usuario = FabricaUsuario.f_obtenerUsuario(m_int_idUsuario, m_str_eid, m_str_uid);
+            samcore.IUsuarioCore usuario = FabricaUsuario.f_obtenerUsuario(m_int_idUsuario, m_str_eid, m_str_uid);
             seg_usuario l_seg_usuario = default;
             for (int i = 0; i < _loc_datos.Count; i++)
             {
@@ -122,7 +120,7 @@ namespace Controllers.Seguridad {
             var _loc_obet = JObject.Parse(p_str_request);
             JArray _loc_arrayAuxiliar = new JArray();
             JArray _loc_datos = JArray.Parse(_loc_obet.SelectToken("seg_usuario").ToString());
-            samcore.IUsuario usuario = FabricaUsuario.f_obtenerUsuario(m_int_idUsuario, m_str_eid, m_str_uid);
+            samcore.IUsuarioCore usuario = FabricaUsuario.f_obtenerUsuario(m_int_idUsuario, m_str_eid, m_str_uid);
             seg_usuario l_seg_usuario = default;
             for (int i = 0; i < _loc_datos.Count; i++)
             {
@@ -142,7 +140,7 @@ namespace Controllers.Seguridad {
 
         public JObject f_job_cambiarClave(CambiarClaveRequest request)
         {
-            samcore.IUsuario usuario = FabricaUsuario.f_obtenerUsuario(m_int_idUsuario, m_str_eid, m_str_uid);
+            samcore.IUsuarioCore usuario = FabricaUsuario.f_obtenerUsuario(m_int_idUsuario, m_str_eid, m_str_uid);
 
             string letrero = usuario.f_str_cambiarClave(m_int_idUsuario, request.ClaveAntigua, request.ClaveNueva, request.ClaveNuevaConfirmacion, false);
             if (!letrero.StartsWith(respuesta.positivo.ToString()))
@@ -159,7 +157,7 @@ namespace Controllers.Seguridad {
         {
             string str_rol = "";
 
-            samcore.IUsuario l_usuario = samcore.FabricaUsuario.f_obtenerUsuario(m_int_idUsuario, m_str_eid, m_str_uid);
+            samcore.IUsuarioCore l_usuario = samcore.FabricaUsuario.f_obtenerUsuario(m_int_idUsuario, m_str_eid, m_str_uid);
             int int_clienteAutenticado = l_usuario.f_int_terceroClienteAutenticado(m_int_idUsuario, m_str_eid);
 
             str_rol = int_clienteAutenticado > 0 ? "cliente" : "";
@@ -182,7 +180,7 @@ namespace Controllers.Seguridad {
                 throw new ArgumentException("error|Especificación erronea de app en el token");
             }
 
-            samcore.IUsuario l_usuario = samcore.FabricaUsuario.f_obtenerUsuario(m_int_idUsuario, m_str_eid, m_str_uid);
+            samcore.IUsuarioCore l_usuario = samcore.FabricaUsuario.f_obtenerUsuario(m_int_idUsuario, m_str_eid, m_str_uid);
             JArray l_jarArrayAux = l_usuario.f_jar_obtenerPermisosXAplicacion(samcore.Miscelanea.f_enu_textToNombreApp(app));
 
             return new JObject { { "permisos", l_jarArrayAux } };
@@ -196,7 +194,7 @@ namespace Controllers.Seguridad {
                 throw new ArgumentException("error|Especificación erronea de app en el token");
             }
 
-            samcore.IUsuario l_usuario = samcore.FabricaUsuario.f_obtenerUsuario(m_int_idUsuario, m_str_eid, m_str_uid);
+            samcore.IUsuarioCore l_usuario = samcore.FabricaUsuario.f_obtenerUsuario(m_int_idUsuario, m_str_eid, m_str_uid);
             bool bol_tienePermiso = l_usuario.f_bool_tienePermisoXCodigoAplicacion(p_str_codigo, samcore.Miscelanea.f_enu_textToNombreApp(app));
 
             return new JObject { { "tienePermiso", bol_tienePermiso } };

@@ -40,7 +40,7 @@ namespace Controllers.Utilitario
         public UtilBearerController()
         {
             IUsuario l_obj_usuario = new Usuario();
-            a_utilitario = new Utilitario(idUsuario: l_obj_usuario.f_int_obtenerIdUsuario(), eid: l_obj_usuario.f_str_obtenerEid(), uid: l_obj_usuario.f_str_obtenerUid());
+            a_utilitario = new Utilitario(p_int_idUsuario: l_obj_usuario.f_int_obtenerIdUsuario(), p_str_eid: l_obj_usuario.f_str_obtenerEid(), p_str_uid: l_obj_usuario.f_str_obtenerUid());
         }
 
         #endregion
@@ -74,7 +74,7 @@ namespace Controllers.Utilitario
             {
                 // Built from the same caller identity that was used to register the request, so
                 // the log and the upload refer to the same user.
-                IUtilitario l_obj_utilitario = new Utilitario(idUsuario: p_int_idUsuario, eid: l_obj_usuario.f_str_obtenerEid(), uid: l_obj_usuario.f_str_obtenerUid());
+                IUtilitario l_obj_utilitario = new Utilitario(p_int_idUsuario: p_int_idUsuario, p_str_eid: l_obj_usuario.f_str_obtenerEid(), p_str_uid: l_obj_usuario.f_str_obtenerUid());
 
                 // Procesamos solicitud
                 l_str_respuesta = l_obj_utilitario.f_str_subirAdjunto(l_str_contenido);

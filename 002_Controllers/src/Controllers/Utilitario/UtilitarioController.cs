@@ -8,7 +8,6 @@ using Swashbuckle.Swagger.Annotations;
 using samcore;
 using SAMMAPI.Models;
 using SAMMAPI.Models.DTO;
-using SAMMAPI.Models.DTO.SP;
 using SAMMAPI.Models.DTO.Utilitario;
 using SAMMAPI.Models.DTO.Utilitario.Examples;
 using SAMMAPI.Models.Request;

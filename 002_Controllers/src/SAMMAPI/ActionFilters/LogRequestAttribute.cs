@@ -46,6 +46,21 @@ namespace SAMMAPI.ActionFilters
             _utilizacion = FabricaUtilizacionServicios.f_obtenerUtilizacionServicios();
         }
 
+        public LogRequestAttribute(string modulo, string metodo) : this(modulo, metodo, true)
+        {
+        }
+
+        /// <summary>
+        /// The request is logged only when permitirInsertarRequest; the log switch of the action
+        /// may turn it off only when permitirBloquearLog. permitirAuditoriaUsuario requires a
+        /// known user.
+        /// </summary>
+        public LogRequestAttribute(string modulo, string descripcion, bool permitirInsertarRequest, bool permitirBloquearLog, bool permitirAuditoriaUsuario)
+            : this(modulo, descripcion, true, true, true, permitirAuditoriaUsuario)
+        {
+            this._permitirRegistrarLog = permitirInsertarRequest && (!permitirBloquearLog || this._permitirRegistrarLog);
+        }
+
         public override async Task OnActionExecutingAsync(HttpActionContext actionContext, System.Threading.CancellationToken cancellationToken)
         {
             await f_registrarRequest();

@@ -3,7 +3,6 @@ using System.Collections.Generic;
 using System.Data;
 using System.Linq;
 using Controllers.Clientes.Sincronizacion.CiberModels;
-using Controllers.General;
 using Controllers.Mantenimiento;
 using Newtonsoft.Json;
 

@@ -1,6 +1,5 @@
 using System;
 using System.Data;
-using Controllers.General;
 using Newtonsoft.Json.Linq;
 
 namespace Controllers.Clientes.Sincronizacion

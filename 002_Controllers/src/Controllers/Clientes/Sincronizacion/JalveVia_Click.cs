@@ -12,7 +12,7 @@ namespace Controllers.Clientes.Sincronizacion
 {
     public class JalveVia_Click : SistemaIntegrar
     {
-        public JalveVia_Click(samm_datos.syn_sistemaIntegrar p_obj_sistemaIntegrar, int p_int_idUsuario, string p_str_eid, string p_str_uid, string p_str_urlConsumir, int p_int_idObjetoSAMM, samm_datos.syn_puntoIntegracion p_obj_puntoIntegracion) : base(p_obj_sistemaIntegrar, p_int_idUsuario, p_str_eid, p_str_uid, p_str_urlConsumir, p_int_idObjetoSAMM, p_obj_puntoIntegracion) { }
+        public JalveVia_Click(capadatos.samm_datos.syn_sistemaIntegrar p_obj_sistemaIntegrar, int p_int_idUsuario, string p_str_eid, string p_str_uid, string p_str_urlConsumir, int p_int_idObjetoSAMM, capadatos.samm_datos.syn_puntoIntegracion p_obj_puntoIntegracion) : base(p_obj_sistemaIntegrar, p_int_idUsuario, p_str_eid, p_str_uid, p_str_urlConsumir, p_int_idObjetoSAMM, p_obj_puntoIntegracion) { }
         public override void f_enviarInformacion(System.Data.DataSet p_dts_datos)
         {
             // The whole data set becomes one JSON object, sent with gzip and deflate accepted.

@@ -1,11 +1,9 @@
 using System;
 using System.Data;
-using Controllers.General;
 using Newtonsoft.Json;
 using Newtonsoft.Json.Linq;
 using samcore;
 using capadatos;
-using samm_logica.models;
 
 namespace Controllers.Clientes.Sincronizacion
 {

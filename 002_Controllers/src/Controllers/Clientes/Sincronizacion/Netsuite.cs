@@ -1,16 +1,10 @@
 using System;
 using SAMMAPI.Models;
-using SAMMAPI.Controllers.Clientes.Sincronizacion;
 using capadatos.samm_datos;
 using samcore;
 using System.Data;
-using samm_logica.Clases;
-using samcore.Manejadores;
 using Newtonsoft.Json.Linq;
 using Newtonsoft.Json;
-using SAMMAPI.Controllers.Clientes.Netsuite;
-using Microsoft.SharePoint.Client;
-using Microsoft.SharePoint.Client.Utilities;
 using System.Runtime.InteropServices.ComTypes;
 
 namespace Controllers.Clientes.Sincronizacion

@@ -5,7 +5,6 @@ using System.Net.Http.Headers;
 using System.Data;
 using SAMMAPI.Models;
 using Newtonsoft.Json;
-using samm_logica.Clases;
 using System.ServiceModel;
 using System.Web;
 using capadatos.samm_datos;
@@ -14,17 +13,11 @@ using Microsoft.IdentityModel.Tokens;
 using System.IdentityModel.Tokens.Jwt;
 using System.Security.Claims;
 using Google.Apis.Auth.OAuth2;
-using static samm_logica.Comun;
 using samm_logica;
 using samcore;
 using Newtonsoft.Json.Linq;
 using System.Linq;
-using Microsoft.SharePoint.Client;
-using Microsoft.SharePoint.Client.Utilities;
-using static samm_logica.ImplementacionMercariaDevolutiva;
 using samcore;
-using Microsoft.SharePoint.Client;
-using Microsoft.SharePoint.Client.Utilities;
 using Newtonsoft.Json;
 using Newtonsoft.Json.Linq;
 using Microsoft.IdentityModel.Tokens;
@@ -32,12 +25,9 @@ using System.IdentityModel.Tokens.Jwt;
 using System.Linq;
 using System.Security.Claims;
 using Newtonsoft.Json.Linq;
-using Microsoft.SharePoint.Client;
 using System.Globalization;
 using System;
 using Newtonsoft.Json.Linq;
-using Microsoft.SharePoint.Client;
-using Microsoft.SharePoint.Client.Utilities;
 using System.Drawing.Printing;
 
 
@@ -180,7 +170,7 @@ namespace Controllers.Clientes.Sincronizacion
 
             //Inicio el script para actualizar cada registro
             IBodega a_obj_bodega = FabricaBodega.f_obj_obtenerBodega(m_int_idUsuario, m_str_eid, m_str_uid);
-            cat_catalogo_bodega t_cat_catalogo_bodega = new cat_catalogo_bodega();
+            cat_catalogo_bodega t_cat_catalogo_bodega = new cat_catalogo_bodega(m_int_idUsuario);
             foreach (JObject job_inventario in t_jar_data)
             {
                 try
@@ -221,15 +211,15 @@ namespace Controllers.Clientes.Sincronizacion
             //Inicio el script para actualizar cada registro
             Iclientes a_obj_cliente = Fabricacliente.obtenerCliente(m_int_idUsuario, m_str_eid, m_str_uid);
             ConsultaBD t_cons_consultarTercero = new ConsultaBD();
-            ter_tercero t_ter_tercero = new ter_tercero();
+            ter_tercero t_ter_tercero = new ter_tercero(m_int_idUsuario);
             foreach (JObject job_tercero in t_jar_data)
             {
                 try
                 {
                     if (t_cons_consultarTercero.f_dtt_datosXtabla("ter_tercero", $"tercero_nit ='{job_tercero["tercero_nit"]?.ToString().Replace("'", "''")}'", "id", m_str_eid).Rows.Count == 0)
-                        resultado = a_obj_cliente.f_str_agregarTerceros(job_tercero, ref t_ter_tercero);
+                        resultado = a_obj_cliente.f_str_agregarTerceros(job_tercero, out t_ter_tercero);
                     else
-                        resultado = a_obj_cliente.f_str_actualizarTerceros(job_tercero, ref t_ter_tercero);
+                        resultado = a_obj_cliente.f_str_actualizarTerceros(job_tercero, out t_ter_tercero);
 
                     resultadoSincro += resultado + "|" + t_ter_tercero.a_int_id.ToString() + "|" + Environment.NewLine;
 
@@ -381,7 +371,7 @@ namespace Controllers.Clientes.Sincronizacion
             //Inicio el script para actualizar cada registro
             Isucursal a_obj_sucursal = Fabricasucursal.obtenerSucursal(m_int_idUsuario, m_str_eid);
             ConsultaBD t_cons_consultaSucursal = new ConsultaBD();
-            ter_sucursal t_ter_sucursal = new ter_sucursal();
+            ter_sucursal t_ter_sucursal = new ter_sucursal(m_int_idUsuario);
             foreach (JObject job_sucursal in t_jar_data)
             {
                 try
@@ -418,7 +408,7 @@ namespace Controllers.Clientes.Sincronizacion
             if (!string.IsNullOrEmpty(resultadoSincro))
                 return resultadoSincro;
 
-            equ_equipo t_equ_equipo = new equ_equipo();
+            equ_equipo t_equ_equipo = new equ_equipo(m_int_idUsuario);
             foreach (JObject job_equipo in t_jar_data.Cast<JObject>())
             {
                 try

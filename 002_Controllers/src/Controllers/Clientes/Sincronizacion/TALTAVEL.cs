@@ -3,7 +3,6 @@ using System.Data;
 using System.Diagnostics;
 using System.Linq;
 using capadatos;
-using Controllers.General;
 using Newtonsoft.Json.Linq;
 using samcore;
 
@@ -224,11 +223,11 @@ namespace Controllers.Clientes.Sincronizacion
                             // filter string.
                             if (t_obj_consultaBD.f_dtt_datosXtabla("ter_tercero", "tercero_nit ='" + t_jso_nodo["tercero_nit"].ToString().Replace("'", "''") + "'", "id", m_str_eid).Rows.Count == 0)
                             {
-                                t_str_temp = t_obj_cliente.f_str_agregarTerceros(t_jso_nodo, ref t_obj_tercero);
+                                t_str_temp = t_obj_cliente.f_str_agregarTerceros(t_jso_nodo, out t_obj_tercero);
                             }
                             else
                             {
-                                t_str_temp = t_obj_cliente.f_str_actualizarTerceros(t_jso_nodo, ref t_obj_tercero);
+                                t_str_temp = t_obj_cliente.f_str_actualizarTerceros(t_jso_nodo, out t_obj_tercero);
                             }
 
                             // The tercero variable is shared across iterations, so a row whose

@@ -9,7 +9,6 @@ using System;
 using System.Collections.Generic;
 using System.Data;
 using System.Linq;
-using SAMMAPI.Models.Security;
 using System.Net.Http;
 
 #endregion

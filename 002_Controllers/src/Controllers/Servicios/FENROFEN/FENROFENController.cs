@@ -11,9 +11,7 @@ using Newtonsoft.Json.Linq;
 using samcore;
 
 using SAMMAPI.Models.DTO;
-using SAMMAPI.Models.DTO.Examples;
 using SAMMAPI.Models.Response;
-using SAMMAPI.Models.Security;
 using Swashbuckle.Examples;
 using Swashbuckle.Swagger.Annotations;
 

@@ -16,7 +16,7 @@ namespace Controllers.Servicios.Inventario
     public class CatalogoReporteTecnicoController : ApiController
     {
         private readonly samcore.ICatalogoReporteTecnico a_catalogo;
-        private readonly Seguridad.Usuario a_usuario;
+        private readonly Controllers.Seguridad.Usuario a_usuario;
         /// <summary>
         /// This value labels each endpoint in the LogRequest entries. Changing it changes how the
         /// calls from this controller are grouped in the log.
@@ -31,7 +31,7 @@ namespace Controllers.Servicios.Inventario
         /// </summary>
         public CatalogoReporteTecnicoController()
         {
-            this.a_usuario = new Seguridad.Usuario();
+            this.a_usuario = new Controllers.Seguridad.Usuario();
             this.a_catalogo = samcore.FabricaCatalogo.f_obj_obtenerCatalogoReporte(
                 this.a_usuario.f_str_obtenerEid(), this.a_usuario.f_int_obtenerIdUsuario());
         }
@@ -42,7 +42,7 @@ namespace Controllers.Servicios.Inventario
         /// </summary>
         [HttpGet]
         [Route("bodegas")]
-        [LogRequest(c_str_modulo, "f_jar_obtenerBodegas", t_bln_consultar: true, t_bln_eliminar: true, t_bln_correo: true, t_bln_resultado: true)]
+        [LogRequest(c_str_modulo, "f_jar_obtenerBodegas", true, true, true, true)]
         [SwaggerResponse(HttpStatusCode.OK, "Devuelve el objeto en formato JSON con información correspondiente.", typeof(SAMMAPI.Models.DTO.BaseResponse))]
         [SwaggerResponse(HttpStatusCode.BadRequest, "La solicitud no es válida.", typeof(SAMMAPI.Models.DTO.BaseResponse))]
         [SwaggerResponse(HttpStatusCode.Unauthorized, "Se ha denegado la autorización para la solicitud.")]
@@ -55,7 +55,7 @@ namespace Controllers.Servicios.Inventario
 
         [HttpGet]
         [Route("centrosCosto")]
-        [LogRequest(c_str_modulo, "f_jar_obtenerCentrosCosto", t_bln_consultar: true, t_bln_eliminar: true, t_bln_correo: true, t_bln_resultado: true)]
+        [LogRequest(c_str_modulo, "f_jar_obtenerCentrosCosto", true, true, true, true)]
         [SwaggerResponse(HttpStatusCode.OK, "Devuelve el objeto en formato JSON con información correspondiente.", typeof(SAMMAPI.Models.DTO.BaseResponse))]
         [SwaggerResponse(HttpStatusCode.BadRequest, "La solicitud no es válida.", typeof(SAMMAPI.Models.DTO.BaseResponse))]
         [SwaggerResponse(HttpStatusCode.Unauthorized, "Se ha denegado la autorización para la solicitud.")]
@@ -68,7 +68,7 @@ namespace Controllers.Servicios.Inventario
 
         [HttpGet]
         [Route("tiposDocumento")]
-        [LogRequest(c_str_modulo, "f_jar_obtenerTiposDocumento", t_bln_consultar: true, t_bln_eliminar: true, t_bln_correo: true, t_bln_resultado: true)]
+        [LogRequest(c_str_modulo, "f_jar_obtenerTiposDocumento", true, true, true, true)]
         [SwaggerResponse(HttpStatusCode.OK, "Devuelve el objeto en formato JSON con información correspondiente.", typeof(SAMMAPI.Models.DTO.BaseResponse))]
         [SwaggerResponse(HttpStatusCode.BadRequest, "La solicitud no es válida.", typeof(SAMMAPI.Models.DTO.BaseResponse))]
         [SwaggerResponse(HttpStatusCode.Unauthorized, "Se ha denegado la autorización para la solicitud.")]
@@ -81,7 +81,7 @@ namespace Controllers.Servicios.Inventario
 
         [HttpGet]
         [Route("textosDefecto")]
-        [LogRequest(c_str_modulo, "f_jar_obtenerTextosDefecto", t_bln_consultar: true, t_bln_eliminar: true, t_bln_correo: true, t_bln_resultado: true)]
+        [LogRequest(c_str_modulo, "f_jar_obtenerTextosDefecto", true, true, true, true)]
         [SwaggerResponse(HttpStatusCode.OK, "Devuelve el objeto en formato JSON con información correspondiente.", typeof(SAMMAPI.Models.DTO.BaseResponse))]
         [SwaggerResponse(HttpStatusCode.BadRequest, "La solicitud no es válida.", typeof(SAMMAPI.Models.DTO.BaseResponse))]
         [SwaggerResponse(HttpStatusCode.Unauthorized, "Se ha denegado la autorización para la solicitud.")]
@@ -94,7 +94,7 @@ namespace Controllers.Servicios.Inventario
 
         [HttpGet]
         [Route("repuestos")]
-        [LogRequest(c_str_modulo, "f_jar_obtenerRepuestos", t_bln_consultar: true, t_bln_eliminar: true, t_bln_correo: true, t_bln_resultado: true)]
+        [LogRequest(c_str_modulo, "f_jar_obtenerRepuestos", true, true, true, true)]
         [SwaggerResponse(HttpStatusCode.OK, "Devuelve el objeto en formato JSON con información correspondiente.", typeof(SAMMAPI.Models.DTO.BaseResponse))]
         [SwaggerResponse(HttpStatusCode.BadRequest, "La solicitud no es válida.", typeof(SAMMAPI.Models.DTO.BaseResponse))]
         [SwaggerResponse(HttpStatusCode.Unauthorized, "Se ha denegado la autorización para la solicitud.")]
@@ -114,7 +114,7 @@ namespace Controllers.Servicios.Inventario
         /// </summary>
         [HttpGet]
         [Route("actividadesXid/{otId:int}/{progId:int}")]
-        [LogRequest(c_str_modulo, "f_jar_obtenerActividadesXid", t_bln_consultar: true, t_bln_eliminar: true, t_bln_correo: true, t_bln_resultado: true)]
+        [LogRequest(c_str_modulo, "f_jar_obtenerActividadesXid", true, true, true, true)]
         [SwaggerResponse(HttpStatusCode.OK, "Devuelve el objeto en formato JSON con información correspondiente.", typeof(SAMMAPI.Models.DTO.BaseResponse))]
         [SwaggerResponse(HttpStatusCode.BadRequest, "La solicitud no es válida.", typeof(SAMMAPI.Models.DTO.BaseResponse))]
         [SwaggerResponse(HttpStatusCode.Unauthorized, "Se ha denegado la autorización para la solicitud.")]

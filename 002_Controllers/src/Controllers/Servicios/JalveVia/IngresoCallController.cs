@@ -11,7 +11,6 @@ using System.Web.Http;
 using Newtonsoft.Json;
 using Newtonsoft.Json.Linq;
 using Swashbuckle.Swagger.Annotations;
-using Controllers.Comercial;
 using SAMMAPI.Models.Response;
 
 namespace Controllers.Servicios.JalveVia

@@ -430,7 +430,7 @@ namespace Controllers.Servicios.Melranor
         private string f_str_consultarInfo(string p_str_tabla, string p_str_filtro)
         {
             ConsultaBD t_csb_consultaDatos = new ConsultaBD();
-            DataTable t_dtt_dtos = t_csb_consultaDatos.f_dtt_datosXtabla(p_str_tabla, p_str_filtro, Aplicacion.f_str_todasColumnas(p_str_tabla, false, true), m_str_eid);
+            DataTable t_dtt_dtos = t_csb_consultaDatos.f_dtt_datosXtabla(p_str_tabla, p_str_filtro, samcore.Aplicacion.f_str_todasColumnas(p_str_tabla, false, true), m_str_eid);
             Serializar t_ser_serializador = new Serializar();
             string t_str_cabeceraSerializada = t_ser_serializador.Serialize(t_dtt_dtos);
             return t_str_cabeceraSerializada;

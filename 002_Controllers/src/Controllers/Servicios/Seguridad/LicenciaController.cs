@@ -4,7 +4,6 @@ using Newtonsoft.Json;
 using Newtonsoft.Json.Linq;
 using samcore;
 using SAMMAPI.ActionFilters;
-using SAMMAPI.Attributes;
 using SAMMAPI.Controllers.Seguridad;
 using SAMMAPI.Models.DTO;
 using SAMMAPI.Models.DTO.Licencia.Examples;

@@ -1,7 +1,4 @@
 using Newtonsoft.Json.Linq;
-using samcore.Datos;
-using samcore.Datos.Herramientas.Dapper;
-using samcore.Seguridad;
 using SAMMAPI.Models.Request;
 using System.Net.Mail;
 using System.Threading.Tasks;
@@ -26,7 +23,7 @@ namespace SAMMAPI.Controllers.Seguridad
         /// </summary>
         /// <param name="p_str_grupoScripts">GrupoScripts que indica si el proceso debe ejecutarse ya sea en BD principal o ScriptsProcesados</param>
         /// <param name="p_str_licencia">Licencia activa en el Web.Config</param>
-        (samcore.respuesta, string) f_str_obtenerRutaScriptsBD(string p_str_grupoScripts, string p_str_licencia);
+        (samcore.respuesta booResultado, string strRuta) f_str_obtenerRutaScriptsBD(string p_str_grupoScripts, string p_str_licencia);
 
         /// <summary>
         /// Actualiza la base de datos ejecutatndo los scripts necesarios según la versión actual de AGENT

@@ -10,4 +10,16 @@ namespace SAMMAPI.Models.DTO
         public string descripcion { get; set; }
         public int id { get; set; }
     }
+
+    /// <summary>A successful envelope that also carries the data of the reply.</summary>
+    public class BaseResponse<T> : BaseResponse
+    {
+        public T datos { get; set; }
+
+        public BaseResponse(T p_obj_datos)
+        {
+            respuesta = enu_tipoRespuestaWS.exitoso;
+            datos = p_obj_datos;
+        }
+    }
 }

@@ -1,4 +1,4 @@
-namespace SAMMAPI.Models.Response
+namespace SAMMAPI.Models.ReportService
 {
     /// <summary>
     /// Base envelope for report endpoints, used alone when a call returns no data.

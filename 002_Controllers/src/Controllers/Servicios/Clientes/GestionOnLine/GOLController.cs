@@ -39,7 +39,7 @@ namespace Controllers.Servicios.Clientes.GestionOnLine
 
             string l_str_url = System.Web.HttpContext.Current.Request.Url.AbsoluteUri;
 
-            IUsuario iUsuario = new Seguridad.Usuario();
+            IUsuario iUsuario = new Controllers.Seguridad.Usuario();
             int l_int_idUsuario = iUsuario.f_int_obtenerIdUsuario();
 
             IMiscelaneaWS iMiscelanea = new MiscelaneaWS();
@@ -105,7 +105,7 @@ namespace Controllers.Servicios.Clientes.GestionOnLine
 
             string l_str_url = System.Web.HttpContext.Current.Request.Url.AbsoluteUri;
 
-            IUsuario iUsuario = new Seguridad.Usuario();
+            IUsuario iUsuario = new Controllers.Seguridad.Usuario();
             int l_int_idUsuario = iUsuario.f_int_obtenerIdUsuario();
 
             IMiscelaneaWS iMiscelanea = new MiscelaneaWS();

@@ -1,5 +1,4 @@
 using capadatos.samm_datos;
-using capadatos.samm_datos.equ_listaEquipo_atributoValor;
 using Controllers.Miscelanea;
 using Newtonsoft.Json.Linq;
 using samcore;

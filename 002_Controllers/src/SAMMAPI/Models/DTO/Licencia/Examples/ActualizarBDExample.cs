@@ -15,7 +15,7 @@ namespace SAMMAPI.Models.DTO.Licencia.Examples
             return new BaseResponse()
             {
                 respuesta = enu_tipoRespuestaWS.exitoso,
-                codigo = "C" + samm_datos.Aplication.f_str_version(),
+                codigo = "C" + capadatos.samm_datos.Aplication.f_str_version(),
                 descripcion = "Actualización exitosa"
             };
         }
