@@ -1,0 +1,198 @@
+-- Base of the MariaDB database that stands behind the SQL Server stand-in (stubs/SqlServerStandin).
+-- Loaded first by scripts/db.sh (files in db/ load in name order, each with the mariadb client).
+--
+-- Conventions for every file in db/:
+--  * A procedure keeps the name and the parameter names and order that the data layer sends:
+--    @p_x in the code is parameter p_x here. A parameter the caller does not send arrives as NULL.
+--  * A procedure that changes rows sets @tds_rowcount = ROW_COUNT(), which the stand-in reports as
+--    the rows affected (without it the stand-in reports ROW_COUNT() of the last statement).
+--  * Each SELECT of a procedure is one result set for the caller.
+--  * The sel_Xs family (f_dttXs in the data layer) receives @p_filtro, @p_orden and @p_campos as SQL
+--    fragments that the callers build, and the _m variants also @p_eid; those procedures call
+--    sel_tabla below, which builds the query with PREPARE/EXECUTE.
+
+-- ---------------------------------------------------------------------------------------------
+-- Helpers
+-- ---------------------------------------------------------------------------------------------
+
+DELIMITER $$
+
+-- Turns a T-SQL fragment written by the callers into MariaDB SQL: [name] -> `name`,
+-- getdate() -> now(), isnull( -> ifnull(, len( -> char_length(.
+DROP FUNCTION IF EXISTS tsql_fragmento $$
+CREATE FUNCTION tsql_fragmento(p_sql LONGTEXT) RETURNS LONGTEXT DETERMINISTIC
+BEGIN
+    DECLARE v_sql LONGTEXT DEFAULT p_sql;
+    IF v_sql IS NULL THEN
+        RETURN NULL;
+    END IF;
+    SET v_sql = REGEXP_REPLACE(v_sql, '[[]([^]]*)[]]', CONCAT('`', CHAR(92), '1`'));
+    SET v_sql = REGEXP_REPLACE(v_sql, '(?i)getdate[[:space:]]*[(][[:space:]]*[)]', 'now()');
+    SET v_sql = REGEXP_REPLACE(v_sql, '(?i)(^|[^_[:alnum:]])isnull[[:space:]]*[(]', CONCAT(CHAR(92), '1ifnull('));
+    SET v_sql = REGEXP_REPLACE(v_sql, '(?i)(^|[^_[:alnum:]])len[[:space:]]*[(]', CONCAT(CHAR(92), '1char_length('));
+    RETURN v_sql;
+END $$
+
+-- The common body of the sel_Xs procedures:
+--   SELECT <p_campos or *> FROM <p_tabla> [WHERE (<p_filtro>) [AND eid = p_eid]] [ORDER BY <p_orden>]
+-- p_campos may start with "top n" (T-SQL), which becomes LIMIT n. p_eid limits the rows to one
+-- ente when it is given and the table has an eid column.
+DROP PROCEDURE IF EXISTS sel_tabla $$
+CREATE PROCEDURE sel_tabla(p_tabla VARCHAR(128), p_filtro LONGTEXT, p_orden LONGTEXT, p_campos LONGTEXT, p_eid VARCHAR(50))
+BEGIN
+    DECLARE v_campos LONGTEXT DEFAULT TRIM(IFNULL(tsql_fragmento(p_campos), ''));
+    DECLARE v_filtro LONGTEXT DEFAULT TRIM(IFNULL(tsql_fragmento(p_filtro), ''));
+    DECLARE v_orden LONGTEXT DEFAULT TRIM(IFNULL(tsql_fragmento(p_orden), ''));
+    DECLARE v_top VARCHAR(40) DEFAULT REGEXP_SUBSTR(v_campos, '(?i)^top[[:space:]]*[(]?[[:space:]]*[0-9]+[[:space:]]*[)]?');
+    DECLARE v_where LONGTEXT DEFAULT '';
+
+    IF v_top <> '' THEN
+        SET v_campos = TRIM(SUBSTRING(v_campos, CHAR_LENGTH(v_top) + 1));
+    END IF;
+    IF v_campos = '' THEN
+        SET v_campos = '*';
+    END IF;
+    IF v_filtro <> '' THEN
+        SET v_where = CONCAT(' WHERE (', v_filtro, ')');
+    END IF;
+    IF p_eid IS NOT NULL AND EXISTS (SELECT 1 FROM information_schema.COLUMNS
+                                     WHERE TABLE_SCHEMA = DATABASE() AND TABLE_NAME = p_tabla AND COLUMN_NAME = 'eid') THEN
+        SET v_where = CONCAT(IF(v_where = '', ' WHERE ', CONCAT(v_where, ' AND ')), 'eid = ', QUOTE(p_eid));
+    END IF;
+
+    SET @tds_sql = CONCAT('SELECT ', v_campos, ' FROM `', REPLACE(p_tabla, '`', '``'), '`', v_where,
+                          IF(v_orden = '', '', CONCAT(' ORDER BY ', v_orden)),
+                          IF(v_top = '', '', CONCAT(' LIMIT ', REGEXP_SUBSTR(v_top, '[0-9]+'))));
+    PREPARE tds_sel_stmt FROM @tds_sql;
+    EXECUTE tds_sel_stmt;
+    DEALLOCATE PREPARE tds_sel_stmt;
+END $$
+
+DELIMITER ;
+
+-- ---------------------------------------------------------------------------------------------
+-- gen_config: configuration values (capadatos.samm_datos.gen_config)
+-- ---------------------------------------------------------------------------------------------
+
+CREATE TABLE gen_config (
+    id                  INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+    uid                 VARCHAR(50) NULL,
+    eid                 VARCHAR(50) NULL,
+    active              TINYINT(1) NOT NULL DEFAULT 1,
+    config              VARCHAR(200) NOT NULL,
+    config_codigo       VARCHAR(200) NULL,
+    modulo              VARCHAR(100) NULL,
+    valor               TEXT NULL,
+    descripcion         VARCHAR(1000) NULL,
+    idObjeto            INT NULL,
+    id_usuario_creo     INT NULL,
+    id_usuario_modifico INT NULL,
+    fechaCreacion       DATETIME NOT NULL DEFAULT CURRENT_TIMESTAMP,
+    fechaModificacion   DATETIME NOT NULL DEFAULT CURRENT_TIMESTAMP,
+    KEY ix_gen_config_config (config, modulo)
+);
+
+INSERT INTO gen_config (uid, eid, active, config, config_codigo, modulo, valor, descripcion, idObjeto, id_usuario_creo, id_usuario_modifico)
+VALUES (NULL, '01', 1, 'versionbd', 'versionbd', 'general', '1.0.0', 'Versión de la base de datos', 0, 1, 1);
+
+DELIMITER $$
+
+DROP PROCEDURE IF EXISTS reg_gen_config $$
+CREATE PROCEDURE reg_gen_config(p_id INT)
+BEGIN
+    SELECT id, uid, eid, active, config, config_codigo, modulo, valor, descripcion, idObjeto,
+           id_usuario_creo, id_usuario_modifico, fechaCreacion, fechaModificacion
+    FROM gen_config
+    WHERE id = p_id;
+END $$
+
+DROP PROCEDURE IF EXISTS ins_gen_config $$
+CREATE PROCEDURE ins_gen_config(p_uid VARCHAR(50), p_eid VARCHAR(50), p_config VARCHAR(200), p_config_codigo VARCHAR(200),
+                                p_modulo VARCHAR(100), p_valor TEXT, p_descripcion VARCHAR(1000), p_idObjeto INT,
+                                p_id_usuario_creo INT, p_id_usuario_modifico INT)
+BEGIN
+    DECLARE v_id INT;
+    INSERT INTO gen_config (uid, eid, active, config, config_codigo, modulo, valor, descripcion, idObjeto,
+                            id_usuario_creo, id_usuario_modifico, fechaCreacion, fechaModificacion)
+    VALUES (p_uid, p_eid, 1, p_config, p_config_codigo, p_modulo, p_valor, p_descripcion, p_idObjeto,
+            p_id_usuario_creo, p_id_usuario_modifico, NOW(), NOW());
+    SET @tds_rowcount = ROW_COUNT();
+    SET v_id = LAST_INSERT_ID();
+    SELECT v_id AS id;
+END $$
+
+-- Only the changed fields are sent; a field not sent (NULL) keeps its value.
+DROP PROCEDURE IF EXISTS upd_gen_config $$
+CREATE PROCEDURE upd_gen_config(p_id INT, p_active TINYINT(1), p_config VARCHAR(200), p_config_codigo VARCHAR(200),
+                                p_modulo VARCHAR(100), p_valor TEXT, p_descripcion VARCHAR(1000), p_idObjeto INT,
+                                p_id_usuario_Modifico INT)
+BEGIN
+    UPDATE gen_config
+    SET active = IFNULL(p_active, active),
+        config = IFNULL(p_config, config),
+        config_codigo = IFNULL(p_config_codigo, config_codigo),
+        modulo = IFNULL(p_modulo, modulo),
+        valor = IFNULL(p_valor, valor),
+        descripcion = IFNULL(p_descripcion, descripcion),
+        idObjeto = IFNULL(p_idObjeto, idObjeto),
+        id_usuario_modifico = p_id_usuario_Modifico,
+        fechaModificacion = NOW()
+    WHERE id = p_id;
+    SET @tds_rowcount = ROW_COUNT();
+END $$
+
+DROP PROCEDURE IF EXISTS act_gen_config $$
+CREATE PROCEDURE act_gen_config(p_id INT, p_active TINYINT(1), p_id_usuario_modifico INT)
+BEGIN
+    UPDATE gen_config
+    SET active = IFNULL(p_active, 1),
+        id_usuario_modifico = p_id_usuario_modifico,
+        fechaModificacion = NOW()
+    WHERE id = p_id;
+    SET @tds_rowcount = ROW_COUNT();
+END $$
+
+-- Sets the value of a configuration by its code, for one ente when p_eid is given.
+DROP PROCEDURE IF EXISTS _actualizarValorConfig $$
+CREATE PROCEDURE _actualizarValorConfig(p_config VARCHAR(200), p_valor TEXT, p_id_usuario_modifico BIGINT, p_eid VARCHAR(50))
+BEGIN
+    UPDATE gen_config
+    SET valor = p_valor,
+        id_usuario_modifico = p_id_usuario_modifico,
+        fechaModificacion = NOW()
+    WHERE config = p_config
+      AND (p_eid IS NULL OR p_eid = '' OR eid = p_eid);
+    SET @tds_rowcount = ROW_COUNT();
+END $$
+
+DROP PROCEDURE IF EXISTS sel_gen_configes $$
+CREATE PROCEDURE sel_gen_configes(p_filtro LONGTEXT, p_orden LONGTEXT, p_campos LONGTEXT)
+BEGIN
+    CALL sel_tabla('gen_config', p_filtro, p_orden, p_campos, NULL);
+END $$
+
+DROP PROCEDURE IF EXISTS sel_gen_configes_m $$
+CREATE PROCEDURE sel_gen_configes_m(p_eid VARCHAR(50), p_filtro LONGTEXT, p_orden LONGTEXT, p_campos LONGTEXT)
+BEGIN
+    CALL sel_tabla('gen_config', p_filtro, p_orden, p_campos, p_eid);
+END $$
+
+DROP PROCEDURE IF EXISTS lis_gen_configes $$
+CREATE PROCEDURE lis_gen_configes()
+BEGIN
+    SELECT id, config, config_codigo, modulo, valor, active
+    FROM gen_config
+    WHERE active = 1
+    ORDER BY modulo, config;
+END $$
+
+DROP PROCEDURE IF EXISTS lis_gen_configes_m $$
+CREATE PROCEDURE lis_gen_configes_m(p_eid VARCHAR(50))
+BEGIN
+    SELECT id, config, config_codigo, modulo, valor, active
+    FROM gen_config
+    WHERE active = 1 AND eid = p_eid
+    ORDER BY modulo, config;
+END $$
+
+DELIMITER ;

@@ -1,0 +1,18 @@
+using System.Net.Http;
+using System.Web.Http;
+using SAMMAPI.App_Start;
+
+namespace SAMMAPI.Tests
+{
+    /// <summary>The API's pipeline in memory, configured as Global.Application_Start does.</summary>
+    public static class Pipeline
+    {
+        public static HttpClient Cliente()
+        {
+            var config = new HttpConfiguration();
+            WebApiConfig.Register(config);
+            config.EnsureInitialized();
+            return new HttpClient(new HttpServer(config)) { BaseAddress = new System.Uri("http://localhost/") };
+        }
+    }
+}
