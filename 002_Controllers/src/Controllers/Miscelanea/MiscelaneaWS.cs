@@ -310,12 +310,12 @@ namespace Controllers.Miscelanea
         }
 
         /// <summary>
-        /// Whether calls of the action are written to the request log: yes, unless gen_config
-        /// holds the action's name in module "log" with value "0".
+        /// Whether calls of the action are written to the request log: yes, unless the general
+        /// parameter named as the action, in module "log", is "0".
         /// </summary>
         public static bool f_bol_permitirLog(string p_str_aplicacion)
         {
-            throw new NotImplementedException();
+            return samcore.Aplicacion.f_str_parametroGeneral(p_str_aplicacion, "log", "01") != "0";
         }
 
         public bool f_bol_permitirRegistrarLog(string s)
@@ -326,7 +326,13 @@ namespace Controllers.Miscelanea
         /// <summary>Writes an error the app reports to the request log, marked failed.</summary>
         public bool RegistrarLog(RegistrarErroresRequest p_obj_log)
         {
-            throw new NotImplementedException();
+            IUtilizacionServicios obj_utilizacion = FabricaUtilizacionServicios.f_obtenerUtilizacionServicios();
+            int int_idPeticion = obj_utilizacion.f_int_registrarPeticion(m_int_idUsuario, "[" + f_str_getUserIP() + "]",
+                p_obj_log.modulo, p_obj_log.metodo, p_obj_log.mensaje);
+            if (int_idPeticion == 0)
+                return false;
+            obj_utilizacion.s_marcarRespuestaPeticion(int_idPeticion, false, $"{respuesta.error}|{p_obj_log.mensaje}|{p_obj_log.detalle}");
+            return true;
         }
 
         #endregion
