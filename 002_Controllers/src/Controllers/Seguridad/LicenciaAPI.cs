@@ -72,7 +72,7 @@ namespace Controllers.Seguridad {
                     throw new ApplicationException("noexist|Archivo no encontrado");
                 }
 
-                return (respuesta.positivo, str_plantilla);
+                return (respuesta.ok, str_plantilla);
             }
             else
             {
