@@ -7,7 +7,7 @@ namespace Controllers.Maestros
     using System.Collections.Generic;
     using System.Data;
     using System.Linq;
-    using static capadatos.samm_datos;
+    using capadatos.samm_datos;
 
     public class Atributo : IAtributo
     {

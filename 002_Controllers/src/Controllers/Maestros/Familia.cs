@@ -6,7 +6,7 @@ namespace Controllers.Maestros
     using samm_logica;
     using System.Data;
     using System.Web.Configuration;
-    using static capadatos.samm_datos;
+    using capadatos.samm_datos;
 
     public class Familia : IFamilia
     {

@@ -3,7 +3,6 @@ namespace Controllers.Maestros
     using Controllers.Miscelanea;
     using Controllers.Seguridad;
     using Newtonsoft.Json.Linq;
-    using SAMMAPI.Maestros;
     using SAMMAPI.Models.Response;
     using samcore;
     using System.Net;

@@ -7,12 +7,12 @@ namespace Controllers.Maestros
     internal interface IAtributo
     {
         string f_str_crearAtributo(string p_str_request);
-        (DataTable p_dtb_opcionesAtributo, DataTable p_dtb_atributoOpcion ) f_dpl_obtenerOpcionesAtributo(List<int> p_intV_idAtributos);
+        (DataTable dttopcionesAtributo, DataTable dtt_atributo_opcionAtributo) f_dpl_obtenerOpcionesAtributo(List<int> p_intV_idAtributos);
         JArray f_jar_obtenerOpcionesAtributo(DataRow[] p_dtrV_opcionesAtributo, DataRow[] p_dtrV_atributo_opcionAtributo);
         /// <summary>
         /// Takes the same pair of tables that f_dpl_obtenerOpcionesAtributo returns, so one fetch
         /// can serve many attribute ids.
         /// </summary>
-        JArray f_jar_obtenerOpciones(int t_int_idAtributo, (DataTable p_dtb_opcionesAtributo, DataTable p_dtb_atributoOpcion) p_dpl_opcionesAtributoDetalle);
+        JArray f_jar_obtenerOpciones(int t_int_idAtributo, (DataTable dttopcionesAtributo, DataTable dtt_atributo_opcionAtributo) p_dpl_opcionesAtributoDetalle);
     }
 }

@@ -4,7 +4,6 @@ namespace Controllers.Maestros
     using System.Collections.Generic;
     using SAMMAPI.Models.Response;
     using Controllers.Miscelanea;
-    using SAMMAPI.Permisos;
     using System.Web.Http;
     using Controllers.Seguridad;
     using System.Web;

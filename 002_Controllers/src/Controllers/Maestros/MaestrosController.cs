@@ -10,7 +10,6 @@ namespace Controllers.Maestros
     using Controllers.Miscelanea;
     using Controllers.Seguridad;
     using Newtonsoft.Json.Linq;
-    using SAMMAPI.Maestros;
     using samcore;
     using Swashbuckle.Swagger.Annotations;
     using SAMMAPI.Models.Response;

@@ -4,7 +4,6 @@ namespace Controllers.Maestros
     using System.Data;
     using SAMMAPI.Models.Response;
     using Controllers.Miscelanea;
-    using SAMMAPI.Permisos;
     using System.Web.Http;
     using Controllers.Seguridad;
     using System.Web;
@@ -14,7 +13,7 @@ namespace Controllers.Maestros
     using samm_logica;
     using System.IdentityModel.Tokens.Jwt;
     using samcore;
-    using static capadatos.samm_datos;
+    using capadatos.samm_datos;
 
     public class ter: Iter
     {
@@ -54,18 +53,18 @@ namespace Controllers.Maestros
                 {
                     t_entregaAlegra = json1.SelectToken(APIws).ToString() == null ? null : json1.SelectToken(APIws).ToString();
                     samcore.Iclientes cli = Fabricacliente.obtenerCliente(m_int_idUsuario, m_str_eid, m_str_uid);
-                    ter_tercero tercero;
+                    ter_tercero tercero = default;
                     DataTable dr = a_consultaBD.f_dtt_datosXtabla("ter_tercero"
                                                                     , "tercero_nit = '" + json1.SelectToken(APIws).ToString().Replace("'", "''") + "'"
                                                                     , "id"
                                                                     , m_str_eid);
                     if (dr.Rows.Count == 0)
                     {
-                        stre = cli.f_str_agregarTerceros(json1, out tercero);
+                        stre = cli.f_str_agregarTerceros(json1, ref tercero);
                     }
                     else
                     {
-                        stre = cli.f_str_actualizarTerceros(json1, out tercero);
+                        stre = cli.f_str_actualizarTerceros(json1, ref tercero);
                     }
 
 
@@ -102,8 +101,8 @@ namespace Controllers.Maestros
                 if (json1.SelectToken(APIws) != null && json1.SelectToken(APIws).ToString() != "")
                 {
                     samcore.Iclientes cli = Fabricacliente.obtenerCliente(m_int_idUsuario, m_str_eid, m_str_uid);
-                    ter_tercero tercero;
-                    stre = cli.f_str_actualizarTerceros(json1, out tercero);
+                    ter_tercero tercero = default;
+                    stre = cli.f_str_actualizarTerceros(json1, ref tercero);
                     if (stre == "")
                     {
                         stre = "ok|" + tercero.a_str_tercero;
