@@ -17,7 +17,7 @@ namespace samcore
             m_str_uid = p_str_uid;
         }
 
-        public string f_str_agregarTerceros(JObject p_job_tercero, ref ter_tercero p_ter_tercero)
+        public string f_str_agregarTerceros(JObject p_job_tercero, out ter_tercero p_ter_tercero)
         {
             p_ter_tercero = new ter_tercero(m_int_idUsuario);
             try
@@ -31,7 +31,7 @@ namespace samcore
             return p_ter_tercero.f_strInsertar(m_str_uid, m_str_eid);
         }
 
-        public string f_str_actualizarTerceros(JObject p_job_tercero, ref ter_tercero p_ter_tercero)
+        public string f_str_actualizarTerceros(JObject p_job_tercero, out ter_tercero p_ter_tercero)
         {
             string t_str_nit = p_job_tercero["tercero_nit"]?.ToString();
             int t_int_id = new ConsultaBD().f_int_buscarValor("tercero_nit", t_str_nit, "ter_tercero");

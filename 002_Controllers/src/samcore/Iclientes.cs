@@ -10,8 +10,8 @@ namespace samcore
     /// </summary>
     public interface Iclientes
     {
-        string f_str_agregarTerceros(JObject p_job_tercero, ref ter_tercero p_ter_tercero);
+        string f_str_agregarTerceros(JObject p_job_tercero, out ter_tercero p_ter_tercero);
         /// <summary>The third party is found by its tercero_nit.</summary>
-        string f_str_actualizarTerceros(JObject p_job_tercero, ref ter_tercero p_ter_tercero);
+        string f_str_actualizarTerceros(JObject p_job_tercero, out ter_tercero p_ter_tercero);
     }
 }

@@ -53,18 +53,18 @@ namespace Controllers.Maestros
                 {
                     t_entregaAlegra = json1.SelectToken(APIws).ToString() == null ? null : json1.SelectToken(APIws).ToString();
                     samcore.Iclientes cli = Fabricacliente.obtenerCliente(m_int_idUsuario, m_str_eid, m_str_uid);
-                    ter_tercero tercero = default;
+                    ter_tercero tercero;
                     DataTable dr = a_consultaBD.f_dtt_datosXtabla("ter_tercero"
                                                                     , "tercero_nit = '" + json1.SelectToken(APIws).ToString().Replace("'", "''") + "'"
                                                                     , "id"
                                                                     , m_str_eid);
                     if (dr.Rows.Count == 0)
                     {
-                        stre = cli.f_str_agregarTerceros(json1, ref tercero);
+                        stre = cli.f_str_agregarTerceros(json1, out tercero);
                     }
                     else
                     {
-                        stre = cli.f_str_actualizarTerceros(json1, ref tercero);
+                        stre = cli.f_str_actualizarTerceros(json1, out tercero);
                     }
 
 
@@ -101,8 +101,8 @@ namespace Controllers.Maestros
                 if (json1.SelectToken(APIws) != null && json1.SelectToken(APIws).ToString() != "")
                 {
                     samcore.Iclientes cli = Fabricacliente.obtenerCliente(m_int_idUsuario, m_str_eid, m_str_uid);
-                    ter_tercero tercero = default;
-                    stre = cli.f_str_actualizarTerceros(json1, ref tercero);
+                    ter_tercero tercero;
+                    stre = cli.f_str_actualizarTerceros(json1, out tercero);
                     if (stre == "")
                     {
                         stre = "ok|" + tercero.a_str_tercero;
