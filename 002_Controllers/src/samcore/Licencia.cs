@@ -1,4 +1,5 @@
 using System;
+using System.Collections.Generic;
 using System.Data;
 using System.Net.Http;
 using System.Threading.Tasks;
@@ -65,7 +66,8 @@ namespace samcore
 
         private static DataRow f_dtr_licenciaXSerial(string p_str_serial)
         {
-            DataTable dtt_licencia = ProcedimientoBD.f_dtt_ejecutar("_obtenerLicenciaXSerial", "@p_serial", p_str_serial ?? "");
+            DataTable dtt_licencia = tablas.f_dts_ejecutarDataSet("_obtenerLicenciaXSerial", new List<KeyValuePair<string, string>> {
+                new KeyValuePair<string, string>("@p_serial", p_str_serial ?? "") }).Tables[0];
             return dtt_licencia.Rows.Count == 0 ? null : dtt_licencia.Rows[0];
         }
     }

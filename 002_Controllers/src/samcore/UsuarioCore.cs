@@ -1,7 +1,6 @@
 using System;
+using System.Collections.Generic;
 using System.Data;
-using System.Linq;
-using System.Reflection;
 using capadatos.samm_datos;
 using Newtonsoft.Json.Linq;
 
@@ -69,7 +68,7 @@ namespace samcore
             p_obj_usuario = new seg_usuario(m_int_idUsuario);
             string str_error = s_asignarCampos(p_job_registro, p_obj_usuario);
             if (str_error != "")
-                return "error|" + str_error;
+                return str_error;
             if (p_obj_usuario.a_str_usuario == "" || p_obj_usuario.a_str_clave == "")
                 return "error|El usuario y la clave son obligatorios";
             if (f_int_idXUsuario(p_obj_usuario.a_str_usuario, m_str_eid) != 0)
@@ -87,8 +86,9 @@ namespace samcore
                 return "error|El usuario no existe";
 
             string str_error = s_asignarCampos(p_job_registro, p_obj_usuario);
-            if (str_error == "")
-                str_error = p_obj_usuario.f_strActualizar();
+            if (str_error != "")
+                return str_error;
+            str_error = p_obj_usuario.f_strActualizar();
             return str_error == "" ? "" : "error|" + str_error;
         }
 
@@ -127,11 +127,9 @@ namespace samcore
             return seg_perfil_funcionalidad.f_bol_obtenerPermisoXCodigoAplicacion(p_str_codigo, m_int_idUsuario, (int)p_enu_aplicacion, m_str_eid);
         }
 
-        /// <summary>Tercero del que el usuario es contacto (ter_contacto); 0 si no es contacto de ninguno.</summary>
         public int f_int_terceroClienteAutenticado(int p_int_idUsuario, string p_str_eid)
         {
-            DataTable dtt_tercero = ProcedimientoBD.f_dtt_ejecutar("_obtenerTerceroXUsuario", "@p_idUsuario", p_int_idUsuario, "@p_eid", p_str_eid);
-            return dtt_tercero.Rows.Count == 0 ? 0 : Convert.ToInt32(dtt_tercero.Rows[0]["id_tercero"]);
+            return samm_logica.Seguridad.f_int_terceroClienteAutenticado(p_int_idUsuario, p_str_eid);
         }
 
         /// <summary>Si el cargo del usuario es de técnico (seg_cargo.esTecnico).</summary>
@@ -143,36 +141,28 @@ namespace samcore
 
         private static int f_int_idXUsuario(string p_str_usuario, string p_str_eid)
         {
-            DataTable dtt_usuario = ProcedimientoBD.f_dtt_ejecutar("_obtenerUsuarioXUsuario", "@p_usuario", p_str_usuario ?? "", "@p_eid", p_str_eid);
+            DataTable dtt_usuario = tablas.f_dts_ejecutarDataSet("_obtenerUsuarioXUsuario", new List<KeyValuePair<string, string>> {
+                new KeyValuePair<string, string>("@p_usuario", p_str_usuario ?? ""),
+                new KeyValuePair<string, string>("@p_eid", p_str_eid ?? "") }).Tables[0];
             return dtt_usuario.Rows.Count == 0 ? 0 : Convert.ToInt32(dtt_usuario.Rows[0]["id"]);
         }
 
         /// <summary>
-        /// Pasa cada propiedad del registro al campo a_ de seg_usuario del mismo nombre (a_str_email
-        /// recibe "email", a_int_id_perfil recibe "id_perfil"); la clave se guarda como su huella.
-        /// Devuelve el error de un nombre o un valor que no sirve.
+        /// Pasa el registro a los campos de seg_usuario (MapeoJson); una clave recibida se guarda
+        /// como su huella. Devuelve el error de un valor que no sirve.
         /// </summary>
         private string s_asignarCampos(JObject p_job_registro, seg_usuario p_obj_usuario)
         {
-            foreach (JProperty jpr_campo in p_job_registro.Properties())
+            try
             {
-                FieldInfo fld_campo = typeof(seg_usuario).GetFields().FirstOrDefault(f =>
-                    f.Name.StartsWith("a_") && f.Name != "a_int_id" &&
-                    f.Name.Substring(f.Name.IndexOf('_', 2) + 1).Equals(jpr_campo.Name, StringComparison.OrdinalIgnoreCase));
-                if (fld_campo == null)
-                    return "Campo desconocido: " + jpr_campo.Name;
-                try
-                {
-                    object obj_valor = jpr_campo.Value.ToObject(fld_campo.FieldType);
-                    if (fld_campo.Name == "a_str_clave")
-                        obj_valor = m_criptografia.f_str_crearHASH((string)obj_valor);
-                    fld_campo.SetValue(p_obj_usuario, obj_valor);
-                }
-                catch (Exception ex) when (ex is FormatException || ex is InvalidCastException || ex is ArgumentException || ex is Newtonsoft.Json.JsonException)
-                {
-                    return "Valor no válido para " + jpr_campo.Name;
-                }
+                MapeoJson.s_asignarCampos(p_job_registro, p_obj_usuario);
             }
+            catch (FormatException ex)
+            {
+                return ex.Message;
+            }
+            if (!string.IsNullOrEmpty(p_job_registro.GetValue("clave", StringComparison.OrdinalIgnoreCase)?.ToString()))
+                p_obj_usuario.a_str_clave = m_criptografia.f_str_crearHASH(p_obj_usuario.a_str_clave);
             return "";
         }
     }
