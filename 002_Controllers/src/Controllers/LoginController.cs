@@ -178,7 +178,7 @@ namespace Controllers
 
             if (str_version_valida == "")
             {
-                IUsuario objUsuario = FabricaUsuario.f_obtenerUsuario();
+                samcore.IUsuarioCore objUsuario = FabricaUsuario.f_obtenerUsuario();
                 try
                 {
                     est_VariablesAutenticacion objVariablesAutenticacion = objUsuario.f_est_validarUsuario(login.Username, login.Password, "01", _Token);
