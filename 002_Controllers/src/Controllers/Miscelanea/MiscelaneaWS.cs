@@ -231,7 +231,7 @@ namespace Controllers.Miscelanea
                 return "";
             Stream stm_cuerpo = htr_request.InputStream;
             stm_cuerpo.Position = 0;
-            StreamReader srd_lector = new StreamReader(stm_cuerpo, htr_request.ContentEncoding);
+            StreamReader srd_lector = new StreamReader(stm_cuerpo);
             string str_cuerpo = await srd_lector.ReadToEndAsync();
             stm_cuerpo.Position = 0;
             return str_cuerpo;
@@ -310,12 +310,13 @@ namespace Controllers.Miscelanea
         }
 
         /// <summary>
-        /// Whether calls of the action are written to the request log: yes, unless the general
-        /// parameter named as the action, in module "log", is "0".
+        /// Whether calls of the action are written to the request log: yes, unless the setting
+        /// aplicacionesSinLog (names separated by commas) names it.
         /// </summary>
         public static bool f_bol_permitirLog(string p_str_aplicacion)
         {
-            return samcore.Aplicacion.f_str_parametroGeneral(p_str_aplicacion, "log", "01") != "0";
+            string str_sinLog = ConfigurationManager.AppSettings["aplicacionesSinLog"] ?? "";
+            return !str_sinLog.Split(',').Select(a => a.Trim()).Contains(p_str_aplicacion, StringComparer.OrdinalIgnoreCase);
         }
 
         public bool f_bol_permitirRegistrarLog(string s)
