@@ -14,7 +14,8 @@ namespace samcore
 {
     /// <summary>
     /// Application-wide settings and texts: general parameters (gen_config), the text resources
-    /// of the site (App_GlobalResources/&lt;archivo&gt;.resx) and the version. Partial: members that
+    /// of the site (plantillas/recursos/&lt;archivo&gt;.resx; not App_GlobalResources,
+    /// which Mono's ASP.NET compiles at start and fails on) and the version. Partial: members that
     /// one area alone calls live in that area's own file.
     /// </summary>
     public static partial class Aplicacion
@@ -42,7 +43,7 @@ namespace samcore
         public static IEnumerable<TextoRecurso> f_ien_obtenerTextosRecursoXArchivo(string p_str_archivo)
         {
             string str_sitio = HttpRuntime.AppDomainAppPath ?? AppDomain.CurrentDomain.BaseDirectory;
-            string str_ruta = Path.Combine(str_sitio, "App_GlobalResources", Path.GetFileName(p_str_archivo) + ".resx");
+            string str_ruta = Path.Combine(str_sitio, "plantillas", "recursos", Path.GetFileName(p_str_archivo) + ".resx");
             if (!File.Exists(str_ruta))
                 return new List<TextoRecurso>();
             return XDocument.Load(str_ruta).Root.Elements("data")
