@@ -19,5 +19,14 @@ namespace SAMMAPI
         {
             GlobalConfiguration.Configure(WebApiConfig.Register);
         }
+
+        /// <summary>
+        /// Mono keeps HttpContext.Current in the call context under "c", which does not follow an
+        /// await; kept in the logical call context it follows the request as on .NET.
+        /// </summary>
+        protected void Application_BeginRequest()
+        {
+            System.Runtime.Remoting.Messaging.CallContext.LogicalSetData("c", HttpContext.Current);
+        }
     }
 }
