@@ -183,7 +183,7 @@ namespace CapaDatos
 
                 SqlParameter Param_metraje = new SqlParameter();
                 Param_metraje.ParameterName = "@metraje";
-                Param_metraje.SqlDbType = System.Data.SqlDbType.Int;
+                Param_metraje.SqlDbType = System.Data.SqlDbType.Decimal;
                 Param_metraje.Value = VarOficina.metraje;
                 cmd.Parameters.Add(Param_metraje);
 
@@ -421,7 +421,7 @@ namespace CapaDatos
 
                 SqlParameter Param_metraje = new SqlParameter();
                 Param_metraje.ParameterName = "@metraje";
-                Param_metraje.SqlDbType = System.Data.SqlDbType.Int;
+                Param_metraje.SqlDbType = System.Data.SqlDbType.Decimal;
                 Param_metraje.Value = varOficina.metraje;
                 cmd.Parameters.Add(Param_metraje);
 
