@@ -223,18 +223,20 @@ namespace Controllers.Miscelanea
             return "[" + f_str_getUserIP() + "] [" + HttpContext.Current?.Request.Url.AbsoluteUri + "]";
         }
 
-        /// <summary>The body of the request as text; the stream is left at its start for the next reader.</summary>
-        public static async Task<string> f_str_obtenerBodyRequest()
+        /// <summary>
+        /// The body of the request as text; the stream is left at its start for the next reader.
+        /// The buffered body is read at once, so the caller goes on in the request's own context.
+        /// </summary>
+        public static Task<string> f_str_obtenerBodyRequest()
         {
             HttpRequest htr_request = HttpContext.Current?.Request;
             if (htr_request == null)
-                return "";
+                return Task.FromResult("");
             Stream stm_cuerpo = htr_request.InputStream;
             stm_cuerpo.Position = 0;
-            StreamReader srd_lector = new StreamReader(stm_cuerpo);
-            string str_cuerpo = await srd_lector.ReadToEndAsync();
+            string str_cuerpo = new StreamReader(stm_cuerpo).ReadToEnd();
             stm_cuerpo.Position = 0;
-            return str_cuerpo;
+            return Task.FromResult(str_cuerpo);
         }
 
         public static List<KeyValuePair<string, string>> f_lst_obtenerQueryStrings()
