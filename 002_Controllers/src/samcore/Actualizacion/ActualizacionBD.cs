@@ -35,7 +35,6 @@ namespace samcore.Actualizacion
         {
             m_str_versionBDActual = Aplicacion.f_str_parametroGeneral("versionbd", "general", m_str_eid);
             string[] str_grupos = p_bol_ejecutarPersonalizados ? new[] { "principal", "personalizados" } : new[] { "principal" };
-            Directory.CreateDirectory(m_str_rutaScriptsBD);
 
             using (HttpClient htc_cliente = new HttpClient { Timeout = TimeSpan.FromMinutes(5) })
             {
@@ -47,6 +46,7 @@ namespace samcore.Actualizacion
                     if (!hrm_respuesta.IsSuccessStatusCode)
                         return (ResultadoActualizacionBD.error, $"El API del fabricante rechazó la descarga de los scripts ({(int)hrm_respuesta.StatusCode})");
 
+                    Directory.CreateDirectory(m_str_rutaScriptsBD);
                     string str_carpeta = Path.Combine(m_str_rutaScriptsBD, str_grupo);
                     string str_zip = Path.Combine(m_str_rutaScriptsBD, "actualizacionbd" + str_grupo + ".zip");
                     File.WriteAllBytes(str_zip, await hrm_respuesta.Content.ReadAsByteArrayAsync().ConfigureAwait(false));
