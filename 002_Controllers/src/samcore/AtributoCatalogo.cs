@@ -38,7 +38,7 @@ namespace samcore
             if (t_int_id == 0)
             {
                 p_cat_atributo = new cat_atributo(m_int_idUsuario);
-                return "error|No existe el atributo " + t_str_codigo;
+                return "noexist|No existe el atributo " + t_str_codigo;
             }
             p_cat_atributo = new cat_atributo(t_int_id, m_int_idUsuario);
             try

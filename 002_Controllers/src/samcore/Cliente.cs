@@ -38,7 +38,7 @@ namespace samcore
             if (t_int_id == 0)
             {
                 p_ter_tercero = new ter_tercero(m_int_idUsuario);
-                return "error|No existe el tercero con nit " + t_str_nit;
+                return "noexist|No existe el tercero con nit " + t_str_nit;
             }
             p_ter_tercero = new ter_tercero(t_int_id, m_int_idUsuario);
             try

@@ -38,7 +38,7 @@ namespace samcore
             if (t_int_id == 0)
             {
                 p_cat_lista = new cat_listaPrecio(m_int_idUsuario);
-                return "error|No existe la lista de precios " + p_job_lista["listaPrecio_codigo"];
+                return "noexist|No existe la lista de precios " + p_job_lista["listaPrecio_codigo"];
             }
             p_cat_lista = new cat_listaPrecio(t_int_id, m_int_idUsuario);
             try

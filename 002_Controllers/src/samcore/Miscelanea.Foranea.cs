@@ -79,7 +79,7 @@ namespace samcore
                 .FirstOrDefault(x => string.Equals(x["foranea"].ToString(), p_str_tabla, StringComparison.OrdinalIgnoreCase));
             if (t_dtr_maestro == null)
             {
-                throw new ApplicationException("schema|No existe el maestro " + p_str_tabla);
+                throw new ApplicationException("noexist|No existe el maestro " + p_str_tabla);
             }
             return t_dtr_maestro;
         }

@@ -38,7 +38,7 @@ namespace samcore
             if (t_int_id == 0)
             {
                 p_ter_sucursal = new ter_sucursal(m_int_idUsuario);
-                return "error|No existe la sucursal " + t_str_codigo;
+                return "noexist|No existe la sucursal " + t_str_codigo;
             }
             p_ter_sucursal = new ter_sucursal(t_int_id, m_int_idUsuario);
             try
