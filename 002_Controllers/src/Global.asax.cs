@@ -19,5 +19,14 @@ namespace SAMMAPI
         {
             GlobalConfiguration.Configure(WebApiConfig.Register);
         }
+
+        /// <summary>
+        /// Mono keeps HttpContext.Current in the call context under "c" as data that stays on its
+        /// thread; set as logical data it follows the request across awaits as well.
+        /// </summary>
+        protected void Application_BeginRequest()
+        {
+            System.Runtime.Remoting.Messaging.CallContext.LogicalSetData("c", HttpContext.Current);
+        }
     }
 }
