@@ -1,6 +1,7 @@
 using System;
 using System.Collections.Generic;
 using System.Data;
+using System.Linq;
 using System.Threading.Tasks;
 using samcore.Modelos.Utilitario;
 
@@ -105,10 +106,16 @@ namespace samcore
             throw new NotImplementedException();
         }
 
-        /// <summary>The main file of a record as base64; "" when it has none.</summary>
+        /// <summary>
+        /// The main file of a record as base64: the first file, by name, of
+        /// {PathSammweb}/archivos/{tabla}/{id}/principal/; "" when it has none.
+        /// </summary>
         public string f_str_base64ArchivoPrincipal(string p_str_tabla, int p_int_id)
         {
-            throw new NotImplementedException();
+            string t_str_carpeta = System.IO.Path.Combine(PathSammweb ?? "", "archivos", p_str_tabla, p_int_id.ToString(), "principal");
+            string t_str_archivo = System.IO.Directory.Exists(t_str_carpeta)
+                ? System.IO.Directory.GetFiles(t_str_carpeta).OrderBy(x => x, StringComparer.Ordinal).FirstOrDefault() : null;
+            return t_str_archivo == null ? "" : Convert.ToBase64String(System.IO.File.ReadAllBytes(t_str_archivo));
         }
     }
 }
