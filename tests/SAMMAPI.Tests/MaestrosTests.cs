@@ -96,6 +96,7 @@ namespace SAMMAPI.Tests
             int t_int_raiz = Sql("INSERT INTO gen_familia (eid, familia, familia_codigo, id_familia) VALUES ('01', @p0, @p1, 0); SELECT LAST_INSERT_ID()", "Raiz " + s_sufijo, "R" + s_sufijo);
             Sql("INSERT INTO gen_familia (eid, familia, familia_codigo, id_familia) VALUES ('01', @p0, @p1, @p2); SELECT LAST_INSERT_ID()", "Hija " + s_sufijo, "H" + s_sufijo, t_int_raiz);
             string t_str_carpeta = Path.Combine(ConfigurationManager.AppSettings["ubicacionSitioPrincipal"], "archivos", "gen_familia", t_int_raiz.ToString(), "principal");
+            if (Directory.Exists(t_str_carpeta)) Directory.Delete(t_str_carpeta, true);
             Directory.CreateDirectory(t_str_carpeta);
             File.WriteAllBytes(Path.Combine(t_str_carpeta, "foto.png"), new byte[] { 1, 2, 3 });
 
