@@ -9,8 +9,8 @@ using System.Net.Http.Headers;
 using System.Text;
 using System.Runtime.Remoting.Messaging;
 using System.Security.Principal;
-using System.Threading;
 using System.Web;
+using System.Web.Http.Controllers;
 using Newtonsoft.Json.Linq;
 using Xunit;
 
@@ -256,15 +256,15 @@ namespace SAMMAPI.Tests
         private static JArray Llamar(HttpMethod p_mtd_metodo, string p_str_ruta, string p_str_usuario, string p_str_cuerpo = null)
         {
             var t_uri_url = new Uri("http://localhost/" + p_str_ruta);
-            CallContext.LogicalSetData("c", new HttpContext(new HttpRequest("", t_uri_url.GetLeftPart(UriPartial.Path), t_uri_url.Query.TrimStart('?')), new HttpResponse(TextWriter.Null)));
+            var t_htc_contexto = new HttpContext(new HttpRequest("", t_uri_url.GetLeftPart(UriPartial.Path), t_uri_url.Query.TrimStart('?')), new HttpResponse(TextWriter.Null));
+            t_htc_contexto.User = new GenericPrincipal(new GenericIdentity(""), new string[0]);
+            CallContext.LogicalSetData("c", t_htc_contexto);
             s_configuracionDeLaAplicacion();
             try
             {
                 var t_msg_pedido = new HttpRequestMessage(p_mtd_metodo, p_str_ruta);
                 t_msg_pedido.Headers.Authorization = new AuthenticationHeaderValue("Basic", Convert.ToBase64String(Encoding.UTF8.GetBytes(p_str_usuario + ":clave")));
-                // In memory [Authorize] reads the principal HttpServer takes from the thread (a host
-                // takes it from HttpContext.User, which TokenValidationHandler sets from the header).
-                Thread.CurrentPrincipal = new GenericPrincipal(new GenericIdentity(p_str_usuario), null);
+                t_msg_pedido.SetRequestContext(new ContextoDelHost());
                 if (p_str_cuerpo != null) t_msg_pedido.Content = new StringContent(p_str_cuerpo, Encoding.UTF8, "application/json");
                 JToken t_jtk = JToken.Parse(Pipeline.Cliente().SendAsync(t_msg_pedido).Result.Content.ReadAsStringAsync().Result);
                 return t_jtk.Type == JTokenType.String ? JArray.Parse((string)t_jtk) : (JArray)t_jtk;
@@ -272,6 +272,16 @@ namespace SAMMAPI.Tests
             finally
             {
                 CallContext.FreeNamedDataSlot("c");
+            }
+        }
+
+        /// <summary>As on the host, the caller is the ASP.NET context's user (set by TokenValidationHandler).</summary>
+        private class ContextoDelHost : HttpRequestContext
+        {
+            public override IPrincipal Principal
+            {
+                get { return HttpContext.Current.User; }
+                set { HttpContext.Current.User = value; }
             }
         }
 
