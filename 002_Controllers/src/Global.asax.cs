@@ -21,8 +21,8 @@ namespace SAMMAPI
         }
 
         /// <summary>
-        /// Mono keeps HttpContext.Current in the call context under "c", which does not follow an
-        /// await; kept in the logical call context it follows the request as on .NET.
+        /// Mono keeps HttpContext.Current in the call context under "c" as data that stays on its
+        /// thread; set as logical data it follows the request across awaits as well.
         /// </summary>
         protected void Application_BeginRequest()
         {
