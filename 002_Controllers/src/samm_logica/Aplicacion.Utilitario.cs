@@ -14,7 +14,7 @@ namespace samm_logica
         /// <summary>Correo de soporte: parámetro general correoSoporte del módulo general.</summary>
         public static string f_str_correoSoporte()
         {
-            return samcore.Aplicacion.f_str_parametroGeneral("correoSoporte", "general", "");
+            return samcore.Aplicacion.f_str_parametroGeneral("correoSoporte", "general", "01");
         }
 
         public static DataTable f_dtt_datosXtabla(string p_str_tabla, string p_str_filtro, string p_str_campos, string p_str_eid)
