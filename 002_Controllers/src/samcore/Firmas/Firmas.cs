@@ -28,7 +28,7 @@ namespace samcore
             string l_str_codificacion = l_job_firma?["codificacion"]?.ToString() ?? "";
             if (l_int_idReporte <= 0 || l_str_firma == "" || l_str_codificacion == "")
             {
-                return "error|Se requieren id_reporte y firma (firma, codificacion)";
+                throw new ApplicationException("schema|Se requieren id_reporte y firma (firma, codificacion)");
             }
             DateTime l_dat_fecha = DateTime.Now;
             if (!string.IsNullOrEmpty(l_job_reporte["fechaFirma"]?.ToString()))
@@ -36,7 +36,12 @@ namespace samcore
                 DateTime.TryParse(l_job_reporte["fechaFirma"].ToString(), out l_dat_fecha);
             }
             byte[] l_bte_firma = FabricaArchivo.f_obj_obtenerArchivo().f_bte_decodificarArchivo(l_str_firma, l_str_codificacion);
-            return f_str_firmarObjeto(l_int_idReporte, typeof(capadatos.samm_datos.ort_reporteTecnico).Name, "", l_bte_firma, false, "appsamm", l_job_firma["formato"]?.ToString() ?? "", l_dat_fecha);
+            string l_str_resultado = f_str_firmarObjeto(l_int_idReporte, typeof(capadatos.samm_datos.ort_reporteTecnico).Name, "", l_bte_firma, false, "appsamm", l_job_firma["formato"]?.ToString() ?? "", l_dat_fecha);
+            if (!l_str_resultado.StartsWith("ok|"))
+            {
+                throw new ApplicationException(l_str_resultado);
+            }
+            return l_str_resultado;
         }
 
         public ArchivoModel f_obj_obtenerFirmaXId(int p_int_idFirma)

@@ -8,7 +8,7 @@ namespace samcore
     {
         /// <summary>
         /// Signs a technical report from the app's JSON: {"id_reporte": n, "firma": {"firma": base64,
-        /// "formato": type, "codificacion": "base64"}, "fechaFirma": date}. "ok|idFirma" or "error|...".
+        /// "formato": type, "codificacion": "base64"}, "fechaFirma": date}. "ok|idFirma"; throws when the request lacks them or the signature is not stored.
         /// </summary>
         string f_str_firmarReporteTecnico(string p_str_request);
 
