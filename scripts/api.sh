@@ -10,10 +10,12 @@ site=$top/002_Controllers/src
 mkdir -p "$run"
 
 stop_api() {
-  if [ -f "$run/api.pid" ]; then
-    kill "$(cat "$run/api.pid")" 2>/dev/null || true
-    rm -f "$run/api.pid"
-  fi
+  for pid in "$run/api.pid" "$run/licencias.pid"; do
+    if [ -f "$pid" ]; then
+      kill "$(cat "$pid")" 2>/dev/null || true
+      rm -f "$pid"
+    fi
+  done
 }
 
 case "${1:-start}" in
@@ -23,6 +25,10 @@ case "${1:-start}" in
     bash "$top/scripts/db.sh" start
     [ -f "$run/xsp4fix/xsp4.exe" ] || bash "$top/stubs/xsp4fix/build.sh" "$run/xsp4fix" >/dev/null
     mkdir -p "$run/sitio"
+    # the vendor's licence server: its stand-in always refuses (port of setting urlApiQUAVAVAN)
+    nohup python3 "$top/stubs/LicenciaServidor/licencia_servidor.py" "${SAMM_LIC_PORT:-18082}" \
+      >"$run/licencias.log" 2>&1 </dev/null &
+    echo $! >"$run/licencias.pid"
     cd "$site"
     MONO_PATH="$run/xsp4fix" MONO_IOMAP=all nohup mono "$run/xsp4fix/xsp4.exe" --nonstop \
       --address 127.0.0.1 --port "$port" --root "$site" >"$run/api.log" 2>&1 </dev/null &

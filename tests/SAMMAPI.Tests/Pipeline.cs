@@ -1,6 +1,10 @@
 using System.Net.Http;
 using System.Web.Http;
 using SAMMAPI.App_Start;
+using Xunit;
+
+// The tests share one ASP.NET configuration system and static settings: run them one at a time.
+[assembly: CollectionBehavior(DisableTestParallelization = true)]
 
 namespace SAMMAPI.Tests
 {
