@@ -404,3 +404,270 @@ BEGIN
 END $$
 
 DELIMITER ;
+
+-- ---------------------------------------------------------------------------------------------
+-- Certificates: equ_certificado (a kind of certificate and how many days it lasts),
+-- equ_certificadoConfiguracion (a certificate a row of a table must hold), equ_certificadoValor
+-- (an issued certificate of a configuration, with its file).
+-- ---------------------------------------------------------------------------------------------
+
+CREATE TABLE IF NOT EXISTS equ_certificado (
+    id                   INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+    uid                  VARCHAR(50) NULL,
+    eid                  VARCHAR(50) NULL,
+    active               TINYINT(1) NOT NULL DEFAULT 1,
+    certificado          VARCHAR(300) NULL,
+    certificado_codigo   VARCHAR(100) NULL,
+    componente           VARCHAR(300) NULL,
+    unidad               VARCHAR(300) NULL,
+    categoria            VARCHAR(300) NULL,
+    alcance              VARCHAR(1000) NULL,
+    dias                 INT NULL,
+    estandaresAplicables VARCHAR(1000) NULL,
+    observaciones        VARCHAR(4000) NULL,
+    id_usuario_creo      INT NULL,
+    id_usuario_modifico  INT NULL,
+    fechaCreacion        DATETIME NOT NULL DEFAULT CURRENT_TIMESTAMP,
+    fechaModificacion    DATETIME NOT NULL DEFAULT CURRENT_TIMESTAMP
+);
+
+CREATE TABLE IF NOT EXISTS equ_certificadoConfiguracion (
+    id                              INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+    uid                             VARCHAR(50) NULL,
+    eid                             VARCHAR(50) NULL,
+    active                          TINYINT(1) NOT NULL DEFAULT 1,
+    certificadoConfiguracion        VARCHAR(300) NULL,
+    certificadoConfiguracion_codigo VARCHAR(100) NULL,
+    id_certificado                  INT NULL,
+    tabla                           VARCHAR(128) NULL,
+    idObjeto                        INT NULL,
+    id_usuario_creo                 INT NULL,
+    id_usuario_modifico             INT NULL,
+    fechaCreacion                   DATETIME NOT NULL DEFAULT CURRENT_TIMESTAMP,
+    fechaModificacion               DATETIME NOT NULL DEFAULT CURRENT_TIMESTAMP,
+    KEY ix_equ_certificadoConfiguracion_objeto (tabla, idObjeto)
+);
+
+CREATE TABLE IF NOT EXISTS equ_certificadoValor (
+    id                          INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+    uid                         VARCHAR(50) NULL,
+    eid                         VARCHAR(50) NULL,
+    active                      TINYINT(1) NOT NULL DEFAULT 1,
+    certificadoValor            VARCHAR(300) NULL,
+    certificadoValor_codigo     VARCHAR(100) NULL,
+    id_certificadoConfiguracion INT NULL,
+    fecha_fh                    DATETIME NULL,
+    certificado_archivo         VARCHAR(300) NULL,
+    id_usuario_creo             INT NULL,
+    id_usuario_modifico         INT NULL,
+    fechaCreacion               DATETIME NOT NULL DEFAULT CURRENT_TIMESTAMP,
+    fechaModificacion           DATETIME NOT NULL DEFAULT CURRENT_TIMESTAMP
+);
+
+DELIMITER $$
+
+DROP PROCEDURE IF EXISTS reg_equ_certificado $$
+CREATE PROCEDURE reg_equ_certificado(p_id INT)
+BEGIN
+    SELECT * FROM equ_certificado WHERE id = p_id;
+END $$
+
+DROP PROCEDURE IF EXISTS ins_equ_certificado $$
+CREATE PROCEDURE ins_equ_certificado(p_uid VARCHAR(50), p_eid VARCHAR(50), p_certificado VARCHAR(300), p_certificado_codigo VARCHAR(100),
+    p_componente VARCHAR(300), p_unidad VARCHAR(300), p_categoria VARCHAR(300), p_alcance VARCHAR(1000), p_dias INT,
+    p_estandaresAplicables VARCHAR(1000), p_observaciones VARCHAR(4000), p_id_usuario_creo INT, p_id_usuario_modifico INT)
+BEGIN
+    INSERT INTO equ_certificado (uid, eid, active, certificado, certificado_codigo, componente, unidad, categoria, alcance, dias,
+        estandaresAplicables, observaciones, id_usuario_creo, id_usuario_modifico, fechaCreacion, fechaModificacion)
+    VALUES (p_uid, p_eid, 1, p_certificado, p_certificado_codigo, p_componente, p_unidad, p_categoria, p_alcance, p_dias,
+        p_estandaresAplicables, p_observaciones, p_id_usuario_creo, p_id_usuario_modifico, NOW(), NOW());
+    SET @tds_rowcount = ROW_COUNT();
+    SELECT LAST_INSERT_ID() AS id;
+END $$
+
+DROP PROCEDURE IF EXISTS upd_equ_certificado $$
+CREATE PROCEDURE upd_equ_certificado(p_id INT, p_active TINYINT(1), p_certificado VARCHAR(300), p_certificado_codigo VARCHAR(100),
+    p_componente VARCHAR(300), p_unidad VARCHAR(300), p_categoria VARCHAR(300), p_alcance VARCHAR(1000), p_dias INT,
+    p_estandaresAplicables VARCHAR(1000), p_observaciones VARCHAR(4000), p_id_usuario_Modifico INT)
+BEGIN
+    UPDATE equ_certificado
+    SET active = IFNULL(p_active, active),
+        certificado = IFNULL(p_certificado, certificado),
+        certificado_codigo = IFNULL(p_certificado_codigo, certificado_codigo),
+        componente = IFNULL(p_componente, componente),
+        unidad = IFNULL(p_unidad, unidad),
+        categoria = IFNULL(p_categoria, categoria),
+        alcance = IFNULL(p_alcance, alcance),
+        dias = IFNULL(p_dias, dias),
+        estandaresAplicables = IFNULL(p_estandaresAplicables, estandaresAplicables),
+        observaciones = IFNULL(p_observaciones, observaciones),
+        id_usuario_modifico = p_id_usuario_Modifico,
+        fechaModificacion = NOW()
+    WHERE id = p_id;
+    SET @tds_rowcount = ROW_COUNT();
+END $$
+
+DROP PROCEDURE IF EXISTS act_equ_certificado $$
+CREATE PROCEDURE act_equ_certificado(p_id INT, p_active TINYINT(1), p_id_usuario_modifico INT)
+BEGIN
+    UPDATE equ_certificado SET active = IFNULL(p_active, 1), id_usuario_modifico = p_id_usuario_modifico, fechaModificacion = NOW()
+    WHERE id = p_id;
+    SET @tds_rowcount = ROW_COUNT();
+END $$
+
+DROP PROCEDURE IF EXISTS sel_equ_certificados $$
+CREATE PROCEDURE sel_equ_certificados(p_filtro LONGTEXT, p_orden LONGTEXT, p_campos LONGTEXT)
+BEGIN
+    CALL sel_tabla('equ_certificado', p_filtro, p_orden, p_campos, NULL);
+END $$
+
+DROP PROCEDURE IF EXISTS sel_equ_certificados_m $$
+CREATE PROCEDURE sel_equ_certificados_m(p_eid VARCHAR(50), p_filtro LONGTEXT, p_orden LONGTEXT, p_campos LONGTEXT)
+BEGIN
+    CALL sel_tabla('equ_certificado', p_filtro, p_orden, p_campos, p_eid);
+END $$
+
+DROP PROCEDURE IF EXISTS reg_equ_certificadoConfiguracion $$
+CREATE PROCEDURE reg_equ_certificadoConfiguracion(p_id INT)
+BEGIN
+    SELECT * FROM equ_certificadoConfiguracion WHERE id = p_id;
+END $$
+
+DROP PROCEDURE IF EXISTS ins_equ_certificadoConfiguracion $$
+CREATE PROCEDURE ins_equ_certificadoConfiguracion(p_uid VARCHAR(50), p_eid VARCHAR(50), p_certificadoConfiguracion VARCHAR(300),
+    p_certificadoConfiguracion_codigo VARCHAR(100), p_id_certificado INT, p_tabla VARCHAR(128), p_idObjeto INT,
+    p_id_usuario_creo INT, p_id_usuario_modifico INT)
+BEGIN
+    INSERT INTO equ_certificadoConfiguracion (uid, eid, active, certificadoConfiguracion, certificadoConfiguracion_codigo,
+        id_certificado, tabla, idObjeto, id_usuario_creo, id_usuario_modifico, fechaCreacion, fechaModificacion)
+    VALUES (p_uid, p_eid, 1, p_certificadoConfiguracion, p_certificadoConfiguracion_codigo, p_id_certificado, p_tabla, p_idObjeto,
+        p_id_usuario_creo, p_id_usuario_modifico, NOW(), NOW());
+    SET @tds_rowcount = ROW_COUNT();
+    SELECT LAST_INSERT_ID() AS id;
+END $$
+
+DROP PROCEDURE IF EXISTS upd_equ_certificadoConfiguracion $$
+CREATE PROCEDURE upd_equ_certificadoConfiguracion(p_id INT, p_active TINYINT(1), p_certificadoConfiguracion VARCHAR(300),
+    p_certificadoConfiguracion_codigo VARCHAR(100), p_id_certificado INT, p_tabla VARCHAR(128), p_idObjeto INT,
+    p_id_usuario_Modifico INT)
+BEGIN
+    UPDATE equ_certificadoConfiguracion
+    SET active = IFNULL(p_active, active),
+        certificadoConfiguracion = IFNULL(p_certificadoConfiguracion, certificadoConfiguracion),
+        certificadoConfiguracion_codigo = IFNULL(p_certificadoConfiguracion_codigo, certificadoConfiguracion_codigo),
+        id_certificado = IFNULL(p_id_certificado, id_certificado),
+        tabla = IFNULL(p_tabla, tabla),
+        idObjeto = IFNULL(p_idObjeto, idObjeto),
+        id_usuario_modifico = p_id_usuario_Modifico,
+        fechaModificacion = NOW()
+    WHERE id = p_id;
+    SET @tds_rowcount = ROW_COUNT();
+END $$
+
+DROP PROCEDURE IF EXISTS act_equ_certificadoConfiguracion $$
+CREATE PROCEDURE act_equ_certificadoConfiguracion(p_id INT, p_active TINYINT(1), p_id_usuario_modifico INT)
+BEGIN
+    UPDATE equ_certificadoConfiguracion SET active = IFNULL(p_active, 1), id_usuario_modifico = p_id_usuario_modifico,
+        fechaModificacion = NOW()
+    WHERE id = p_id;
+    SET @tds_rowcount = ROW_COUNT();
+END $$
+
+DROP PROCEDURE IF EXISTS sel_equ_certificadoConfiguraciones $$
+CREATE PROCEDURE sel_equ_certificadoConfiguraciones(p_filtro LONGTEXT, p_orden LONGTEXT, p_campos LONGTEXT)
+BEGIN
+    CALL sel_tabla('equ_certificadoConfiguracion', p_filtro, p_orden, p_campos, NULL);
+END $$
+
+DROP PROCEDURE IF EXISTS sel_equ_certificadoConfiguraciones_m $$
+CREATE PROCEDURE sel_equ_certificadoConfiguraciones_m(p_eid VARCHAR(50), p_filtro LONGTEXT, p_orden LONGTEXT, p_campos LONGTEXT)
+BEGIN
+    CALL sel_tabla('equ_certificadoConfiguracion', p_filtro, p_orden, p_campos, p_eid);
+END $$
+
+DROP PROCEDURE IF EXISTS reg_equ_certificadoValor $$
+CREATE PROCEDURE reg_equ_certificadoValor(p_id INT)
+BEGIN
+    SELECT * FROM equ_certificadoValor WHERE id = p_id;
+END $$
+
+DROP PROCEDURE IF EXISTS ins_equ_certificadoValor $$
+CREATE PROCEDURE ins_equ_certificadoValor(p_uid VARCHAR(50), p_eid VARCHAR(50), p_certificadoValor VARCHAR(300),
+    p_certificadoValor_codigo VARCHAR(100), p_id_certificadoConfiguracion INT, p_fecha_fh DATETIME,
+    p_certificado_archivo VARCHAR(300), p_id_usuario_creo INT, p_id_usuario_modifico INT)
+BEGIN
+    INSERT INTO equ_certificadoValor (uid, eid, active, certificadoValor, certificadoValor_codigo, id_certificadoConfiguracion,
+        fecha_fh, certificado_archivo, id_usuario_creo, id_usuario_modifico, fechaCreacion, fechaModificacion)
+    VALUES (p_uid, p_eid, 1, p_certificadoValor, p_certificadoValor_codigo, p_id_certificadoConfiguracion, p_fecha_fh,
+        p_certificado_archivo, p_id_usuario_creo, p_id_usuario_modifico, NOW(), NOW());
+    SET @tds_rowcount = ROW_COUNT();
+    SELECT LAST_INSERT_ID() AS id;
+END $$
+
+DROP PROCEDURE IF EXISTS upd_equ_certificadoValor $$
+CREATE PROCEDURE upd_equ_certificadoValor(p_id INT, p_active TINYINT(1), p_certificadoValor VARCHAR(300),
+    p_certificadoValor_codigo VARCHAR(100), p_id_certificadoConfiguracion INT, p_fecha_fh DATETIME,
+    p_certificado_archivo VARCHAR(300), p_id_usuario_Modifico INT)
+BEGIN
+    UPDATE equ_certificadoValor
+    SET active = IFNULL(p_active, active),
+        certificadoValor = IFNULL(p_certificadoValor, certificadoValor),
+        certificadoValor_codigo = IFNULL(p_certificadoValor_codigo, certificadoValor_codigo),
+        id_certificadoConfiguracion = IFNULL(p_id_certificadoConfiguracion, id_certificadoConfiguracion),
+        fecha_fh = IFNULL(p_fecha_fh, fecha_fh),
+        certificado_archivo = IFNULL(p_certificado_archivo, certificado_archivo),
+        id_usuario_modifico = p_id_usuario_Modifico,
+        fechaModificacion = NOW()
+    WHERE id = p_id;
+    SET @tds_rowcount = ROW_COUNT();
+END $$
+
+DROP PROCEDURE IF EXISTS act_equ_certificadoValor $$
+CREATE PROCEDURE act_equ_certificadoValor(p_id INT, p_active TINYINT(1), p_id_usuario_modifico INT)
+BEGIN
+    UPDATE equ_certificadoValor SET active = IFNULL(p_active, 1), id_usuario_modifico = p_id_usuario_modifico, fechaModificacion = NOW()
+    WHERE id = p_id;
+    SET @tds_rowcount = ROW_COUNT();
+END $$
+
+DROP PROCEDURE IF EXISTS sel_equ_certificadoValores $$
+CREATE PROCEDURE sel_equ_certificadoValores(p_filtro LONGTEXT, p_orden LONGTEXT, p_campos LONGTEXT)
+BEGIN
+    CALL sel_tabla('equ_certificadoValor', p_filtro, p_orden, p_campos, NULL);
+END $$
+
+DROP PROCEDURE IF EXISTS sel_equ_certificadoValores_m $$
+CREATE PROCEDURE sel_equ_certificadoValores_m(p_eid VARCHAR(50), p_filtro LONGTEXT, p_orden LONGTEXT, p_campos LONGTEXT)
+BEGIN
+    CALL sel_tabla('equ_certificadoValor', p_filtro, p_orden, p_campos, p_eid);
+END $$
+
+-- The active configurations of the rows p_idsObjeto (ids joined by commas) of the table, each with
+-- its certificate and its latest issued value: the due date is the issue date plus the
+-- certificate's days (none when it has no days), the state sinCertificado (no value), vigente
+-- (not yet due) or noVigente.
+DROP PROCEDURE IF EXISTS _consultarCertificadoValores $$
+CREATE PROCEDURE _consultarCertificadoValores(p_tabla VARCHAR(128), p_idsObjeto LONGTEXT, p_eid VARCHAR(50))
+BEGIN
+    SELECT IFNULL(x.id_certificadoValor, x.id_certificadoConfiguracion) AS id, IFNULL(x.id_certificadoValor, 0) AS id_certificadoValor,
+           x.id_certificadoConfiguracion, x.id_certificado, x.id_archivo, x.idObjeto, x.tabla, x.certificado, x.unidad, x.categoria,
+           x.alcance, x.fechaCertificado, x.fechaVencimiento,
+           DATEDIFF(x.fechaVencimiento, CURDATE()) AS diasFaltantes,
+           CASE WHEN x.id_certificadoValor IS NULL THEN 'sinCertificado'
+                WHEN x.fechaVencimiento IS NULL OR x.fechaVencimiento >= CURDATE() THEN 'vigente'
+                ELSE 'noVigente' END AS estadoCertificado
+    FROM (SELECT c.id AS id_certificadoConfiguracion, c.id_certificado, c.idObjeto, c.tabla, ce.certificado, ce.unidad,
+                 ce.categoria, ce.alcance, v.id AS id_certificadoValor,
+                 IF(IFNULL(v.certificado_archivo, '') = '', NULL, v.id) AS id_archivo, v.fecha_fh AS fechaCertificado,
+                 IF(v.id IS NULL OR ce.dias IS NULL, NULL, DATE_ADD(v.fecha_fh, INTERVAL ce.dias DAY)) AS fechaVencimiento
+          FROM equ_certificadoConfiguracion c
+          JOIN equ_certificado ce ON ce.id = c.id_certificado AND ce.active = 1
+          LEFT JOIN equ_certificadoValor v ON v.id = (SELECT v2.id FROM equ_certificadoValor v2
+                                                      WHERE v2.id_certificadoConfiguracion = c.id AND v2.active = 1
+                                                      ORDER BY v2.fecha_fh DESC, v2.id DESC LIMIT 1)
+          WHERE c.active = 1 AND c.tabla = p_tabla AND FIND_IN_SET(c.idObjeto, p_idsObjeto) > 0
+            AND (p_eid IS NULL OR c.eid = p_eid)) x
+    ORDER BY x.idObjeto, x.id_certificadoConfiguracion;
+END $$
+
+DELIMITER ;
