@@ -146,7 +146,8 @@ namespace Controllers.Miscelanea
         }
 
         /// <summary>
-        /// The objects of the array with their property names in lower case; the array held
+        /// The objects of the array with the first letter of each property name in lower case
+        /// ("CodigoInventario" becomes "codigoInventario", the column's name); the array held
         /// under the property <paramref name="t"/> of each object, when given, is converted too.
         /// </summary>
         public JArray f_jar_convertirMinusculasNombresAtributos(JArray j, string t)
@@ -165,7 +166,7 @@ namespace Controllers.Miscelanea
                     JToken jtk_valor = jpr_propiedad.Value;
                     if (!string.IsNullOrEmpty(t) && jpr_propiedad.Name == t && jtk_valor is JArray jar_hijos)
                         jtk_valor = f_jar_convertirMinusculasNombresAtributos(jar_hijos, t);
-                    job_nuevo[jpr_propiedad.Name.ToLowerInvariant()] = jtk_valor;
+                    job_nuevo[char.ToLowerInvariant(jpr_propiedad.Name[0]) + jpr_propiedad.Name.Substring(1)] = jtk_valor;
                 }
                 jar_resultado.Add(job_nuevo);
             }
