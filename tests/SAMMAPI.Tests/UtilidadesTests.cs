@@ -1,0 +1,325 @@
+using System;
+using System.Configuration;
+using System.Data.SqlClient;
+using System.IO;
+using System.Linq;
+using System.Net;
+using System.Net.Http;
+using System.Net.Http.Headers;
+using System.Net.Sockets;
+using System.Reflection;
+using System.Runtime.Remoting.Messaging;
+using System.Security.Cryptography;
+using System.Security.Principal;
+using System.Text;
+using System.Web;
+using System.Web.Http.Controllers;
+using Newtonsoft.Json.Linq;
+using Stubs;
+using Xunit;
+
+namespace SAMMAPI.Tests
+{
+    /// <summary>
+    /// Notifications, signatures, report PDFs, the stored-procedure gateway, report sections and the
+    /// exchange rate, through the API's pipeline with the stand-ins of the mail server, the report
+    /// server and the exchange-rate service started in-process.
+    /// </summary>
+    public class UtilidadesTests
+    {
+        private static readonly string s_str_sitio = ConfigurationManager.AppSettings["ubicacionSitioPrincipal"];
+
+        [Fact]
+        public void Un_correo_basico_sale_por_el_remitente_de_su_regla_con_sus_adjuntos()
+        {
+            using (var correo = new Correo())
+            {
+                int regla = Regla(correo.Remitente(), "", "");
+                string temporal = Path.Combine(s_str_sitio, "archivos", "temp");
+                Directory.CreateDirectory(temporal);
+                string identificador = Guid.NewGuid().ToString("N");
+                File.WriteAllText(Path.Combine(temporal, "acta__" + identificador + ".txt"), "acta firmada");
+                var cuerpo = new JObject
+                {
+                    ["Asunto"] = "Orden lista", ["Cuerpo"] = B64("<p>Su orden está lista</p>"), ["Receptores"] = new JArray("cliente@correo.example"),
+                    ["Bcc"] = new JArray(), ["ResponderA"] = "ana@correo.example", ["IdEnvioCorreo"] = regla, ["IdRegistroEnvio"] = 5,
+                    ["IdentificadorArchivos"] = identificador, ["Archivos"] = new JArray(new JObject { ["Nombre"] = "nota.txt", ["Base64"] = B64("nota") })
+                };
+
+                JObject respuesta = JObject.Parse(Enviar(HttpMethod.Post, "api/notificaciones/correo/basic", Usuario(), cuerpo).Item2);
+
+                Assert.Equal(200, (int)respuesta["respuesta"]);
+                string mensaje = correo.Mensajes().Single();
+                Assert.Contains("X-Envelope-To: cliente@correo.example", mensaje);
+                Assert.Contains("Subject: Orden lista", mensaje);
+                Assert.Contains("filename=nota.txt", mensaje);
+                Assert.Contains("filename=acta.txt", mensaje);
+            }
+        }
+
+        [Fact]
+        public void El_envio_masivo_registra_cada_destinatario_y_avisa_el_que_no_tiene_correo()
+        {
+            using (var correo = new Correo())
+            {
+                string tabla = "prueba_masivo_" + Guid.NewGuid().ToString("N").Substring(0, 8);
+                Sql($"CREATE TABLE {tabla} (id INT PRIMARY KEY, email VARCHAR(100), nombre VARCHAR(50)); " +
+                    $"INSERT INTO {tabla} VALUES (1, 'uno@correo.example', 'Uno'), (2, '', 'Dos')");
+                int regla = Regla(correo.Remitente(), tabla, "<p>Hola {nombre}</p>");
+
+                JObject respuesta = JObject.Parse(Enviar(HttpMethod.Post, "api/notificaciones/correo/masivo/" + regla, Usuario(), null).Item2);
+
+                Assert.Equal(402, (int)respuesta["respuesta"]);
+                Assert.Equal("1:1:0,2:0:0", Sql("SELECT GROUP_CONCAT(CONCAT(d.idObjeto, ':', d.estado, ':', d.reintentar) ORDER BY d.idObjeto) " +
+                                                "FROM gen_detalleRegistroEnvio d JOIN gen_registroEnvio r ON r.id = d.id_registroEnvio WHERE r.id_envioCorreo = @v", regla));
+                string mensaje = correo.Mensajes().Single();
+                Assert.Contains("X-Envelope-To: uno@correo.example, copia@correo.example", mensaje);
+                Assert.Contains(B64("<p>Hola Uno</p>"), mensaje);
+            }
+        }
+
+        [Fact]
+        public void Recordar_la_clave_descifra_el_enlace_envia_una_clave_temporal_y_obliga_a_cambiarla()
+        {
+            using (var correo = new Correo())
+            {
+                Sql("UPDATE gen_remitenteCorreo SET active = 0");
+                correo.Remitente();
+                string usuario = Usuario();
+                string p = ConfigurationManager.AppSettings["licencia"] + DateTime.UtcNow.ToString("yyyyMMddhh");
+                string k = Cifrar("semilla", p), d = Cifrar(usuario + "|" + usuario + "@correo.example", "semilla" + p);
+
+                JObject respuesta = JObject.Parse(Enviar(HttpMethod.Get, "api/notificaciones/correo/recordarContrasena?d=" + Uri.EscapeDataString(d) + "&k=" + Uri.EscapeDataString(k), null, null).Item2);
+
+                Assert.True(200 == (int)respuesta["respuesta"], respuesta.ToString());
+                Assert.Equal("1:0", Sql("SELECT CONCAT(cambiarClave, ':', clave = SHA2('clave', 256)) FROM seg_usuario WHERE usuario = @v", usuario));
+                Assert.Contains("X-Envelope-To: " + usuario + "@correo.example", correo.Mensajes().Single());
+            }
+        }
+
+        [Fact]
+        public void Una_firma_de_reporte_se_guarda_y_se_devuelve_como_imagen()
+        {
+            string usuario = Usuario();
+            byte[] imagen = { 0x89, 0x50, 0x4E, 0x47, 1, 2, 3 };
+            var firma = new JObject { ["id_reporte"] = 15, ["firma"] = new JObject { ["firma"] = Convert.ToBase64String(imagen), ["formato"] = "image/png", ["codificacion"] = "base64" } };
+
+            int idFirma = (int)JObject.Parse(Enviar(HttpMethod.Post, "api/fir/firmarReporte", usuario, firma).Item2)["id"];
+            var respuesta = Enviar(HttpMethod.Get, "api/fir/obtener/idFirma/" + idFirma, usuario, null);
+
+            Assert.True(idFirma > 0);
+            Assert.Equal(imagen, respuesta.Item3);
+            JObject sinFirma = JObject.Parse(Enviar(HttpMethod.Post, "api/fir/firmarReporte", usuario, new JObject { ["id_reporte"] = 15 }).Item2);
+            Assert.Equal(400, (int)sinFirma["respuesta"]);
+        }
+
+        [Fact]
+        public void Los_pdf_vienen_del_servidor_de_reportes_con_lo_que_se_pidio()
+        {
+            var servidor = new ServidorReportes(new Uri(ConfigurationManager.AppSettings["urlSAMMReportes"]).Port, ConfigurationManager.AppSettings["ubicacionSitioReportes"]);
+            servidor.Iniciar();
+            try
+            {
+                string codigo = "R" + Guid.NewGuid().ToString("N").Substring(0, 8);
+                int idReporte = Convert.ToInt32(Sql("INSERT INTO rep_reporte (eid, reporte, reporte_codigo, tabla) VALUES ('01', 'Orden', @v, 'doc_documento_ot'); SELECT LAST_INSERT_ID();", codigo));
+                string usuario = Usuario();
+
+                var documento = JObject.Parse(Enviar(HttpMethod.Post, "api/util/documentopdf", usuario,
+                    new JObject { ["reporte_codigo"] = codigo, ["campoReporte"] = new JArray(new JObject { ["campo"] = "id", ["valor"] = "42" }) }).Item2);
+                var ssrs = JObject.Parse(Enviar(HttpMethod.Get, $"api/util/reporte/{idReporte}/objeto/7/pdf", usuario, null).Item2);
+
+                string pdf = Encoding.ASCII.GetString(Convert.FromBase64String((string)documento["base64"]));
+                Assert.StartsWith("%PDF", pdf);
+                Assert.Contains("(p_int_idObjeto: 42)", pdf);
+                Assert.Contains("(p_int_idReporte: " + idReporte + ")", pdf);
+                Assert.Contains("(IdObjeto: 7)", Encoding.ASCII.GetString(Convert.FromBase64String((string)ssrs["base64"])));
+            }
+            finally
+            {
+                servidor.Detener();
+            }
+        }
+
+        [Fact]
+        public void La_pasarela_de_procedimientos_rechaza_nombres_con_caracteres_especiales_y_ejecuta_con_parametros()
+        {
+            string usuario = Usuario();
+
+            JArray rechazo = JArray.Parse(Enviar(HttpMethod.Get, "api/util/mobsp/sel_x;drop", usuario, null).Item2);
+            JArray filas = JArray.Parse(Enviar(HttpMethod.Post, "api/util/mobspParametros", usuario, new JObject
+            {
+                ["nombreSp"] = "sel_parametroGeneral",
+                ["parametros"] = new JArray(new JObject { ["clave"] = "p_config", ["valor"] = "versionbd" }, new JObject { ["clave"] = "p_modulo", ["valor"] = "general" }, new JObject { ["clave"] = "p_eid", ["valor"] = "01" })
+            }).Item2);
+
+            Assert.Equal("El nombre del SP no debe contener caracteres especiales", (string)rechazo[0]["descripcion"]);
+            Assert.Equal("1.0.0", (string)filas[0]["valor"]);
+        }
+
+        [Fact]
+        public void El_orden_de_secciones_sigue_la_configuracion_sin_firma_evaluacion_ni_gastos()
+        {
+            Sql("DELETE FROM gen_config WHERE config = 'seccionesreporte'; INSERT INTO gen_config (eid, config, modulo, valor) VALUES ('01', 'seccionesreporte', 'ots', '3,8,1,9,11,6')");
+
+            JArray secciones = JArray.Parse(Enviar(HttpMethod.Get, "api/util/mostrarOrden", Usuario(), null).Item2);
+
+            Assert.Equal(new[] { "trabajos", "datosGenerales", "repuestos" }, secciones.Select(s => (string)s["seccion"]));
+        }
+
+        [Fact]
+        public void La_TRM_del_dia_actualiza_el_cambio_de_la_moneda_configurada()
+        {
+            string tasas = Path.GetTempFileName();
+            File.WriteAllText(tasas, DateTime.Now.AddDays(-3).ToString("yyyy-MM-dd") + " 4100.5\n");
+            var servidor = new ServidorTasaCambio(new Uri(ClienteTrm()).Port, tasas);
+            servidor.Iniciar();
+            try
+            {
+                int moneda = Convert.ToInt32(Sql("INSERT INTO gen_moneda (eid, moneda, moneda_codigo, cambio, fechaModificacion) VALUES ('01', 'Dólar', @v, 1, '2020-01-01'); SELECT LAST_INSERT_ID();", "USD"));
+                Sql("DELETE FROM gen_config WHERE config = 'superfinancieraTrm'; INSERT INTO gen_config (eid, config, modulo, valor) VALUES ('01', 'superfinancieraTrm', 'general', @v)", moneda.ToString());
+
+                new global::Controllers.Utilitario.Utilitario(1, "01", "").s_actualizarTRM();
+
+                Assert.Equal(4100.5, Convert.ToDouble(Sql("SELECT cambio FROM gen_moneda WHERE id = @v", moneda)), 2);
+            }
+            finally
+            {
+                servidor.Detener();
+            }
+        }
+
+        // ---------------------------------------------------------------------------------------
+
+        /// <summary>The SMTP stand-in on a free port, its messages in a folder of its own.</summary>
+        private sealed class Correo : IDisposable
+        {
+            private readonly string m_str_carpeta = Path.Combine(Path.GetTempPath(), "correo-" + Guid.NewGuid().ToString("N"));
+            private readonly ServidorCorreo m_servidor;
+
+            public Correo()
+            {
+                var libre = new TcpListener(IPAddress.Loopback, 0);
+                libre.Start();
+                int puerto = ((IPEndPoint)libre.LocalEndpoint).Port;
+                libre.Stop();
+                m_servidor = new ServidorCorreo(puerto, m_str_carpeta);
+                m_servidor.Iniciar();
+            }
+
+            /// <summary>An active sender row pointing at this stand-in; its id.</summary>
+            public int Remitente()
+            {
+                return Convert.ToInt32(Sql("INSERT INTO gen_remitenteCorreo (eid, remitenteCorreo, servidor, puerto, credenciales) VALUES ('01', 'avisos@empresa.example', '127.0.0.1', @v, 'secreto'); SELECT LAST_INSERT_ID();", m_servidor.Puerto.ToString()));
+            }
+
+            public string[] Mensajes()
+            {
+                return Directory.GetFiles(m_str_carpeta, "*.eml").OrderBy(f => f).Select(File.ReadAllText).ToArray();
+            }
+
+            public void Dispose() { m_servidor.Detener(); }
+        }
+
+        /// <summary>A bulk-mail rule (code 7_...) of the sender over the table; its id.</summary>
+        private static int Regla(int p_int_remitente, string p_str_tabla, string p_str_plantilla)
+        {
+            return Convert.ToInt32(Sql("INSERT INTO gen_envioCorreo (eid, envioCorreo, envioCorreo_codigo, estrategia, tabla, correoAdicional, plantillaAdjunto, cantidadMensajes, id_remitenteCorreo) " +
+                                       $"VALUES ('01', 'Aviso', '7_AVISO', 1, '{p_str_tabla}', 'copia@correo.example', @v, 10, {p_int_remitente}); SELECT LAST_INSERT_ID();", p_str_plantilla));
+        }
+
+        /// <summary>A new user with password "clave"; its name.</summary>
+        private static string Usuario()
+        {
+            string usuario = "u" + Guid.NewGuid().ToString("N").Substring(0, 10);
+            Sql("INSERT INTO seg_usuario (uid, eid, usuario, clave, nombre, email, accesoActivo, cambiarClave) VALUES ('" + ConfigurationManager.AppSettings["licencia"] +
+                "', '01', @v, SHA2('clave', 256), 'Prueba', CONCAT(@v, '@correo.example'), 1, 0)", usuario);
+            return usuario;
+        }
+
+        private static string ClienteTrm()
+        {
+            return System.Xml.Linq.XDocument.Load(AppDomain.CurrentDomain.SetupInformation.ConfigurationFile)
+                .Descendants("endpoint").First(e => (string)e.Attribute("name") == "TcrmServicesInterfacePort").Attribute("address").Value;
+        }
+
+        private static string B64(string p_str_texto) { return Convert.ToBase64String(Encoding.UTF8.GetBytes(p_str_texto)); }
+
+        /// <summary>AES-256-CBC with the key SHA-256(clave), the IV ahead of the text, in base64: the site's link cipher.</summary>
+        private static string Cifrar(string p_str_texto, string p_str_clave)
+        {
+            using (Aes aes = Aes.Create())
+            using (SHA256 sha = SHA256.Create())
+            {
+                aes.Key = sha.ComputeHash(Encoding.UTF8.GetBytes(p_str_clave));
+                aes.GenerateIV();
+                byte[] plano = Encoding.UTF8.GetBytes(p_str_texto);
+                byte[] cifrado = aes.CreateEncryptor().TransformFinalBlock(plano, 0, plano.Length);
+                return Convert.ToBase64String(aes.IV.Concat(cifrado).ToArray());
+            }
+        }
+
+        /// <summary>
+        /// Outside a host, Mono's System.Web would read the settings of a web site for each ASP.NET
+        /// context; the tests keep them read from their own App.config (as PlumbingTests does).
+        /// </summary>
+        static UtilidadesTests()
+        {
+            var campos = new[] { "configSystem", "configFactory" }
+                .Select(n => typeof(ConfigurationManager).GetField(n, BindingFlags.NonPublic | BindingFlags.Static)).ToArray();
+            var _ = ConfigurationManager.ConnectionStrings;
+            object[] propios = campos.Select(c => c.GetValue(null)).ToArray();
+            var __ = System.Web.Configuration.WebConfigurationManager.AppSettings;
+            new HttpContext(new HttpRequest("", "http://localhost/", ""), new HttpResponse(TextWriter.Null));
+            for (int i = 0; i < campos.Length; i++)
+                campos[i].SetValue(null, propios[i]);
+        }
+
+        /// <summary>
+        /// A call through the pipeline, as the user with password "clave" (none: anonymous), with the
+        /// ASP.NET context in the logical call context as the host has it. Status, text and bytes.
+        /// </summary>
+        private static Tuple<HttpStatusCode, string, byte[]> Enviar(HttpMethod p_metodo, string p_str_ruta, string p_str_usuario, JToken p_jtk_cuerpo)
+        {
+            var url = new Uri("http://localhost/" + p_str_ruta);
+            var contexto = new HttpContext(new HttpRequest("", url.AbsoluteUri, url.Query.TrimStart('?')), new HttpResponse(TextWriter.Null));
+            contexto.User = new GenericPrincipal(new GenericIdentity(""), new string[0]);
+            CallContext.LogicalSetData("c", contexto);
+            try
+            {
+                var peticion = new HttpRequestMessage(p_metodo, p_str_ruta);
+                peticion.SetRequestContext(new ContextoDelHost());
+                if (p_str_usuario != null)
+                    peticion.Headers.Authorization = new AuthenticationHeaderValue("Basic", Convert.ToBase64String(Encoding.UTF8.GetBytes(p_str_usuario + ":clave")));
+                if (p_jtk_cuerpo != null)
+                    peticion.Content = new StringContent(p_jtk_cuerpo.ToString(), Encoding.UTF8, "application/json");
+                HttpResponseMessage respuesta = Pipeline.Cliente().SendAsync(peticion).Result;
+                byte[] bytes = respuesta.Content.ReadAsByteArrayAsync().Result;
+                return Tuple.Create(respuesta.StatusCode, Encoding.UTF8.GetString(bytes), bytes);
+            }
+            finally
+            {
+                CallContext.FreeNamedDataSlot("c");
+            }
+        }
+
+        private class ContextoDelHost : HttpRequestContext
+        {
+            public override IPrincipal Principal
+            {
+                get { return HttpContext.Current.User; }
+                set { HttpContext.Current.User = value; }
+            }
+        }
+
+        private static object Sql(string p_str_sql, object p_obj_valor = null)
+        {
+            using (var conexion = new SqlConnection(ConfigurationManager.ConnectionStrings["SAMM"].ConnectionString))
+            using (var comando = new SqlCommand(p_str_sql, conexion))
+            {
+                comando.Parameters.AddWithValue("@v", p_obj_valor ?? DBNull.Value);
+                conexion.Open();
+                return comando.ExecuteScalar();
+            }
+        }
+    }
+}
