@@ -2,6 +2,7 @@ using System;
 using System.Collections.Generic;
 using System.Data;
 using System.IO;
+using System.Linq;
 using System.Threading.Tasks;
 using samcore.Modelos.Utilitario;
 
@@ -174,10 +175,16 @@ namespace samcore
             return (p_str_ruta ?? "").Replace('\\', Path.DirectorySeparatorChar);
         }
 
-        /// <summary>The main file of a record as base64; "" when it has none.</summary>
+        /// <summary>
+        /// The main file of a record as base64: the first file, by name, of
+        /// {raiz}/archivos/{tabla}/{id}/principal/; "" when it has none.
+        /// </summary>
         public string f_str_base64ArchivoPrincipal(string p_str_tabla, int p_int_id)
         {
-            throw new NotImplementedException();
+            string t_str_carpeta = Path.Combine(f_str_raiz(), "archivos", p_str_tabla, p_int_id.ToString(), "principal");
+            string t_str_archivo = Directory.Exists(t_str_carpeta)
+                ? Directory.GetFiles(t_str_carpeta).OrderBy(x => x, StringComparer.Ordinal).FirstOrDefault() : null;
+            return t_str_archivo == null ? "" : Convert.ToBase64String(File.ReadAllBytes(t_str_archivo));
         }
     }
 }
