@@ -25,6 +25,8 @@ case "${1:-start}" in
     bash "$top/scripts/db.sh" start
     [ -f "$run/xsp4fix/xsp4.exe" ] || bash "$top/stubs/xsp4fix/build.sh" "$run/xsp4fix" >/dev/null
     mkdir -p "$run/sitio"
+    # the mail server, the report server and the exchange-rate service: their stand-ins
+    bash "$top/stubs/iniciar.sh" start >/dev/null
     # the vendor's licence server: its stand-in always refuses (port of setting urlApiQUAVAVAN)
     nohup python3 "$top/stubs/LicenciaServidor/licencia_servidor.py" "${SAMM_LIC_PORT:-18082}" \
       >"$run/licencias.log" 2>&1 </dev/null &
@@ -42,6 +44,7 @@ case "${1:-start}" in
     ;;
   stop)
     stop_api
+    bash "$top/stubs/iniciar.sh" stop
     bash "$top/scripts/db.sh" stop
     ;;
 esac
