@@ -188,6 +188,42 @@ namespace SAMMAPI.Tests
             }
         }
 
+        [Fact]
+        public void Un_adjunto_subido_se_lista_con_su_url_y_se_descarga_por_su_id()
+        {
+            string usuario = Usuario();
+            int id = new Random().Next(100000, 999999);
+            var adjuntos = new JObject { ["doc_documento_ot"] = new JArray(
+                new JObject { ["id"] = id, ["descripcion"] = "Foto", ["base64"] = B64("foto del equipo"), ["nombre"] = "foto.txt" },
+                new JObject { ["id"] = id, ["codigo"] = "PRINCIPAL", ["descripcion"] = "Portada", ["base64"] = "data:text/plain;base64," + B64("portada"), ["nombre"] = "portada.txt" },
+                new JObject { ["id"] = id, ["descripcion"] = "Dañado", ["base64"] = "%%%", ["nombre"] = "malo.txt" }) };
+
+            JArray subida = JArray.Parse(Enviar(HttpMethod.Post, "api/util/adjunto", usuario, adjuntos).Item2);
+            JObject lista = JObject.Parse(Enviar(HttpMethod.Get, $"api/util/adjuntos/doc_documento_ot/{id}", usuario, null).Item2);
+            int idArchivo = Convert.ToInt32(Sql("SELECT id FROM gen_archivo WHERE tabla = 'doc_documento_ot' AND idObjeto = @v AND principal = 1", id));
+            var descarga = Enviar(HttpMethod.Get, "api/util/adjuntos/idArchivo/" + idArchivo, usuario, null);
+
+            Assert.Equal(new[] { 200, 200, 402 }, subida.Select(r => (int)r["respuesta"]));
+            Assert.Equal(new[] { "archivos/doc_documento_ot/" + id + "/foto.txt", "archivos/doc_documento_ot/" + id + "/principal/portada.txt" },
+                lista["archivos"].Select(a => new Uri((string)a["url"]).AbsolutePath.TrimStart('/')));
+            Assert.Equal("portada", descarga.Item2);
+            Assert.Equal(HttpStatusCode.NotFound, Enviar(HttpMethod.Get, "api/util/adjuntos/idArchivo/0", usuario, null).Item1);
+        }
+
+        [Fact]
+        public void Calcular_tamano_guarda_el_tamano_actual_de_cada_adjunto()
+        {
+            string usuario = Usuario();
+            int id = new Random().Next(100000, 999999);
+            Enviar(HttpMethod.Post, "api/util/adjunto", usuario, new JObject { ["equ_equipo"] = new JArray(new JObject { ["id"] = id, ["descripcion"] = "Manual", ["base64"] = B64("uno"), ["nombre"] = "manual.txt" }) });
+            File.WriteAllText(Path.Combine(s_str_sitio, "archivos", "equ_equipo", id.ToString(), "manual.txt"), "cinco");
+
+            JObject respuesta = JObject.Parse(Enviar(HttpMethod.Post, "api/util/adjunto/calcularTamano", usuario, null).Item2);
+
+            Assert.Equal(200, (int)respuesta["respuesta"]);
+            Assert.Equal(5L, Convert.ToInt64(Sql("SELECT tamano FROM gen_archivo WHERE tabla = 'equ_equipo' AND idObjeto = @v", id)));
+        }
+
         // ---------------------------------------------------------------------------------------
 
         /// <summary>The SMTP stand-in on a free port, its messages in a folder of its own.</summary>
