@@ -1,4 +1,5 @@
 using System;
+using System.Configuration;
 using System.IO;
 using System.IO.Compression;
 using System.Linq;
@@ -51,11 +52,18 @@ namespace SAMMAPI.Tests
             Assert.Equal(new[] { 200, 400 }, t_jtk_creados.Select(x => (int)x["respuesta"]));
             Assert.Equal("El campo equipo_serial es obligatorio", (string)t_jtk_creados[1]["descripcion"]);
             Assert.Equal(new[] { 200, 404 }, t_jtk_actualizados.Select(x => (int)x["respuesta"]));
+            Sql("INSERT INTO cat_catalogo_equipo (id, eid, manejaHorometro) VALUES (@p0, '01', 1); SELECT 0", s_int_modelo);
+            string t_str_carpeta = Path.Combine(ConfigurationManager.AppSettings["ubicacionSitioPrincipal"], "archivos", "equ_equipo", t_jtk_creados[0]["id"].ToString(), "principal");
+            if (Directory.Exists(t_str_carpeta)) Directory.Delete(t_str_carpeta, true);
+            Directory.CreateDirectory(t_str_carpeta);
+            File.WriteAllBytes(Path.Combine(t_str_carpeta, "foto.png"), new byte[] { 1, 2, 3 });
             JToken t_jtk_equipo = Llamar(HttpMethod.Get, "api/equ/equipo/" + t_str_serial + "?conForeignIds=true", s_admin)["equ_equipo"];
             Assert.Equal((int)t_jtk_creados[0]["id"], (int)t_jtk_equipo["id"]);
             Assert.Equal("Bodega", (string)t_jtk_equipo["ubicacion"]["valor"]);
             Assert.Equal("metadata_eid", (string)t_jtk_equipo["eid"]["recurso"]);
             Assert.Equal(s_int_modelo, (int)t_jtk_equipo["id_catalogo.equipo"]);
+            Assert.True((bool)t_jtk_equipo["manejaHorometro"]);
+            Assert.Equal("AQID", (string)t_jtk_equipo["imagen"]);
             Assert.Null(Llamar(HttpMethod.Get, "api/equ/equipo/" + t_str_serial, s_admin)["equ_equipo"]["id_catalogo.equipo"]);
         }
 

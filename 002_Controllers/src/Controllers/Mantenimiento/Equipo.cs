@@ -61,7 +61,8 @@ namespace Controllers.Mantenimiento
         /// <summary>
         /// The equipment with the serial as {equ_equipo: {...}}: each column as {recurso, valor}
         /// (the record's metadata under the resource metadata_{column}), the foreign ids only when
-        /// asked, and the values of its attributes.
+        /// asked, whether its model keeps an hour meter, its main image (base64) and the values of
+        /// its attributes.
         /// </summary>
         public string f_str_consultarEquipo(string p_str_serial, bool conForeignIds)
         {
@@ -93,6 +94,9 @@ namespace Controllers.Mantenimiento
                 });
             }
             var equipo = new equ_equipo(int_id, m_int_idUsuario);
+            DataTable dtt_modelo = new ConsultaBD().f_dtt_datosXtabla("cat_catalogo_equipo", "id = " + equipo.a_int_id_catalogo_equipo, "manejaHorometro", m_str_eid);
+            job_equipo.Add("manejaHorometro", dtt_modelo.Rows.Count == 0 ? null : (bool?)Convert.ToBoolean(dtt_modelo.Rows[0]["manejaHorometro"]));
+            job_equipo.Add("imagen", new Archivo(m_int_idUsuario, m_str_eid, m_str_uid).f_str_base64ArchivoPrincipal("equ_equipo", int_id));
             job_equipo.Add("equ_equipoAtributo", JArray.FromObject(equipo.f_dtt_equipoAtributos(m_str_eid)));
             return new JObject { { "equ_equipo", job_equipo } }.ToString();
         }
