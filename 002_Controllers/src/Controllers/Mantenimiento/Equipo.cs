@@ -135,11 +135,11 @@ namespace Controllers.Mantenimiento
             return jar_atributos.ToString();
         }
 
-        /// <summary>The equipment the user may see: a client's user only its third party's.</summary>
+        /// <summary>The active equipment the user may see: a client's user only its third party's.</summary>
         public string f_str_listarEquipos(int id_usuario)
         {
             int int_idTercero = samm_logica.Seguridad.f_int_terceroClienteAutenticado(id_usuario, m_str_eid);
-            DataTable dtt_equipos = equ_equipo.f_dttequ_equipos(int_idTercero > 0 ? "id_tercero = " + int_idTercero : "active = 1", "equipo",
+            DataTable dtt_equipos = equ_equipo.f_dttequ_equipos("active = 1" + (int_idTercero > 0 ? " and id_tercero = " + int_idTercero : ""), "equipo",
                 "id, equipo, equipo_codigo, equipo_serial, ubicacion, id_tercero, id_sucursal", m_str_eid);
             return new Serializar().Serialize(dtt_equipos);
         }
