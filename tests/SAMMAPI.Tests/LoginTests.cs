@@ -168,6 +168,7 @@ namespace SAMMAPI.Tests
         public void Activar_una_licencia_termina_en_el_rechazo_del_servidor_de_licencias()
         {
             JObject solicitud = new JObject { { "SerialAnterior", "SIN-LICENCIA" }, { "Serial", "AAAA-BB-CCCC-DDDD" }, { "swl", "x" } };
+            CrearUsuario(); // the superadministrator is user 1, so the common user is never the first
             JObject usuarioComun = Enviar(new HttpMethod("PATCH"), "api/lic/activar", solicitud, "Bearer " + Token(CrearUsuario(), "col")).Json;
             JObject sinUsuario = Enviar(new HttpMethod("PATCH"), "api/lic/activar", solicitud, Basic("nadie", "x")).Json;
 
