@@ -231,7 +231,9 @@ namespace Controllers.Miscelanea
         public static Task<string> f_str_obtenerBodyRequest()
         {
             HttpRequest htr_request = HttpContext.Current?.Request;
-            if (htr_request == null)
+            // A request without a body (e.g. DELETE with no Content-Length) has nothing to read;
+            // reading its stream would block under Mono's host.
+            if (htr_request == null || htr_request.ContentLength <= 0)
                 return Task.FromResult("");
             Stream stm_cuerpo = htr_request.InputStream;
             stm_cuerpo.Position = 0;
