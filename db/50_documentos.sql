@@ -975,3 +975,63 @@ BEGIN
 END $$
 
 DELIMITER ;
+
+DELIMITER $$
+
+-- The attribute values of a document, with the attribute's code and name.
+DROP PROCEDURE IF EXISTS _atributosDocumento $$
+CREATE PROCEDURE _atributosDocumento(p_id_documento INT)
+BEGIN
+    SELECT x.id, x.id_atributo, a.atributo_codigo, a.atributo, x.documentoAtributo, x.documentoAtributo_codigo, x.id_opcionAtributo
+    FROM doc_documentoAtributo x
+    JOIN cat_atributo a ON a.id = x.id_atributo
+    WHERE x.id_documento = p_id_documento AND x.active = 1
+    ORDER BY x.id;
+END $$
+
+-- The id of the state of a document type by its code (0 when it has none).
+DROP PROCEDURE IF EXISTS _obtenerEstadoDocumento $$
+CREATE PROCEDURE _obtenerEstadoDocumento(p_estadoTipoDocumento_codigo VARCHAR(100), p_id_tipoDocumento INT, p_eid VARCHAR(50))
+BEGIN
+    SELECT id FROM doc_estadoTipoDocumento
+    WHERE estadoTipoDocumento_codigo = p_estadoTipoDocumento_codigo AND id_tipoDocumento = p_id_tipoDocumento AND active = 1
+      AND (p_eid IS NULL OR p_eid = '' OR eid IS NULL OR eid = p_eid)
+    ORDER BY id
+    LIMIT 1;
+END $$
+
+-- The documents with this prefix and number, in the given current state (by code) when one is given.
+DROP PROCEDURE IF EXISTS _buscarDocumento $$
+CREATE PROCEDURE _buscarDocumento(p_prefijo VARCHAR(20), p_documento_numero INT, p_estado VARCHAR(100), p_eid VARCHAR(50))
+BEGIN
+    SELECT d.id, d.prefijo, d.documento_numero, e.estadoTipoDocumento_codigo
+    FROM doc_documento d
+    LEFT JOIN doc_estadoTipoDocumento e ON e.id = d.id_estadoTipoDocumento
+    WHERE d.prefijo = p_prefijo AND d.documento_numero = p_documento_numero AND d.active = 1
+      AND (p_estado IS NULL OR p_estado = '' OR e.estadoTipoDocumento_codigo = p_estado)
+      AND (p_eid IS NULL OR p_eid = '' OR d.eid = p_eid);
+END $$
+
+-- The documents that carry this code (documento_codigo).
+DROP PROCEDURE IF EXISTS _buscarDocumentoXcodigo $$
+CREATE PROCEDURE _buscarDocumentoXcodigo(p_documento_codigo VARCHAR(200), p_eid VARCHAR(50))
+BEGIN
+    SELECT id, prefijo, documento_numero
+    FROM doc_documento
+    WHERE documento_codigo = p_documento_codigo AND active = 1 AND (p_eid IS NULL OR p_eid = '' OR eid = p_eid);
+END $$
+
+-- Whether a subtype lets a document go from a state to another, and what runs then: the
+-- configured move (id_estadoTipoDocumento = current state) with its final procedure.
+DROP PROCEDURE IF EXISTS _transicionEstadoDocumento $$
+CREATE PROCEDURE _transicionEstadoDocumento(p_id_subtipoDocumento INT, p_id_estadoActual INT, p_id_estadoDestino INT)
+BEGIN
+    SELECT id, IFNULL(sp_ejecucionFinal, '') AS sp_ejecucionFinal
+    FROM doc_estadoTipoDocumento_subtipoDocumento
+    WHERE id_subtipoDocumento = p_id_subtipoDocumento AND id_estadoTipoDocumento = p_id_estadoActual
+      AND id_estadoTipoDocumento_destino = p_id_estadoDestino AND active = 1
+    ORDER BY id
+    LIMIT 1;
+END $$
+
+DELIMITER ;
