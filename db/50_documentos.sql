@@ -326,6 +326,21 @@ CREATE TABLE IF NOT EXISTS ort_programacion (
     fechaModificacion   DATETIME NOT NULL DEFAULT CURRENT_TIMESTAMP
 );
 
+-- The attributes that an option of a list attribute makes appear (dependent attributes).
+CREATE TABLE IF NOT EXISTS cat_atributo_opcionAtributo (
+    id                  INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+    uid                 VARCHAR(50) NULL,
+    eid                 VARCHAR(50) NULL,
+    active              TINYINT(1) NOT NULL DEFAULT 1,
+    atributo_opcionAtributo VARCHAR(200) NULL,
+    id_atributo         INT NOT NULL,
+    id_opcionAtributo   INT NOT NULL,
+    id_usuario_creo     INT NULL,
+    id_usuario_modifico INT NULL,
+    fechaCreacion       DATETIME NOT NULL DEFAULT CURRENT_TIMESTAMP,
+    fechaModificacion   DATETIME NOT NULL DEFAULT CURRENT_TIMESTAMP
+);
+
 -- Checklist templates (lista de chequeo) for the work orders of a subtype, and their items:
 -- attributes to fill in, in order.
 CREATE TABLE IF NOT EXISTS cat_pruebaCheckList (
@@ -934,10 +949,10 @@ DROP PROCEDURE IF EXISTS mob_serviciosCliente $$
 CREATE PROCEDURE mob_serviciosCliente(p_eid VARCHAR(50), p_id_usuario INT)
 BEGIN
     SELECT p.id AS id_programacion, d.id AS id_ot, CONCAT(d.prefijo, '-', d.documento_numero) AS NumOT,
-           CONCAT('Código: ', IFNULL(d.documento_codigo, ''), '\nCliente: ', IFNULL(t.tercero, ''),
-                  '\nSede: ', IFNULL(su.sucursal, ''), '\nContacto: ', IFNULL(o.contacto, ''),
-                  '\nDirección: ', IFNULL(o.direccionUbicacion, ''), '\nTeléfono: ', IFNULL(o.telefono, ''),
-                  '\nMotivo servicio: ', IFNULL(o.motivoServicio, ''), '\n') AS Ubicacion,
+           CONCAT('Código: ', IFNULL(d.documento_codigo, ''), CHAR(10), 'Cliente: ', IFNULL(t.tercero, ''),
+                  CHAR(10), 'Sede: ', IFNULL(su.sucursal, ''), CHAR(10), 'Contacto: ', IFNULL(o.contacto, ''),
+                  CHAR(10), 'Dirección: ', IFNULL(o.direccionUbicacion, ''), CHAR(10), 'Teléfono: ', IFNULL(o.telefono, ''),
+                  CHAR(10), 'Motivo servicio: ', IFNULL(o.motivoServicio, ''), CHAR(10)) AS Ubicacion,
            IFNULL(o.id_equipo, 0) AS id_equipo, p.fechaInicio_fh AS HoraInicio, p.fechaFin_fh AS HoraFin,
            IFNULL(p.comentario, '') AS comentario
     FROM ort_programacion p
@@ -962,6 +977,18 @@ BEGIN
     JOIN cat_atributo a ON a.id = x.id_atributo
     WHERE d.id = p_idot
     ORDER BY c.id, x.orden;
+END $$
+
+DROP PROCEDURE IF EXISTS sel_cat_atributo_opcionAtributos $$
+CREATE PROCEDURE sel_cat_atributo_opcionAtributos(p_filtro LONGTEXT, p_orden LONGTEXT, p_campos LONGTEXT)
+BEGIN
+    CALL sel_tabla('cat_atributo_opcionAtributo', p_filtro, p_orden, p_campos, NULL);
+END $$
+
+DROP PROCEDURE IF EXISTS sel_cat_atributo_opcionAtributos_m $$
+CREATE PROCEDURE sel_cat_atributo_opcionAtributos_m(p_eid VARCHAR(50), p_filtro LONGTEXT, p_orden LONGTEXT, p_campos LONGTEXT)
+BEGIN
+    CALL sel_tabla('cat_atributo_opcionAtributo', p_filtro, p_orden, p_campos, p_eid);
 END $$
 
 -- The spare parts planned on a work order (its items).

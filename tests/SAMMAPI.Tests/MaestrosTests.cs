@@ -235,66 +235,19 @@ namespace SAMMAPI.Tests
                 "Sucursal " + p_str_nombre, p_str_nombre + s_sufijo, p_int_tercero, p_int_madre);
         }
 
-        /// <summary>Runs SQL with the values as @p0, @p1... and gives the first column of its first row.</summary>
         private static int Sql(string p_str_sql, params object[] p_objV_valores)
         {
-            using (var t_cnx = new SqlConnection(ConfigurationManager.ConnectionStrings["SAMM"].ConnectionString))
-            using (var t_cmd = new SqlCommand(p_str_sql, t_cnx))
-            {
-                for (int i = 0; i < p_objV_valores.Length; i++) t_cmd.Parameters.AddWithValue("@p" + i, p_objV_valores[i]);
-                t_cnx.Open();
-                return Convert.ToInt32(t_cmd.ExecuteScalar());
-            }
+            return Ayudas.Sql(p_str_sql, p_objV_valores);
         }
 
         /// <summary>
-        /// Calls the route as the user (Basic, as the apps send it) and reads the reply as an array;
-        /// a reply that is a JSON string holding the array (api/maestros/sucursales) is read inside.
-        /// The ASP.NET context the code reads goes in the logical call context, where Mono's
-        /// HttpContext.Current looks for it.
+        /// Calls the route as the user and reads the reply as an array; a reply that is a JSON
+        /// string holding the array (api/maestros/sucursales) is read inside.
         /// </summary>
         private static JArray Llamar(HttpMethod p_mtd_metodo, string p_str_ruta, string p_str_usuario, string p_str_cuerpo = null)
         {
-            var t_uri_url = new Uri("http://localhost/" + p_str_ruta);
-            var t_htc_contexto = new HttpContext(new HttpRequest("", t_uri_url.GetLeftPart(UriPartial.Path), t_uri_url.Query.TrimStart('?')), new HttpResponse(TextWriter.Null));
-            t_htc_contexto.User = new GenericPrincipal(new GenericIdentity(""), new string[0]);
-            CallContext.LogicalSetData("c", t_htc_contexto);
-            s_configuracionDeLaAplicacion();
-            try
-            {
-                var t_msg_pedido = new HttpRequestMessage(p_mtd_metodo, p_str_ruta);
-                t_msg_pedido.Headers.Authorization = new AuthenticationHeaderValue("Basic", Convert.ToBase64String(Encoding.UTF8.GetBytes(p_str_usuario + ":clave")));
-                t_msg_pedido.SetRequestContext(new ContextoDelHost());
-                if (p_str_cuerpo != null) t_msg_pedido.Content = new StringContent(p_str_cuerpo, Encoding.UTF8, "application/json");
-                JToken t_jtk = JToken.Parse(Pipeline.Cliente().SendAsync(t_msg_pedido).Result.Content.ReadAsStringAsync().Result);
-                return t_jtk.Type == JTokenType.String ? JArray.Parse((string)t_jtk) : (JArray)t_jtk;
-            }
-            finally
-            {
-                CallContext.FreeNamedDataSlot("c");
-            }
-        }
-
-        /// <summary>As on the host, the caller is the ASP.NET context's user (set by TokenValidationHandler).</summary>
-        private class ContextoDelHost : HttpRequestContext
-        {
-            public override IPrincipal Principal
-            {
-                get { return HttpContext.Current.User; }
-                set { HttpContext.Current.User = value; }
-            }
-        }
-
-        /// <summary>
-        /// Mono's HttpRuntime, started by the first HttpContext, puts the web configuration system
-        /// in place of the application's; outside a host it finds no settings, so the
-        /// application's (App.config) is put back.
-        /// </summary>
-        private static void s_configuracionDeLaAplicacion()
-        {
-            FieldInfo t_fld_sistema = typeof(ConfigurationManager).GetField("configSystem", BindingFlags.NonPublic | BindingFlags.Static);
-            if (t_fld_sistema.GetValue(null).GetType().Name == "HttpConfigurationSystem")
-                t_fld_sistema.SetValue(null, Activator.CreateInstance(typeof(ConfigurationManager).Assembly.GetType("System.Configuration.ClientConfigurationSystem"), true));
+            JToken t_jtk = Ayudas.Llamar(p_mtd_metodo, p_str_ruta, p_str_usuario, p_str_cuerpo);
+            return t_jtk.Type == JTokenType.String ? JArray.Parse((string)t_jtk) : (JArray)t_jtk;
         }
     }
 }

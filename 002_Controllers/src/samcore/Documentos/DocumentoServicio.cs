@@ -8,7 +8,11 @@ using samcore.Modelos;
 
 namespace samcore
 {
-    /// <summary>Lookups, changes of state, export and metadata common to every kind of document.</summary>
+    /// <summary>
+    /// Lookups, changes of state, export and metadata common to every kind of document. The lookups
+    /// and the change of state answer "" when done, otherwise the reason as plain text (the caller
+    /// puts it in its reply as it is).
+    /// </summary>
     internal class DocumentoServicio : Documento, IDocumentoServicio
     {
         public DocumentoServicio(int p_int_idUsuario, string p_str_eid, string p_str_uid) : base(p_int_idUsuario, p_str_eid, p_str_uid) { }
@@ -34,12 +38,12 @@ namespace samcore
         public string f_str_buscarDocumento(ref int p_int_idDocumento, string p_str_prefijo, string p_str_numero, string p_str_estado)
         {
             p_int_idDocumento = 0;
-            if (!int.TryParse(p_str_numero, out int t_int_numero)) return "schema|El número de documento '" + p_str_numero + "' no es un número entero";
+            if (!int.TryParse(p_str_numero, out int t_int_numero)) return "El número de documento '" + p_str_numero + "' no es un número entero";
             DataTable t_dtt_documentos = f_dts_ejecutar("_buscarDocumento", p("p_prefijo", p_str_prefijo), p("p_documento_numero", t_int_numero),
                 p("p_estado", p_str_estado), p("p_eid", m_str_eid)).Tables[0];
             string t_str_documento = p_str_prefijo + "-" + p_str_numero + (string.IsNullOrEmpty(p_str_estado) ? "" : " en estado " + p_str_estado);
-            if (t_dtt_documentos.Rows.Count == 0) return "noexist|No existe el documento " + t_str_documento;
-            if (t_dtt_documentos.Rows.Count > 1) return "error|Hay varios documentos " + t_str_documento;
+            if (t_dtt_documentos.Rows.Count == 0) return "No existe el documento " + t_str_documento;
+            if (t_dtt_documentos.Rows.Count > 1) return "Hay varios documentos " + t_str_documento;
             p_int_idDocumento = Convert.ToInt32(t_dtt_documentos.Rows[0]["id"]);
             return "";
         }
@@ -52,23 +56,23 @@ namespace samcore
             doc_documento t_doc_documento = new doc_documento(t_int_idDocumento, m_int_idUsuario);
 
             int t_int_idEstado = samm_logica.Documento.f_int_estadoDocumento(p_str_codigoEstado, t_doc_documento.a_int_id_tipodocumento(), m_str_eid);
-            if (t_int_idEstado == 0) return "noexist|No existe el estado " + p_str_codigoEstado + " para el tipo del documento " + p_str_prefijo + "-" + p_str_numero;
+            if (t_int_idEstado == 0) return "No existe el estado " + p_str_codigoEstado + " para el tipo del documento " + p_str_prefijo + "-" + p_str_numero;
             int t_int_idMotivo = 0;
             if (!string.IsNullOrEmpty(p_str_motivoEstado))
             {
                 t_int_idMotivo = new ConsultaBD().f_int_buscarValor("motivoestado_codigo", p_str_motivoEstado, "doc_motivoestado");
-                if (t_int_idMotivo == 0) return "noexist|No existe el motivo de estado " + p_str_motivoEstado;
+                if (t_int_idMotivo == 0) return "No existe el motivo de estado " + p_str_motivoEstado;
             }
 
             // The subtype says which moves are allowed (doc_estadoTipoDocumento_subtipoDocumento).
             DataTable t_dtt_transicion = f_dts_ejecutar("_transicionEstadoDocumento", p("p_id_subtipoDocumento", t_doc_documento.a_int_id_subtipoDocumento),
                 p("p_id_estadoActual", t_doc_documento.a_int_id_estadoTipoDocumento), p("p_id_estadoDestino", t_int_idEstado)).Tables[0];
-            if (t_dtt_transicion.Rows.Count == 0) return "error|El documento " + p_str_prefijo + "-" + p_str_numero + " no puede pasar a " + p_str_codigoEstado + " desde su estado actual";
+            if (t_dtt_transicion.Rows.Count == 0) return "El documento " + p_str_prefijo + "-" + p_str_numero + " no puede pasar a " + p_str_codigoEstado + " desde su estado actual";
 
             t_doc_documento.a_int_id_estadoTipoDocumento = t_int_idEstado;
             t_doc_documento.a_int_id_motivoestado = t_int_idMotivo;
             t_str_res = t_doc_documento.f_strActualizar();
-            if (t_str_res != "") return "error|" + t_str_res;
+            if (t_str_res != "") return t_str_res;
 
             doc_documento_estadoTipoDocumento t_doc_historia = new doc_documento_estadoTipoDocumento(m_int_idUsuario);
             t_doc_historia.a_int_id_documento = t_int_idDocumento;
@@ -76,7 +80,7 @@ namespace samcore
             t_doc_historia.a_int_id_motivoestado = t_int_idMotivo;
             t_doc_historia.a_str_notas = p_str_mensaje ?? "";
             t_str_res = t_doc_historia.f_strInsertar(m_str_uid, m_str_eid);
-            if (t_str_res != "") return "error|" + t_str_res;
+            if (t_str_res != "") return t_str_res;
             p_int_idEstadoTipoDocumento = t_doc_historia.a_int_id;
 
             string t_str_final = t_dtt_transicion.Rows[0]["sp_ejecucionFinal"].ToString();
@@ -103,7 +107,7 @@ namespace samcore
                 m_str_archivos = new List<ArchivoCorreoModel>()
             };
             respuesta t_enu_envio = Notificacion.FabricaNotificacion.obtenerDatosNotificacion(m_int_idUsuario, m_str_eid, m_str_uid).f_enviarCorreo(t_obj_correo);
-            return t_enu_envio == respuesta.error ? "error|Se cambió el estado del documento " + p_str_documento + " pero no se pudo enviar el correo" : "";
+            return t_enu_envio == respuesta.error ? "Se cambió el estado del documento " + p_str_documento + " pero no se pudo enviar el correo" : "";
         }
 
         public JArray f_jar_obtenerFlujosXTipoDocumento(int p_int_idTipoDocumento)

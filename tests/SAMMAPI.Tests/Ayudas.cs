@@ -1,0 +1,83 @@
+using System;
+using System.Configuration;
+using System.Data.SqlClient;
+using System.IO;
+using System.Net.Http;
+using System.Net.Http.Headers;
+using System.Reflection;
+using System.Runtime.Remoting.Messaging;
+using System.Security.Principal;
+using System.Text;
+using System.Web;
+using System.Web.Http.Controllers;
+using Newtonsoft.Json.Linq;
+
+namespace SAMMAPI.Tests
+{
+    /// <summary>What several test classes share: SQL with parameters and calls through the pipeline as a user.</summary>
+    internal static class Ayudas
+    {
+        /// <summary>Runs SQL with the values as @p0, @p1... and gives the first column of its first row.</summary>
+        internal static int Sql(string p_str_sql, params object[] p_objV_valores)
+        {
+            using (var t_cnx = new SqlConnection(ConfigurationManager.ConnectionStrings["SAMM"].ConnectionString))
+            using (var t_cmd = new SqlCommand(p_str_sql, t_cnx))
+            {
+                for (int i = 0; i < p_objV_valores.Length; i++) t_cmd.Parameters.AddWithValue("@p" + i, p_objV_valores[i]);
+                t_cnx.Open();
+                return Convert.ToInt32(t_cmd.ExecuteScalar());
+            }
+        }
+
+        /// <summary>
+        /// Calls the route as the user (Basic, as the apps send it) and reads the reply as JSON. The
+        /// ASP.NET context the code reads (with the body) goes in the logical call context, where
+        /// Mono's HttpContext.Current looks for it.
+        /// </summary>
+        internal static JToken Llamar(HttpMethod p_mtd_metodo, string p_str_ruta, string p_str_usuario, string p_str_cuerpo = null)
+        {
+            var t_uri_url = new Uri("http://localhost/" + p_str_ruta);
+            var t_htc_contexto = new HttpContext(new HttpRequest("", t_uri_url.GetLeftPart(UriPartial.Path), t_uri_url.Query.TrimStart('?')), new HttpResponse(TextWriter.Null));
+            t_htc_contexto.User = new GenericPrincipal(new GenericIdentity(""), new string[0]);
+            // The body, as the host gives it to code that reads the ASP.NET request (Mono's own field).
+            typeof(HttpRequest).GetField("input_stream", BindingFlags.NonPublic | BindingFlags.Instance)
+                .SetValue(t_htc_contexto.Request, new MemoryStream(Encoding.UTF8.GetBytes(p_str_cuerpo ?? "")));
+            CallContext.LogicalSetData("c", t_htc_contexto);
+            s_configuracionDeLaAplicacion();
+            try
+            {
+                var t_msg_pedido = new HttpRequestMessage(p_mtd_metodo, p_str_ruta);
+                t_msg_pedido.Headers.Authorization = new AuthenticationHeaderValue("Basic", Convert.ToBase64String(Encoding.UTF8.GetBytes(p_str_usuario + ":clave")));
+                t_msg_pedido.SetRequestContext(new ContextoDelHost());
+                if (p_str_cuerpo != null) t_msg_pedido.Content = new StringContent(p_str_cuerpo, Encoding.UTF8, "application/json");
+                return JToken.Parse(Pipeline.Cliente().SendAsync(t_msg_pedido).Result.Content.ReadAsStringAsync().Result);
+            }
+            finally
+            {
+                CallContext.FreeNamedDataSlot("c");
+            }
+        }
+
+        /// <summary>As on the host, the caller is the ASP.NET context's user (set by TokenValidationHandler).</summary>
+        private class ContextoDelHost : HttpRequestContext
+        {
+            public override IPrincipal Principal
+            {
+                get { return HttpContext.Current.User; }
+                set { HttpContext.Current.User = value; }
+            }
+        }
+
+        /// <summary>
+        /// Mono's HttpRuntime, started by the first HttpContext, puts the web configuration system
+        /// in place of the application's; outside a host it finds no settings, so the
+        /// application's (App.config) is put back.
+        /// </summary>
+        internal static void s_configuracionDeLaAplicacion()
+        {
+            FieldInfo t_fld_sistema = typeof(ConfigurationManager).GetField("configSystem", BindingFlags.NonPublic | BindingFlags.Static);
+            if (t_fld_sistema.GetValue(null).GetType().Name == "HttpConfigurationSystem")
+                t_fld_sistema.SetValue(null, Activator.CreateInstance(typeof(ConfigurationManager).Assembly.GetType("System.Configuration.ClientConfigurationSystem"), true));
+        }
+    }
+}
