@@ -1062,3 +1062,164 @@ BEGIN
 END $$
 
 DELIMITER ;
+
+-- ---------------------------------------------------------------------------------------------
+-- Reports (J35): indicators, report categories, formats of a screen code, report names and the
+-- rows a report field offers. rep_reporte is in 40_utilidades.sql.
+-- ---------------------------------------------------------------------------------------------
+
+-- An indicator shows what its report's procedure (rep_reporte.tabla) answers.
+CREATE TABLE IF NOT EXISTS rep_indicador (
+    id                  INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+    uid                 VARCHAR(50) NULL,
+    eid                 VARCHAR(50) NULL,
+    active              TINYINT(1) NOT NULL DEFAULT 1,
+    indicador           VARCHAR(300) NOT NULL,
+    indicador_codigo    VARCHAR(100) NOT NULL,
+    id_reporte          INT NOT NULL,
+    titulo              VARCHAR(300) NULL,
+    descripcion         VARCHAR(1000) NULL,
+    cabecera            VARCHAR(1000) NULL,
+    id_usuario_creo     INT NULL,
+    id_usuario_modifico INT NULL,
+    fechaCreacion       DATETIME NOT NULL DEFAULT CURRENT_TIMESTAMP,
+    fechaModificacion   DATETIME NOT NULL DEFAULT CURRENT_TIMESTAMP
+);
+
+-- Report categories (a tree: id_categoria is the parent, 0 at the top) and the reports in each.
+CREATE TABLE IF NOT EXISTS rep_categoria (
+    id                  INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+    uid                 VARCHAR(50) NULL,
+    eid                 VARCHAR(50) NULL,
+    active              TINYINT(1) NOT NULL DEFAULT 1,
+    categoria           VARCHAR(300) NOT NULL,
+    categoria_codigo    VARCHAR(100) NULL,
+    id_categoria        INT NOT NULL DEFAULT 0,
+    id_usuario_creo     INT NULL,
+    id_usuario_modifico INT NULL,
+    fechaCreacion       DATETIME NOT NULL DEFAULT CURRENT_TIMESTAMP,
+    fechaModificacion   DATETIME NOT NULL DEFAULT CURRENT_TIMESTAMP
+);
+
+CREATE TABLE IF NOT EXISTS rep_reporte_categoria (
+    id                  INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+    uid                 VARCHAR(50) NULL,
+    eid                 VARCHAR(50) NULL,
+    active              TINYINT(1) NOT NULL DEFAULT 1,
+    reporte_categoria   VARCHAR(300) NULL,
+    id_categoria        INT NOT NULL,
+    id_reporte          INT NOT NULL,
+    id_usuario_creo     INT NULL,
+    id_usuario_modifico INT NULL,
+    fechaCreacion       DATETIME NOT NULL DEFAULT CURRENT_TIMESTAMP,
+    fechaModificacion   DATETIME NOT NULL DEFAULT CURRENT_TIMESTAMP
+);
+
+DELIMITER $$
+
+DROP PROCEDURE IF EXISTS _listarIndicadores $$
+CREATE PROCEDURE _listarIndicadores(p_eid VARCHAR(50))
+BEGIN
+    SELECT i.id, i.indicador, i.indicador_codigo, i.titulo, i.descripcion, i.id_reporte
+    FROM rep_indicador i
+    WHERE i.active = 1 AND (p_eid IS NULL OR p_eid = '' OR i.eid IS NULL OR i.eid = p_eid)
+    ORDER BY i.indicador;
+END $$
+
+-- An indicator by id or by code, with the procedure of its report.
+DROP PROCEDURE IF EXISTS _obtenerIndicador $$
+CREATE PROCEDURE _obtenerIndicador(p_id INT, p_indicador_codigo VARCHAR(100), p_eid VARCHAR(50))
+BEGIN
+    SELECT i.id, i.indicador, i.indicador_codigo, IFNULL(i.titulo, '') AS titulo, IFNULL(i.descripcion, '') AS descripcion,
+           IFNULL(r.tabla, '') AS tabla
+    FROM rep_indicador i
+    JOIN rep_reporte r ON r.id = i.id_reporte
+    WHERE i.active = 1 AND (i.id = p_id OR i.indicador_codigo = p_indicador_codigo)
+      AND (p_eid IS NULL OR p_eid = '' OR i.eid IS NULL OR i.eid = p_eid)
+    LIMIT 1;
+END $$
+
+-- The formats (reports marked esFormato) of a screen or table code, as column codigo.
+DROP PROCEDURE IF EXISTS _obtenerFormatosCodigo $$
+CREATE PROCEDURE _obtenerFormatosCodigo(p_codigo VARCHAR(200), p_id_objeto INT, p_id_usuario INT, p_eid VARCHAR(50))
+BEGIN
+    SELECT reporte_codigo AS codigo
+    FROM rep_reporte
+    WHERE tabla = p_codigo AND esFormato = 1 AND active = 1 AND (p_eid IS NULL OR p_eid = '' OR eid IS NULL OR eid = p_eid)
+    ORDER BY orden, id;
+END $$
+
+-- The name of the report of an object by the first format of the code: the format's name and,
+-- for a document, its prefix and number, otherwise the object's id.
+DROP PROCEDURE IF EXISTS _GetReportName $$
+CREATE PROCEDURE _GetReportName(Code VARCHAR(200), Id INT, IdUser INT, Eid VARCHAR(50))
+BEGIN
+    SELECT CONCAT(r.reporte, ' ', IFNULL(CONCAT(d.prefijo, '-', d.documento_numero), Id)) AS nombre
+    FROM rep_reporte r
+    LEFT JOIN doc_documento d ON d.id = Id AND LEFT(r.tabla, 13) = 'doc_documento'
+    WHERE r.tabla = Code AND r.esFormato = 1 AND r.active = 1 AND (Eid IS NULL OR Eid = '' OR r.eid IS NULL OR r.eid = Eid)
+    ORDER BY r.orden, r.id
+    LIMIT 1;
+END $$
+
+-- The report categories (all of them) and the reports in each, only those of the code (rep_reporte.tabla) when one is given.
+DROP PROCEDURE IF EXISTS _obtenerReportesXCategorias $$
+CREATE PROCEDURE _obtenerReportesXCategorias(p_codigo VARCHAR(200), p_eid VARCHAR(50))
+BEGIN
+    SELECT id, categoria, id_categoria
+    FROM rep_categoria
+    WHERE active = 1 AND (p_eid IS NULL OR p_eid = '' OR eid IS NULL OR eid = p_eid)
+    ORDER BY categoria;
+    SELECT r.id, r.reporte, r.orden, x.id_categoria
+    FROM rep_reporte_categoria x
+    JOIN rep_reporte r ON r.id = x.id_reporte AND r.active = 1
+    WHERE x.active = 1 AND (p_codigo IS NULL OR p_codigo = '' OR r.tabla = p_codigo)
+    ORDER BY r.orden, r.reporte;
+END $$
+
+-- The rows (Id, Resource, Code) of a table that a report field offers: id, {name}, {name}_codigo
+-- of table x_{name}, those whose name or code holds the keyword, at most NumRows, with the count
+-- of all of them. The dependencies come as a table-valued parameter, which the SQL Server stand-in
+-- can't carry; they are not read here.
+DROP PROCEDURE IF EXISTS _GetBasicEntityInfo $$
+CREATE PROCEDURE _GetBasicEntityInfo(TableName VARCHAR(128), KeyWord VARCHAR(200), Dependencies TEXT, NumRows INT, IdUser INT,
+    Eid VARCHAR(50), OUT TotalRows_output INT)
+BEGIN
+    DECLARE v_nombre VARCHAR(128) DEFAULT SUBSTRING(TableName, LOCATE('_', TableName) + 1);
+    IF NOT EXISTS (SELECT 1 FROM information_schema.COLUMNS WHERE TABLE_SCHEMA = DATABASE() AND TABLE_NAME = TableName
+                   AND COLUMN_NAME = CONCAT(v_nombre, '_codigo')) THEN
+        SIGNAL SQLSTATE '45000' SET MESSAGE_TEXT = 'La tabla no tiene nombre y codigo';
+    END IF;
+    SET @tds_palabra = CONCAT('%', IFNULL(KeyWord, ''), '%');
+    SET @tds_sql = CONCAT('SELECT COUNT(*) INTO @tds_total FROM `', TableName, '` WHERE active = 1 AND (`', v_nombre, '` LIKE ? OR `', v_nombre, '_codigo` LIKE ?)');
+    PREPARE tds_stmt FROM @tds_sql;
+    EXECUTE tds_stmt USING @tds_palabra, @tds_palabra;
+    DEALLOCATE PREPARE tds_stmt;
+    SET TotalRows_output = @tds_total;
+    SET @tds_sql = CONCAT('SELECT id AS Id, `', v_nombre, '` AS Resource, `', v_nombre, '_codigo` AS Code FROM `', TableName,
+                          '` WHERE active = 1 AND (`', v_nombre, '` LIKE ? OR `', v_nombre, '_codigo` LIKE ?) ORDER BY 2 LIMIT ',
+                          IF(IFNULL(NumRows, 0) > 0, NumRows, 1000000));
+    PREPARE tds_stmt FROM @tds_sql;
+    EXECUTE tds_stmt USING @tds_palabra, @tds_palabra;
+    DEALLOCATE PREPARE tds_stmt;
+END $$
+
+DELIMITER ;
+
+DELIMITER $$
+
+-- An indicator's procedure: how many active documents each state holds, of one subtype when
+-- p_id_subtipoDocumento is given.
+DROP PROCEDURE IF EXISTS _indicadorDocumentosXestado $$
+CREATE PROCEDURE _indicadorDocumentosXestado(p_id_subtipoDocumento VARCHAR(20), p_id_usuario VARCHAR(20), p_eid VARCHAR(50))
+BEGIN
+    SELECT e.estadoTipoDocumento_codigo AS estado, e.estadoTipoDocumento AS nombre, COUNT(*) AS documentos
+    FROM doc_documento d
+    JOIN doc_estadoTipoDocumento e ON e.id = d.id_estadoTipoDocumento
+    WHERE d.active = 1 AND (p_id_subtipoDocumento IS NULL OR p_id_subtipoDocumento = '' OR d.id_subtipoDocumento = p_id_subtipoDocumento)
+      AND (p_eid IS NULL OR p_eid = '' OR d.eid = p_eid)
+    GROUP BY e.id, e.estadoTipoDocumento_codigo, e.estadoTipoDocumento
+    ORDER BY e.orden, e.id;
+END $$
+
+DELIMITER ;

@@ -3,7 +3,8 @@
 // f_str_pathReporteDocumento) and the ReportService (POST <urlReportService>api/reportes/generar with
 // the filter as JSON). Each request gets a one-page PDF that lists what was asked. The ASMX writes it
 // under <folder>\archivos\temp\ (the reports site's folder) and answers its path, as the site does;
-// the ReportService answers the PDF itself.
+// the ReportService answers the PDF itself. GET <urlReportService>api/reportes/categorias answers one
+// category holding one report named after the code and object asked for.
 using System;
 using System.Collections.Generic;
 using System.IO;
@@ -63,6 +64,14 @@ namespace Stubs
                     lineas.Add("Authorization: " + (p_contexto.Request.Headers["Authorization"] ?? ""));
                     respuesta.AddHeader("Content-Disposition", "attachment; filename=reporte_" + filtro["IdReporte"] + "_" + filtro["IdObjeto"] + ".pdf");
                     Escribir(respuesta, 200, "application/pdf", Pdf(lineas));
+                }
+                else if (ruta.EndsWith("/api/reportes/categorias"))
+                {
+                    string codigo = p_contexto.Request.QueryString["codigo"] ?? "", objeto = p_contexto.Request.QueryString["idObjeto"] ?? "";
+                    var reporte = new Newtonsoft.Json.Linq.JObject { { "Id", 1 }, { "Report", ("Reporte " + codigo + " " + objeto).Trim() }, { "Order", 1 } };
+                    var categoria = new Newtonsoft.Json.Linq.JObject { { "Id", 1 }, { "Category", "ReportService" }, { "Reports", new Newtonsoft.Json.Linq.JArray(reporte) }, { "Children", new Newtonsoft.Json.Linq.JArray() } };
+                    var datos = new Newtonsoft.Json.Linq.JObject { { "Data", new Newtonsoft.Json.Linq.JObject { { "Categories", new Newtonsoft.Json.Linq.JArray(categoria) } } } };
+                    Escribir(respuesta, 200, "application/json", Encoding.UTF8.GetBytes(datos.ToString()));
                 }
                 else
                 {

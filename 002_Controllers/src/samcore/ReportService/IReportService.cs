@@ -4,7 +4,7 @@ using samcore.Modelos.Utilitario;
 namespace samcore.ReportService
 {
     /// <summary>PDFs made by the report server at the setting urlReportService.</summary>
-    public interface IReportService
+    public partial interface IReportService
     {
         /// <summary>The PDF of the report for the filter, kept in the site's temp folder.</summary>
         ArchivoBaseModel f_obj_generarReporte(FiltroReporteModelo p_obj_filtro);

@@ -12,7 +12,7 @@ namespace samcore.ReportService
     /// Asks the report server (POST {urlReportService}api/reportes/generar, the filter as JSON and the
     /// caller's Authorization) for a PDF, and keeps it in {ubicacionSitioPrincipal}archivos/temp/.
     /// </summary>
-    public class ReportService : IReportService
+    public partial class ReportService : IReportService
     {
         private readonly int m_int_idUsuario;
         private readonly string m_str_eid;
