@@ -76,8 +76,22 @@ namespace SAMMAPI.Tests
         internal static void s_configuracionDeLaAplicacion()
         {
             FieldInfo t_fld_sistema = typeof(ConfigurationManager).GetField("configSystem", BindingFlags.NonPublic | BindingFlags.Static);
-            if (t_fld_sistema.GetValue(null).GetType().Name == "HttpConfigurationSystem")
-                t_fld_sistema.SetValue(null, Activator.CreateInstance(typeof(ConfigurationManager).Assembly.GetType("System.Configuration.ClientConfigurationSystem"), true));
+            object t_obj_sistema = t_fld_sistema.GetValue(null);
+            if (t_obj_sistema.GetType().Name == "HttpConfigurationSystem")
+                t_fld_sistema.SetValue(null, s_obj_sistemaAplicacion ?? (s_obj_sistemaAplicacion = Activator.CreateInstance(typeof(ConfigurationManager).Assembly.GetType("System.Configuration.ClientConfigurationSystem"), true)));
+            else
+                s_obj_sistemaAplicacion = t_obj_sistema;
+        }
+
+        /// <summary>The application's configuration system, kept so that a setting a test changes stays changed across calls.</summary>
+        private static object s_obj_sistemaAplicacion;
+
+        /// <summary>The application's configuration as the code reads it; a setting changed here is what the next call reads.</summary>
+        internal static Configuration f_obj_configuracionDeLaAplicacion()
+        {
+            s_configuracionDeLaAplicacion();
+            object t_obj_sistema = typeof(ConfigurationManager).GetField("configSystem", BindingFlags.NonPublic | BindingFlags.Static).GetValue(null);
+            return (Configuration)t_obj_sistema.GetType().GetProperty("Configuration", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(t_obj_sistema);
         }
     }
 }

@@ -8,7 +8,7 @@ namespace SAMMAPI.Tests
 {
     /// <summary>
     /// Documents through the API's pipeline (api/docs): creation (J20), export and confirmation
-    /// (J21), metadata (J22) and the technician's tray (J23). Each run makes its own document types,
+    /// (J21), metadata (J22) and the technician's tray (J23); and the report catalogue (api/rep, J35). Each run makes its own document types,
     /// subtypes (codes with a fresh suffix) and states with SQL.
     /// </summary>
     public class DocumentosTests
@@ -212,6 +212,71 @@ namespace SAMMAPI.Tests
 
             Assert.Equal(10, (int)t_jtk["tipo"]);
             Assert.Equal("Malo", (string)t_jtk["opciones"].Single()["opcion"]);
+        }
+
+        // ---------------------------------------------------------------------------------------
+        // J35 indicators and report catalogue
+        // ---------------------------------------------------------------------------------------
+
+        [Fact]
+        public void Ejecutar_indicador_corre_el_procedimiento_de_su_reporte_con_sus_parametros()
+        {
+            Ot();
+            int t_int_reporte = Sql("INSERT INTO rep_reporte (eid, reporte, reporte_codigo, tabla) VALUES ('01', 'Por estado', @p0, '_indicadorDocumentosXestado'); SELECT LAST_INSERT_ID()", "R" + s_sufijo);
+            Sql("INSERT INTO rep_indicador (eid, indicador, indicador_codigo, id_reporte) VALUES ('01', 'Por estado', @p0, @p1); SELECT LAST_INSERT_ID()", "I" + s_sufijo, t_int_reporte);
+
+            JToken t_jtk = Llamar(HttpMethod.Post, "api/rep/ejecutarIndicadores", new JObject { { "indicador_codigo", "I" + s_sufijo }, { "parametros", new JObject { { "id_subtipoDocumento", s_int_subOt.ToString() } } } }.ToString());
+
+            Assert.Contains(Llamar(HttpMethod.Post, "api/rep/obtenerIndicadores", "{}"), x => (string)x["indicador_codigo"] == "I" + s_sufijo);
+            Assert.Equal(Sql("SELECT COUNT(*) FROM doc_documento WHERE id_subtipoDocumento = @p0 AND id_estadoTipoDocumento = @p1", s_int_subOt, s_int_nueOt),
+                (int)t_jtk["datos"].Single(x => (string)x["estado"] == "NUE")["documentos"]);
+            Assert.Equal("No existe el indicador X" + s_sufijo, (string)Llamar(HttpMethod.Post, "api/rep/ejecutarIndicadores", new JObject { { "indicador_codigo", "X" + s_sufijo } }.ToString())["descripcion"]);
+        }
+
+        [Fact]
+        public void Formato_y_nombre_de_un_codigo_salen_de_sus_reportes_de_formato()
+        {
+            string t_str_tabla = "equ_equipo" + s_sufijo;
+            Sql("INSERT INTO rep_reporte (eid, reporte, reporte_codigo, esFormato, tabla) VALUES ('01', 'Formato OT', @p0, 1, @p1); SELECT LAST_INSERT_ID()", "F" + s_sufijo, t_str_tabla);
+
+            JToken t_jtk_formatos = Llamar(HttpMethod.Get, "api/rep/formatoCodigo/" + t_str_tabla + "/7");
+            JToken t_jtk_nombre = Llamar(HttpMethod.Get, "api/rep/nombreFormato/" + t_str_tabla + "/7");
+
+            Assert.Equal(new[] { "F" + s_sufijo }, t_jtk_formatos["Data"].Select(x => (string)x));
+            Assert.Equal("Formato OT 7", (string)t_jtk_nombre["Data"]);
+        }
+
+        [Fact]
+        public void Reportes_por_categorias_se_leen_de_la_base_con_Datawarehouse_y_otro_valor_no_esta_implementado()
+        {
+            int t_int_padre = Sql("INSERT INTO rep_categoria (eid, categoria, id_categoria) VALUES ('01', @p0, 0); SELECT LAST_INSERT_ID()", "Cat " + s_sufijo);
+            int t_int_hija = Sql("INSERT INTO rep_categoria (eid, categoria, id_categoria) VALUES ('01', 'Hija', @p0); SELECT LAST_INSERT_ID()", t_int_padre);
+            int t_int_reporte = Sql("INSERT INTO rep_reporte (eid, reporte, reporte_codigo, tabla) VALUES ('01', 'En la hija', @p0, @p0); SELECT LAST_INSERT_ID()", "C" + s_sufijo);
+            Sql("INSERT INTO rep_reporte_categoria (eid, id_categoria, id_reporte) VALUES ('01', @p0, @p1); SELECT LAST_INSERT_ID()", t_int_hija, t_int_reporte);
+
+            JToken t_jtk_no = Llamar(HttpMethod.Get, "api/rep/obtenerReportesXCategorias?codigo=C" + s_sufijo);
+            JToken t_jtk = ConTipoReportServices("Datawarehouse", () => Llamar(HttpMethod.Get, "api/rep/obtenerReportesXCategorias?codigo=C" + s_sufijo));
+
+            Assert.Equal(500, (int)t_jtk_no["StatusCode"]);
+            JToken t_jtk_padre = t_jtk["Data"]["Categorias"].Single(x => (int)x["Id"] == t_int_padre);
+            Assert.Empty(t_jtk_padre["Reportes"]);
+            Assert.Equal("En la hija", (string)t_jtk_padre["Hijos"].Single()["Reportes"].Single()["Reporte"]);
+        }
+
+        /// <summary>Runs the call with the setting tipoReportServices set to the value, then puts the setting back.</summary>
+        private static JToken ConTipoReportServices(string p_str_valor, Func<JToken> p_fnc_llamada)
+        {
+            var t_kvc_ajustes = Ayudas.f_obj_configuracionDeLaAplicacion().AppSettings.Settings;
+            string t_str_antes = t_kvc_ajustes["tipoReportServices"].Value;
+            t_kvc_ajustes["tipoReportServices"].Value = p_str_valor;
+            try
+            {
+                return p_fnc_llamada();
+            }
+            finally
+            {
+                t_kvc_ajustes["tipoReportServices"].Value = t_str_antes;
+            }
         }
 
         // ---------------------------------------------------------------------------------------
