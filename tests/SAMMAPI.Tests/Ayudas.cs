@@ -9,31 +9,19 @@ using System.Runtime.Remoting.Messaging;
 using System.Security.Principal;
 using System.Text;
 using System.Web;
+using System.Web.Http;
 using System.Web.Http.Controllers;
 using Newtonsoft.Json.Linq;
 
 namespace SAMMAPI.Tests
 {
-    /// <summary>What several test classes share: SQL with parameters and calls through the pipeline as a user.</summary>
+    /// <summary>
+    /// Helpers the test classes share: a call through the API's pipeline with an ASP.NET context as
+    /// on the host, and a scalar SQL statement on the program's database.
+    /// </summary>
     internal static class Ayudas
     {
-        /// <summary>Runs SQL with the values as @p0, @p1... and gives the first column of its first row.</summary>
-        internal static int Sql(string p_str_sql, params object[] p_objV_valores)
-        {
-            using (var t_cnx = new SqlConnection(ConfigurationManager.ConnectionStrings["SAMM"].ConnectionString))
-            using (var t_cmd = new SqlCommand(p_str_sql, t_cnx))
-            {
-                for (int i = 0; i < p_objV_valores.Length; i++) t_cmd.Parameters.AddWithValue("@p" + i, p_objV_valores[i]);
-                t_cnx.Open();
-                return Convert.ToInt32(t_cmd.ExecuteScalar());
-            }
-        }
-
-        /// <summary>
-        /// Calls the route as the user (Basic, as the apps send it) and reads the reply as JSON. The
-        /// ASP.NET context the code reads (with the body) goes in the logical call context, where
-        /// Mono's HttpContext.Current looks for it.
-        /// </summary>
+        /// <summary>The JSON answer of a call made as <paramref name="p_str_usuario"/> (Basic, any password).</summary>
         internal static JToken Llamar(HttpMethod p_mtd_metodo, string p_str_ruta, string p_str_usuario, string p_str_cuerpo = null)
         {
             var t_uri_url = new Uri("http://localhost/" + p_str_ruta);
@@ -50,11 +38,25 @@ namespace SAMMAPI.Tests
                 t_msg_pedido.Headers.Authorization = new AuthenticationHeaderValue("Basic", Convert.ToBase64String(Encoding.UTF8.GetBytes(p_str_usuario + ":clave")));
                 t_msg_pedido.SetRequestContext(new ContextoDelHost());
                 if (p_str_cuerpo != null) t_msg_pedido.Content = new StringContent(p_str_cuerpo, Encoding.UTF8, "application/json");
-                return JToken.Parse(Pipeline.Cliente().SendAsync(t_msg_pedido).Result.Content.ReadAsStringAsync().Result);
+                JToken t_jtk = JToken.Parse(Pipeline.Cliente().SendAsync(t_msg_pedido).Result.Content.ReadAsStringAsync().Result);
+                return t_jtk.Type == JTokenType.String ? JToken.Parse((string)t_jtk) : t_jtk;
             }
             finally
             {
                 CallContext.FreeNamedDataSlot("c");
+            }
+        }
+
+        /// <summary>The first value of the first row (0 when none); values go as @p0, @p1…</summary>
+        internal static int Sql(string p_str_sql, params object[] p_objV_valores)
+        {
+            using (var t_cnx = new SqlConnection(ConfigurationManager.ConnectionStrings["SAMM"].ConnectionString))
+            using (var t_cmd = new SqlCommand(p_str_sql, t_cnx))
+            {
+                for (int i = 0; i < p_objV_valores.Length; i++) t_cmd.Parameters.AddWithValue("@p" + i, p_objV_valores[i]);
+                t_cnx.Open();
+                object t_obj = t_cmd.ExecuteScalar();
+                return t_obj == null || t_obj == DBNull.Value ? 0 : Convert.ToInt32(t_obj);
             }
         }
 
@@ -73,7 +75,7 @@ namespace SAMMAPI.Tests
         /// in place of the application's; outside a host it finds no settings, so the
         /// application's (App.config) is put back.
         /// </summary>
-        internal static void s_configuracionDeLaAplicacion()
+        private static void s_configuracionDeLaAplicacion()
         {
             FieldInfo t_fld_sistema = typeof(ConfigurationManager).GetField("configSystem", BindingFlags.NonPublic | BindingFlags.Static);
             object t_obj_sistema = t_fld_sistema.GetValue(null);
