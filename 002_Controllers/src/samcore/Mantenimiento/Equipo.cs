@@ -4,7 +4,7 @@ using capadatos.samm_datos;
 namespace samcore.Mantenimiento
 {
     /// <summary>The equipment readers of capadatos.samm_datos.equ_equipo for one user and ente.</summary>
-    public class Equipo : IEquipo
+    public partial class Equipo : IEquipo
     {
         private readonly int m_int_idUsuario;
         private readonly string m_str_eid;

@@ -1,6 +1,6 @@
 namespace samcore.Mantenimiento
 {
-    public static class FabricaEquipo
+    public static partial class FabricaEquipo
     {
         public static IEquipo f_str_CrearEquipo(int p_int_idUsuario, string p_str_eid)
         {

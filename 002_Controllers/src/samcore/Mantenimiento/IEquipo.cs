@@ -3,7 +3,7 @@ using System.Data;
 namespace samcore.Mantenimiento
 {
     /// <summary>Readers of one piece of equipment for the integrations (basic data, components, plans, services).</summary>
-    public interface IEquipo
+    public partial interface IEquipo
     {
         DataTable f_dtt_ConsultarInfoBasicaEquipo(int p_int_idEquipo);
         DataTable f_dtt_datosComponentesEquipo(int p_int_idEquipo);

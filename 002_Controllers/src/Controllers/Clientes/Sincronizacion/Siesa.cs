@@ -15,6 +15,7 @@ using System.Security.Claims;
 using Google.Apis.Auth.OAuth2;
 using samm_logica;
 using samcore;
+using samcore.Mantenimiento;
 using Newtonsoft.Json.Linq;
 using System.Linq;
 using samcore;
