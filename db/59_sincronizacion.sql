@@ -153,6 +153,17 @@ BEGIN
     SET @tds_rowcount = ROW_COUNT();
 END $$
 
+-- The objects still to be synchronised (doc_documento.f_dtt_obtenerDocumentosASincronizar): those
+-- whose last send to the point was not taken, oldest first.
+DROP PROCEDURE IF EXISTS _obtenerDocumentosASincronizar $$
+CREATE PROCEDURE _obtenerDocumentosASincronizar(p_idUsuario INT, p_eid VARCHAR(50))
+BEGIN
+    SELECT id_documento, id_puntoIntegracion
+    FROM syn_documentosASincronizar
+    WHERE sincronizado = 0 AND (p_eid IS NULL OR eid = p_eid)
+    ORDER BY fechaModificacion, id;
+END $$
+
 -- ---------------------------------------------------------------------------------------------
 -- gen_archivo readers (capadatos.samm_datos.gen_archivo), used by the SharePoint integrator
 -- (JalveVia_Claro). The gen_archivo table belongs to the attachments.
