@@ -164,35 +164,4 @@ BEGIN
     ORDER BY fechaModificacion, id;
 END $$
 
--- ---------------------------------------------------------------------------------------------
--- gen_archivo readers (capadatos.samm_datos.gen_archivo), used by the SharePoint integrator
--- (JalveVia_Claro). The gen_archivo table belongs to the attachments.
--- ---------------------------------------------------------------------------------------------
-
-DROP PROCEDURE IF EXISTS sel_gen_archivos $$
-CREATE PROCEDURE sel_gen_archivos(p_filtro LONGTEXT, p_orden LONGTEXT, p_campos LONGTEXT)
-BEGIN
-    CALL sel_tabla('gen_archivo', p_filtro, p_orden, p_campos, NULL);
-END $$
-
-DROP PROCEDURE IF EXISTS sel_gen_archivos_m $$
-CREATE PROCEDURE sel_gen_archivos_m(p_eid VARCHAR(50), p_filtro LONGTEXT, p_orden LONGTEXT, p_campos LONGTEXT)
-BEGIN
-    CALL sel_tabla('gen_archivo', p_filtro, p_orden, p_campos, p_eid);
-END $$
-
--- The files of a work order (\archivos\doc_documento_ot\<id>\<archivo>) while the document is in
--- the given state.
-DROP PROCEDURE IF EXISTS sel_gen_archivosXEstadoDocumento $$
-CREATE PROCEDURE sel_gen_archivosXEstadoDocumento(p_id_documento INT, p_estadoTipoDocumento_codigo VARCHAR(100))
-BEGIN
-    SELECT CONCAT('\\archivos\\doc_documento_ot\\', a.idObjeto, '\\', a.archivo) AS ruta
-    FROM gen_archivo a
-    JOIN doc_documento d ON d.id = a.idObjeto
-    JOIN doc_estadoTipoDocumento e ON e.id = d.id_estadoTipoDocumento
-    WHERE a.idObjeto = p_id_documento AND a.tabla = 'doc_documento_ot' AND a.active = 1
-      AND e.estadoTipoDocumento_codigo = p_estadoTipoDocumento_codigo
-    ORDER BY a.id;
-END $$
-
 DELIMITER ;
