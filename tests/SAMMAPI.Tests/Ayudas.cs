@@ -37,7 +37,7 @@ namespace SAMMAPI.Tests
         internal static JToken Llamar(HttpMethod p_mtd_metodo, string p_str_ruta, string p_str_usuario, string p_str_cuerpo = null)
         {
             var t_uri_url = new Uri("http://localhost/" + p_str_ruta);
-            var t_htc_contexto = new HttpContext(new HttpRequest("", t_uri_url.GetLeftPart(UriPartial.Path), t_uri_url.Query.TrimStart('?')), new HttpResponse(TextWriter.Null));
+            var t_htc_contexto = new HttpContext(new HttpRequest("", t_uri_url.AbsoluteUri, t_uri_url.Query.TrimStart('?')), new HttpResponse(TextWriter.Null));
             t_htc_contexto.User = new GenericPrincipal(new GenericIdentity(""), new string[0]);
             // The body, as the host gives it to code that reads the ASP.NET request (Mono's own field).
             typeof(HttpRequest).GetField("input_stream", BindingFlags.NonPublic | BindingFlags.Instance)

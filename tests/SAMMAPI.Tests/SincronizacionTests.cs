@@ -17,11 +17,14 @@ namespace SAMMAPI.Tests
     {
         private static readonly string s_sufijo = Guid.NewGuid().ToString("N").Substring(0, 6);
         private static readonly string s_usuario = "syn_" + s_sufijo;
+        private static readonly int s_int_tipoOt;
 
         static SincronizacionTests()
         {
             Ayudas.Sql("INSERT INTO seg_usuario (uid, eid, usuario, nombre, clave, accesoActivo, cambiarClave) VALUES (@p1, '01', @p0, @p0, SHA2('clave', 256), 1, 0); SELECT LAST_INSERT_ID()",
                 s_usuario, System.Configuration.ConfigurationManager.AppSettings["licencia"]);
+            s_int_tipoOt = Ayudas.Sql("INSERT INTO doc_tipoDocumento (eid, tipoDocumento, tipoDocumento_codigo) VALUES ('01', 'OT', @p0); SELECT LAST_INSERT_ID()", "T" + s_sufijo);
+            Ayudas.Sql("INSERT INTO doc_estadoTipoDocumento (eid, estadoTipoDocumento, estadoTipoDocumento_codigo, id_tipoDocumento) VALUES ('01', 'Nueva', 'NUE', @p0), ('01', 'Completada', 'Completed', @p0)", s_int_tipoOt);
         }
 
         // ---------------------------------------------------------------------------------------
@@ -92,6 +95,41 @@ namespace SAMMAPI.Tests
         }
 
         // ---------------------------------------------------------------------------------------
+        // J43 Click inbound
+        // ---------------------------------------------------------------------------------------
+
+        [Fact]
+        public void Click_reporta_la_tarea_y_su_adjunto_y_la_app_obtiene_el_archivo_con_su_token()
+        {
+            int ot = Ot("CLK-" + s_sufijo);
+
+            JToken tarea = Llamar("api/cli/reporte", new JObject { ["Task"] = new JObject { ["CallID"] = "CLK-" + s_sufijo, ["Number"] = 1, ["Status"] = "Completed", ["Comment"] = "Probado" } });
+            JToken adjunto = Llamar("api/cli/reporte/archivo", new JObject { ["Attachment"] = new JObject {
+                ["ExternalKey_SO"] = "CLK-" + s_sufijo, ["FileName"] = "acta_" + s_sufijo + ".txt", ["Body"] = Convert.ToBase64String(System.Text.Encoding.UTF8.GetBytes("acta")) } });
+            int archivo = Ayudas.Sql("SELECT id FROM gen_archivo WHERE tabla = 'doc_documento_ot' AND idObjeto = @p0 AND archivo = @p1", ot, "acta_" + s_sufijo + ".txt");
+            string token = (string)Ayudas.Llamar(HttpMethod.Post, "api/login/authenticate", s_usuario, new JObject { ["Username"] = s_usuario, ["Password"] = "clave" }.ToString());
+            JObject descarga = (JObject)Ayudas.Llamar(HttpMethod.Get, "api/cli/archivoAWS?id=" + archivo + "&t=" + token, null);
+
+            Assert.Equal("<MessageResult Status='1'/>", (string)tarea);
+            Assert.Equal("<MessageResult Status='1'/>", (string)adjunto);
+            Assert.Equal(1, Ayudas.Sql("SELECT d.id_estadoTipoDocumento = e.id FROM doc_documento d JOIN doc_estadoTipoDocumento e ON e.estadoTipoDocumento_codigo = 'Completed' AND e.id_tipoDocumento = @p1 WHERE d.id = @p0", ot, s_int_tipoOt));
+            Assert.Equal(200, (int)descarga["respuesta"]);
+            Assert.EndsWith("archivos/doc_documento_ot/" + ot + "/acta_" + s_sufijo + ".txt", (string)descarga["descripcion"]);
+        }
+
+        [Fact]
+        public void Click_recibe_un_error_por_una_orden_desconocida_o_sin_tarea_y_el_archivo_pide_un_token_valido()
+        {
+            JToken desconocida = Llamar("api/cli/reporte", new JObject { ["Task"] = new JObject { ["CallID"] = "NO-" + s_sufijo, ["Number"] = 1, ["Status"] = "Completed" } });
+            JToken vacia = Llamar("api/cli/reporte/archivo", new JObject { ["Otro"] = 1 });
+            JObject sinToken = (JObject)Ayudas.Llamar(HttpMethod.Get, "api/cli/archivoAWS?id=1&t=abc", null);
+
+            Assert.Equal("<Error>noexist|No existe un documento con el código NO-" + s_sufijo + "</Error>", (string)desconocida);
+            Assert.Equal("<Error>error|La petición no trae Task ni Attachment</Error>", (string)vacia);
+            Assert.NotEqual(200, (int)sinToken["respuesta"]);
+        }
+
+        // ---------------------------------------------------------------------------------------
         // Helpers
         // ---------------------------------------------------------------------------------------
 
@@ -132,6 +170,20 @@ namespace SAMMAPI.Tests
                 t_cnx.Open();
                 return (string)t_cmd.ExecuteScalar() ?? "";
             }
+        }
+
+        /// <summary>
+        /// A work order of code <paramref name="p_str_codigo"/> in state NUE of the test's type,
+        /// whose subtype lets it go to state Completed.
+        /// </summary>
+        private static int Ot(string p_str_codigo)
+        {
+            int sub = Ayudas.Sql("INSERT INTO doc_subtipoDocumento (eid, subtipoDocumento, subtipoDocumento_codigo, prefijo, id_tipoDocumento) VALUES ('01', 'OT', @p0, @p0, @p1); SELECT LAST_INSERT_ID()", "O" + s_sufijo, s_int_tipoOt);
+            int nue = Ayudas.Sql("SELECT id FROM doc_estadoTipoDocumento WHERE id_tipoDocumento = @p0 AND estadoTipoDocumento_codigo = 'NUE'", s_int_tipoOt);
+            int com = Ayudas.Sql("SELECT id FROM doc_estadoTipoDocumento WHERE id_tipoDocumento = @p0 AND estadoTipoDocumento_codigo = 'Completed'", s_int_tipoOt);
+            Ayudas.Sql("INSERT INTO doc_estadoTipoDocumento_subtipoDocumento (eid, id_estadoTipoDocumento, id_subtipoDocumento, id_estadoTipoDocumento_destino) VALUES ('01', @p0, @p1, @p2)", nue, sub, com);
+            return Ayudas.Sql("INSERT INTO doc_documento (eid, documento, documento_codigo, documento_numero, prefijo, id_subtipoDocumento, id_estadoTipoDocumento) " +
+                              "VALUES ('01', 'Revisión', @p0, 1, @p1, @p2, @p3); SELECT LAST_INSERT_ID()", p_str_codigo, "O" + s_sufijo, sub, nue);
         }
 
         private static int PuertoLibre()
