@@ -17,7 +17,7 @@ namespace SAMMAPI.Tests
     /// <summary>What several test classes share: SQL with parameters and calls through the pipeline as a user.</summary>
     internal static class Ayudas
     {
-        /// <summary>Runs SQL with the values as @p0, @p1... and gives the first column of its first row.</summary>
+        /// <summary>Runs SQL with the values as @p0, @p1... and gives the first column of its first row (0 when none or NULL).</summary>
         internal static int Sql(string p_str_sql, params object[] p_objV_valores)
         {
             using (var t_cnx = new SqlConnection(ConfigurationManager.ConnectionStrings["SAMM"].ConnectionString))
@@ -25,7 +25,8 @@ namespace SAMMAPI.Tests
             {
                 for (int i = 0; i < p_objV_valores.Length; i++) t_cmd.Parameters.AddWithValue("@p" + i, p_objV_valores[i]);
                 t_cnx.Open();
-                return Convert.ToInt32(t_cmd.ExecuteScalar());
+                object t_obj = t_cmd.ExecuteScalar();
+                return t_obj == null || t_obj == DBNull.Value ? 0 : Convert.ToInt32(t_obj);
             }
         }
 
@@ -50,7 +51,10 @@ namespace SAMMAPI.Tests
                 t_msg_pedido.Headers.Authorization = new AuthenticationHeaderValue("Basic", Convert.ToBase64String(Encoding.UTF8.GetBytes(p_str_usuario + ":clave")));
                 t_msg_pedido.SetRequestContext(new ContextoDelHost());
                 if (p_str_cuerpo != null) t_msg_pedido.Content = new StringContent(p_str_cuerpo, Encoding.UTF8, "application/json");
-                return JToken.Parse(Pipeline.Cliente().SendAsync(t_msg_pedido).Result.Content.ReadAsStringAsync().Result);
+                JToken t_jtk = JToken.Parse(Pipeline.Cliente().SendAsync(t_msg_pedido).Result.Content.ReadAsStringAsync().Result);
+                // A JSON text sent back as a JSON string is read as the JSON it holds.
+                string t_str_texto = t_jtk.Type == JTokenType.String ? ((string)t_jtk).TrimStart() : "";
+                return t_str_texto.StartsWith("{") || t_str_texto.StartsWith("[") ? JToken.Parse(t_str_texto) : t_jtk;
             }
             finally
             {
