@@ -15,39 +15,10 @@ using Newtonsoft.Json.Linq;
 
 namespace SAMMAPI.Tests
 {
-    /// <summary>
-    /// Helpers the test classes share: a call through the API's pipeline with an ASP.NET context as
-    /// on the host, and a scalar SQL statement on the program's database.
-    /// </summary>
+    /// <summary>What several test classes share: SQL with parameters and calls through the pipeline as a user.</summary>
     internal static class Ayudas
     {
-        /// <summary>The JSON answer of a call made as <paramref name="p_str_usuario"/> (Basic, any password).</summary>
-        internal static JToken Llamar(HttpMethod p_mtd_metodo, string p_str_ruta, string p_str_usuario, string p_str_cuerpo = null)
-        {
-            var t_uri_url = new Uri("http://localhost/" + p_str_ruta);
-            var t_htc_contexto = new HttpContext(new HttpRequest("", t_uri_url.GetLeftPart(UriPartial.Path), t_uri_url.Query.TrimStart('?')), new HttpResponse(TextWriter.Null));
-            t_htc_contexto.User = new GenericPrincipal(new GenericIdentity(""), new string[0]);
-            // The body, as the host gives it to code that reads the ASP.NET request (Mono's own field).
-            typeof(HttpRequest).GetField("input_stream", BindingFlags.NonPublic | BindingFlags.Instance)
-                .SetValue(t_htc_contexto.Request, new MemoryStream(Encoding.UTF8.GetBytes(p_str_cuerpo ?? "")));
-            CallContext.LogicalSetData("c", t_htc_contexto);
-            s_configuracionDeLaAplicacion();
-            try
-            {
-                var t_msg_pedido = new HttpRequestMessage(p_mtd_metodo, p_str_ruta);
-                t_msg_pedido.Headers.Authorization = new AuthenticationHeaderValue("Basic", Convert.ToBase64String(Encoding.UTF8.GetBytes(p_str_usuario + ":clave")));
-                t_msg_pedido.SetRequestContext(new ContextoDelHost());
-                if (p_str_cuerpo != null) t_msg_pedido.Content = new StringContent(p_str_cuerpo, Encoding.UTF8, "application/json");
-                JToken t_jtk = JToken.Parse(Pipeline.Cliente().SendAsync(t_msg_pedido).Result.Content.ReadAsStringAsync().Result);
-                return t_jtk.Type == JTokenType.String ? JToken.Parse((string)t_jtk) : t_jtk;
-            }
-            finally
-            {
-                CallContext.FreeNamedDataSlot("c");
-            }
-        }
-
-        /// <summary>The first value of the first row (0 when none); values go as @p0, @p1…</summary>
+        /// <summary>Runs SQL with the values as @p0, @p1... and gives the first column of its first row (0 when none or NULL).</summary>
         internal static int Sql(string p_str_sql, params object[] p_objV_valores)
         {
             using (var t_cnx = new SqlConnection(ConfigurationManager.ConnectionStrings["SAMM"].ConnectionString))
@@ -57,6 +28,40 @@ namespace SAMMAPI.Tests
                 t_cnx.Open();
                 object t_obj = t_cmd.ExecuteScalar();
                 return t_obj == null || t_obj == DBNull.Value ? 0 : Convert.ToInt32(t_obj);
+            }
+        }
+
+        /// <summary>
+        /// Calls the route as the user (Basic, as the apps send it) and reads the reply as JSON. The
+        /// ASP.NET context the code reads (with the body) goes in the logical call context, where
+        /// Mono's HttpContext.Current looks for it.
+        /// </summary>
+        internal static JToken Llamar(HttpMethod p_mtd_metodo, string p_str_ruta, string p_str_usuario, string p_str_cuerpo = null)
+        {
+            var t_uri_url = new Uri("http://localhost/" + p_str_ruta);
+            var t_htc_contexto = new HttpContext(new HttpRequest("", t_uri_url.AbsoluteUri, t_uri_url.Query.TrimStart('?')), new HttpResponse(TextWriter.Null));
+            t_htc_contexto.User = new GenericPrincipal(new GenericIdentity(""), new string[0]);
+            // The body, as the host gives it to code that reads the ASP.NET request (Mono's own field).
+            typeof(HttpRequest).GetField("input_stream", BindingFlags.NonPublic | BindingFlags.Instance)
+                .SetValue(t_htc_contexto.Request, new MemoryStream(Encoding.UTF8.GetBytes(p_str_cuerpo ?? "")));
+            typeof(HttpRequest).GetField("content_length", BindingFlags.NonPublic | BindingFlags.Instance)
+                .SetValue(t_htc_contexto.Request, Encoding.UTF8.GetByteCount(p_str_cuerpo ?? ""));
+            CallContext.LogicalSetData("c", t_htc_contexto);
+            s_configuracionDeLaAplicacion();
+            try
+            {
+                var t_msg_pedido = new HttpRequestMessage(p_mtd_metodo, p_str_ruta);
+                t_msg_pedido.Headers.Authorization = new AuthenticationHeaderValue("Basic", Convert.ToBase64String(Encoding.UTF8.GetBytes(p_str_usuario + ":clave")));
+                t_msg_pedido.SetRequestContext(new ContextoDelHost());
+                if (p_str_cuerpo != null) t_msg_pedido.Content = new StringContent(p_str_cuerpo, Encoding.UTF8, "application/json");
+                JToken t_jtk = JToken.Parse(Pipeline.Cliente().SendAsync(t_msg_pedido).Result.Content.ReadAsStringAsync().Result);
+                // A JSON text sent back as a JSON string is read as the JSON it holds.
+                string t_str_texto = t_jtk.Type == JTokenType.String ? ((string)t_jtk).TrimStart() : "";
+                return t_str_texto.StartsWith("{") || t_str_texto.StartsWith("[") ? JToken.Parse(t_str_texto) : t_jtk;
+            }
+            finally
+            {
+                CallContext.FreeNamedDataSlot("c");
             }
         }
 

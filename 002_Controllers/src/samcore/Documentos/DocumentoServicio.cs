@@ -13,7 +13,7 @@ namespace samcore
     /// and the change of state answer "" when done, otherwise the reason as plain text (the caller
     /// puts it in its reply as it is).
     /// </summary>
-    internal class DocumentoServicio : Documento, IDocumentoServicio
+    internal partial class DocumentoServicio : Documento, IDocumentoServicio
     {
         public DocumentoServicio(int p_int_idUsuario, string p_str_eid, string p_str_uid) : base(p_int_idUsuario, p_str_eid, p_str_uid) { }
 
