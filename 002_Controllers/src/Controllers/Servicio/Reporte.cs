@@ -774,7 +774,7 @@ namespace Controllers.Servicio
             try
             {
                 string t_str_pathReporteTecnico;
-                if (this.m_str_tipoReportServices?.Trim() == ((int)enumTipoReportServices.NUEVO).ToString())
+                if (this.m_str_tipoReportServices?.Trim() == ((int)enu_tipoIntegracionReporteServices.ReportService).ToString())
                 {
                     IReportService t_obj_reportServices = FabricaReportService.obtenerDatosReportService(m_int_idUsuario, m_str_eid, m_str_uid, p_str_token, this.m_str_ubicacionSitioPrincipal, this.m_str_urlReportService);
                     ArchivoBaseModel archivo = t_obj_reportServices.f_obj_generarReporte(p_int_id, this.a_int_idOT);

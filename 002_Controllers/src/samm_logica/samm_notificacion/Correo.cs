@@ -14,7 +14,7 @@ namespace samm_logica.samm_notificacion
     /// Envío de correos por reglas gen_envioCorreo y su registro por corridas (gen_registroEnvio)
     /// y por destinatario (gen_detalleRegistroEnvio). Los métodos devuelven "" o el mensaje de error.
     /// </summary>
-    public class Correo
+    public partial class Correo
     {
         private readonly string m_str_sitioWeb;
         private readonly string m_str_rutaSitio;
