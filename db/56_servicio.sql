@@ -38,12 +38,18 @@ CREATE TABLE IF NOT EXISTS cat_pruebaCheckList_atributo (
     fechaModificacion         DATETIME NOT NULL DEFAULT CURRENT_TIMESTAMP
 );
 
--- The checklists of a work order.
+-- db/50 may have made the checklist tables first, with fewer columns.
+ALTER TABLE cat_pruebaCheckList ADD COLUMN IF NOT EXISTS id_subtipoDocumento INT NOT NULL DEFAULT 0;
+ALTER TABLE cat_pruebaCheckList_atributo ADD COLUMN IF NOT EXISTS active TINYINT(1) NOT NULL DEFAULT 1;
+ALTER TABLE cat_pruebaCheckList_atributo ADD COLUMN IF NOT EXISTS esDependiente TINYINT(1) NOT NULL DEFAULT 0;
+
+-- The checklists answered on a work order.
 CREATE TABLE IF NOT EXISTS `doc_documento.ot_pruebaCheckList` (
     id                    INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
     uid                   VARCHAR(50) NULL,
     eid                   VARCHAR(50) NULL,
     active                TINYINT(1) NOT NULL DEFAULT 1,
+    documento_ot_pruebaCheckList VARCHAR(500) NULL,
     `id_documento.ot`     INT NOT NULL,
     id_pruebaCheckList    INT NOT NULL,
     id_usuario_creo       INT NULL,
@@ -115,26 +121,27 @@ BEGIN
     WHERE l.active = 1 AND l.activo = 1 AND l.eid = p_eid;
 END $$
 
--- The items of the checklists of a work order (one row each), with the list and whether the item
--- depends on another answer.
+-- The items to fill on a work order (one row each): those of the checklists of its subtype, with
+-- the list and whether the item depends on another answer.
 DROP PROCEDURE IF EXISTS mob_plantillaListaChequeo $$
 CREATE PROCEDURE mob_plantillaListaChequeo(p_id_OT VARCHAR(50))
 BEGIN
     SELECT a.id, pa.id_pruebaCheckList AS id_lista, a.atributo, a.id_tipoAtributo, a.esObligatorio, pa.orden,
            pa.esDependiente = 1 AS esDependiente
-    FROM `doc_documento.ot_pruebaCheckList` op
-    JOIN cat_pruebaCheckList_atributo pa ON pa.id_pruebaCheckList = op.id_pruebaCheckList AND pa.active = 1
+    FROM doc_documento d
+    JOIN cat_pruebaCheckList l ON l.id_subtipoDocumento = d.id_subtipoDocumento AND l.active = 1 AND l.activo = 1
+    JOIN cat_pruebaCheckList_atributo pa ON pa.id_pruebaCheckList = l.id AND pa.active = 1
     JOIN cat_atributo a ON a.id = pa.id_atributo
-    WHERE op.`id_documento.ot` = CAST(p_id_OT AS INT) AND op.active = 1
+    WHERE d.id = CAST(p_id_OT AS INT)
     ORDER BY pa.id_pruebaCheckList, pa.orden;
 END $$
 
 DROP PROCEDURE IF EXISTS ins_doc_documento_ot_pruebaCheckList $$
-CREATE PROCEDURE ins_doc_documento_ot_pruebaCheckList(p_uid VARCHAR(50), p_eid VARCHAR(50), p_id_documento_ot INT,
-                                                      p_id_pruebaCheckList INT, p_id_usuario_creo INT, p_id_usuario_modifico INT)
+CREATE PROCEDURE ins_doc_documento_ot_pruebaCheckList(p_uid VARCHAR(50), p_eid VARCHAR(50), p_documento_ot_pruebaCheckList VARCHAR(500),
+                                                      p_id_documento_ot INT, p_id_pruebaCheckList INT, p_id_usuario_creo INT, p_id_usuario_modifico INT)
 BEGIN
-    INSERT INTO `doc_documento.ot_pruebaCheckList` (uid, eid, `id_documento.ot`, id_pruebaCheckList, id_usuario_creo, id_usuario_modifico)
-    VALUES (p_uid, p_eid, p_id_documento_ot, p_id_pruebaCheckList, p_id_usuario_creo, p_id_usuario_modifico);
+    INSERT INTO `doc_documento.ot_pruebaCheckList` (uid, eid, documento_ot_pruebaCheckList, `id_documento.ot`, id_pruebaCheckList, id_usuario_creo, id_usuario_modifico)
+    VALUES (p_uid, p_eid, p_documento_ot_pruebaCheckList, p_id_documento_ot, p_id_pruebaCheckList, p_id_usuario_creo, p_id_usuario_modifico);
     SET @tds_rowcount = ROW_COUNT();
     SELECT LAST_INSERT_ID() AS id;
 END $$
@@ -201,6 +208,498 @@ DROP PROCEDURE IF EXISTS sel_equ_equipoAtributos_m $$
 CREATE PROCEDURE sel_equ_equipoAtributos_m(p_eid VARCHAR(50), p_filtro LONGTEXT, p_orden LONGTEXT, p_campos LONGTEXT)
 BEGIN
     CALL sel_tabla('equ_equipoAtributo', p_filtro, p_orden, p_campos, p_eid);
+END $$
+
+DELIMITER ;
+-- ---------------------------------------------------------------------------------------------
+-- Equipment (equ_equipo): the report reads the order's equipment, moves its hour meter and state,
+-- and may add a component (a piece of equipment inside it, id_equipo).
+-- ---------------------------------------------------------------------------------------------
+
+CREATE TABLE IF NOT EXISTS equ_equipo (
+    id                    INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+    uid                   VARCHAR(50) NULL,
+    eid                   VARCHAR(50) NULL,
+    active                TINYINT(1) NOT NULL DEFAULT 1,
+    equipo                VARCHAR(500) NULL,
+    equipo_codigo         VARCHAR(100) NULL,
+    equipo_serial         VARCHAR(200) NULL,
+    nombreContacto        VARCHAR(200) NULL,
+    telefonoContacto      VARCHAR(100) NULL,
+    ubicacion             VARCHAR(500) NULL,
+    observaciones         VARCHAR(4000) NULL,
+    fechaPuestaMarcha_fh  DATETIME NULL,
+    vencimientoGarantiaFabrica_ffDATETIME NULL,
+    vencimientoGarantiaDistribuidor_ffDATETIME NULL,
+    horasGarantia         DOUBLE NOT NULL DEFAULT 0,
+    ultimaLectura_fh      DATETIME NULL,
+    horometroActual       DOUBLE NOT NULL DEFAULT 0,
+    promedioHoras         DOUBLE NOT NULL DEFAULT 0,
+    costo                 DOUBLE NOT NULL DEFAULT 0,
+    fechaImportacion_ff   DATETIME NULL,
+    garantiaCancelada     VARCHAR(200) NULL,
+    `id_catalogo.equipo`  INT NOT NULL DEFAULT 0,
+    id_sistema            INT NOT NULL DEFAULT 0,
+    id_sucursal           INT NOT NULL DEFAULT 0,
+    id_zona               INT NOT NULL DEFAULT 0,
+    id_versionEquipo      INT NOT NULL DEFAULT 0,
+    id_tercero_comprador  INT NOT NULL DEFAULT 0,
+    id_tercero            INT NOT NULL DEFAULT 0,
+    id_tercero_servicio   INT NOT NULL DEFAULT 0,
+    id_equipo             INT NOT NULL DEFAULT 0,
+    id_estadoEquipo       INT NOT NULL DEFAULT 0,
+    id_centroCosto        INT NOT NULL DEFAULT 0,
+    id_usuario_creo       INT NULL,
+    id_usuario_modifico   INT NULL,
+    fechaCreacion         DATETIME NOT NULL DEFAULT CURRENT_TIMESTAMP,
+    fechaModificacion     DATETIME NOT NULL DEFAULT CURRENT_TIMESTAMP
+);
+
+DELIMITER $$
+
+DROP PROCEDURE IF EXISTS reg_equ_equipo $$
+CREATE PROCEDURE reg_equ_equipo(p_id INT)
+BEGIN
+    SELECT id, uid, eid, active, equipo, equipo_codigo, equipo_serial, nombreContacto, telefonoContacto, ubicacion, observaciones, fechaPuestaMarcha_fh, vencimientoGarantiaFabrica_ff, vencimientoGarantiaDistribuidor_ff, horasGarantia, ultimaLectura_fh, horometroActual, promedioHoras, costo, fechaImportacion_ff, garantiaCancelada, `id_catalogo.equipo`, id_sistema, id_sucursal, id_zona, id_versionEquipo, id_tercero_comprador, id_tercero, id_tercero_servicio, id_equipo, id_estadoEquipo, id_centroCosto
+    FROM equ_equipo
+    WHERE id = p_id;
+END $$
+
+DROP PROCEDURE IF EXISTS ins_equ_equipo $$
+CREATE PROCEDURE ins_equ_equipo(p_uid VARCHAR(50), p_eid VARCHAR(50), p_equipo VARCHAR(500), p_equipo_codigo VARCHAR(100), p_equipo_serial VARCHAR(200), p_nombreContacto VARCHAR(200), p_telefonoContacto VARCHAR(100), p_ubicacion VARCHAR(500), p_observaciones VARCHAR(4000), p_fechaPuestaMarcha_fh DATETIME, p_vencimientoGarantiaFabrica_ff DATETIME, p_vencimientoGarantiaDistribuidor_ff DATETIME, p_horasGarantia DOUBLE, p_ultimaLectura_fh DATETIME, p_horometroActual DOUBLE, p_promedioHoras DOUBLE, p_costo DOUBLE, p_fechaImportacion_ff DATETIME, p_garantiaCancelada VARCHAR(200), p_id_catalogo_equipo INT, p_id_sistema INT, p_id_sucursal INT, p_id_zona INT, p_id_versionEquipo INT, p_id_tercero_comprador INT, p_id_tercero INT, p_id_tercero_servicio INT, p_id_equipo INT, p_id_estadoEquipo INT, p_id_centroCosto INT, p_id_usuario_creo INT, p_id_usuario_modifico INT)
+BEGIN
+    INSERT INTO equ_equipo (uid, eid, equipo, equipo_codigo, equipo_serial, nombreContacto, telefonoContacto, ubicacion, observaciones, fechaPuestaMarcha_fh, vencimientoGarantiaFabrica_ff, vencimientoGarantiaDistribuidor_ff, horasGarantia, ultimaLectura_fh, horometroActual, promedioHoras, costo, fechaImportacion_ff, garantiaCancelada, `id_catalogo.equipo`, id_sistema, id_sucursal, id_zona, id_versionEquipo, id_tercero_comprador, id_tercero, id_tercero_servicio, id_equipo, id_estadoEquipo, id_centroCosto, id_usuario_creo, id_usuario_modifico)
+    VALUES (p_uid, p_eid, p_equipo, p_equipo_codigo, p_equipo_serial, p_nombreContacto, p_telefonoContacto, p_ubicacion, p_observaciones, p_fechaPuestaMarcha_fh, p_vencimientoGarantiaFabrica_ff, p_vencimientoGarantiaDistribuidor_ff, IFNULL(p_horasGarantia, 0), p_ultimaLectura_fh, IFNULL(p_horometroActual, 0), IFNULL(p_promedioHoras, 0), IFNULL(p_costo, 0), p_fechaImportacion_ff, p_garantiaCancelada, IFNULL(p_id_catalogo_equipo, 0), IFNULL(p_id_sistema, 0), IFNULL(p_id_sucursal, 0), IFNULL(p_id_zona, 0), IFNULL(p_id_versionEquipo, 0), IFNULL(p_id_tercero_comprador, 0), IFNULL(p_id_tercero, 0), IFNULL(p_id_tercero_servicio, 0), IFNULL(p_id_equipo, 0), IFNULL(p_id_estadoEquipo, 0), IFNULL(p_id_centroCosto, 0), p_id_usuario_creo, p_id_usuario_modifico);
+    SET @tds_rowcount = ROW_COUNT();
+    SELECT LAST_INSERT_ID() AS id;
+END $$
+
+-- Only the changed fields are sent; a field not sent (NULL) keeps its value.
+DROP PROCEDURE IF EXISTS upd_equ_equipo $$
+CREATE PROCEDURE upd_equ_equipo(p_id INT, p_active TINYINT(1), p_equipo VARCHAR(500), p_equipo_codigo VARCHAR(100), p_equipo_serial VARCHAR(200), p_nombreContacto VARCHAR(200), p_telefonoContacto VARCHAR(100), p_ubicacion VARCHAR(500), p_observaciones VARCHAR(4000), p_fechaPuestaMarcha_fh DATETIME, p_vencimientoGarantiaFabrica_ff DATETIME, p_vencimientoGarantiaDistribuidor_ff DATETIME, p_horasGarantia DOUBLE, p_ultimaLectura_fh DATETIME, p_horometroActual DOUBLE, p_promedioHoras DOUBLE, p_costo DOUBLE, p_fechaImportacion_ff DATETIME, p_garantiaCancelada VARCHAR(200), p_id_catalogo_equipo INT, p_id_sistema INT, p_id_sucursal INT, p_id_zona INT, p_id_versionEquipo INT, p_id_tercero_comprador INT, p_id_tercero INT, p_id_tercero_servicio INT, p_id_equipo INT, p_id_estadoEquipo INT, p_id_centroCosto INT, p_id_usuario_Modifico INT)
+BEGIN
+    UPDATE equ_equipo
+    SET active = IFNULL(p_active, active),
+        equipo = IFNULL(p_equipo, equipo),
+        equipo_codigo = IFNULL(p_equipo_codigo, equipo_codigo),
+        equipo_serial = IFNULL(p_equipo_serial, equipo_serial),
+        nombreContacto = IFNULL(p_nombreContacto, nombreContacto),
+        telefonoContacto = IFNULL(p_telefonoContacto, telefonoContacto),
+        ubicacion = IFNULL(p_ubicacion, ubicacion),
+        observaciones = IFNULL(p_observaciones, observaciones),
+        fechaPuestaMarcha_fh = IFNULL(p_fechaPuestaMarcha_fh, fechaPuestaMarcha_fh),
+        vencimientoGarantiaFabrica_ff = IFNULL(p_vencimientoGarantiaFabrica_ff, vencimientoGarantiaFabrica_ff),
+        vencimientoGarantiaDistribuidor_ff = IFNULL(p_vencimientoGarantiaDistribuidor_ff, vencimientoGarantiaDistribuidor_ff),
+        horasGarantia = IFNULL(p_horasGarantia, horasGarantia),
+        ultimaLectura_fh = IFNULL(p_ultimaLectura_fh, ultimaLectura_fh),
+        horometroActual = IFNULL(p_horometroActual, horometroActual),
+        promedioHoras = IFNULL(p_promedioHoras, promedioHoras),
+        costo = IFNULL(p_costo, costo),
+        fechaImportacion_ff = IFNULL(p_fechaImportacion_ff, fechaImportacion_ff),
+        garantiaCancelada = IFNULL(p_garantiaCancelada, garantiaCancelada),
+        `id_catalogo.equipo` = IFNULL(p_id_catalogo_equipo, `id_catalogo.equipo`),
+        id_sistema = IFNULL(p_id_sistema, id_sistema),
+        id_sucursal = IFNULL(p_id_sucursal, id_sucursal),
+        id_zona = IFNULL(p_id_zona, id_zona),
+        id_versionEquipo = IFNULL(p_id_versionEquipo, id_versionEquipo),
+        id_tercero_comprador = IFNULL(p_id_tercero_comprador, id_tercero_comprador),
+        id_tercero = IFNULL(p_id_tercero, id_tercero),
+        id_tercero_servicio = IFNULL(p_id_tercero_servicio, id_tercero_servicio),
+        id_equipo = IFNULL(p_id_equipo, id_equipo),
+        id_estadoEquipo = IFNULL(p_id_estadoEquipo, id_estadoEquipo),
+        id_centroCosto = IFNULL(p_id_centroCosto, id_centroCosto),
+        id_usuario_modifico = p_id_usuario_Modifico,
+        fechaModificacion = NOW()
+    WHERE id = p_id;
+    SET @tds_rowcount = ROW_COUNT();
+END $$
+
+-- The serial code of a piece of equipment: its own serial, else EQ-{id}.
+DROP PROCEDURE IF EXISTS sel_equ_CMM_serial $$
+CREATE PROCEDURE sel_equ_CMM_serial(p_idEquipo INT, p_idUsuario INT)
+BEGIN
+    SELECT IFNULL(NULLIF(equipo_serial, ''), CONCAT('EQ-', id)) AS serial FROM equ_equipo WHERE id = p_idEquipo;
+END $$
+
+-- The name of a piece of equipment: its catalogue item's name and its serial.
+DROP PROCEDURE IF EXISTS sel_equ_CMM_general $$
+CREATE PROCEDURE sel_equ_CMM_general(p_idEquipo INT)
+BEGIN
+    SELECT CONCAT_WS(' - ', NULLIF(e.equipo, ''), IFNULL(NULLIF(e.equipo_serial, ''), CONCAT('EQ-', e.id))) AS equipo
+    FROM equ_equipo e WHERE e.id = p_idEquipo;
+END $$
+
+DELIMITER ;
+
+-- ---------------------------------------------------------------------------------------------
+-- The technical report (ort_reporteTecnico) and the orders it covers
+-- ---------------------------------------------------------------------------------------------
+
+ALTER TABLE ort_reporteTecnico ADD COLUMN IF NOT EXISTS uid VARCHAR(50) NULL;
+ALTER TABLE ort_reporteTecnico ADD COLUMN IF NOT EXISTS eid VARCHAR(50) NULL;
+ALTER TABLE ort_reporteTecnico ADD COLUMN IF NOT EXISTS active TINYINT(1) NOT NULL DEFAULT 1;
+ALTER TABLE ort_reporteTecnico ADD COLUMN IF NOT EXISTS reporteTecnico VARCHAR(4000) NULL;
+ALTER TABLE ort_reporteTecnico ADD COLUMN IF NOT EXISTS reporteTecnico_codigo VARCHAR(100) NULL;
+ALTER TABLE ort_reporteTecnico ADD COLUMN IF NOT EXISTS numero VARCHAR(100) NULL;
+ALTER TABLE ort_reporteTecnico ADD COLUMN IF NOT EXISTS id_gasto INT NOT NULL DEFAULT 0;
+ALTER TABLE ort_reporteTecnico ADD COLUMN IF NOT EXISTS id_canalAtencion INT NOT NULL DEFAULT 0;
+ALTER TABLE ort_reporteTecnico ADD COLUMN IF NOT EXISTS diagnostico VARCHAR(4000) NULL;
+ALTER TABLE ort_reporteTecnico ADD COLUMN IF NOT EXISTS `id_documento.gasto` INT NOT NULL DEFAULT 0;
+ALTER TABLE ort_reporteTecnico ADD COLUMN IF NOT EXISTS trabajos_enriquecido LONGTEXT NULL;
+ALTER TABLE ort_reporteTecnico ADD COLUMN IF NOT EXISTS recomendaciones_enriquecido LONGTEXT NULL;
+ALTER TABLE ort_reporteTecnico ADD COLUMN IF NOT EXISTS compromisos_enriquecido LONGTEXT NULL;
+ALTER TABLE ort_reporteTecnico ADD COLUMN IF NOT EXISTS diagnostico_enriquecido LONGTEXT NULL;
+ALTER TABLE ort_reporteTecnico ADD COLUMN IF NOT EXISTS id_usuario_creo INT NULL;
+ALTER TABLE ort_reporteTecnico ADD COLUMN IF NOT EXISTS id_usuario_modifico INT NULL;
+ALTER TABLE ort_reporteTecnico ADD COLUMN IF NOT EXISTS fechaCreacion DATETIME NOT NULL DEFAULT CURRENT_TIMESTAMP;
+ALTER TABLE ort_reporteTecnico ADD COLUMN IF NOT EXISTS fechaModificacion DATETIME NOT NULL DEFAULT CURRENT_TIMESTAMP;
+
+CREATE TABLE IF NOT EXISTS ort_reporteTecnico_ot (
+    id                    INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+    uid                   VARCHAR(50) NULL,
+    eid                   VARCHAR(50) NULL,
+    active                TINYINT(1) NOT NULL DEFAULT 1,
+    id_reporteTecnico     INT NOT NULL,
+    `id_documento.ot`     INT NOT NULL,
+    observaciones         VARCHAR(4000) NULL,
+    id_usuario_creo       INT NULL,
+    id_usuario_modifico   INT NULL,
+    fechaCreacion         DATETIME NOT NULL DEFAULT CURRENT_TIMESTAMP,
+    fechaModificacion     DATETIME NOT NULL DEFAULT CURRENT_TIMESTAMP
+);
+
+-- ---------------------------------------------------------------------------------------------
+-- Programming: db/50 makes the technicians' visits (ort_programacion); a report adds its own
+-- blocks of time, by activity, on the same table.
+-- ---------------------------------------------------------------------------------------------
+
+CREATE TABLE IF NOT EXISTS ort_programacion (
+    id                  INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+    uid                 VARCHAR(50) NULL,
+    eid                 VARCHAR(50) NULL,
+    active              TINYINT(1) NOT NULL DEFAULT 1,
+    programacion        VARCHAR(500) NULL,
+    id_documento        INT NOT NULL DEFAULT 0,
+    id_usuario          INT NOT NULL DEFAULT 0,
+    fechaInicio_fh      DATETIME NULL,
+    fechaFin_fh         DATETIME NULL,
+    comentario          TEXT NULL,
+    terminada           TINYINT(1) NOT NULL DEFAULT 0,
+    id_usuario_creo     INT NULL,
+    id_usuario_modifico INT NULL,
+    fechaCreacion       DATETIME NOT NULL DEFAULT CURRENT_TIMESTAMP,
+    fechaModificacion   DATETIME NOT NULL DEFAULT CURRENT_TIMESTAMP
+);
+ALTER TABLE ort_programacion ADD COLUMN IF NOT EXISTS programacion_codigo VARCHAR(100) NULL;
+ALTER TABLE ort_programacion ADD COLUMN IF NOT EXISTS desde_fh DATETIME NULL;
+ALTER TABLE ort_programacion ADD COLUMN IF NOT EXISTS duracion DOUBLE NOT NULL DEFAULT 0;
+ALTER TABLE ort_programacion ADD COLUMN IF NOT EXISTS `id_documento.ot` INT NOT NULL DEFAULT 0;
+ALTER TABLE ort_programacion ADD COLUMN IF NOT EXISTS `id_catalogo.actividad` INT NOT NULL DEFAULT 0;
+ALTER TABLE ort_programacion ADD COLUMN IF NOT EXISTS id_tipoProgramacion INT NOT NULL DEFAULT 0;
+ALTER TABLE ort_programacion ADD COLUMN IF NOT EXISTS id_reporteTecnico INT NOT NULL DEFAULT 0;
+ALTER TABLE ort_programacion ADD COLUMN IF NOT EXISTS id_sesionMaquina INT NOT NULL DEFAULT 0;
+
+-- A movement in the history of a piece of equipment: an hour-meter reading or a change of state.
+CREATE TABLE IF NOT EXISTS equ_trazabilidad (
+    id                    INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+    uid                   VARCHAR(50) NULL,
+    eid                   VARCHAR(50) NULL,
+    active                TINYINT(1) NOT NULL DEFAULT 1,
+    trazabilidad          VARCHAR(500) NULL,
+    fecha_ff              DATETIME NULL,
+    horometro             DOUBLE NOT NULL DEFAULT 0,
+    id_equipo             INT NOT NULL DEFAULT 0,
+    id_estadoEquipo       INT NOT NULL DEFAULT 0,
+    id_tipoTrazabilidad   INT NOT NULL DEFAULT 0,
+    id_documento          INT NOT NULL DEFAULT 0,
+    id_reporteTecnico     INT NOT NULL DEFAULT 0,
+    id_tercero            INT NOT NULL DEFAULT 0,
+    id_sucursal           INT NOT NULL DEFAULT 0,
+    id_usuario_creo       INT NULL,
+    id_usuario_modifico   INT NULL,
+    fechaCreacion         DATETIME NOT NULL DEFAULT CURRENT_TIMESTAMP,
+    fechaModificacion     DATETIME NOT NULL DEFAULT CURRENT_TIMESTAMP
+);
+
+-- The parts left pending on an order by a report, and the parts the technician delivered.
+CREATE TABLE IF NOT EXISTS doc_pendienteDocumento (
+    id                      INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+    uid                     VARCHAR(50) NULL,
+    eid                     VARCHAR(50) NULL,
+    active                  TINYINT(1) NOT NULL DEFAULT 1,
+    pendienteDocumento      VARCHAR(1000) NULL,
+    pendienteDocumento_codigo VARCHAR(100) NULL,
+    cantidad                DOUBLE NOT NULL DEFAULT 0,
+    id_documento            INT NOT NULL DEFAULT 0,
+    id_catalogo             INT NOT NULL DEFAULT 0,
+    id_tipoDocumento        INT NOT NULL DEFAULT 0,
+    olvidar                 TINYINT(1) NOT NULL DEFAULT 0,
+    id_reporteTecnico       INT NOT NULL DEFAULT 0,
+    id_tipoPendiente        INT NOT NULL DEFAULT 0,
+    id_usuario_creo         INT NULL,
+    id_usuario_modifico     INT NULL,
+    fechaCreacion           DATETIME NOT NULL DEFAULT CURRENT_TIMESTAMP,
+    fechaModificacion       DATETIME NOT NULL DEFAULT CURRENT_TIMESTAMP
+);
+
+-- The files of the rows of any table (samcore IArchivo): the file is
+-- {ubicacionSitioPrincipal}/archivos/{tabla}/{idObjeto}/{archivo}.
+CREATE TABLE IF NOT EXISTS gen_archivo (
+    id                    INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+    uid                   VARCHAR(50) NULL,
+    eid                   VARCHAR(50) NULL,
+    active                TINYINT(1) NOT NULL DEFAULT 1,
+    archivo               VARCHAR(500) NOT NULL,
+    descripcion           VARCHAR(1000) NULL,
+    tabla                 VARCHAR(128) NOT NULL,
+    idObjeto              INT NOT NULL,
+    esPrincipal           TINYINT(1) NOT NULL DEFAULT 0,
+    id_tipoArchivo        INT NOT NULL DEFAULT 0,
+    id_usuario_creo       INT NULL,
+    id_usuario_modifico   INT NULL,
+    fechaCreacion         DATETIME NOT NULL DEFAULT CURRENT_TIMESTAMP,
+    fechaModificacion     DATETIME NOT NULL DEFAULT CURRENT_TIMESTAMP
+);
+
+-- Rows of a table with the columns of the tables they point to, named {table}_{column}, as the
+-- callers of sel_datosXtabla ask for them (doc_subtipoDocumento_archivosAdjuntosApp,
+-- cat_atributo_id_tipoAtributo).
+CREATE OR REPLACE VIEW v_doc_documento AS
+SELECT d.*, IFNULL(s.archivosAdjuntosApp, 0) AS doc_subtipoDocumento_archivosAdjuntosApp
+FROM doc_documento d
+LEFT JOIN doc_subtipoDocumento s ON s.id = d.id_subtipoDocumento;
+
+CREATE OR REPLACE VIEW v_equ_equipoAtributo AS
+SELECT e.*, IFNULL(a.id_tipoAtributo, 0) AS cat_atributo_id_tipoAtributo
+FROM equ_equipoAtributo e
+LEFT JOIN cat_atributo a ON a.id = e.id_atributo;
+
+DELIMITER $$
+
+-- sel_datosXtabla (db/10) reads the view v_{tabla} when there is one, so the joined columns above
+-- can be asked for by the table's name.
+DROP PROCEDURE IF EXISTS sel_datosXtabla $$
+CREATE PROCEDURE sel_datosXtabla(p_tabla VARCHAR(128), p_filtro LONGTEXT, p_orden LONGTEXT, p_campos LONGTEXT, p_eid VARCHAR(50))
+BEGIN
+    DECLARE v_tabla VARCHAR(128) DEFAULT p_tabla;
+    IF EXISTS (SELECT 1 FROM information_schema.VIEWS WHERE TABLE_SCHEMA = DATABASE() AND TABLE_NAME = CONCAT('v_', p_tabla)) THEN
+        SET v_tabla = CONCAT('v_', p_tabla);
+    END IF;
+    CALL sel_tabla(v_tabla, p_filtro, p_orden, p_campos, NULLIF(p_eid, ''));
+END $$
+
+-- ort_reporteTecnico --------------------------------------------------------------------------
+
+DROP PROCEDURE IF EXISTS reg_ort_reporteTecnico $$
+CREATE PROCEDURE reg_ort_reporteTecnico(p_id INT)
+BEGIN
+    SELECT id, uid, eid, active, reporteTecnico, reporteTecnico_codigo, numero, trabajos, recomendaciones, compromisos, id_gasto,
+           id_canalAtencion, diagnostico, `id_documento.gasto`, trabajos_enriquecido, recomendaciones_enriquecido,
+           compromisos_enriquecido, diagnostico_enriquecido
+    FROM ort_reporteTecnico
+    WHERE id = p_id;
+END $$
+
+DROP PROCEDURE IF EXISTS ins_ort_reporteTecnico $$
+CREATE PROCEDURE ins_ort_reporteTecnico(p_uid VARCHAR(50), p_eid VARCHAR(50), p_reporteTecnico VARCHAR(4000), p_reporteTecnico_codigo VARCHAR(100),
+                                        p_numero VARCHAR(100), p_trabajos VARCHAR(4000), p_recomendaciones VARCHAR(4000), p_compromisos VARCHAR(4000),
+                                        p_id_gasto INT, p_id_canalAtencion INT, p_diagnostico VARCHAR(4000), p_id_documento_gasto INT,
+                                        p_trabajos_enriquecido LONGTEXT, p_recomendaciones_enriquecido LONGTEXT, p_compromisos_enriquecido LONGTEXT,
+                                        p_diagnostico_enriquecido LONGTEXT, p_id_usuario_creo INT, p_id_usuario_modifico INT)
+BEGIN
+    INSERT INTO ort_reporteTecnico (uid, eid, reporteTecnico, reporteTecnico_codigo, numero, trabajos, recomendaciones, compromisos, id_gasto,
+                                    id_canalAtencion, diagnostico, `id_documento.gasto`, trabajos_enriquecido, recomendaciones_enriquecido,
+                                    compromisos_enriquecido, diagnostico_enriquecido, id_usuario_creo, id_usuario_modifico)
+    VALUES (p_uid, p_eid, p_reporteTecnico, NULLIF(p_reporteTecnico_codigo, ''), p_numero, p_trabajos, p_recomendaciones, p_compromisos,
+            IFNULL(p_id_gasto, 0), IFNULL(p_id_canalAtencion, 0), p_diagnostico, IFNULL(p_id_documento_gasto, 0), p_trabajos_enriquecido,
+            p_recomendaciones_enriquecido, p_compromisos_enriquecido, p_diagnostico_enriquecido, p_id_usuario_creo, p_id_usuario_modifico);
+    SET @tds_rowcount = ROW_COUNT();
+    SELECT LAST_INSERT_ID() AS id;
+END $$
+
+DROP PROCEDURE IF EXISTS upd_ort_reporteTecnico $$
+CREATE PROCEDURE upd_ort_reporteTecnico(p_id INT, p_active TINYINT(1), p_reporteTecnico VARCHAR(4000), p_reporteTecnico_codigo VARCHAR(100),
+                                        p_numero VARCHAR(100), p_trabajos VARCHAR(4000), p_recomendaciones VARCHAR(4000), p_compromisos VARCHAR(4000),
+                                        p_id_gasto INT, p_id_canalAtencion INT, p_diagnostico VARCHAR(4000), p_id_documento_gasto INT,
+                                        p_trabajos_enriquecido LONGTEXT, p_recomendaciones_enriquecido LONGTEXT, p_compromisos_enriquecido LONGTEXT,
+                                        p_diagnostico_enriquecido LONGTEXT, p_id_usuario_Modifico INT)
+BEGIN
+    UPDATE ort_reporteTecnico
+    SET active = IFNULL(p_active, active),
+        reporteTecnico = IFNULL(p_reporteTecnico, reporteTecnico),
+        reporteTecnico_codigo = IFNULL(p_reporteTecnico_codigo, reporteTecnico_codigo),
+        numero = IFNULL(p_numero, numero),
+        trabajos = IFNULL(p_trabajos, trabajos),
+        recomendaciones = IFNULL(p_recomendaciones, recomendaciones),
+        compromisos = IFNULL(p_compromisos, compromisos),
+        id_gasto = IFNULL(p_id_gasto, id_gasto),
+        id_canalAtencion = IFNULL(p_id_canalAtencion, id_canalAtencion),
+        diagnostico = IFNULL(p_diagnostico, diagnostico),
+        `id_documento.gasto` = IFNULL(p_id_documento_gasto, `id_documento.gasto`),
+        trabajos_enriquecido = IFNULL(p_trabajos_enriquecido, trabajos_enriquecido),
+        recomendaciones_enriquecido = IFNULL(p_recomendaciones_enriquecido, recomendaciones_enriquecido),
+        compromisos_enriquecido = IFNULL(p_compromisos_enriquecido, compromisos_enriquecido),
+        diagnostico_enriquecido = IFNULL(p_diagnostico_enriquecido, diagnostico_enriquecido),
+        id_usuario_modifico = p_id_usuario_Modifico,
+        fechaModificacion = NOW()
+    WHERE id = p_id;
+    SET @tds_rowcount = ROW_COUNT();
+END $$
+
+DROP PROCEDURE IF EXISTS sel_ort_reporteTecnicos $$
+CREATE PROCEDURE sel_ort_reporteTecnicos(p_filtro LONGTEXT, p_orden LONGTEXT, p_campos LONGTEXT)
+BEGIN
+    CALL sel_tabla('ort_reporteTecnico', p_filtro, p_orden, p_campos, NULL);
+END $$
+
+DROP PROCEDURE IF EXISTS sel_ort_reporteTecnicos_m $$
+CREATE PROCEDURE sel_ort_reporteTecnicos_m(p_eid VARCHAR(50), p_filtro LONGTEXT, p_orden LONGTEXT, p_campos LONGTEXT)
+BEGIN
+    CALL sel_tabla('ort_reporteTecnico', p_filtro, p_orden, p_campos, p_eid);
+END $$
+
+-- Links the report to an order; answers the number of links of the report (v_count).
+DROP PROCEDURE IF EXISTS ins_ort_reporteTecnico_ot $$
+CREATE PROCEDURE ins_ort_reporteTecnico_ot(p_id INT, p_uid VARCHAR(50), p_eid VARCHAR(50), p_id_usuario_modifico INT, p_id_usuario_creo INT,
+                                           p_fechaCreacion VARCHAR(50), p_id_reporteTecnico INT, p_id_documento_ot INT, p_observaciones VARCHAR(4000))
+BEGIN
+    IF IFNULL(p_id, 0) = 0 THEN
+        INSERT INTO ort_reporteTecnico_ot (uid, eid, id_reporteTecnico, `id_documento.ot`, observaciones, id_usuario_creo, id_usuario_modifico)
+        VALUES (p_uid, p_eid, p_id_reporteTecnico, p_id_documento_ot, p_observaciones, p_id_usuario_creo, p_id_usuario_modifico);
+    ELSE
+        UPDATE ort_reporteTecnico_ot
+        SET `id_documento.ot` = p_id_documento_ot, observaciones = p_observaciones, id_usuario_modifico = p_id_usuario_modifico, fechaModificacion = NOW()
+        WHERE id = p_id;
+    END IF;
+    SET @tds_rowcount = ROW_COUNT();
+    SELECT COUNT(*) AS v_count FROM ort_reporteTecnico_ot WHERE id_reporteTecnico = p_id_reporteTecnico AND active = 1;
+END $$
+
+-- ort_programacion ----------------------------------------------------------------------------
+
+DROP PROCEDURE IF EXISTS reg_ort_programacion $$
+CREATE PROCEDURE reg_ort_programacion(p_id INT)
+BEGIN
+    SELECT id, uid, eid, active, programacion, programacion_codigo, IFNULL(desde_fh, fechaInicio_fh) AS desde_fh, duracion,
+           IF(`id_documento.ot` = 0, id_documento, `id_documento.ot`) AS `id_documento.ot`, `id_catalogo.actividad`,
+           id_tipoProgramacion, id_usuario, id_reporteTecnico, id_sesionMaquina
+    FROM ort_programacion
+    WHERE id = p_id;
+END $$
+
+-- A block of time is also a visit of db/50's schedule (id_documento, fechaInicio_fh, fechaFin_fh);
+-- a block made by a report, or reported (programacion_codigo), is no longer pending (terminada).
+DROP PROCEDURE IF EXISTS ins_ort_programacion $$
+CREATE PROCEDURE ins_ort_programacion(p_uid VARCHAR(50), p_eid VARCHAR(50), p_programacion VARCHAR(500), p_programacion_codigo VARCHAR(100),
+                                      p_desde_fh DATETIME, p_duracion DOUBLE, p_id_documento_ot INT, p_id_catalogo_actividad INT,
+                                      p_id_tipoProgramacion INT, p_id_usuario INT, p_id_reporteTecnico INT, p_id_sesionMaquina INT,
+                                      p_id_usuario_creo INT, p_id_usuario_modifico INT)
+BEGIN
+    INSERT INTO ort_programacion (uid, eid, programacion, programacion_codigo, desde_fh, duracion, `id_documento.ot`, id_documento,
+                                  `id_catalogo.actividad`, id_tipoProgramacion, id_usuario, id_reporteTecnico, id_sesionMaquina,
+                                  fechaInicio_fh, fechaFin_fh, terminada, id_usuario_creo, id_usuario_modifico)
+    VALUES (p_uid, p_eid, p_programacion, NULLIF(p_programacion_codigo, ''), p_desde_fh, IFNULL(p_duracion, 0), IFNULL(p_id_documento_ot, 0),
+            IFNULL(p_id_documento_ot, 0), IFNULL(p_id_catalogo_actividad, 0), IFNULL(p_id_tipoProgramacion, 0), IFNULL(p_id_usuario, 0),
+            IFNULL(p_id_reporteTecnico, 0), IFNULL(p_id_sesionMaquina, 0), p_desde_fh,
+            p_desde_fh + INTERVAL ROUND(IFNULL(p_duracion, 0) * 3600) SECOND,
+            IFNULL(p_id_reporteTecnico, 0) > 0 OR IFNULL(p_programacion_codigo, '') <> '', p_id_usuario_creo, p_id_usuario_modifico);
+    SET @tds_rowcount = ROW_COUNT();
+    SELECT LAST_INSERT_ID() AS id;
+END $$
+
+DROP PROCEDURE IF EXISTS upd_ort_programacion $$
+CREATE PROCEDURE upd_ort_programacion(p_id INT, p_active TINYINT(1), p_programacion VARCHAR(500), p_programacion_codigo VARCHAR(100),
+                                      p_desde_fh DATETIME, p_duracion DOUBLE, p_id_documento_ot INT, p_id_catalogo_actividad INT,
+                                      p_id_tipoProgramacion INT, p_id_usuario INT, p_id_reporteTecnico INT, p_id_sesionMaquina INT,
+                                      p_id_usuario_Modifico INT)
+BEGIN
+    UPDATE ort_programacion
+    SET active = IFNULL(p_active, active),
+        programacion = IFNULL(p_programacion, programacion),
+        programacion_codigo = IFNULL(p_programacion_codigo, programacion_codigo),
+        desde_fh = IFNULL(p_desde_fh, desde_fh),
+        duracion = IFNULL(p_duracion, duracion),
+        `id_documento.ot` = IFNULL(p_id_documento_ot, `id_documento.ot`),
+        `id_catalogo.actividad` = IFNULL(p_id_catalogo_actividad, `id_catalogo.actividad`),
+        id_tipoProgramacion = IFNULL(p_id_tipoProgramacion, id_tipoProgramacion),
+        id_usuario = IFNULL(p_id_usuario, id_usuario),
+        id_reporteTecnico = IFNULL(p_id_reporteTecnico, id_reporteTecnico),
+        id_sesionMaquina = IFNULL(p_id_sesionMaquina, id_sesionMaquina),
+        fechaInicio_fh = IFNULL(p_desde_fh, fechaInicio_fh),
+        fechaFin_fh = IFNULL(desde_fh, fechaInicio_fh) + INTERVAL ROUND(IFNULL(duracion, 0) * 3600) SECOND,
+        terminada = IF(IFNULL(p_programacion_codigo, '') <> '', 1, terminada),
+        id_usuario_modifico = p_id_usuario_Modifico,
+        fechaModificacion = NOW()
+    WHERE id = p_id;
+    SET @tds_rowcount = ROW_COUNT();
+END $$
+
+DROP PROCEDURE IF EXISTS sel_ort_programaciones $$
+CREATE PROCEDURE sel_ort_programaciones(p_filtro LONGTEXT, p_orden LONGTEXT, p_campos LONGTEXT)
+BEGIN
+    CALL sel_tabla('ort_programacion', p_filtro, p_orden, p_campos, NULL);
+END $$
+
+DROP PROCEDURE IF EXISTS sel_ort_programaciones_m $$
+CREATE PROCEDURE sel_ort_programaciones_m(p_eid VARCHAR(50), p_filtro LONGTEXT, p_orden LONGTEXT, p_campos LONGTEXT)
+BEGIN
+    CALL sel_tabla('ort_programacion', p_filtro, p_orden, p_campos, p_eid);
+END $$
+
+-- equ_trazabilidad ----------------------------------------------------------------------------
+
+DROP PROCEDURE IF EXISTS ins_equ_trazabilidad $$
+CREATE PROCEDURE ins_equ_trazabilidad(p_uid VARCHAR(50), p_eid VARCHAR(50), p_trazabilidad VARCHAR(500), p_fecha_ff DATETIME, p_horometro DOUBLE,
+                                      p_id_equipo INT, p_id_estadoEquipo INT, p_id_tipoTrazabilidad INT, p_id_documento INT,
+                                      p_id_reporteTecnico INT, p_id_tercero INT, p_id_sucursal INT, p_id_usuario_creo INT, p_id_usuario_modifico INT)
+BEGIN
+    INSERT INTO equ_trazabilidad (uid, eid, trazabilidad, fecha_ff, horometro, id_equipo, id_estadoEquipo, id_tipoTrazabilidad, id_documento,
+                                  id_reporteTecnico, id_tercero, id_sucursal, id_usuario_creo, id_usuario_modifico)
+    VALUES (p_uid, p_eid, p_trazabilidad, p_fecha_ff, IFNULL(p_horometro, 0), IFNULL(p_id_equipo, 0), IFNULL(p_id_estadoEquipo, 0),
+            IFNULL(p_id_tipoTrazabilidad, 0), IFNULL(p_id_documento, 0), IFNULL(p_id_reporteTecnico, 0), IFNULL(p_id_tercero, 0),
+            IFNULL(p_id_sucursal, 0), p_id_usuario_creo, p_id_usuario_modifico);
+    SET @tds_rowcount = ROW_COUNT();
+    SELECT LAST_INSERT_ID() AS id;
+END $$
+
+DROP PROCEDURE IF EXISTS sel_equ_trazabilidades $$
+CREATE PROCEDURE sel_equ_trazabilidades(p_filtro LONGTEXT, p_orden LONGTEXT, p_campos LONGTEXT)
+BEGIN
+    CALL sel_tabla('equ_trazabilidad', p_filtro, p_orden, p_campos, NULL);
+END $$
+
+DROP PROCEDURE IF EXISTS sel_equ_trazabilidades_m $$
+CREATE PROCEDURE sel_equ_trazabilidades_m(p_eid VARCHAR(50), p_filtro LONGTEXT, p_orden LONGTEXT, p_campos LONGTEXT)
+BEGIN
+    CALL sel_tabla('equ_trazabilidad', p_filtro, p_orden, p_campos, p_eid);
+END $$
+
+-- doc_pendienteDocumento ----------------------------------------------------------------------
+
+DROP PROCEDURE IF EXISTS ins_doc_pendienteDocumento $$
+CREATE PROCEDURE ins_doc_pendienteDocumento(p_uid VARCHAR(50), p_eid VARCHAR(50), p_pendienteDocumento VARCHAR(1000), p_pendienteDocumento_codigo VARCHAR(100),
+                                            p_cantidad DOUBLE, p_id_documento INT, p_id_catalogo INT, p_id_tipoDocumento INT, p_olvidar TINYINT(1),
+                                            p_id_reporteTecnico INT, p_id_tipoPendiente INT, p_id_usuario_creo INT, p_id_usuario_modifico INT)
+BEGIN
+    INSERT INTO doc_pendienteDocumento (uid, eid, pendienteDocumento, pendienteDocumento_codigo, cantidad, id_documento, id_catalogo,
+                                        id_tipoDocumento, olvidar, id_reporteTecnico, id_tipoPendiente, id_usuario_creo, id_usuario_modifico)
+    VALUES (p_uid, p_eid, p_pendienteDocumento, p_pendienteDocumento_codigo,
+            IFNULL(p_cantidad, 0), IFNULL(p_id_documento, 0), IFNULL(p_id_catalogo, 0), IFNULL(p_id_tipoDocumento, 0), IFNULL(p_olvidar, 0),
+            IFNULL(p_id_reporteTecnico, 0), IFNULL(p_id_tipoPendiente, 0), p_id_usuario_creo, p_id_usuario_modifico);
+    SET @tds_rowcount = ROW_COUNT();
+    SELECT LAST_INSERT_ID() AS id;
+END $$
+
+-- gen_archivo ---------------------------------------------------------------------------------
+
+DROP PROCEDURE IF EXISTS ins_gen_archivo $$
+CREATE PROCEDURE ins_gen_archivo(p_uid VARCHAR(50), p_eid VARCHAR(50), p_archivo VARCHAR(500), p_descripcion VARCHAR(1000), p_tabla VARCHAR(128),
+                                 p_idObjeto INT, p_esPrincipal TINYINT(1), p_id_usuario_creo INT, p_id_usuario_modifico INT)
+BEGIN
+    INSERT INTO gen_archivo (uid, eid, archivo, descripcion, tabla, idObjeto, esPrincipal, id_usuario_creo, id_usuario_modifico)
+    VALUES (p_uid, p_eid, p_archivo, p_descripcion, p_tabla, p_idObjeto, IFNULL(p_esPrincipal, 0), p_id_usuario_creo, p_id_usuario_modifico);
+    SET @tds_rowcount = ROW_COUNT();
+    SELECT LAST_INSERT_ID() AS id;
 END $$
 
 DELIMITER ;
