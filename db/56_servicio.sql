@@ -58,29 +58,6 @@ CREATE TABLE IF NOT EXISTS `doc_documento.ot_pruebaCheckList` (
     fechaModificacion     DATETIME NOT NULL DEFAULT CURRENT_TIMESTAMP
 );
 
--- Values of attributes: of a piece of equipment, and the answers of checklists (of a work order
--- and a report, or the technician's start checklist, which has neither).
-CREATE TABLE IF NOT EXISTS equ_equipoAtributo (
-    id                    INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
-    uid                   VARCHAR(50) NULL,
-    eid                   VARCHAR(50) NULL,
-    active                TINYINT(1) NOT NULL DEFAULT 1,
-    equipoAtributo        VARCHAR(4000) NULL,
-    equipoAtributo_codigo VARCHAR(50) NULL,
-    fecha_ff              DATETIME NULL,
-    id_equipo             INT NOT NULL DEFAULT 0,
-    `id_documento.ot`     INT NOT NULL DEFAULT 0,
-    id_atributo           INT NOT NULL DEFAULT 0,
-    id_opcionAtributo     INT NOT NULL DEFAULT 0,
-    id_reporteTecnico     INT NOT NULL DEFAULT 0,
-    id_pruebaCheckList    INT NOT NULL DEFAULT 0,
-    id_evento             INT NOT NULL DEFAULT 0,
-    id_usuario_creo       INT NULL,
-    id_usuario_modifico   INT NULL,
-    fechaCreacion         DATETIME NOT NULL DEFAULT CURRENT_TIMESTAMP,
-    fechaModificacion     DATETIME NOT NULL DEFAULT CURRENT_TIMESTAMP
-);
-
 DELIMITER $$
 
 -- The items of one checklist as a JSON array: attribute, type, whether required, options.
@@ -127,7 +104,7 @@ DROP PROCEDURE IF EXISTS mob_plantillaListaChequeo $$
 CREATE PROCEDURE mob_plantillaListaChequeo(p_id_OT VARCHAR(50))
 BEGIN
     SELECT a.id, pa.id_pruebaCheckList AS id_lista, a.atributo, a.id_tipoAtributo, a.esObligatorio, pa.orden,
-           pa.esDependiente = 1 AS esDependiente
+           pa.esDependiente
     FROM doc_documento d
     JOIN cat_pruebaCheckList l ON l.id_subtipoDocumento = d.id_subtipoDocumento AND l.active = 1 AND l.activo = 1
     JOIN cat_pruebaCheckList_atributo pa ON pa.id_pruebaCheckList = l.id AND pa.active = 1
@@ -146,173 +123,12 @@ BEGIN
     SELECT LAST_INSERT_ID() AS id;
 END $$
 
--- equ_equipoAtributo ---------------------------------------------------------------------------
-
-DROP PROCEDURE IF EXISTS reg_equ_equipoAtributo $$
-CREATE PROCEDURE reg_equ_equipoAtributo(p_id INT)
-BEGIN
-    SELECT id, uid, eid, active, equipoAtributo, equipoAtributo_codigo, fecha_ff, id_equipo, `id_documento.ot`,
-           id_atributo, id_opcionAtributo, id_reporteTecnico, id_pruebaCheckList, id_evento
-    FROM equ_equipoAtributo
-    WHERE id = p_id;
-END $$
-
-DROP PROCEDURE IF EXISTS ins_equ_equipoAtributo $$
-CREATE PROCEDURE ins_equ_equipoAtributo(p_uid VARCHAR(50), p_eid VARCHAR(50), p_equipoAtributo VARCHAR(4000),
-                                        p_equipoAtributo_codigo VARCHAR(50), p_fecha_ff DATETIME, p_id_equipo INT,
-                                        p_id_documento_ot INT, p_id_atributo INT, p_id_opcionAtributo INT,
-                                        p_id_reporteTecnico INT, p_id_pruebaCheckList INT, p_id_evento INT,
-                                        p_id_usuario_creo INT, p_id_usuario_modifico INT)
-BEGIN
-    INSERT INTO equ_equipoAtributo (uid, eid, equipoAtributo, equipoAtributo_codigo, fecha_ff, id_equipo, `id_documento.ot`,
-                                    id_atributo, id_opcionAtributo, id_reporteTecnico, id_pruebaCheckList, id_evento,
-                                    id_usuario_creo, id_usuario_modifico)
-    VALUES (p_uid, p_eid, p_equipoAtributo, p_equipoAtributo_codigo, p_fecha_ff, IFNULL(p_id_equipo, 0), IFNULL(p_id_documento_ot, 0),
-            IFNULL(p_id_atributo, 0), IFNULL(p_id_opcionAtributo, 0), IFNULL(p_id_reporteTecnico, 0), IFNULL(p_id_pruebaCheckList, 0),
-            IFNULL(p_id_evento, 0), p_id_usuario_creo, p_id_usuario_modifico);
-    SET @tds_rowcount = ROW_COUNT();
-    SELECT LAST_INSERT_ID() AS id;
-END $$
-
-DROP PROCEDURE IF EXISTS upd_equ_equipoAtributo $$
-CREATE PROCEDURE upd_equ_equipoAtributo(p_id INT, p_active TINYINT(1), p_equipoAtributo VARCHAR(4000), p_equipoAtributo_codigo VARCHAR(50),
-                                        p_fecha_ff DATETIME, p_id_equipo INT, p_id_documento_ot INT, p_id_atributo INT,
-                                        p_id_opcionAtributo INT, p_id_reporteTecnico INT, p_id_pruebaCheckList INT, p_id_evento INT,
-                                        p_id_usuario_Modifico INT)
-BEGIN
-    UPDATE equ_equipoAtributo
-    SET active = IFNULL(p_active, active),
-        equipoAtributo = IFNULL(p_equipoAtributo, equipoAtributo),
-        equipoAtributo_codigo = IFNULL(p_equipoAtributo_codigo, equipoAtributo_codigo),
-        fecha_ff = IFNULL(p_fecha_ff, fecha_ff),
-        id_equipo = IFNULL(p_id_equipo, id_equipo),
-        `id_documento.ot` = IFNULL(p_id_documento_ot, `id_documento.ot`),
-        id_atributo = IFNULL(p_id_atributo, id_atributo),
-        id_opcionAtributo = IFNULL(p_id_opcionAtributo, id_opcionAtributo),
-        id_reporteTecnico = IFNULL(p_id_reporteTecnico, id_reporteTecnico),
-        id_pruebaCheckList = IFNULL(p_id_pruebaCheckList, id_pruebaCheckList),
-        id_evento = IFNULL(p_id_evento, id_evento),
-        id_usuario_modifico = p_id_usuario_Modifico,
-        fechaModificacion = NOW()
-    WHERE id = p_id;
-    SET @tds_rowcount = ROW_COUNT();
-END $$
-
-DROP PROCEDURE IF EXISTS sel_equ_equipoAtributos $$
-CREATE PROCEDURE sel_equ_equipoAtributos(p_filtro LONGTEXT, p_orden LONGTEXT, p_campos LONGTEXT)
-BEGIN
-    CALL sel_tabla('equ_equipoAtributo', p_filtro, p_orden, p_campos, NULL);
-END $$
-
-DROP PROCEDURE IF EXISTS sel_equ_equipoAtributos_m $$
-CREATE PROCEDURE sel_equ_equipoAtributos_m(p_eid VARCHAR(50), p_filtro LONGTEXT, p_orden LONGTEXT, p_campos LONGTEXT)
-BEGIN
-    CALL sel_tabla('equ_equipoAtributo', p_filtro, p_orden, p_campos, p_eid);
-END $$
-
 DELIMITER ;
 -- ---------------------------------------------------------------------------------------------
--- Equipment (equ_equipo): the report reads the order's equipment, moves its hour meter and state,
--- and may add a component (a piece of equipment inside it, id_equipo).
+-- Equipment (equ_equipo, db/54): the codes of a component the report adds to the order's equipment
 -- ---------------------------------------------------------------------------------------------
 
-CREATE TABLE IF NOT EXISTS equ_equipo (
-    id                    INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
-    uid                   VARCHAR(50) NULL,
-    eid                   VARCHAR(50) NULL,
-    active                TINYINT(1) NOT NULL DEFAULT 1,
-    equipo                VARCHAR(500) NULL,
-    equipo_codigo         VARCHAR(100) NULL,
-    equipo_serial         VARCHAR(200) NULL,
-    nombreContacto        VARCHAR(200) NULL,
-    telefonoContacto      VARCHAR(100) NULL,
-    ubicacion             VARCHAR(500) NULL,
-    observaciones         VARCHAR(4000) NULL,
-    fechaPuestaMarcha_fh  DATETIME NULL,
-    vencimientoGarantiaFabrica_ffDATETIME NULL,
-    vencimientoGarantiaDistribuidor_ffDATETIME NULL,
-    horasGarantia         DOUBLE NOT NULL DEFAULT 0,
-    ultimaLectura_fh      DATETIME NULL,
-    horometroActual       DOUBLE NOT NULL DEFAULT 0,
-    promedioHoras         DOUBLE NOT NULL DEFAULT 0,
-    costo                 DOUBLE NOT NULL DEFAULT 0,
-    fechaImportacion_ff   DATETIME NULL,
-    garantiaCancelada     VARCHAR(200) NULL,
-    `id_catalogo.equipo`  INT NOT NULL DEFAULT 0,
-    id_sistema            INT NOT NULL DEFAULT 0,
-    id_sucursal           INT NOT NULL DEFAULT 0,
-    id_zona               INT NOT NULL DEFAULT 0,
-    id_versionEquipo      INT NOT NULL DEFAULT 0,
-    id_tercero_comprador  INT NOT NULL DEFAULT 0,
-    id_tercero            INT NOT NULL DEFAULT 0,
-    id_tercero_servicio   INT NOT NULL DEFAULT 0,
-    id_equipo             INT NOT NULL DEFAULT 0,
-    id_estadoEquipo       INT NOT NULL DEFAULT 0,
-    id_centroCosto        INT NOT NULL DEFAULT 0,
-    id_usuario_creo       INT NULL,
-    id_usuario_modifico   INT NULL,
-    fechaCreacion         DATETIME NOT NULL DEFAULT CURRENT_TIMESTAMP,
-    fechaModificacion     DATETIME NOT NULL DEFAULT CURRENT_TIMESTAMP
-);
-
 DELIMITER $$
-
-DROP PROCEDURE IF EXISTS reg_equ_equipo $$
-CREATE PROCEDURE reg_equ_equipo(p_id INT)
-BEGIN
-    SELECT id, uid, eid, active, equipo, equipo_codigo, equipo_serial, nombreContacto, telefonoContacto, ubicacion, observaciones, fechaPuestaMarcha_fh, vencimientoGarantiaFabrica_ff, vencimientoGarantiaDistribuidor_ff, horasGarantia, ultimaLectura_fh, horometroActual, promedioHoras, costo, fechaImportacion_ff, garantiaCancelada, `id_catalogo.equipo`, id_sistema, id_sucursal, id_zona, id_versionEquipo, id_tercero_comprador, id_tercero, id_tercero_servicio, id_equipo, id_estadoEquipo, id_centroCosto
-    FROM equ_equipo
-    WHERE id = p_id;
-END $$
-
-DROP PROCEDURE IF EXISTS ins_equ_equipo $$
-CREATE PROCEDURE ins_equ_equipo(p_uid VARCHAR(50), p_eid VARCHAR(50), p_equipo VARCHAR(500), p_equipo_codigo VARCHAR(100), p_equipo_serial VARCHAR(200), p_nombreContacto VARCHAR(200), p_telefonoContacto VARCHAR(100), p_ubicacion VARCHAR(500), p_observaciones VARCHAR(4000), p_fechaPuestaMarcha_fh DATETIME, p_vencimientoGarantiaFabrica_ff DATETIME, p_vencimientoGarantiaDistribuidor_ff DATETIME, p_horasGarantia DOUBLE, p_ultimaLectura_fh DATETIME, p_horometroActual DOUBLE, p_promedioHoras DOUBLE, p_costo DOUBLE, p_fechaImportacion_ff DATETIME, p_garantiaCancelada VARCHAR(200), p_id_catalogo_equipo INT, p_id_sistema INT, p_id_sucursal INT, p_id_zona INT, p_id_versionEquipo INT, p_id_tercero_comprador INT, p_id_tercero INT, p_id_tercero_servicio INT, p_id_equipo INT, p_id_estadoEquipo INT, p_id_centroCosto INT, p_id_usuario_creo INT, p_id_usuario_modifico INT)
-BEGIN
-    INSERT INTO equ_equipo (uid, eid, equipo, equipo_codigo, equipo_serial, nombreContacto, telefonoContacto, ubicacion, observaciones, fechaPuestaMarcha_fh, vencimientoGarantiaFabrica_ff, vencimientoGarantiaDistribuidor_ff, horasGarantia, ultimaLectura_fh, horometroActual, promedioHoras, costo, fechaImportacion_ff, garantiaCancelada, `id_catalogo.equipo`, id_sistema, id_sucursal, id_zona, id_versionEquipo, id_tercero_comprador, id_tercero, id_tercero_servicio, id_equipo, id_estadoEquipo, id_centroCosto, id_usuario_creo, id_usuario_modifico)
-    VALUES (p_uid, p_eid, p_equipo, p_equipo_codigo, p_equipo_serial, p_nombreContacto, p_telefonoContacto, p_ubicacion, p_observaciones, p_fechaPuestaMarcha_fh, p_vencimientoGarantiaFabrica_ff, p_vencimientoGarantiaDistribuidor_ff, IFNULL(p_horasGarantia, 0), p_ultimaLectura_fh, IFNULL(p_horometroActual, 0), IFNULL(p_promedioHoras, 0), IFNULL(p_costo, 0), p_fechaImportacion_ff, p_garantiaCancelada, IFNULL(p_id_catalogo_equipo, 0), IFNULL(p_id_sistema, 0), IFNULL(p_id_sucursal, 0), IFNULL(p_id_zona, 0), IFNULL(p_id_versionEquipo, 0), IFNULL(p_id_tercero_comprador, 0), IFNULL(p_id_tercero, 0), IFNULL(p_id_tercero_servicio, 0), IFNULL(p_id_equipo, 0), IFNULL(p_id_estadoEquipo, 0), IFNULL(p_id_centroCosto, 0), p_id_usuario_creo, p_id_usuario_modifico);
-    SET @tds_rowcount = ROW_COUNT();
-    SELECT LAST_INSERT_ID() AS id;
-END $$
-
--- Only the changed fields are sent; a field not sent (NULL) keeps its value.
-DROP PROCEDURE IF EXISTS upd_equ_equipo $$
-CREATE PROCEDURE upd_equ_equipo(p_id INT, p_active TINYINT(1), p_equipo VARCHAR(500), p_equipo_codigo VARCHAR(100), p_equipo_serial VARCHAR(200), p_nombreContacto VARCHAR(200), p_telefonoContacto VARCHAR(100), p_ubicacion VARCHAR(500), p_observaciones VARCHAR(4000), p_fechaPuestaMarcha_fh DATETIME, p_vencimientoGarantiaFabrica_ff DATETIME, p_vencimientoGarantiaDistribuidor_ff DATETIME, p_horasGarantia DOUBLE, p_ultimaLectura_fh DATETIME, p_horometroActual DOUBLE, p_promedioHoras DOUBLE, p_costo DOUBLE, p_fechaImportacion_ff DATETIME, p_garantiaCancelada VARCHAR(200), p_id_catalogo_equipo INT, p_id_sistema INT, p_id_sucursal INT, p_id_zona INT, p_id_versionEquipo INT, p_id_tercero_comprador INT, p_id_tercero INT, p_id_tercero_servicio INT, p_id_equipo INT, p_id_estadoEquipo INT, p_id_centroCosto INT, p_id_usuario_Modifico INT)
-BEGIN
-    UPDATE equ_equipo
-    SET active = IFNULL(p_active, active),
-        equipo = IFNULL(p_equipo, equipo),
-        equipo_codigo = IFNULL(p_equipo_codigo, equipo_codigo),
-        equipo_serial = IFNULL(p_equipo_serial, equipo_serial),
-        nombreContacto = IFNULL(p_nombreContacto, nombreContacto),
-        telefonoContacto = IFNULL(p_telefonoContacto, telefonoContacto),
-        ubicacion = IFNULL(p_ubicacion, ubicacion),
-        observaciones = IFNULL(p_observaciones, observaciones),
-        fechaPuestaMarcha_fh = IFNULL(p_fechaPuestaMarcha_fh, fechaPuestaMarcha_fh),
-        vencimientoGarantiaFabrica_ff = IFNULL(p_vencimientoGarantiaFabrica_ff, vencimientoGarantiaFabrica_ff),
-        vencimientoGarantiaDistribuidor_ff = IFNULL(p_vencimientoGarantiaDistribuidor_ff, vencimientoGarantiaDistribuidor_ff),
-        horasGarantia = IFNULL(p_horasGarantia, horasGarantia),
-        ultimaLectura_fh = IFNULL(p_ultimaLectura_fh, ultimaLectura_fh),
-        horometroActual = IFNULL(p_horometroActual, horometroActual),
-        promedioHoras = IFNULL(p_promedioHoras, promedioHoras),
-        costo = IFNULL(p_costo, costo),
-        fechaImportacion_ff = IFNULL(p_fechaImportacion_ff, fechaImportacion_ff),
-        garantiaCancelada = IFNULL(p_garantiaCancelada, garantiaCancelada),
-        `id_catalogo.equipo` = IFNULL(p_id_catalogo_equipo, `id_catalogo.equipo`),
-        id_sistema = IFNULL(p_id_sistema, id_sistema),
-        id_sucursal = IFNULL(p_id_sucursal, id_sucursal),
-        id_zona = IFNULL(p_id_zona, id_zona),
-        id_versionEquipo = IFNULL(p_id_versionEquipo, id_versionEquipo),
-        id_tercero_comprador = IFNULL(p_id_tercero_comprador, id_tercero_comprador),
-        id_tercero = IFNULL(p_id_tercero, id_tercero),
-        id_tercero_servicio = IFNULL(p_id_tercero_servicio, id_tercero_servicio),
-        id_equipo = IFNULL(p_id_equipo, id_equipo),
-        id_estadoEquipo = IFNULL(p_id_estadoEquipo, id_estadoEquipo),
-        id_centroCosto = IFNULL(p_id_centroCosto, id_centroCosto),
-        id_usuario_modifico = p_id_usuario_Modifico,
-        fechaModificacion = NOW()
-    WHERE id = p_id;
-    SET @tds_rowcount = ROW_COUNT();
-END $$
 
 -- The serial code of a piece of equipment: its own serial, else EQ-{id}.
 DROP PROCEDURE IF EXISTS sel_equ_CMM_serial $$
@@ -338,12 +154,12 @@ DELIMITER ;
 ALTER TABLE ort_reporteTecnico ADD COLUMN IF NOT EXISTS uid VARCHAR(50) NULL;
 ALTER TABLE ort_reporteTecnico ADD COLUMN IF NOT EXISTS eid VARCHAR(50) NULL;
 ALTER TABLE ort_reporteTecnico ADD COLUMN IF NOT EXISTS active TINYINT(1) NOT NULL DEFAULT 1;
-ALTER TABLE ort_reporteTecnico ADD COLUMN IF NOT EXISTS reporteTecnico VARCHAR(4000) NULL;
+ALTER TABLE ort_reporteTecnico ADD COLUMN IF NOT EXISTS reporteTecnico TEXT NULL;
 ALTER TABLE ort_reporteTecnico ADD COLUMN IF NOT EXISTS reporteTecnico_codigo VARCHAR(100) NULL;
 ALTER TABLE ort_reporteTecnico ADD COLUMN IF NOT EXISTS numero VARCHAR(100) NULL;
 ALTER TABLE ort_reporteTecnico ADD COLUMN IF NOT EXISTS id_gasto INT NOT NULL DEFAULT 0;
 ALTER TABLE ort_reporteTecnico ADD COLUMN IF NOT EXISTS id_canalAtencion INT NOT NULL DEFAULT 0;
-ALTER TABLE ort_reporteTecnico ADD COLUMN IF NOT EXISTS diagnostico VARCHAR(4000) NULL;
+ALTER TABLE ort_reporteTecnico ADD COLUMN IF NOT EXISTS diagnostico TEXT NULL;
 ALTER TABLE ort_reporteTecnico ADD COLUMN IF NOT EXISTS `id_documento.gasto` INT NOT NULL DEFAULT 0;
 ALTER TABLE ort_reporteTecnico ADD COLUMN IF NOT EXISTS trabajos_enriquecido LONGTEXT NULL;
 ALTER TABLE ort_reporteTecnico ADD COLUMN IF NOT EXISTS recomendaciones_enriquecido LONGTEXT NULL;
@@ -440,25 +256,6 @@ CREATE TABLE IF NOT EXISTS doc_pendienteDocumento (
     id_usuario_modifico     INT NULL,
     fechaCreacion           DATETIME NOT NULL DEFAULT CURRENT_TIMESTAMP,
     fechaModificacion       DATETIME NOT NULL DEFAULT CURRENT_TIMESTAMP
-);
-
--- The files of the rows of any table (samcore IArchivo): the file is
--- {ubicacionSitioPrincipal}/archivos/{tabla}/{idObjeto}/{archivo}.
-CREATE TABLE IF NOT EXISTS gen_archivo (
-    id                    INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
-    uid                   VARCHAR(50) NULL,
-    eid                   VARCHAR(50) NULL,
-    active                TINYINT(1) NOT NULL DEFAULT 1,
-    archivo               VARCHAR(500) NOT NULL,
-    descripcion           VARCHAR(1000) NULL,
-    tabla                 VARCHAR(128) NOT NULL,
-    idObjeto              INT NOT NULL,
-    esPrincipal           TINYINT(1) NOT NULL DEFAULT 0,
-    id_tipoArchivo        INT NOT NULL DEFAULT 0,
-    id_usuario_creo       INT NULL,
-    id_usuario_modifico   INT NULL,
-    fechaCreacion         DATETIME NOT NULL DEFAULT CURRENT_TIMESTAMP,
-    fechaModificacion     DATETIME NOT NULL DEFAULT CURRENT_TIMESTAMP
 );
 
 -- Rows of a table with the columns of the tables they point to, named {table}_{column}, as the
@@ -686,18 +483,6 @@ BEGIN
     VALUES (p_uid, p_eid, p_pendienteDocumento, p_pendienteDocumento_codigo,
             IFNULL(p_cantidad, 0), IFNULL(p_id_documento, 0), IFNULL(p_id_catalogo, 0), IFNULL(p_id_tipoDocumento, 0), IFNULL(p_olvidar, 0),
             IFNULL(p_id_reporteTecnico, 0), IFNULL(p_id_tipoPendiente, 0), p_id_usuario_creo, p_id_usuario_modifico);
-    SET @tds_rowcount = ROW_COUNT();
-    SELECT LAST_INSERT_ID() AS id;
-END $$
-
--- gen_archivo ---------------------------------------------------------------------------------
-
-DROP PROCEDURE IF EXISTS ins_gen_archivo $$
-CREATE PROCEDURE ins_gen_archivo(p_uid VARCHAR(50), p_eid VARCHAR(50), p_archivo VARCHAR(500), p_descripcion VARCHAR(1000), p_tabla VARCHAR(128),
-                                 p_idObjeto INT, p_esPrincipal TINYINT(1), p_id_usuario_creo INT, p_id_usuario_modifico INT)
-BEGIN
-    INSERT INTO gen_archivo (uid, eid, archivo, descripcion, tabla, idObjeto, esPrincipal, id_usuario_creo, id_usuario_modifico)
-    VALUES (p_uid, p_eid, p_archivo, p_descripcion, p_tabla, p_idObjeto, IFNULL(p_esPrincipal, 0), p_id_usuario_creo, p_id_usuario_modifico);
     SET @tds_rowcount = ROW_COUNT();
     SELECT LAST_INSERT_ID() AS id;
 END $$

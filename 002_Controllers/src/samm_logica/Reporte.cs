@@ -46,6 +46,29 @@ namespace samm_logica
             }
             return string.Empty;
         }
+
+        /// <summary>
+        /// Moves the order to its type's state of code p_str_codigoEstado, when the order is not in it
+        /// already and its subtype allows the move; otherwise the order stays as it is.
+        /// </summary>
+        public static void s_cambiarEstado(int p_int_idOT, dynamic p_str_codigoEstado, int p_int_idUsuario, string p_str_eid, string p_str_uid)
+        {
+            doc_documento t_doc_ot = new doc_documento(p_int_idOT, p_int_idUsuario);
+            int t_int_idEstado = Documento.f_int_estadoDocumento((string)p_str_codigoEstado, t_doc_ot.a_int_id_tipodocumento(), p_str_eid);
+            if (t_int_idEstado == 0 || t_int_idEstado == t_doc_ot.a_int_id_estadoTipoDocumento)
+            {
+                return;
+            }
+            samcore.FabricaDocumentos.obtenerDocumentoServicio(p_int_idUsuario, p_str_eid, p_str_uid)
+                .f_str_cambiarEstadoDocumento(ref t_doc_ot, t_int_idEstado, DateTime.Now, true, string.Empty, true);
+        }
+    }
+
+    /// <summary>Codes of the states of documents (doc_estadoTipoDocumento.estadoTipoDocumento_codigo) the code names.</summary>
+    public enum enu_estadoDocumentoCodigo
+    {
+        /// <summary>In progress: a technical report was made on the order.</summary>
+        CUR
     }
 
     /// <summary>Programming of technicians' time on orders.</summary>

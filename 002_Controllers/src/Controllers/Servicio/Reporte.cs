@@ -1855,7 +1855,7 @@ namespace Controllers.Servicio
             }
             string t_str_ruta = @"plantillas\soporte\autoguardadoapp";
             rta = t_obj_funciones.f_str_crearYalamacenarTxt(t_str_nombre, t_str_ruta, Newtonsoft.Json.JsonConvert.SerializeObject(t_lst_adjuntosDTO), false);
-            if (!rta.StartsWith(samcore.respuesta._1.ToString()))
+            if (!rta.StartsWith(samcore.respuesta.ok.ToString()))
             {
                 throw new ApplicationException("Error al guardar el archivo adjunto. Error: " + rta);
             }

@@ -9,7 +9,7 @@ using samcore.Modelos;
 namespace samcore
 {
     /// <summary>Lookups, changes of state, export and metadata common to every kind of document.</summary>
-    internal class DocumentoServicio : Documento, IDocumentoServicio
+    internal partial class DocumentoServicio : Documento, IDocumentoServicio
     {
         public DocumentoServicio(int p_int_idUsuario, string p_str_eid, string p_str_uid) : base(p_int_idUsuario, p_str_eid, p_str_uid) { }
 

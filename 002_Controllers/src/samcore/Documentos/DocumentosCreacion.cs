@@ -45,7 +45,7 @@ namespace samcore
         }
     }
 
-    internal class DocumentoGasto : Documento, IDocumentoGasto
+    internal partial class DocumentoGasto : Documento, IDocumentoGasto
     {
         public DocumentoGasto(int p_int_idUsuario, string p_str_eid, string p_str_uid) : base(p_int_idUsuario, p_str_eid, p_str_uid) { }
 

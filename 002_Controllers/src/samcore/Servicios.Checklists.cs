@@ -5,7 +5,7 @@ using Newtonsoft.Json.Linq;
 
 namespace samcore
 {
-    /// <summary>The technicians' services: checklists of the app. Partial: each area adds the members it calls.</summary>
+    /// <summary>The technician's services in the app: the start checklist and the checklist templates.</summary>
     public partial interface IServicios
     {
         /// <summary>The start checklist of the user (mob_plantillaListaInicio), a JSON array.</summary>
@@ -16,27 +16,8 @@ namespace samcore
         JArray f_jar_obtenerListasChequeo();
     }
 
-    public static partial class FServicios
+    internal partial class Servicios
     {
-        public static IServicios getServicios(string p_str_eid, string p_str_uid, int p_int_idUsuario)
-        {
-            return new Servicios(p_str_eid, p_str_uid, p_int_idUsuario);
-        }
-    }
-
-    public partial class Servicios : IServicios
-    {
-        private readonly string m_str_eid;
-        private readonly string m_str_uid;
-        private readonly int m_int_idUsuario;
-
-        public Servicios(string p_str_eid, string p_str_uid, int p_int_idUsuario)
-        {
-            m_str_eid = p_str_eid;
-            m_str_uid = p_str_uid;
-            m_int_idUsuario = p_int_idUsuario;
-        }
-
         public JArray f_jar_listaChequeoInicio()
         {
             return f_jar_aArreglo(cat_pruebaCheckList.f_str_itemsListaInicio(m_int_idUsuario, m_str_eid));
