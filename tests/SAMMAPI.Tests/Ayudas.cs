@@ -15,18 +15,35 @@ using Newtonsoft.Json.Linq;
 
 namespace SAMMAPI.Tests
 {
-    /// <summary>
-    /// Helpers the test classes share: a call through the API's pipeline with an ASP.NET context as
-    /// on the host, and a scalar SQL statement on the program's database.
-    /// </summary>
+    /// <summary>What several test classes share: SQL with parameters and calls through the pipeline as a user.</summary>
     internal static class Ayudas
     {
-        /// <summary>The JSON answer of a call made as <paramref name="p_str_usuario"/> (Basic, any password).</summary>
+        /// <summary>Runs SQL with the values as @p0, @p1... and gives the first column of its first row.</summary>
+        internal static int Sql(string p_str_sql, params object[] p_objV_valores)
+        {
+            using (var t_cnx = new SqlConnection(ConfigurationManager.ConnectionStrings["SAMM"].ConnectionString))
+            using (var t_cmd = new SqlCommand(p_str_sql, t_cnx))
+            {
+                for (int i = 0; i < p_objV_valores.Length; i++) t_cmd.Parameters.AddWithValue("@p" + i, p_objV_valores[i]);
+                t_cnx.Open();
+                object t_obj = t_cmd.ExecuteScalar();
+                return t_obj == null || t_obj == DBNull.Value ? 0 : Convert.ToInt32(t_obj);
+            }
+        }
+
+        /// <summary>
+        /// Calls the route as the user (Basic, as the apps send it) and reads the reply as JSON. The
+        /// ASP.NET context the code reads (with the body) goes in the logical call context, where
+        /// Mono's HttpContext.Current looks for it.
+        /// </summary>
         internal static JToken Llamar(HttpMethod p_mtd_metodo, string p_str_ruta, string p_str_usuario, string p_str_cuerpo = null)
         {
             var t_uri_url = new Uri("http://localhost/" + p_str_ruta);
             var t_htc_contexto = new HttpContext(new HttpRequest("", t_uri_url.GetLeftPart(UriPartial.Path), t_uri_url.Query.TrimStart('?')), new HttpResponse(TextWriter.Null));
             t_htc_contexto.User = new GenericPrincipal(new GenericIdentity(""), new string[0]);
+            // The body, as the host gives it to code that reads the ASP.NET request (Mono's own field).
+            typeof(HttpRequest).GetField("input_stream", BindingFlags.NonPublic | BindingFlags.Instance)
+                .SetValue(t_htc_contexto.Request, new MemoryStream(Encoding.UTF8.GetBytes(p_str_cuerpo ?? "")));
             CallContext.LogicalSetData("c", t_htc_contexto);
             s_configuracionDeLaAplicacion();
             try
@@ -41,19 +58,6 @@ namespace SAMMAPI.Tests
             finally
             {
                 CallContext.FreeNamedDataSlot("c");
-            }
-        }
-
-        /// <summary>The first value of the first row (0 when none); values go as @p0, @p1…</summary>
-        internal static int Sql(string p_str_sql, params object[] p_objV_valores)
-        {
-            using (var t_cnx = new SqlConnection(ConfigurationManager.ConnectionStrings["SAMM"].ConnectionString))
-            using (var t_cmd = new SqlCommand(p_str_sql, t_cnx))
-            {
-                for (int i = 0; i < p_objV_valores.Length; i++) t_cmd.Parameters.AddWithValue("@p" + i, p_objV_valores[i]);
-                t_cnx.Open();
-                object t_obj = t_cmd.ExecuteScalar();
-                return t_obj == null || t_obj == DBNull.Value ? 0 : Convert.ToInt32(t_obj);
             }
         }
 
@@ -72,7 +76,7 @@ namespace SAMMAPI.Tests
         /// in place of the application's; outside a host it finds no settings, so the
         /// application's (App.config) is put back.
         /// </summary>
-        private static void s_configuracionDeLaAplicacion()
+        internal static void s_configuracionDeLaAplicacion()
         {
             FieldInfo t_fld_sistema = typeof(ConfigurationManager).GetField("configSystem", BindingFlags.NonPublic | BindingFlags.Static);
             if (t_fld_sistema.GetValue(null).GetType().Name == "HttpConfigurationSystem")
