@@ -215,6 +215,20 @@ ALTER TABLE ort_programacion ADD COLUMN IF NOT EXISTS id_tipoProgramacion INT NO
 ALTER TABLE ort_programacion ADD COLUMN IF NOT EXISTS id_reporteTecnico INT NOT NULL DEFAULT 0;
 ALTER TABLE ort_programacion ADD COLUMN IF NOT EXISTS id_sesionMaquina INT NOT NULL DEFAULT 0;
 
+-- The order of a visit is id_documento for db/50's schedule and `id_documento.ot` for the report's
+-- readers: a row written with one of them gets the other.
+DELIMITER $$
+DROP TRIGGER IF EXISTS tri_ort_programacion_orden $$
+CREATE TRIGGER tri_ort_programacion_orden BEFORE INSERT ON ort_programacion FOR EACH ROW
+BEGIN
+    IF IFNULL(NEW.`id_documento.ot`, 0) = 0 THEN
+        SET NEW.`id_documento.ot` = IFNULL(NEW.id_documento, 0);
+    ELSEIF IFNULL(NEW.id_documento, 0) = 0 THEN
+        SET NEW.id_documento = NEW.`id_documento.ot`;
+    END IF;
+END $$
+DELIMITER ;
+
 -- A movement in the history of a piece of equipment: an hour-meter reading or a change of state.
 CREATE TABLE IF NOT EXISTS equ_trazabilidad (
     id                    INT NOT NULL AUTO_INCREMENT PRIMARY KEY,

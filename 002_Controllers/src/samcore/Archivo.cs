@@ -173,8 +173,9 @@ namespace samcore
         {
             try
             {
-                // A relative folder is the API's own (~/), where its callers read these files back.
-                string str_carpeta = Path.Combine(System.Web.HttpContext.Current?.Server.MapPath("~/") ?? f_str_raiz(), f_str_rutaLocal(p_str_ruta));
+                // A relative folder is the API's own (~/, the working folder when there is no
+                // request), where its callers read these files back.
+                string str_carpeta = Path.Combine(System.Web.HttpContext.Current?.Server.MapPath("~/") ?? "", f_str_rutaLocal(p_str_ruta));
                 Directory.CreateDirectory(str_carpeta);
                 string str_archivo = Path.Combine(str_carpeta, p_str_nombre);
                 if (p_bol_agregar)
