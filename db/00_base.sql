@@ -10,6 +10,9 @@
 --  * The sel_Xs family (f_dttXs in the data layer) receives @p_filtro, @p_orden and @p_campos as SQL
 --    fragments that the callers build, and the _m variants also @p_eid; those procedures call
 --    sel_tabla below, which builds the query with PREPARE/EXECUTE.
+--  * A table-valued parameter arrives as JSON text: an array of rows, each an array of the column
+--    values in the table type's order (SqlClient sends no column names), e.g. [[5],[7]] for a
+--    typ_ids; read it with JSON_TABLE(p, '$[*]' COLUMNS (id INT PATH '$[0]')).
 
 -- ---------------------------------------------------------------------------------------------
 -- Helpers

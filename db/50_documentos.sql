@@ -1178,27 +1178,35 @@ BEGIN
 END $$
 
 -- The rows (Id, Resource, Code) of a table that a report field offers: id, {name}, {name}_codigo
--- of table x_{name}, those whose name or code holds the keyword, at most NumRows, with the count
--- of all of them. The dependencies come as a table-valued parameter, which the SQL Server stand-in
--- can't carry; they are not read here.
+-- of table x_{name}, those whose name or code holds the keyword and whose columns named by the
+-- dependencies (Key, Value) hold those values, at most NumRows, with the count of all of them.
+-- Dependencies is the table-valued parameter typ_keyValue as the stand-in passes it: a JSON array
+-- of rows, each an array of the column values in order ([["id_tercero","53"]]).
 DROP PROCEDURE IF EXISTS _GetBasicEntityInfo $$
-CREATE PROCEDURE _GetBasicEntityInfo(TableName VARCHAR(128), KeyWord VARCHAR(200), Dependencies TEXT, NumRows INT, IdUser INT,
+CREATE PROCEDURE _GetBasicEntityInfo(TableName VARCHAR(128), KeyWord VARCHAR(200), Dependencies LONGTEXT, NumRows INT, IdUser INT,
     Eid VARCHAR(50), OUT TotalRows_output INT)
 BEGIN
     DECLARE v_nombre VARCHAR(128) DEFAULT SUBSTRING(TableName, LOCATE('_', TableName) + 1);
+    DECLARE v_where LONGTEXT;
     IF NOT EXISTS (SELECT 1 FROM information_schema.COLUMNS WHERE TABLE_SCHEMA = DATABASE() AND TABLE_NAME = TableName
                    AND COLUMN_NAME = CONCAT(v_nombre, '_codigo')) THEN
         SIGNAL SQLSTATE '45000' SET MESSAGE_TEXT = 'La tabla no tiene nombre y codigo';
     END IF;
     SET @tds_palabra = CONCAT('%', IFNULL(KeyWord, ''), '%');
-    SET @tds_sql = CONCAT('SELECT COUNT(*) INTO @tds_total FROM `', TableName, '` WHERE active = 1 AND (`', v_nombre, '` LIKE ? OR `', v_nombre, '_codigo` LIKE ?)');
+    SET @tds_dependencias = IFNULL(Dependencies, '[]');
+    -- one condition per dependency that names a column of the table; the value is read from @tds_dependencias
+    SELECT CONCAT(' WHERE active = 1 AND (`', v_nombre, '` LIKE ? OR `', v_nombre, '_codigo` LIKE ?)',
+                  IFNULL(GROUP_CONCAT(CONCAT(' AND `', c.COLUMN_NAME, '` = JSON_VALUE(@tds_dependencias, ''$[', d.n - 1, '][1]'')') SEPARATOR ''), ''))
+    INTO v_where
+    FROM JSON_TABLE(@tds_dependencias, '$[*]' COLUMNS (n FOR ORDINALITY, k VARCHAR(128) PATH '$[0]')) d
+    LEFT JOIN information_schema.COLUMNS c ON c.TABLE_SCHEMA = DATABASE() AND c.TABLE_NAME = TableName AND c.COLUMN_NAME = d.k;
+    SET @tds_sql = CONCAT('SELECT COUNT(*) INTO @tds_total FROM `', TableName, '`', v_where);
     PREPARE tds_stmt FROM @tds_sql;
     EXECUTE tds_stmt USING @tds_palabra, @tds_palabra;
     DEALLOCATE PREPARE tds_stmt;
     SET TotalRows_output = @tds_total;
-    SET @tds_sql = CONCAT('SELECT id AS Id, `', v_nombre, '` AS Resource, `', v_nombre, '_codigo` AS Code FROM `', TableName,
-                          '` WHERE active = 1 AND (`', v_nombre, '` LIKE ? OR `', v_nombre, '_codigo` LIKE ?) ORDER BY 2 LIMIT ',
-                          IF(IFNULL(NumRows, 0) > 0, NumRows, 1000000));
+    SET @tds_sql = CONCAT('SELECT id AS Id, `', v_nombre, '` AS Resource, `', v_nombre, '_codigo` AS Code FROM `', TableName, '`', v_where,
+                          ' ORDER BY 2 LIMIT ', IF(IFNULL(NumRows, 0) > 0, NumRows, 1000000));
     PREPARE tds_stmt FROM @tds_sql;
     EXECUTE tds_stmt USING @tds_palabra, @tds_palabra;
     DEALLOCATE PREPARE tds_stmt;

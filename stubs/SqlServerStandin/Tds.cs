@@ -192,7 +192,7 @@ public sealed class TdsType
         Guid = 0x24, IntN = 0x26, DecimalN = 0x6A, NumericN = 0x6C, BitN = 0x68, FltN = 0x6D, MoneyN = 0x6E, DateTimN = 0x6F,
         DateN = 0x28, TimeN = 0x29, DateTime2N = 0x2A, DateTimeOffsetN = 0x2B,
         BigVarBinary = 0xA5, BigVarChar = 0xA7, BigBinary = 0xAD, BigChar = 0xAF, NVarChar = 0xE7, NChar = 0xEF,
-        Text = 0x23, Image = 0x22, NText = 0x63, Variant = 0x62;
+        Text = 0x23, Image = 0x22, NText = 0x63, Variant = 0x62, Tvp = 0xF3;
 
     // SQL_Latin1_General_CP1_CI_AS
     public static readonly byte[] DefaultCollation = { 0x09, 0x04, 0xD0, 0x00, 0x34 };
@@ -204,6 +204,7 @@ public sealed class TdsType
     public int MaxLen;        // byte length for fixed/byte-len types, 0xFFFF = max for ushort types
     public byte Prec, Scale;
     public byte[] Collation;
+    public List<(TdsType Type, bool Default)> Columns;   // a table-valued parameter's columns, in order (SqlClient sends no names)
 
     public bool IsUShortLen => Code is BigVarBinary or BigVarChar or BigBinary or BigChar or NVarChar or NChar;
     public bool IsPlp => IsUShortLen && MaxLen == 0xFFFF;
@@ -239,6 +240,7 @@ public sealed class TdsType
             case BigVarChar: case BigChar: case NVarChar: case NChar: t.MaxLen = r.U16(); t.Collation = r.Bytes(5); break;
             case Image: t.MaxLen = r.I32(); break;
             case Text: case NText: t.MaxLen = r.I32(); t.Collation = r.Bytes(5); break;
+            case Tvp: t.ReadTvpMetadata(r); break;
             default: throw new NotSupportedException($"TDS type 0x{t.Code:X2} is not supported by the stand-in");
         }
         return t;
@@ -277,8 +279,55 @@ public sealed class TdsType
 
     // ---- reading values (client parameters) ----
 
+    /// <summary>TVP_TYPENAME (database, schema, name), TVP_COLMETADATA and the optional ordering tokens.</summary>
+    void ReadTvpMetadata(TdsReader r)
+    {
+        r.BVarchar(); r.BVarchar(); r.BVarchar();
+        Columns = new();
+        ushort n = r.U16();                                     // 0xFFFF: no columns (an empty table)
+        for (int i = 0; n != 0xFFFF && i < n; i++)
+        {
+            r.U32();
+            ushort flags = r.U16();
+            Columns.Add((ReadTypeInfo(r), (flags & 0x0200) != 0));   // fDefault: the rows carry no value
+            r.BVarchar();
+        }
+        for (byte tok; (tok = r.U8()) != 0;) r.Pos += r.U16() * (tok == 0x10 ? 3 : 2);
+    }
+
+    /// <summary>The rows of a table-valued parameter as a JSON array, one array of column values per row.</summary>
+    string ReadTvpRows(TdsReader r)
+    {
+        var ms = new MemoryStream();
+        using (var j = new System.Text.Json.Utf8JsonWriter(ms))
+        {
+            j.WriteStartArray();
+            while (r.U8() == 0x01)
+            {
+                j.WriteStartArray();
+                foreach (var c in Columns)
+                {
+                    object v = c.Default ? DBNull.Value : c.Type.ReadValue(r);
+                    switch (v)
+                    {
+                        case DBNull: j.WriteNullValue(); break;
+                        case bool b: j.WriteNumberValue(b ? 1 : 0); break;
+                        case byte or short or int or long: j.WriteNumberValue(Convert.ToInt64(v)); break;
+                        case double d: j.WriteNumberValue(d); break;
+                        case decimal m: j.WriteNumberValue(m); break;
+                        default: j.WriteStringValue(ToText(v)); break;
+                    }
+                }
+                j.WriteEndArray();
+            }
+            j.WriteEndArray();
+        }
+        return Encoding.UTF8.GetString(ms.ToArray());
+    }
+
     public object ReadValue(TdsReader r)
     {
+        if (Code == Tvp) return ReadTvpRows(r);
         switch (Code)
         {
             case Null: return DBNull.Value;
