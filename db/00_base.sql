@@ -21,7 +21,8 @@
 DELIMITER $$
 
 -- Turns a T-SQL fragment written by the callers into MariaDB SQL: [name] -> `name`,
--- getdate() -> now(), isnull( -> ifnull(, len( -> char_length(.
+-- getdate() -> now(), isnull( -> ifnull(, len( -> char_length(, dateadd(/datediff( ->
+-- timestampadd(/timestampdiff( (same arguments), 'text'+column -> CONCAT('text', column).
 DROP FUNCTION IF EXISTS tsql_fragmento $$
 CREATE FUNCTION tsql_fragmento(p_sql LONGTEXT) RETURNS LONGTEXT DETERMINISTIC
 BEGIN
@@ -33,6 +34,9 @@ BEGIN
     SET v_sql = REGEXP_REPLACE(v_sql, '(?i)getdate[[:space:]]*[(][[:space:]]*[)]', 'now()');
     SET v_sql = REGEXP_REPLACE(v_sql, '(?i)(^|[^_[:alnum:]])isnull[[:space:]]*[(]', CONCAT(CHAR(92), '1ifnull('));
     SET v_sql = REGEXP_REPLACE(v_sql, '(?i)(^|[^_[:alnum:]])len[[:space:]]*[(]', CONCAT(CHAR(92), '1char_length('));
+    SET v_sql = REGEXP_REPLACE(v_sql, '(?i)(^|[^_[:alnum:]])date(add|diff)[[:space:]]*[(]', CONCAT(CHAR(92), '1timestamp', CHAR(92), '2('));
+    SET v_sql = REGEXP_REPLACE(v_sql, '(''(?:[^'']|'''')*'')[[:space:]]*[+][[:space:]]*([_[:alnum:]`.]+)',
+                               CONCAT('CONCAT(', CHAR(92), '1, ', CHAR(92), '2)'));
     RETURN v_sql;
 END $$
 
