@@ -91,7 +91,7 @@ namespace Controllers.Servicios.Melranor
             {
                 if (t_dttOTs.Rows.Count == 0)
                 {
-                    return "[]";
+                    return "{}";
                 }
                 t_str_filtro = t_str_filtro + " and id in (" + samm_logica.Miscelanea.f_str_campoToComas(t_dttOTs, "id", ",") + ")";
             }

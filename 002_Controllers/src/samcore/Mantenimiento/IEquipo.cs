@@ -1,0 +1,18 @@
+using System.Data;
+
+namespace samcore.Mantenimiento
+{
+    /// <summary>
+    /// Readings of one equipment (equ_equipo) for the call centre: its rows by a filter, basic data,
+    /// components, maintenance plans and services; and its inactivation.
+    /// </summary>
+    public interface IEquipo
+    {
+        DataTable f_dta_ConsultarEquipo(string p_str_filtro, string p_str_orden, string p_str_campos, string p_str_eid);
+        DataTable f_dtt_ConsultarInfoBasicaEquipo(int p_int_idEquipo);
+        DataTable f_dtt_datosComponentesEquipo(int p_int_idEquipo);
+        DataTable f_dtt_planesMttoEquipo(int p_int_idEquipo);
+        DataTable f_dtt_serviciosEquipo(int p_int_idEquipo);
+        DataTable f_dtt_InactivarEquipo(int p_int_idEquipo);
+    }
+}
