@@ -158,62 +158,6 @@ CREATE TABLE IF NOT EXISTS equ_estadoEquipo (
     activo              TINYINT(1) NOT NULL DEFAULT 1
 );
 
-CREATE TABLE IF NOT EXISTS equ_equipo (
-    id                                  INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
-    uid                                 VARCHAR(50) NULL,
-    eid                                 VARCHAR(50) NULL,
-    active                              TINYINT(1) NOT NULL DEFAULT 1,
-    equipo                              VARCHAR(500) NULL,
-    equipo_codigo                       VARCHAR(100) NULL,
-    equipo_serial                       VARCHAR(100) NULL,
-    nombreContacto                      VARCHAR(200) NULL,
-    telefonoContacto                    VARCHAR(50) NULL,
-    ubicacion                           VARCHAR(500) NULL,
-    observaciones                       TEXT NULL,
-    fechaPuestaMarcha_fh                DATETIME NULL,
-    vencimientoGarantiaFabrica_ff       DATE NULL,
-    vencimientoGarantiaDistribuidor_ff  DATE NULL,
-    horasGarantia                       DOUBLE NOT NULL DEFAULT 0,
-    ultimaLectura_fh                    DATETIME NULL,
-    horometroActual                     DOUBLE NOT NULL DEFAULT 0,
-    promedioHoras                       DOUBLE NOT NULL DEFAULT 0,
-    costo                               DOUBLE NOT NULL DEFAULT 0,
-    fechaImportacion_ff                 DATE NULL,
-    garantiaCancelada                   TINYINT(1) NOT NULL DEFAULT 0,
-    id_catalogo_equipo                  INT NOT NULL DEFAULT 0,
-    id_sistema                          INT NOT NULL DEFAULT 0,
-    id_sucursal                         INT NOT NULL DEFAULT 0,
-    id_zona                             INT NOT NULL DEFAULT 0,
-    id_versionEquipo                    INT NOT NULL DEFAULT 0,
-    id_tercero_comprador                INT NOT NULL DEFAULT 0,
-    id_tercero                          INT NOT NULL DEFAULT 0,
-    id_tercero_servicio                 INT NOT NULL DEFAULT 0,
-    id_equipo                           INT NOT NULL DEFAULT 0,
-    id_estadoEquipo                     INT NOT NULL DEFAULT 0,
-    id_centroCosto                      INT NOT NULL DEFAULT 0,
-    id_usuario_creo                     INT NULL,
-    id_usuario_modifico                 INT NULL,
-    fechaCreacion                       DATETIME NOT NULL DEFAULT CURRENT_TIMESTAMP,
-    fechaModificacion                   DATETIME NOT NULL DEFAULT CURRENT_TIMESTAMP
-);
-
-CREATE TABLE IF NOT EXISTS equ_equipoAtributo (
-    id                     INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
-    uid                    VARCHAR(50) NULL,
-    eid                    VARCHAR(50) NULL,
-    active                 TINYINT(1) NOT NULL DEFAULT 1,
-    equipoAtributo         TEXT NULL,
-    equipoAtributo_codigo  VARCHAR(100) NULL,
-    fecha_ff               DATE NULL,
-    id_equipo              INT NOT NULL DEFAULT 0,
-    id_documento_ot        INT NOT NULL DEFAULT 0,
-    id_atributo            INT NOT NULL DEFAULT 0,
-    id_opcionAtributo      INT NOT NULL DEFAULT 0,
-    id_reporteTecnico      INT NOT NULL DEFAULT 0,
-    id_pruebaCheckList     INT NOT NULL DEFAULT 0,
-    id_evento              INT NOT NULL DEFAULT 0
-);
-
 CREATE TABLE IF NOT EXISTS cat_sistema (
     id               INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
     uid              VARCHAR(50) NULL,
@@ -222,104 +166,6 @@ CREATE TABLE IF NOT EXISTS cat_sistema (
     sistema          VARCHAR(200) NULL,
     sistema_codigo   VARCHAR(50) NULL,
     id_sistema       INT NOT NULL DEFAULT 0
-);
-
-CREATE TABLE IF NOT EXISTS doc_documento (
-    id                      INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
-    uid                     VARCHAR(50) NULL,
-    eid                     VARCHAR(50) NULL,
-    active                  TINYINT(1) NOT NULL DEFAULT 1,
-    documento               VARCHAR(500) NULL,
-    documento_codigo        VARCHAR(100) NULL,
-    documento_numero        VARCHAR(50) NULL,
-    prefijo                 VARCHAR(20) NULL,
-    subtotal                DOUBLE NOT NULL DEFAULT 0,
-    descuento               DOUBLE NOT NULL DEFAULT 0,
-    iva                     DOUBLE NOT NULL DEFAULT 0,
-    total                   DOUBLE NOT NULL DEFAULT 0,
-    costo                   DOUBLE NOT NULL DEFAULT 0,
-    rentabilidad            DOUBLE NOT NULL DEFAULT 0,
-    trm                     DOUBLE NOT NULL DEFAULT 0,
-    fecha_fh                DATETIME NULL,
-    fechaSugerida_fh        DATETIME NULL,
-    fechaCierre_ff          DATE NULL,
-    fechaLimite_fh          DATETIME NULL,
-    id_subtipoDocumento     INT NOT NULL DEFAULT 0,
-    id_tercero_cliente      INT NOT NULL DEFAULT 0,
-    id_documento            INT NOT NULL DEFAULT 0,
-    id_tercero_proveedor    INT NOT NULL DEFAULT 0,
-    id_prioridadDocumento   INT NOT NULL DEFAULT 0,
-    id_moneda               INT NOT NULL DEFAULT 0,
-    id_estadoTipoDocumento  INT NOT NULL DEFAULT 0,
-    id_motivoestado         INT NOT NULL DEFAULT 0,
-    subtotalPlaneado        DOUBLE NOT NULL DEFAULT 0,
-    descuentoPlaneado       DOUBLE NOT NULL DEFAULT 0,
-    ivaPlaneado             DOUBLE NOT NULL DEFAULT 0,
-    totalPlaneado           DOUBLE NOT NULL DEFAULT 0,
-    costoPlaneado           DOUBLE NOT NULL DEFAULT 0,
-    id_usuario_asignado     INT NOT NULL DEFAULT 0,
-    id_usuario_enUso        INT NOT NULL DEFAULT 0,
-    id_usuario_creo         INT NULL,
-    id_usuario_modifico     INT NULL,
-    fechaCreacion           DATETIME NOT NULL DEFAULT CURRENT_TIMESTAMP,
-    fechaModificacion       DATETIME NOT NULL DEFAULT CURRENT_TIMESTAMP
-);
-
--- A work order (id = its doc_documento row).
-CREATE TABLE IF NOT EXISTS doc_documento_ot (
-    id                        INT NOT NULL PRIMARY KEY,
-    documento_ot              VARCHAR(500) NULL,
-    motivoServicio            TEXT NULL,
-    enTaller                  TINYINT(1) NOT NULL DEFAULT 0,
-    diagnosticoInicial        TEXT NULL,
-    contacto                  VARCHAR(200) NULL,
-    cargo                     VARCHAR(100) NULL,
-    telefono                  VARCHAR(50) NULL,
-    fax                       VARCHAR(50) NULL,
-    email                     VARCHAR(200) NULL,
-    direccionUbicacion        VARCHAR(500) NULL,
-    duracionEstimada          DOUBLE NOT NULL DEFAULT 0,
-    fechaGarantia_ff          DATE NULL,
-    fechaCompromiso_fh        DATETIME NULL,
-    trabajos                  TEXT NULL,
-    recomendaciones           TEXT NULL,
-    compromisos               TEXT NULL,
-    reclamacionFabrica        TINYINT(1) NOT NULL DEFAULT 0,
-    porcentajeCliente         DOUBLE NOT NULL DEFAULT 0,
-    porcentajeDistribuidor    DOUBLE NOT NULL DEFAULT 0,
-    porcentajeFabricante      DOUBLE NOT NULL DEFAULT 0,
-    segunTempario             TINYINT(1) NOT NULL DEFAULT 0,
-    distribuyeCentros         TINYINT(1) NOT NULL DEFAULT 0,
-    id_tipoServicio           INT NOT NULL DEFAULT 0,
-    id_equipo                 INT NOT NULL DEFAULT 0,
-    id_usuario_coordinador    INT NOT NULL DEFAULT 0,
-    id_motivoCancelacion      INT NOT NULL DEFAULT 0,
-    id_sucursal               INT NOT NULL DEFAULT 0,
-    id_sistema                INT NOT NULL DEFAULT 0,
-    id_departamentoSolicitud  INT NOT NULL DEFAULT 0,
-    id_contrato               INT NOT NULL DEFAULT 0,
-    id_zona                   INT NOT NULL DEFAULT 0
-);
-
-CREATE TABLE IF NOT EXISTS doc_itemDocumento (
-    id              INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
-    eid             VARCHAR(50) NULL,
-    active          TINYINT(1) NOT NULL DEFAULT 1,
-    id_documento    INT NOT NULL,
-    id_catalogo     INT NOT NULL,
-    cantidad        DOUBLE NOT NULL DEFAULT 1
-);
-
-CREATE TABLE IF NOT EXISTS doc_subtipoDocumento_atributo (
-    id                         INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
-    uid                        VARCHAR(50) NULL,
-    eid                        VARCHAR(50) NULL,
-    active                     TINYINT(1) NOT NULL DEFAULT 1,
-    subtipoDocumento_atributo  VARCHAR(200) NULL,
-    id_subtipoDocumento        INT NOT NULL DEFAULT 0,
-    id_atributo                INT NOT NULL DEFAULT 0,
-    orden                      INT NOT NULL DEFAULT 0,
-    mostrarAPI                 TINYINT(1) NOT NULL DEFAULT 0
 );
 
 CREATE TABLE IF NOT EXISTS cnt_visitaFija (
@@ -383,12 +229,16 @@ BEGIN
     CALL sel_tabla('doc_prioridadDocumento', p_filtro, p_orden, p_campos, p_eid);
 END $$
 
-CREATE PROCEDURE IF NOT EXISTS sel_equ_equipos(p_filtro LONGTEXT, p_orden LONGTEXT, p_campos LONGTEXT)
+-- The equipment readers of db/54_equipos.sql, over the view that adds the state's columns (the
+-- call centre selects equ_estadoEquipo_estadoEquipo and equ_estadoEquipo_activo).
+DROP PROCEDURE IF EXISTS sel_equ_equipos $$
+CREATE PROCEDURE sel_equ_equipos(p_filtro LONGTEXT, p_orden LONGTEXT, p_campos LONGTEXT)
 BEGIN
     CALL sel_tabla('v_equ_equipo', p_filtro, p_orden, p_campos, NULL);
 END $$
 
-CREATE PROCEDURE IF NOT EXISTS sel_equ_equipos_m(p_filtro LONGTEXT, p_orden LONGTEXT, p_campos LONGTEXT, p_eid VARCHAR(50))
+DROP PROCEDURE IF EXISTS sel_equ_equipos_m $$
+CREATE PROCEDURE sel_equ_equipos_m(p_filtro LONGTEXT, p_orden LONGTEXT, p_campos LONGTEXT, p_eid VARCHAR(50))
 BEGIN
     CALL sel_tabla('v_equ_equipo', p_filtro, p_orden, p_campos, p_eid);
 END $$
@@ -444,6 +294,27 @@ BEGIN
             IFNULL(p_dias_garantia, 0));
     SET @tds_rowcount = 1;
     SELECT v_id AS id;
+END $$
+
+-- ---------------------------------------------------------------------------------------------
+-- A document's attribute changed (the duration of a phone call): a field not sent keeps its value
+-- ---------------------------------------------------------------------------------------------
+
+CREATE PROCEDURE IF NOT EXISTS upd_doc_documentoAtributo(p_id INT, p_active TINYINT(1), p_documentoAtributo TEXT,
+                                           p_documentoAtributo_codigo VARCHAR(200), p_id_documento INT,
+                                           p_id_atributo INT, p_id_opcionAtributo INT, p_id_usuario_Modifico INT)
+BEGIN
+    UPDATE doc_documentoAtributo
+    SET active = IFNULL(p_active, active),
+        documentoAtributo = IFNULL(p_documentoAtributo, documentoAtributo),
+        documentoAtributo_codigo = IFNULL(p_documentoAtributo_codigo, documentoAtributo_codigo),
+        id_documento = IFNULL(p_id_documento, id_documento),
+        id_atributo = IFNULL(p_id_atributo, id_atributo),
+        id_opcionAtributo = IFNULL(p_id_opcionAtributo, id_opcionAtributo),
+        id_usuario_modifico = p_id_usuario_Modifico,
+        fechaModificacion = NOW()
+    WHERE id = p_id;
+    SET @tds_rowcount = ROW_COUNT();
 END $$
 
 -- ---------------------------------------------------------------------------------------------
