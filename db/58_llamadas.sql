@@ -443,6 +443,22 @@ BEGIN
       AND s.id IN (SELECT e.id_sistema FROM equ_equipo e WHERE e.id = p_idEquipo OR e.id_equipo = p_idEquipo);
 END $$
 
+-- The catalogue items configured for a type of service (by id, and for a third party, or by the
+-- type's code): the activities a call-centre work order can carry.
+DROP PROCEDURE IF EXISTS _catalogosXTipoServicio $$
+CREATE PROCEDURE _catalogosXTipoServicio(p_idTipoServicio BIGINT, p_idTercero BIGINT, p_codTipoServicio VARCHAR(50))
+BEGIN
+    SELECT DISTINCT c.id, c.catalogo, c.catalogo_codigo
+    FROM gen_configuracionServicio g
+    JOIN gen_tipoServicio ts ON ts.id = g.id_tipoServicio
+    JOIN cat_catalogo c ON c.id = g.id_catalogo AND c.active = 1
+    WHERE g.active = 1
+      AND (p_idTipoServicio IS NULL OR g.id_tipoServicio = p_idTipoServicio)
+      AND (p_idTercero IS NULL OR g.id_tercero = p_idTercero)
+      AND (p_codTipoServicio IS NULL OR ts.tipoServicio_codigo = p_codTipoServicio)
+    ORDER BY c.catalogo;
+END $$
+
 -- The attributes of a work order for the call of an equipment: the attributes of the OT subtypes
 -- shown to the API, with the option of code p_codOpcionAtributo when the attribute has it.
 DROP PROCEDURE IF EXISTS _asb_atributosOtCall $$

@@ -10,7 +10,7 @@ site=$top/002_Controllers/src
 mkdir -p "$run"
 
 stop_api() {
-  for pid in "$run/api.pid" "$run/licencias.pid"; do
+  for pid in "$run/api.pid" "$run/licencias.pid" "$run/ia.pid"; do
     if [ -f "$pid" ]; then
       kill "$(cat "$pid")" 2>/dev/null || true
       rm -f "$pid"
@@ -31,6 +31,9 @@ case "${1:-start}" in
     nohup python3 "$top/stubs/LicenciaServidor/licencia_servidor.py" "${SAMM_LIC_PORT:-18082}" \
       >"$run/licencias.log" 2>&1 </dev/null &
     echo $! >"$run/licencias.pid"
+    # the AI service (setting urlApiIA): its stand-in classifies each case from the request
+    nohup python3 "$top/stubs/ServicioIA/servicio_ia.py" "${SAMM_IA_PORT:-18084}" >"$run/ia.log" 2>&1 </dev/null &
+    echo $! >"$run/ia.pid"
     cd "$site"
     MONO_PATH="$run/xsp4fix" MONO_IOMAP=all nohup mono "$run/xsp4fix/xsp4.exe" --nonstop \
       --address 127.0.0.1 --port "$port" --root "$site" >"$run/api.log" 2>&1 </dev/null &
