@@ -1,6 +1,6 @@
 -- Call centre (IngresoCall), customer offices (cus_oficinas, cus_oficina), phone calls to service
 -- requests (PRITALIO) and the SELVIRO masters: their tables, views and procedures.
--- Tables that belong to other parts (catalogue, equipment, documents, contracts) are written
+-- Tables that belong to other parts (equipment states, systems, contracts) are written
 -- IF NOT EXISTS with the columns of their capadatos classes, so that the part's own file, when it
 -- loads first, keeps its definition.
 
@@ -108,45 +108,12 @@ INSERT INTO _columnas (tabla, columna, requerido, tipo, tamano, expresionRegular
 -- Tables of other parts that the procedures below read
 -- ---------------------------------------------------------------------------------------------
 
-CREATE TABLE IF NOT EXISTS cat_catalogo (
-    id                  INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
-    uid                 VARCHAR(50) NULL,
-    eid                 VARCHAR(50) NULL,
-    active              TINYINT(1) NOT NULL DEFAULT 1,
-    catalogo            VARCHAR(500) NULL,
-    catalogo_codigo     VARCHAR(100) NULL,
-    codigoInventario    VARCHAR(100) NULL,
-    precioVenta         DOUBLE NOT NULL DEFAULT 0,
-    tiempoConsecucion   INT NOT NULL DEFAULT 0,
-    esNacional          TINYINT(1) NOT NULL DEFAULT 0,
-    id_familia          INT NULL,
-    id_subtipoCatalogo  INT NULL,
-    id_unidad           INT NULL,
-    id_impuesto         INT NULL,
-    descripcion         TEXT NULL,
-    bloquearCostear     TINYINT(1) NOT NULL DEFAULT 0,
-    id_usuario_creo     INT NULL,
-    id_usuario_modifico INT NULL,
-    fechaCreacion       DATETIME NOT NULL DEFAULT CURRENT_TIMESTAMP,
-    fechaModificacion   DATETIME NOT NULL DEFAULT CURRENT_TIMESTAMP
-);
-
 CREATE TABLE IF NOT EXISTS cat_subtipoCatalogo (
     id               INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
     eid              VARCHAR(50) NULL,
     active           TINYINT(1) NOT NULL DEFAULT 1,
     subtipoCatalogo  VARCHAR(200) NULL,
     id_tipoCatalogo  INT NOT NULL
-);
-
--- An activity of the catalogue (id = its cat_catalogo row).
-CREATE TABLE IF NOT EXISTS cat_catalogo_actividad (
-    id                  INT NOT NULL PRIMARY KEY,
-    catalogo_actividad  VARCHAR(500) NULL,
-    esProductiva        TINYINT(1) NOT NULL DEFAULT 0,
-    duracionEstimada    DOUBLE NOT NULL DEFAULT 0,
-    procedimiento       TEXT NULL,
-    dias_garantia       INT NOT NULL DEFAULT 0
 );
 
 CREATE TABLE IF NOT EXISTS equ_estadoEquipo (
@@ -188,11 +155,10 @@ CREATE TABLE IF NOT EXISTS cnt_visitaFija (
     id_configContrato         INT NOT NULL DEFAULT 0
 );
 
--- The catalogue's activities with the prefixed names that SELVIRO filters and reads.
+-- The catalogue's activities under the name SELVIRO reads them by (db/52_catalogo.sql's view, with
+-- `catalogo.actividad` and the prefixed cat_catalogo_actividad_catalogo_codigo).
 CREATE OR REPLACE VIEW `cat_catalogo.actividad` AS
-SELECT c.id, c.eid, c.active, a.catalogo_actividad AS `catalogo.actividad`,
-       c.catalogo_codigo AS cat_catalogo_actividad_catalogo_codigo, c.id_subtipoCatalogo
-FROM cat_catalogo c JOIN cat_catalogo_actividad a ON a.id = c.id;
+SELECT * FROM vw_cat_catalogo_actividad;
 
 -- Equipment with the names of its state, as the equipment readers select them.
 CREATE OR REPLACE VIEW v_equ_equipo AS
@@ -244,7 +210,7 @@ BEGIN
 END $$
 
 -- ---------------------------------------------------------------------------------------------
--- SELVIRO masters: types of service, their configuration per third party, activities
+-- SELVIRO masters: types of service and their configuration per third party
 -- ---------------------------------------------------------------------------------------------
 
 CREATE PROCEDURE IF NOT EXISTS ins_gen_tipoServicio(p_uid VARCHAR(50), p_eid VARCHAR(50), p_tipoServicio VARCHAR(200),
@@ -270,30 +236,6 @@ BEGIN
             IFNULL(p_id_tipoServicio, 0), IFNULL(p_id_catalogo, 0), p_id_usuario_creo, p_id_usuario_modifico);
     SET @tds_rowcount = ROW_COUNT();
     SELECT LAST_INSERT_ID() AS id;
-END $$
-
--- An activity is a catalogue row (its text and code) with its activity row.
-CREATE PROCEDURE IF NOT EXISTS ins_cat_catalogo_actividad(p_uid VARCHAR(50), p_eid VARCHAR(50), p_catalogo_actividad VARCHAR(500),
-                                            p_esProductiva TINYINT(1), p_duracionEstimada DOUBLE, p_procedimiento TEXT,
-                                            p_dias_garantia INT, p_catalogo_codigo VARCHAR(100), p_codigoInventario VARCHAR(100),
-                                            p_precioVenta DOUBLE, p_tiempoConsecucion INT, p_esNacional TINYINT(1),
-                                            p_id_familia INT, p_id_subtipoCatalogo INT, p_id_unidad INT, p_id_impuesto INT,
-                                            p_descripcion TEXT, p_bloquearCostear TINYINT(1), p_id_usuario_creo INT,
-                                            p_id_usuario_modifico INT)
-BEGIN
-    DECLARE v_id INT;
-    INSERT INTO cat_catalogo (uid, eid, active, catalogo, catalogo_codigo, codigoInventario, precioVenta, tiempoConsecucion,
-                              esNacional, id_familia, id_subtipoCatalogo, id_unidad, id_impuesto, descripcion, bloquearCostear,
-                              id_usuario_creo, id_usuario_modifico)
-    VALUES (p_uid, p_eid, 1, p_catalogo_actividad, p_catalogo_codigo, p_codigoInventario, IFNULL(p_precioVenta, 0),
-            IFNULL(p_tiempoConsecucion, 0), IFNULL(p_esNacional, 0), p_id_familia, p_id_subtipoCatalogo, p_id_unidad,
-            p_id_impuesto, p_descripcion, IFNULL(p_bloquearCostear, 0), p_id_usuario_creo, p_id_usuario_modifico);
-    SET v_id = LAST_INSERT_ID();
-    INSERT INTO cat_catalogo_actividad (id, catalogo_actividad, esProductiva, duracionEstimada, procedimiento, dias_garantia)
-    VALUES (v_id, p_catalogo_actividad, IFNULL(p_esProductiva, 0), IFNULL(p_duracionEstimada, 0), p_procedimiento,
-            IFNULL(p_dias_garantia, 0));
-    SET @tds_rowcount = 1;
-    SELECT v_id AS id;
 END $$
 
 -- ---------------------------------------------------------------------------------------------

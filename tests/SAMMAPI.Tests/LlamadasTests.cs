@@ -4,7 +4,16 @@ using System.Diagnostics;
 using System.IO;
 using System.Linq;
 using System.Net.Http;
+using System.Net.Http.Headers;
 using System.Net.Sockets;
+using System.Data.SqlClient;
+using System.Runtime.Remoting.Messaging;
+using System.Security.Principal;
+using System.Text;
+using System.Web;
+using System.Web.Hosting;
+using System.Web.Http;
+using System.Web.Http.Controllers;
 using Newtonsoft.Json.Linq;
 using Xunit;
 using static SAMMAPI.Tests.Ayudas;
@@ -32,15 +41,15 @@ namespace SAMMAPI.Tests
             string t_str_nit = "N" + s_sufijo;
             int t_int_tercero = Insertar("INSERT INTO ter_tercero (eid, tercero, tercero_nit) VALUES ('01', 'Banco', @p0)", t_str_nit);
             int t_int_sucursal = Insertar("INSERT INTO ter_sucursal (eid, sucursal, sucursal_codigo, Direccion, id_tercero) VALUES ('01', 'Norte', '05', 'Av 5', @p0)", t_int_tercero);
-            Insertar("INSERT INTO ter_sucursal (eid, sucursal, sucursal_codigo, id_tercero) VALUES ('01', 'Sur', '07', @p0)", t_int_tercero);
+            Sql("INSERT INTO ter_sucursal (eid, sucursal, sucursal_codigo, id_tercero) VALUES ('01', 'Sur', '07', @p0)", t_int_tercero);
             int t_int_equipo = Insertar("INSERT INTO equ_equipo (eid, active, equipo, equipo_codigo, id_sucursal) VALUES ('01', 1, 'Ascensor', 'ASC', @p0)", t_int_sucursal);
             int t_int_atributo = Insertar("INSERT INTO cat_atributo (eid, atributo, atributo_codigo) VALUES ('01', 'Marca', @p0)", "M" + s_sufijo);
-            Insertar("INSERT INTO equ_equipoAtributo (eid, active, equipoAtributo, id_equipo, id_atributo) VALUES ('01', 1, 'Otis', @p0, @p1)", t_int_equipo, t_int_atributo);
+            Sql("INSERT INTO equ_equipoAtributo (eid, active, equipoAtributo, id_equipo, id_atributo) VALUES ('01', 1, 'Otis', @p0, @p1)", t_int_equipo, t_int_atributo);
             int t_int_ot = Insertar("INSERT INTO doc_documento (eid, active, documento_codigo, fecha_fh, id_subtipoDocumento) VALUES ('01', 1, 'OT-1', NOW(), 0)");
             Sql("INSERT INTO doc_documento_ot (id, motivoServicio, id_equipo, id_sucursal) VALUES (@p0, 'Ruido', @p1, @p2)", t_int_ot, t_int_equipo, t_int_sucursal);
 
-            JObject t_job_oficinas = JObject.Parse(Enviar(HttpMethod.Get, "api/cli/melranor/oficinas/" + t_str_nit, s_usuario).Item2);
-            JObject t_job_oficina = JObject.Parse(Enviar(HttpMethod.Get, "api/cli/melranor/oficinas/" + t_str_nit + "/05", s_usuario).Item2);
+            JObject t_job_oficinas = (JObject)Llamar(HttpMethod.Get, "api/cli/melranor/oficinas/" + t_str_nit, s_usuario);
+            JObject t_job_oficina = (JObject)Llamar(HttpMethod.Get, "api/cli/melranor/oficinas/" + t_str_nit + "/05", s_usuario);
 
             Assert.Equal(new[] { "05", "07" }, t_job_oficinas["oficinas"].Select(o => (string)o["codigo"]));
             Assert.Equal("Av 5", (string)t_job_oficina["datosGenerales"][0]["direccion"]);
@@ -52,7 +61,7 @@ namespace SAMMAPI.Tests
         [Fact]
         public void Un_nit_sin_oficinas_responde_no_hay_datos()
         {
-            JObject t_job = JObject.Parse(Enviar(HttpMethod.Get, "api/cli/melranor/oficinas/X" + s_sufijo, s_usuario).Item2);
+            JObject t_job = (JObject)Llamar(HttpMethod.Get, "api/cli/melranor/oficinas/X" + s_sufijo, s_usuario);
 
             Assert.Equal("No hay datos", (string)t_job["descripcion"]);
         }
@@ -71,25 +80,25 @@ namespace SAMMAPI.Tests
             JObject t_job_servicios = JObject.Parse(t_str_causa);
             t_job_servicios.Add("servicios", new JArray { new JObject { { "claseServicio", "GR" }, { "servicio", s_sufijo }, { "descripcion", "Grua" } } });
 
-            JToken t_jtk_causa = JObject.Parse(Enviar(HttpMethod.Post, "api/cli/selviro/causas", s_usuario, new JObject { { "causas", new JArray { t_job_causa } } }.ToString()).Item2)["causas"][0];
-            JToken t_jtk_servicio = JObject.Parse(Enviar(HttpMethod.Post, "api/cli/selviro/servicios", s_usuario, t_job_servicios.ToString()).Item2)["servicios"][0];
+            JToken t_jtk_causa = Llamar(HttpMethod.Post, "api/cli/selviro/causas", s_usuario, new JObject { { "causas", new JArray { t_job_causa } } }.ToString())["causas"][0];
+            JToken t_jtk_servicio = Llamar(HttpMethod.Post, "api/cli/selviro/servicios", s_usuario, t_job_servicios.ToString())["servicios"][0];
 
             Assert.Equal(200, (int)t_jtk_causa["respuesta"]);
             Assert.Equal("R" + s_sufijo + "-P-C" + s_sufijo, (string)t_jtk_causa["codigo"]);
-            Assert.Equal(t_int_tercero, Convert.ToInt32(Sql("SELECT id_tercero FROM gen_configuracionServicio WHERE id = @p0", (int)t_jtk_causa["id"])));
+            Assert.Equal(t_int_tercero, Sql("SELECT id_tercero FROM gen_configuracionServicio WHERE id = @p0", (int)t_jtk_causa["id"]));
             Assert.Equal(200, (int)t_jtk_servicio["respuesta"]);
-            Assert.Equal("Grua", Sql("SELECT c.catalogo FROM gen_configuracionServicio g JOIN cat_catalogo c ON c.id = g.id_catalogo WHERE g.id = @p0", (int)t_jtk_servicio["id"]));
+            Assert.Equal("Grua", Texto("SELECT c.catalogo FROM gen_configuracionServicio g JOIN cat_catalogo c ON c.id = g.id_catalogo WHERE g.id = @p0", (int)t_jtk_servicio["id"]));
         }
 
         [Fact]
         public void Selviro_no_cambia_la_descripcion_de_una_causa_ni_acepta_campos_faltantes_o_ramo_sin_tercero()
         {
-            Insertar("INSERT INTO ter_tercero (eid, tercero, tercero_nit, fax) VALUES ('01', 'Aseguradora', @p0, @p1)", "T" + s_sufijo, "Q" + s_sufijo + "-P");
+            Sql("INSERT INTO ter_tercero (eid, tercero, tercero_nit, fax) VALUES ('01', 'Aseguradora', @p0, @p1)", "T" + s_sufijo, "Q" + s_sufijo + "-P");
             Func<string, string, string, JObject> causa = (ramo, producto, descripcion) =>
                 new JObject { { "ramo", ramo }, { "producto", producto }, { "causa", "D" + s_sufijo }, { "descripcion", descripcion } };
             var t_jar_causas = new JArray { causa("Q" + s_sufijo, "P", "Robo"), causa("Q" + s_sufijo, "P", "Hurto"), causa("Q" + s_sufijo, "", "Robo"), causa("Z" + s_sufijo, "P", "Robo") };
 
-            JArray t_jar = (JArray)JObject.Parse(Enviar(HttpMethod.Post, "api/cli/selviro/causas", s_usuario, new JObject { { "causas", t_jar_causas } }.ToString()).Item2)["causas"];
+            JArray t_jar = (JArray)Llamar(HttpMethod.Post, "api/cli/selviro/causas", s_usuario, new JObject { { "causas", t_jar_causas } }.ToString())["causas"];
 
             Assert.Equal(200, (int)t_jar[0]["respuesta"]);
             Assert.Equal("El tipo servicio 'Hurto' con codigo D" + s_sufijo + " no puede ser modificado", (string)t_jar[1]["descripcion"]);
@@ -109,7 +118,7 @@ namespace SAMMAPI.Tests
             int t_int_sucursal = Insertar("INSERT INTO ter_sucursal (eid, sucursal, sucursal_codigo, telefono, Direccion, contacto, id_tercero) VALUES ('01', 'Sede', 'S', @p0, 'Av 9', 'Luis', @p1)", "T" + s_sufijo, t_int_tercero);
             int t_int_departamento = Insertar("INSERT INTO ort_departamentoSolicitud (eid, departamentoSolicitud, departamentoSolicitud_codigo) VALUES ('01', 'Siniestros', @p0)", "E" + s_sufijo);
             string t_str_llamada = "LL" + s_sufijo;
-            Func<JObject, JToken> llamar = j => JObject.Parse(Enviar(HttpMethod.Post, "api/cli/pritalio/llamada", s_usuario, new JObject { { "llamada", new JArray { j } } }.ToString()).Item2)["llamadas"][0];
+            Func<JObject, JToken> llamar = j => Llamar(HttpMethod.Post, "api/cli/pritalio/llamada", s_usuario, new JObject { { "llamada", new JArray { j } } }.ToString())["llamadas"][0];
 
             JToken t_jtk_inicio = llamar(new JObject { { "id", t_str_llamada }, { "nit", "L" + s_sufijo }, { "origen", "T" + s_sufijo }, { "extension", "E" + s_sufijo }, { "inicio", "2026-12-15 08:00:00" } });
             JToken t_jtk_fin = llamar(new JObject { { "id", t_str_llamada }, { "fin", "2026-12-15 08:12:30" } });
@@ -118,9 +127,9 @@ namespace SAMMAPI.Tests
             int t_int_id = (int)t_jtk_inicio["id"];
             Assert.Equal(200, (int)t_jtk_inicio["respuesta"]);
             Assert.Equal("Av 9|Luis|" + t_int_sucursal + "|" + t_int_departamento,
-                Sql("SELECT CONCAT(direccion, '|', solicitante, '|', id_sucursal, '|', id_departamentoSolicitud) FROM doc_documento_solicitud WHERE id = @p0", t_int_id));
+                Texto("SELECT CONCAT(direccion, '|', solicitante, '|', id_sucursal, '|', id_departamentoSolicitud) FROM doc_documento_solicitud WHERE id = @p0", t_int_id));
             Assert.Equal(new[] { 200, 200 }, new[] { (int)t_jtk_fin["respuesta"], (int)t_jtk_otroFin["respuesta"] });
-            Assert.Equal("20", Sql("SELECT GROUP_CONCAT(documentoAtributo) FROM doc_documentoAtributo WHERE id_documento = @p0", t_int_id));
+            Assert.Equal("20", Texto("SELECT GROUP_CONCAT(documentoAtributo) FROM doc_documentoAtributo WHERE id_documento = @p0", t_int_id));
         }
 
         [Fact]
@@ -133,13 +142,38 @@ namespace SAMMAPI.Tests
                 new JObject { { "id", t_str_llamada }, { "nit", "no" + s_sufijo }, { "origen", "" }, { "extension", "no" }, { "inicio", "2026-12-15 09:00:00" } }
             };
 
-            JToken t_jtk_inicio = JObject.Parse(Enviar(HttpMethod.Post, "api/cli/pritalio/llamada", s_usuario, new JObject { { "llamada", t_jar } }.ToString()).Item2)["llamadas"][0];
+            JToken t_jtk_inicio = Llamar(HttpMethod.Post, "api/cli/pritalio/llamada", s_usuario, new JObject { { "llamada", t_jar } }.ToString())["llamadas"][0];
             t_jar[0] = new JObject { { "id", t_str_llamada }, { "fin", "nunca" } };
-            JToken t_jtk_fin = JObject.Parse(Enviar(HttpMethod.Post, "api/cli/pritalio/llamada", s_usuario, new JObject { { "llamada", t_jar } }.ToString()).Item2)["llamadas"][0];
+            JToken t_jtk_fin = Llamar(HttpMethod.Post, "api/cli/pritalio/llamada", s_usuario, new JObject { { "llamada", t_jar } }.ToString())["llamadas"][0];
 
-            Assert.Equal("PIVOT|VERIFICA", Sql("SELECT CONCAT(t.tercero_nit, '|', o.departamentoSolicitud_codigo) FROM doc_documento d JOIN doc_documento_solicitud s ON s.id = d.id " +
+            Assert.Equal("PIVOT|VERIFICA", Texto("SELECT CONCAT(t.tercero_nit, '|', o.departamentoSolicitud_codigo) FROM doc_documento d JOIN doc_documento_solicitud s ON s.id = d.id " +
                 "JOIN ter_tercero t ON t.id = d.id_tercero_cliente JOIN ort_departamentoSolicitud o ON o.id = s.id_departamentoSolicitud WHERE d.id = @p0", (int)t_jtk_inicio["id"]));
             Assert.Equal("Fecha fin invalida", (string)t_jtk_fin["descripcion"]);
+        }
+
+        private static int Insertar(string p_str_sql, params object[] p_objV_valores)
+        {
+            return Sql(p_str_sql + "; SELECT LAST_INSERT_ID()", p_objV_valores);
+        }
+
+        /// <summary>The first value of the first row as text.</summary>
+        private static string Texto(string p_str_sql, params object[] p_objV_valores)
+        {
+            using (var t_cnx = new SqlConnection(ConfigurationManager.ConnectionStrings["SAMM"].ConnectionString))
+            using (var t_cmd = new SqlCommand(p_str_sql, t_cnx))
+            {
+                for (int i = 0; i < p_objV_valores.Length; i++) t_cmd.Parameters.AddWithValue("@p" + i, p_objV_valores[i]);
+                t_cnx.Open();
+                return Convert.ToString(t_cmd.ExecuteScalar());
+            }
+        }
+
+        /// <summary>A user of ente 01 whose password is "clave" (SHA-256 hex, as the API's own hash), the one Ayudas.Llamar sends.</summary>
+        private static string CrearUsuario()
+        {
+            string t_str_usuario = "u" + Guid.NewGuid().ToString("N").Substring(0, 10);
+            Sql("INSERT INTO seg_usuario (uid, eid, usuario, nombre, clave, cambiarClave) VALUES ('SIN-LICENCIA', '01', @p0, @p0, SHA2('clave', 256), 0)", t_str_usuario);
+            return t_str_usuario;
         }
 
         /// <summary>The rows the phone calls need once: type 1 (requests), its SOL subtype, NUE state, ALTA priority, VERIFICA department, PT_DURACION and PIVOT.</summary>
@@ -162,10 +196,10 @@ namespace SAMMAPI.Tests
         public void Clasificar_un_caso_da_la_prioridad_y_el_usuario_que_el_servicio_de_IA_deduce_del_mensaje()
         {
             int t_int_documento = Insertar("INSERT INTO doc_documento (eid, active, documento_codigo, fecha_fh, id_subtipoDocumento) VALUES ('01', 1, @p0, NOW(), 0)", "SOL-" + s_sufijo);
-            int t_int_usuario = Convert.ToInt32(Sql("SELECT id FROM seg_usuario WHERE usuario = @p0", s_usuario));
+            int t_int_usuario = Sql("SELECT id FROM seg_usuario WHERE usuario = @p0", s_usuario);
             string t_str_cuerpo = new JObject { { "IdDocumento", t_int_documento }, { "Mensaje", "Ascensor detenido, urgente; que lo vea " + s_usuario } }.ToString();
 
-            Tuple<int, string> t_tup = Enviar(HttpMethod.Post, "api/ai/solicitudes/clasificarCaso", s_usuario, t_str_cuerpo);
+            Tuple<int, string> t_tup = LlamarEnElSitio(HttpMethod.Post, "api/ai/solicitudes/clasificarCaso", s_usuario, t_str_cuerpo);
 
             JObject t_job = JObject.Parse(t_tup.Item2);
             Assert.Equal(200, t_tup.Item1);
@@ -177,9 +211,62 @@ namespace SAMMAPI.Tests
         [Fact]
         public void Clasificar_un_caso_sin_mensaje_es_error()
         {
-            JObject t_job = JObject.Parse(Enviar(HttpMethod.Post, "api/ai/solicitudes/clasificarCaso", s_usuario, "{\"IdDocumento\":1,\"Mensaje\":\" \"}").Item2);
+            JObject t_job = JObject.Parse(LlamarEnElSitio(HttpMethod.Post, "api/ai/solicitudes/clasificarCaso", s_usuario, "{\"IdDocumento\":1,\"Mensaje\":\" \"}").Item2);
 
             Assert.Equal("El campo 'Mensaje' es requerido.", (string)t_job["descripcion"]);
+        }
+
+        /// <summary>
+        /// A call as Ayudas.Llamar makes it, but with an ASP.NET request of the site's folder (a
+        /// worker request), so that Server.MapPath("~/plantillas/...") maps as on the host. Gives the
+        /// status and the text of the reply.
+        /// </summary>
+        private static Tuple<int, string> LlamarEnElSitio(HttpMethod p_mtd_metodo, string p_str_ruta, string p_str_usuario, string p_str_cuerpo)
+        {
+            var t_htc_contexto = new HttpContext(new PeticionDelSitio(new Uri("http://localhost/" + p_str_ruta)));
+            t_htc_contexto.User = new GenericPrincipal(new GenericIdentity(""), new string[0]);
+            CallContext.LogicalSetData("c", t_htc_contexto);
+            try
+            {
+                var t_msg_pedido = new HttpRequestMessage(p_mtd_metodo, p_str_ruta) { Content = new StringContent(p_str_cuerpo, Encoding.UTF8, "application/json") };
+                t_msg_pedido.Headers.Authorization = new AuthenticationHeaderValue("Basic", Convert.ToBase64String(Encoding.UTF8.GetBytes(p_str_usuario + ":clave")));
+                t_msg_pedido.SetRequestContext(new ContextoDelHost());
+                HttpResponseMessage t_msg_respuesta = Pipeline.Cliente().SendAsync(t_msg_pedido).Result;
+                return Tuple.Create((int)t_msg_respuesta.StatusCode, t_msg_respuesta.Content.ReadAsStringAsync().Result);
+            }
+            finally
+            {
+                CallContext.FreeNamedDataSlot("c");
+            }
+        }
+
+        /// <summary>As on the host, the caller is the ASP.NET context's user (set by TokenValidationHandler).</summary>
+        private class ContextoDelHost : HttpRequestContext
+        {
+            public override IPrincipal Principal
+            {
+                get { return HttpContext.Current.User; }
+                set { HttpContext.Current.User = value; }
+            }
+        }
+
+        private class PeticionDelSitio : SimpleWorkerRequest
+        {
+            private static readonly string s_str_sitio = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../../002_Controllers/src/"));
+
+            static PeticionDelSitio()
+            {
+                AppDomain.CurrentDomain.SetData(".appPath", s_str_sitio);
+                AppDomain.CurrentDomain.SetData(".appVPath", "/");
+            }
+
+            public PeticionDelSitio(Uri p_uri_url)
+                : base("/", s_str_sitio, p_uri_url.AbsolutePath.TrimStart('/'), p_uri_url.Query.TrimStart('?'), TextWriter.Null) { }
+
+            public override string MapPath(string p_str_ruta)
+            {
+                return Path.Combine(s_str_sitio, p_str_ruta.TrimStart('/'));
+            }
         }
 
         /// <summary>The AI service's stand-in (stubs/ServicioIA) on the port of setting urlApiIA, while the class runs.</summary>
