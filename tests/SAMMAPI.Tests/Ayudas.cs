@@ -27,6 +27,9 @@ namespace SAMMAPI.Tests
             var t_uri_url = new Uri("http://localhost/" + p_str_ruta);
             var t_htc_contexto = new HttpContext(new HttpRequest("", t_uri_url.GetLeftPart(UriPartial.Path), t_uri_url.Query.TrimStart('?')), new HttpResponse(TextWriter.Null));
             t_htc_contexto.User = new GenericPrincipal(new GenericIdentity(""), new string[0]);
+            // The body, as the host gives it to code that reads the ASP.NET request (Mono's own field).
+            typeof(HttpRequest).GetField("input_stream", BindingFlags.NonPublic | BindingFlags.Instance)
+                .SetValue(t_htc_contexto.Request, new MemoryStream(Encoding.UTF8.GetBytes(p_str_cuerpo ?? "")));
             CallContext.LogicalSetData("c", t_htc_contexto);
             s_configuracionDeLaAplicacion();
             try
@@ -75,8 +78,22 @@ namespace SAMMAPI.Tests
         private static void s_configuracionDeLaAplicacion()
         {
             FieldInfo t_fld_sistema = typeof(ConfigurationManager).GetField("configSystem", BindingFlags.NonPublic | BindingFlags.Static);
-            if (t_fld_sistema.GetValue(null).GetType().Name == "HttpConfigurationSystem")
-                t_fld_sistema.SetValue(null, Activator.CreateInstance(typeof(ConfigurationManager).Assembly.GetType("System.Configuration.ClientConfigurationSystem"), true));
+            object t_obj_sistema = t_fld_sistema.GetValue(null);
+            if (t_obj_sistema.GetType().Name == "HttpConfigurationSystem")
+                t_fld_sistema.SetValue(null, s_obj_sistemaAplicacion ?? (s_obj_sistemaAplicacion = Activator.CreateInstance(typeof(ConfigurationManager).Assembly.GetType("System.Configuration.ClientConfigurationSystem"), true)));
+            else
+                s_obj_sistemaAplicacion = t_obj_sistema;
+        }
+
+        /// <summary>The application's configuration system, kept so that a setting a test changes stays changed across calls.</summary>
+        private static object s_obj_sistemaAplicacion;
+
+        /// <summary>The application's configuration as the code reads it; a setting changed here is what the next call reads.</summary>
+        internal static Configuration f_obj_configuracionDeLaAplicacion()
+        {
+            s_configuracionDeLaAplicacion();
+            object t_obj_sistema = typeof(ConfigurationManager).GetField("configSystem", BindingFlags.NonPublic | BindingFlags.Static).GetValue(null);
+            return (Configuration)t_obj_sistema.GetType().GetProperty("Configuration", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(t_obj_sistema);
         }
     }
 }
