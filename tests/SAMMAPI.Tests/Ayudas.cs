@@ -15,13 +15,27 @@ using Newtonsoft.Json.Linq;
 
 namespace SAMMAPI.Tests
 {
-    /// <summary>
-    /// Helpers the test classes share: a call through the API's pipeline with an ASP.NET context as
-    /// on the host, and a scalar SQL statement on the program's database.
-    /// </summary>
+    /// <summary>What several test classes share: SQL with parameters and calls through the pipeline as a user.</summary>
     internal static class Ayudas
     {
-        /// <summary>The JSON answer of a call made as <paramref name="p_str_usuario"/> (Basic, any password).</summary>
+        /// <summary>Runs SQL with the values as @p0, @p1... and gives the first column of its first row.</summary>
+        internal static int Sql(string p_str_sql, params object[] p_objV_valores)
+        {
+            using (var t_cnx = new SqlConnection(ConfigurationManager.ConnectionStrings["SAMM"].ConnectionString))
+            using (var t_cmd = new SqlCommand(p_str_sql, t_cnx))
+            {
+                for (int i = 0; i < p_objV_valores.Length; i++) t_cmd.Parameters.AddWithValue("@p" + i, p_objV_valores[i]);
+                t_cnx.Open();
+                object t_obj = t_cmd.ExecuteScalar();
+                return t_obj == null || t_obj == DBNull.Value ? 0 : Convert.ToInt32(t_obj);
+            }
+        }
+
+        /// <summary>
+        /// Calls the route as the user (Basic, as the apps send it) and reads the reply as JSON. The
+        /// ASP.NET context the code reads (with the body) goes in the logical call context, where
+        /// Mono's HttpContext.Current looks for it.
+        /// </summary>
         internal static JToken Llamar(HttpMethod p_mtd_metodo, string p_str_ruta, string p_str_usuario, string p_str_cuerpo = null)
         {
             var t_uri_url = new Uri("http://localhost/" + p_str_ruta);
@@ -47,19 +61,6 @@ namespace SAMMAPI.Tests
             }
         }
 
-        /// <summary>The first value of the first row (0 when none); values go as @p0, @p1…</summary>
-        internal static int Sql(string p_str_sql, params object[] p_objV_valores)
-        {
-            using (var t_cnx = new SqlConnection(ConfigurationManager.ConnectionStrings["SAMM"].ConnectionString))
-            using (var t_cmd = new SqlCommand(p_str_sql, t_cnx))
-            {
-                for (int i = 0; i < p_objV_valores.Length; i++) t_cmd.Parameters.AddWithValue("@p" + i, p_objV_valores[i]);
-                t_cnx.Open();
-                object t_obj = t_cmd.ExecuteScalar();
-                return t_obj == null || t_obj == DBNull.Value ? 0 : Convert.ToInt32(t_obj);
-            }
-        }
-
         /// <summary>As on the host, the caller is the ASP.NET context's user (set by TokenValidationHandler).</summary>
         private class ContextoDelHost : HttpRequestContext
         {
@@ -75,25 +76,11 @@ namespace SAMMAPI.Tests
         /// in place of the application's; outside a host it finds no settings, so the
         /// application's (App.config) is put back.
         /// </summary>
-        private static void s_configuracionDeLaAplicacion()
+        internal static void s_configuracionDeLaAplicacion()
         {
             FieldInfo t_fld_sistema = typeof(ConfigurationManager).GetField("configSystem", BindingFlags.NonPublic | BindingFlags.Static);
-            object t_obj_sistema = t_fld_sistema.GetValue(null);
-            if (t_obj_sistema.GetType().Name == "HttpConfigurationSystem")
-                t_fld_sistema.SetValue(null, s_obj_sistemaAplicacion ?? (s_obj_sistemaAplicacion = Activator.CreateInstance(typeof(ConfigurationManager).Assembly.GetType("System.Configuration.ClientConfigurationSystem"), true)));
-            else
-                s_obj_sistemaAplicacion = t_obj_sistema;
-        }
-
-        /// <summary>The application's configuration system, kept so that a setting a test changes stays changed across calls.</summary>
-        private static object s_obj_sistemaAplicacion;
-
-        /// <summary>The application's configuration as the code reads it; a setting changed here is what the next call reads.</summary>
-        internal static Configuration f_obj_configuracionDeLaAplicacion()
-        {
-            s_configuracionDeLaAplicacion();
-            object t_obj_sistema = typeof(ConfigurationManager).GetField("configSystem", BindingFlags.NonPublic | BindingFlags.Static).GetValue(null);
-            return (Configuration)t_obj_sistema.GetType().GetProperty("Configuration", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(t_obj_sistema);
+            if (t_fld_sistema.GetValue(null).GetType().Name == "HttpConfigurationSystem")
+                t_fld_sistema.SetValue(null, Activator.CreateInstance(typeof(ConfigurationManager).Assembly.GetType("System.Configuration.ClientConfigurationSystem"), true));
         }
     }
 }

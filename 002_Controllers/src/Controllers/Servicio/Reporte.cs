@@ -774,7 +774,7 @@ namespace Controllers.Servicio
             try
             {
                 string t_str_pathReporteTecnico;
-                if (this.m_str_tipoReportServices?.Trim() == ((int)enumTipoReportServices.NUEVO).ToString())
+                if (this.m_str_tipoReportServices?.Trim() == ((int)enu_tipoIntegracionReporteServices.ReportService).ToString())
                 {
                     IReportService t_obj_reportServices = FabricaReportService.obtenerDatosReportService(m_int_idUsuario, m_str_eid, m_str_uid, p_str_token, this.m_str_ubicacionSitioPrincipal, this.m_str_urlReportService);
                     ArchivoBaseModel archivo = t_obj_reportServices.f_obj_generarReporte(p_int_id, this.a_int_idOT);
@@ -1855,7 +1855,7 @@ namespace Controllers.Servicio
             }
             string t_str_ruta = @"plantillas\soporte\autoguardadoapp";
             rta = t_obj_funciones.f_str_crearYalamacenarTxt(t_str_nombre, t_str_ruta, Newtonsoft.Json.JsonConvert.SerializeObject(t_lst_adjuntosDTO), false);
-            if (!rta.StartsWith(samcore.respuesta._1.ToString()))
+            if (!rta.StartsWith(samcore.respuesta.ok.ToString()))
             {
                 throw new ApplicationException("Error al guardar el archivo adjunto. Error: " + rta);
             }
