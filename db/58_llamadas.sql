@@ -452,3 +452,84 @@ BEGIN
 END $$
 
 DELIMITER ;
+
+-- ---------------------------------------------------------------------------------------------
+-- Documents as the call centre reads them (views with the names of their related rows); the
+-- documents' file (db/50_documentos.sql) keeps the tables
+-- ---------------------------------------------------------------------------------------------
+
+CREATE OR REPLACE VIEW view_doc_documento AS
+SELECT d.*, e.estadoTipoDocumento AS doc_estadoTipoDocumento_estadoTipoDocumento,
+       e.estadoTipoDocumento_codigo AS doc_estadoTipoDocumento_estadoTipoDocumento_codigo
+FROM doc_documento d LEFT JOIN doc_estadoTipoDocumento e ON e.id = d.id_estadoTipoDocumento;
+
+CREATE OR REPLACE VIEW view_doc_documento_solicitud AS
+SELECT s.*, d.eid, d.active, d.documento_codigo AS doc_documento_solicitud_documento_codigo,
+       d.documento_numero AS doc_documento_solicitud_documento_numero, d.fecha_fh, d.id_tercero_cliente
+FROM doc_documento_solicitud s JOIN doc_documento d ON d.id = s.id;
+
+CREATE OR REPLACE VIEW view_doc_documento_ot AS
+SELECT o.*, d.eid, d.active, d.documento_codigo AS doc_documento_ot_documento_codigo,
+       d.documento_numero AS doc_documento_ot_documento_numero, d.fecha_fh, d.id_tercero_cliente,
+       ts.tipoServicio AS gen_tipoServicio_tipoServicio,
+       ds.departamentoSolicitud_codigo AS ort_departamentoSolicitud_departamentoSolicitud_codigo
+FROM doc_documento_ot o
+JOIN doc_documento d ON d.id = o.id
+LEFT JOIN gen_tipoServicio ts ON ts.id = o.id_tipoServicio
+LEFT JOIN ort_departamentoSolicitud ds ON ds.id = o.id_departamentoSolicitud;
+
+DELIMITER $$
+
+CREATE PROCEDURE IF NOT EXISTS sel_doc_documento_otes(p_filtro LONGTEXT, p_orden LONGTEXT, p_campos LONGTEXT)
+BEGIN
+    CALL sel_tabla('view_doc_documento_ot', p_filtro, p_orden, p_campos, NULL);
+END $$
+
+CREATE PROCEDURE IF NOT EXISTS sel_doc_documento_otes_m(p_filtro LONGTEXT, p_orden LONGTEXT, p_campos LONGTEXT, p_eid VARCHAR(50))
+BEGIN
+    CALL sel_tabla('view_doc_documento_ot', p_filtro, p_orden, p_campos, p_eid);
+END $$
+
+CREATE PROCEDURE IF NOT EXISTS sel_doc_documento_solicitudes(p_filtro LONGTEXT, p_orden LONGTEXT, p_campos LONGTEXT)
+BEGIN
+    CALL sel_tabla('view_doc_documento_solicitud', p_filtro, p_orden, p_campos, NULL);
+END $$
+
+CREATE PROCEDURE IF NOT EXISTS sel_doc_documento_solicitudes_m(p_filtro LONGTEXT, p_orden LONGTEXT, p_campos LONGTEXT, p_eid VARCHAR(50))
+BEGIN
+    CALL sel_tabla('view_doc_documento_solicitud', p_filtro, p_orden, p_campos, p_eid);
+END $$
+
+CREATE PROCEDURE IF NOT EXISTS sel_doc_documento_estadoTipoDocumentos(p_filtro LONGTEXT, p_orden LONGTEXT, p_campos LONGTEXT)
+BEGIN
+    CALL sel_tabla('doc_documento_estadoTipoDocumento', p_filtro, p_orden, p_campos, NULL);
+END $$
+
+CREATE PROCEDURE IF NOT EXISTS sel_doc_documento_estadoTipoDocumentos_m(p_filtro LONGTEXT, p_orden LONGTEXT, p_campos LONGTEXT, p_eid VARCHAR(50))
+BEGIN
+    CALL sel_tabla('doc_documento_estadoTipoDocumento', p_filtro, p_orden, p_campos, p_eid);
+END $$
+
+-- An item of a document (the warranty activity of a reopened work order); the table keeps the
+-- quantities and values it has, the other values sent are not kept.
+CREATE PROCEDURE IF NOT EXISTS ins_doc_itemDocumento(p_uid VARCHAR(50), p_eid VARCHAR(50), p_itemDocumento TEXT, p_itemDocumento_codigo VARCHAR(200),
+    p_detalle TEXT, p_horasOrdinales DOUBLE, p_horasFestivas DOUBLE, p_horasNocturnas DOUBLE, p_cantidadPlaneado DOUBLE,
+    p_cantidadEjecutado DOUBLE, p_valorUnitarioPlaneado DOUBLE, p_valorUnitarioEjecutado DOUBLE, p_subtotalPlaneado DOUBLE,
+    p_subtotalEjecutado DOUBLE, p_totalPlaneado DOUBLE, p_totalEjecutado DOUBLE, p_porciva DOUBLE, p_ivaPlaneado DOUBLE,
+    p_ivaEjecutado DOUBLE, p_porcdto DOUBLE, p_dtoPlaneado DOUBLE, p_dtoEjecutado DOUBLE, p_costear TINYINT(1), p_esUrgente TINYINT(1),
+    p_vencimientoGarantia_ff DATETIME, p_horasGarantia DOUBLE, p_porcentajeCliente DOUBLE, p_porcentajeDistribuidor DOUBLE,
+    p_porcentajeFabricante DOUBLE, p_afectoInventario TINYINT(1), p_id_documento INT, p_id_itemDocumento INT, p_id_centroCosto INT,
+    p_id_catalogo INT, p_id_bodega INT, p_id_incoterm INT, p_id_itemDocumento_superior INT, p_costoPlaneado DOUBLE,
+    p_costoEjecutado DOUBLE, p_id_listaprecio INT, p_vrbase DOUBLE, p_vrenlista DOUBLE, p_porcdescuento DOUBLE, p_cantAuxiliar DOUBLE,
+    p_porcentajeMargen DOUBLE, p_margenPlaneado DOUBLE, p_orden INT, p_id_opcion INT, p_id_usuario_creo INT, p_id_usuario_modifico INT)
+BEGIN
+    INSERT INTO doc_itemDocumento (uid, eid, active, itemDocumento, itemDocumento_codigo, detalle, cantidadPlaneado, cantidadEjecutado,
+                                   valorUnitarioPlaneado, totalPlaneado, id_documento, id_catalogo, id_usuario_creo, id_usuario_modifico)
+    VALUES (p_uid, p_eid, 1, p_itemDocumento, p_itemDocumento_codigo, p_detalle, IFNULL(p_cantidadPlaneado, 0), IFNULL(p_cantidadEjecutado, 0),
+            IFNULL(p_valorUnitarioPlaneado, 0), IFNULL(p_totalPlaneado, 0), p_id_documento, IFNULL(p_id_catalogo, 0),
+            p_id_usuario_creo, p_id_usuario_modifico);
+    SET @tds_rowcount = ROW_COUNT();
+    SELECT LAST_INSERT_ID() AS id;
+END $$
+
+DELIMITER ;

@@ -41,7 +41,7 @@ namespace samcore
                     if (t_str_valor == "0") return false;
                     return bool.Parse(t_str_valor);
                 }
-                if (p_typ_destino == typeof(DateTime)) return p_jtk_valor.ToObject<DateTime>();
+                if (p_typ_destino == typeof(DateTime)) return p_jtk_valor.Type == JTokenType.String && DateTime.TryParseExact(t_str_valor, "dd/MM/yyyy", CultureInfo.InvariantCulture, DateTimeStyles.None, out DateTime t_dat_fecha) ? t_dat_fecha : p_jtk_valor.ToObject<DateTime>();
                 return Convert.ChangeType(t_str_valor, p_typ_destino, CultureInfo.InvariantCulture);
             }
             catch (Exception ex) when (ex is FormatException || ex is OverflowException || ex is InvalidCastException)

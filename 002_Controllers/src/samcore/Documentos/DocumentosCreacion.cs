@@ -6,7 +6,7 @@ namespace samcore
     // The creators of each kind of document: a new capadatos document of the kind, filled from the
     // record and inserted with the caller's uid and eid.
 
-    internal class DocumentoSolicitud : Documento, IDocumentoSolicitud
+    internal partial class DocumentoSolicitud : Documento, IDocumentoSolicitud
     {
         public DocumentoSolicitud(int p_int_idUsuario, string p_str_eid, string p_str_uid) : base(p_int_idUsuario, p_str_eid, p_str_uid) { }
 
@@ -58,7 +58,7 @@ namespace samcore
         }
     }
 
-    internal class DocumentoOrdenTrabajo : Documento, IDocumentoOrdenTrabajo
+    internal partial class DocumentoOrdenTrabajo : Documento, IDocumentoOrdenTrabajo
     {
         public DocumentoOrdenTrabajo(int p_int_idUsuario, string p_str_eid, string p_str_uid) : base(p_int_idUsuario, p_str_eid, p_str_uid) { }
 

@@ -296,7 +296,7 @@ namespace Controllers.Servicios.Melranor
                     }
                 }
             }
-            return t_strCaso;
+            return a_miscelaneaWS.f_job_armarRespuesta(p_str_idOT, "ok|" + t_strCaso, t_int_idOT).ToString();
         }
 
         public JArray f_jar_obtenerSistemasXEquipo(int p_int_idEquipo)
@@ -359,10 +359,10 @@ namespace Controllers.Servicios.Melranor
             int.TryParse(t_job_OT["id"].ToString(), out t_idDocumento);
             if (t_idDocumento > 0)
             {
-                Documento t_doc = new Documento();
+                samm_logica.Documento t_doc = new samm_logica.Documento();
                 DataTable t_dtt_sesion = capadatos.samm_datos.seg_sesion.f_dttseg_sesiones("sesion<>'ok' and id_usuario_creo=" + m_int_idUsuario.ToString(), "", "sesion", m_str_eid);
                 capadatos.samm_datos.doc_documento t_docm_documento = new capadatos.samm_datos.doc_documento(t_idDocumento, m_int_idUsuario);
-                t_docm_documento.a_int_id_estadoTipoDocumento = Documento.f_int_estadoDocumento(t_job_OT["estado"].ToString(),2, m_str_eid);
+                t_docm_documento.a_int_id_estadoTipoDocumento = samm_logica.Documento.f_int_estadoDocumento(t_job_OT["estado"].ToString(),2, m_str_eid);
                 t_str_respuestaCambioEstado = t_doc.f_str_cambiarEstadoDocumentoAPI(ref t_docm_documento, t_docm_documento.a_int_id_estadoTipoDocumento, m_str_eid,m_str_uid, m_int_idUsuario, "", "", false, t_job_OT.SelectToken("notas").ToString(), DateTime.MinValue, false, null, null, null, false, "",t_dtt_sesion.Rows[0]["sesion"].ToString(),true,false);
                 if(string.IsNullOrEmpty(t_str_respuestaCambioEstado))
                     t_str_respuestaCambioEstado = "ok|" + t_str_respuestaCambioEstado;
