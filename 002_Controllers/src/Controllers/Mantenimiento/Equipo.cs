@@ -61,7 +61,8 @@ namespace Controllers.Mantenimiento
         /// <summary>
         /// The equipment with the serial as {equ_equipo: {...}}: each column as {recurso, valor}
         /// (the record's metadata under the resource metadata_{column}), the foreign ids only when
-        /// asked, and the values of its attributes.
+        /// asked, whether its model keeps an hour meter, its main image (base64) and the values of
+        /// its attributes.
         /// </summary>
         public string f_str_consultarEquipo(string p_str_serial, bool conForeignIds)
         {
@@ -93,6 +94,9 @@ namespace Controllers.Mantenimiento
                 });
             }
             var equipo = new equ_equipo(int_id, m_int_idUsuario);
+            DataTable dtt_modelo = new ConsultaBD().f_dtt_datosXtabla("cat_catalogo_equipo", "id = " + equipo.a_int_id_catalogo_equipo, "manejaHorometro", m_str_eid);
+            job_equipo.Add("manejaHorometro", dtt_modelo.Rows.Count == 0 ? null : (bool?)Convert.ToBoolean(dtt_modelo.Rows[0]["manejaHorometro"]));
+            job_equipo.Add("imagen", new Archivo(m_int_idUsuario, m_str_eid, m_str_uid).f_str_base64ArchivoPrincipal("equ_equipo", int_id));
             job_equipo.Add("equ_equipoAtributo", JArray.FromObject(equipo.f_dtt_equipoAtributos(m_str_eid)));
             return new JObject { { "equ_equipo", job_equipo } }.ToString();
         }
@@ -131,11 +135,11 @@ namespace Controllers.Mantenimiento
             return jar_atributos.ToString();
         }
 
-        /// <summary>The equipment the user may see: a client's user only its third party's.</summary>
+        /// <summary>The active equipment the user may see: a client's user only its third party's.</summary>
         public string f_str_listarEquipos(int id_usuario)
         {
             int int_idTercero = samm_logica.Seguridad.f_int_terceroClienteAutenticado(id_usuario, m_str_eid);
-            DataTable dtt_equipos = equ_equipo.f_dttequ_equipos(int_idTercero > 0 ? "id_tercero = " + int_idTercero : "active = 1", "equipo",
+            DataTable dtt_equipos = equ_equipo.f_dttequ_equipos("active = 1" + (int_idTercero > 0 ? " and id_tercero = " + int_idTercero : ""), "equipo",
                 "id, equipo, equipo_codigo, equipo_serial, ubicacion, id_tercero, id_sucursal", m_str_eid);
             return new Serializar().Serialize(dtt_equipos);
         }
