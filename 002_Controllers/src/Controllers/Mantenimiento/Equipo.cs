@@ -141,7 +141,7 @@ namespace Controllers.Mantenimiento
             int int_idTercero = samm_logica.Seguridad.f_int_terceroClienteAutenticado(id_usuario, m_str_eid);
             DataTable dtt_equipos = equ_equipo.f_dttequ_equipos("active = 1" + (int_idTercero > 0 ? " and id_tercero = " + int_idTercero : ""), "equipo",
                 "id, equipo, equipo_codigo, equipo_serial, ubicacion, id_tercero, id_sucursal", m_str_eid);
-            return new Serializar().Serialize(dtt_equipos);
+            return Newtonsoft.Json.JsonConvert.SerializeObject(dtt_equipos);
         }
 
         /// <summary>The variables of the equipment's model with their last reading (JSON text).</summary>

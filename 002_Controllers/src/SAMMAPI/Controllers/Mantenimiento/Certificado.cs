@@ -36,7 +36,7 @@ namespace SAMMAPI.Controllers.Mantenimiento
 
         public string f_str_consultarCertificados()
         {
-            return new Serializar().Serialize(equ_certificado.f_dttequ_certificados("active = 1", "id", "", m_str_eid));
+            return Newtonsoft.Json.JsonConvert.SerializeObject(equ_certificado.f_dttequ_certificados("active = 1", "id", "", m_str_eid));
         }
 
         /// <summary>Adds each record of the array equ_certificado; its name (certificado) is required.</summary>

@@ -36,7 +36,7 @@ namespace SAMMAPI.Controllers.Mantenimiento
 
         public string f_str_consultarCertificadoConfiguraciones()
         {
-            return new Serializar().Serialize(equ_certificadoConfiguracion.f_dttequ_certificadoConfiguraciones("active = 1", "id", "", m_str_eid));
+            return Newtonsoft.Json.JsonConvert.SerializeObject(equ_certificadoConfiguracion.f_dttequ_certificadoConfiguraciones("active = 1", "id", "", m_str_eid));
         }
 
         /// <summary>

@@ -55,7 +55,7 @@ namespace SAMMAPI.Controllers.Mantenimiento
 
         public string f_str_consultarCertificadoValores()
         {
-            return new Serializar().Serialize(equ_certificadoValor.f_dttequ_certificadoValores("active = 1", "id", "", m_str_eid));
+            return Newtonsoft.Json.JsonConvert.SerializeObject(equ_certificadoValor.f_dttequ_certificadoValores("active = 1", "id", "", m_str_eid));
         }
 
         public CertificadoValorConsultaPaginadaDTO f_obj_consultar(CertificadoValorConsultaDTO p_obj_consulta)
