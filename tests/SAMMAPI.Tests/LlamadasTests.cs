@@ -189,6 +189,97 @@ namespace SAMMAPI.Tests
         }
 
         // ---------------------------------------------------------------------------------------
+        // J45 call-centre lookups, J46 actions
+        // ---------------------------------------------------------------------------------------
+
+        [Fact]
+        public void El_call_center_busca_el_equipo_y_lee_su_cabecera_componentes_y_sistemas()
+        {
+            int t_int_tercero = Insertar("INSERT INTO ter_tercero (eid, tercero, tercero_nit) VALUES ('01', 'Cliente', @p0)", "Q" + s_sufijo);
+            int t_int_estado = Insertar("INSERT INTO equ_estadoEquipo (eid, estadoEquipo, activo) VALUES ('01', 'En operación', 1)");
+            int t_int_sistema = Insertar("INSERT INTO cat_sistema (eid, sistema, sistema_codigo) VALUES ('01', 'Tracción', @p0)", "S" + s_sufijo);
+            int t_int_equipo = Insertar("INSERT INTO equ_equipo (eid, active, equipo, equipo_codigo, id_tercero, id_equipo, id_estadoEquipo, id_sistema) VALUES ('01', 1, 'Ascensor', @p0, @p1, 0, @p2, @p3)",
+                "EQ" + s_sufijo, t_int_tercero, t_int_estado, t_int_sistema);
+            int t_int_componente = Insertar("INSERT INTO equ_equipo (eid, active, equipo, equipo_codigo, id_tercero, id_equipo) VALUES ('01', 1, 'Motor', @p0, @p1, @p2)", "EQ" + s_sufijo + "M", t_int_tercero, t_int_equipo);
+            string t_str_busqueda = new JObject { { "porComponente", "losdos" }, { "palabraClave", "EQ" + s_sufijo }, { "idCliente", t_int_tercero }, { "ot", "" }, { "documento_codigo", "" } }.ToString();
+
+            JToken t_jtk_equipos = Llamar(HttpMethod.Post, "api/cli/ingresoCall/busEquipos", s_usuario, t_str_busqueda);
+            JToken t_jtk_cabecera = Llamar(HttpMethod.Get, "api/cli/ingresoCall/cab/" + t_int_equipo, s_usuario);
+            JToken t_jtk_componentes = Llamar(HttpMethod.Get, "api/cli/ingresoCall/infoc/" + t_int_equipo, s_usuario);
+            JToken t_jtk_sistemas = Llamar(HttpMethod.Get, "api/cli/ingresoCall/sistemasXEquipo/" + t_int_equipo, s_usuario);
+
+            Assert.Equal(new[] { t_int_equipo, t_int_componente }, t_jtk_equipos["equ_equipo"].Select(e => (int)e["id"]));
+            Assert.Equal("En operación", (string)t_jtk_cabecera["equ_equipo"][0]["estado"]);
+            Assert.Equal("EQ" + s_sufijo + "M", (string)t_jtk_componentes["datosComponentesEquipo"].Single()["codigo"]);
+            Assert.Equal("S" + s_sufijo, (string)t_jtk_sistemas.Single()["codigo"]);
+        }
+
+        [Fact]
+        public void Buscar_equipos_por_una_OT_que_no_existe_no_da_ninguno_y_el_caso_SELVIRO_es_el_numero_o_el_rechazo()
+        {
+            string t_str_busqueda = new JObject { { "porComponente", "losdos" }, { "palabraClave", "" }, { "idCliente", 0 }, { "ot", "" }, { "documento_codigo", "NO" + s_sufijo } }.ToString();
+            int t_int_aceptada = Insertar("INSERT INTO doc_documento (eid, documento_codigo, id_subtipoDocumento) VALUES ('01', 'A', 0)");
+            int t_int_rechazada = Insertar("INSERT INTO doc_documento (eid, documento_codigo, id_subtipoDocumento) VALUES ('01', 'R', 0)");
+            Sql("INSERT INTO doc_documento_estadoTipoDocumento (eid, notas, id_documento, id_estadoTipoDocumento) VALUES ('01', '{\"code\":\"200\",\"numCaso\":\"C-7\"}', @p0, 1)", t_int_aceptada);
+            Sql("INSERT INTO doc_documento_estadoTipoDocumento (eid, notas, id_documento, id_estadoTipoDocumento) VALUES ('01', '{\"code\":\"500\",\"message\":\"Poliza vencida\"}', @p0, 1)", t_int_rechazada);
+
+            Assert.Equal("{}", Llamar(HttpMethod.Post, "api/cli/ingresoCall/busEquipos", s_usuario, t_str_busqueda).ToString());
+            Assert.Equal("C-7", (string)Llamar(HttpMethod.Get, "api/cli/ingresoCall/otSELVIRO/" + t_int_aceptada, s_usuario)["descripcion"]);
+            Assert.Equal("Poliza vencida", (string)Llamar(HttpMethod.Get, "api/cli/ingresoCall/otSELVIRO/" + t_int_rechazada, s_usuario)["descripcion"]);
+        }
+
+        [Fact]
+        public void Una_OT_del_call_center_toma_el_cliente_del_equipo_y_reabrirla_crea_otra_con_la_actividad_de_garantia_que_se_aprueba()
+        {
+            int t_int_subtipo = s_maestrosDeOT();
+            int t_int_tercero = Insertar("INSERT INTO ter_tercero (eid, tercero, tercero_nit) VALUES ('01', 'Cliente', @p0)", "O" + s_sufijo);
+            int t_int_equipo = Insertar("INSERT INTO equ_equipo (eid, active, equipo, equipo_codigo, id_tercero, id_sucursal, id_zona, ubicacion) VALUES ('01', 1, 'Ascensor', @p0, @p1, 7, 3, 'Piso 2')", "OE" + s_sufijo, t_int_tercero);
+            int t_int_tipoServicio = Insertar("INSERT INTO gen_tipoServicio (eid, tipoServicio, tipoServicio_codigo) VALUES ('01', 'Correctivo', @p0)", "G" + s_sufijo);
+            int t_int_garantia = Insertar("INSERT INTO cat_catalogo (eid, catalogo, catalogo_codigo) VALUES ('01', 'Garantía', @p0)", "G" + s_sufijo + "-GAR");
+            Sql("INSERT INTO cat_catalogo_actividad (id, eid, `catalogo.actividad`) VALUES (@p0, '01', 'Garantía')", t_int_garantia);
+            Insertar("INSERT INTO seg_sesion (eid, sesion, id_usuario_creo) SELECT '01', 'sesion', id FROM seg_usuario WHERE usuario = @p0", s_usuario);
+            string t_str_ot = new JObject { { "doc_documento_ot", new JArray { new JObject {
+                { "id_subtipoDocumento", t_int_subtipo }, { "id_equipo", t_int_equipo }, { "id_tipoServicio", t_int_tipoServicio }, { "motivoServicio", "No arranca" } } } } }.ToString();
+
+            int t_int_ot = (int)Llamar(HttpMethod.Post, "api/cli/ingresoCall/insot", s_usuario, t_str_ot)[0]["id"];
+            JToken t_jtk_reapertura = Llamar(HttpMethod.Post, "api/cli/ingresoCall/reaot", s_usuario,
+                new JObject { { "idOT", t_int_ot }, { "doc_documento_ot", new JObject { { "motivoServicio", "Vuelve a fallar" } } } }.ToString());
+            int t_int_nueva = (int)t_jtk_reapertura["id"];
+            JToken t_jtk_aprobacion = Llamar(HttpMethod.Post, "api/cli/ingresoCall/aprot", s_usuario, new JObject { { "id", t_int_nueva }, { "estado", "APR" }, { "notas", "Aprobada" } }.ToString());
+
+            Assert.Equal(t_int_tercero + "|7|Piso 2", Texto("SELECT CONCAT(d.id_tercero_cliente, '|', o.id_sucursal, '|', o.direccionUbicacion) FROM doc_documento d JOIN doc_documento_ot o ON o.id = d.id WHERE d.id = @p0", t_int_ot));
+            Assert.Equal(200, (int)t_jtk_reapertura["respuesta"]);
+            Assert.Equal(t_int_ot + "|" + t_int_equipo + "|" + t_int_garantia, Texto("SELECT CONCAT(d.id_documento, '|', o.id_equipo, '|', i.id_catalogo) FROM doc_documento d " +
+                "JOIN doc_documento_ot o ON o.id = d.id JOIN doc_itemDocumento i ON i.id_documento = d.id WHERE d.id = @p0", t_int_nueva));
+            Assert.Equal(200, (int)t_jtk_aprobacion["respuesta"]);
+            Assert.Equal("APR|Aprobada", Texto("SELECT CONCAT(e.estadoTipoDocumento_codigo, '|', h.notas) FROM doc_documento d JOIN doc_estadoTipoDocumento e ON e.id = d.id_estadoTipoDocumento " +
+                "JOIN doc_documento_estadoTipoDocumento h ON h.id_documento = d.id AND h.id_estadoTipoDocumento = e.id WHERE d.id = @p0", t_int_nueva));
+        }
+
+        [Fact]
+        public void Aprobar_sin_id_no_hace_nada_e_inactivar_un_equipo_inactiva_sus_componentes()
+        {
+            int t_int_equipo = Insertar("INSERT INTO equ_equipo (eid, active, equipo, id_equipo) VALUES ('01', 1, 'Ascensor', 0)");
+            int t_int_componente = Insertar("INSERT INTO equ_equipo (eid, active, equipo, id_equipo) VALUES ('01', 1, 'Motor', @p0)", t_int_equipo);
+
+            JToken t_jtk_aprobacion = Llamar(HttpMethod.Post, "api/cli/ingresoCall/aprot", s_usuario, "{\"id\":0,\"estado\":\"APR\",\"notas\":\"\"}");
+            JToken t_jtk_inactivacion = Llamar(HttpMethod.Post, "api/cli/ingresoCall/inactof/" + t_int_equipo, s_usuario, "{}");
+
+            Assert.Equal("No llega ID", (string)t_jtk_aprobacion["descripcion"]);
+            Assert.Equal(2, (int)t_jtk_inactivacion["Table"][0]["inactivados"]);
+            Assert.Equal(0, Sql("SELECT COUNT(*) FROM equ_equipo WHERE id IN (@p0, @p1) AND active = 1", t_int_equipo, t_int_componente));
+        }
+
+        /// <summary>Work orders are document type 2 (the approval reads its states there): the type, its NUE and APR states and a subtype of this run.</summary>
+        private static int s_maestrosDeOT()
+        {
+            Sql("INSERT INTO doc_tipoDocumento (id, eid, tipoDocumento, tipoDocumento_codigo) SELECT 2, '01', 'Orden de trabajo', 'OT' FROM DUAL WHERE NOT EXISTS (SELECT 1 FROM doc_tipoDocumento WHERE id = 2)");
+            foreach (string t_str_estado in new[] { "NUE", "APR" })
+                Sql("INSERT INTO doc_estadoTipoDocumento (eid, estadoTipoDocumento, estadoTipoDocumento_codigo, id_tipoDocumento) SELECT '01', @p0, @p0, 2 FROM DUAL WHERE NOT EXISTS (SELECT 1 FROM doc_estadoTipoDocumento WHERE id_tipoDocumento = 2 AND estadoTipoDocumento_codigo = @p0)", t_str_estado);
+            return Insertar("INSERT INTO doc_subtipoDocumento (eid, subtipoDocumento, subtipoDocumento_codigo, prefijo, id_tipoDocumento) VALUES ('01', 'OT', @p0, @p0, 2)", "OT" + s_sufijo);
+        }
+
+        // ---------------------------------------------------------------------------------------
         // J49 AI triage
         // ---------------------------------------------------------------------------------------
 
