@@ -380,11 +380,10 @@ BEGIN
   SET @tds_rowcount = ROW_COUNT();
 END$$
 
--- ls_Where is taken as a text to look for in the descriptions of offices, premises and plots; it is
--- a value, never run as SQL.
+-- Offices, premises and plots in one list; ls_Where is the WHERE clause the caller builds over the
+-- columns below (Tipo, Id, descripcion, metraje, costo).
 CREATE OR REPLACE PROCEDURE BusquedaConsulta(IN ls_Where VARCHAR(200))
 BEGIN
-  -- ls_Where is the WHERE clause the caller builds over the columns below.
   SET @sql = CONCAT('SELECT * FROM (',
     'SELECT ''OFICINA'' AS Tipo, o.IdPisoOficina AS Id, o.descripcion, o.metraje, o.Costo AS costo FROM inm_oficina o ',
     'UNION ALL SELECT ''LOCAL'', l.IdLocal, l.descripcion, l.metraje, l.costo FROM inm_local l ',

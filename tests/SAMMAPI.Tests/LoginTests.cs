@@ -216,7 +216,7 @@ namespace SAMMAPI.Tests
         private static string CrearUsuario()
         {
             string usuario = "u" + Guid.NewGuid().ToString("N").Substring(0, 10);
-            Sql("INSERT INTO seg_usuario (uid, eid, usuario, nombre, clave, cambiarClave) VALUES ('SIN-LICENCIA', '01', @v, 'Prueba', SHA2('" + c_str_clave + "', 256), 0)", usuario);
+            Ayudas.Sql("INSERT INTO seg_usuario (uid, eid, usuario, nombre, clave, cambiarClave) VALUES ('SIN-LICENCIA', '01', @p0, 'Prueba', SHA2(@p1, 256), 0)", usuario, c_str_clave);
             return usuario;
         }
 

@@ -259,16 +259,16 @@ namespace SAMMAPI.Tests
         /// <summary>A bulk-mail rule (code 7_...) of the sender over the table; its id.</summary>
         private static int Regla(int p_int_remitente, string p_str_tabla, string p_str_plantilla)
         {
-            return Convert.ToInt32(Sql("INSERT INTO gen_envioCorreo (eid, envioCorreo, envioCorreo_codigo, estrategia, tabla, correoAdicional, plantillaAdjunto, cantidadMensajes, id_remitenteCorreo) " +
-                                       $"VALUES ('01', 'Aviso', '7_AVISO', 1, '{p_str_tabla}', 'copia@correo.example', @v, 10, {p_int_remitente}); SELECT LAST_INSERT_ID();", p_str_plantilla));
+            return Ayudas.Sql("INSERT INTO gen_envioCorreo (eid, envioCorreo, envioCorreo_codigo, estrategia, tabla, correoAdicional, plantillaAdjunto, cantidadMensajes, id_remitenteCorreo) " +
+                              "VALUES ('01', 'Aviso', '7_AVISO', 1, @p0, 'copia@correo.example', @p1, 10, @p2); SELECT LAST_INSERT_ID();", p_str_tabla, p_str_plantilla, p_int_remitente);
         }
 
         /// <summary>A new user with password "clave"; its name.</summary>
         private static string Usuario()
         {
             string usuario = "u" + Guid.NewGuid().ToString("N").Substring(0, 10);
-            Sql("INSERT INTO seg_usuario (uid, eid, usuario, clave, nombre, email, accesoActivo, cambiarClave) VALUES ('" + ConfigurationManager.AppSettings["licencia"] +
-                "', '01', @v, SHA2('clave', 256), 'Prueba', CONCAT(@v, '@correo.example'), 1, 0)", usuario);
+            Ayudas.Sql("INSERT INTO seg_usuario (uid, eid, usuario, clave, nombre, email, accesoActivo, cambiarClave) VALUES (@p1, '01', @p0, SHA2('clave', 256), 'Prueba', CONCAT(@p0, '@correo.example'), 1, 0)",
+                usuario, ConfigurationManager.AppSettings["licencia"]);
             return usuario;
         }
 

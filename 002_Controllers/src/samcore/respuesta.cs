@@ -26,7 +26,6 @@ namespace samcore
         success,
         Datos_ok,
         JOB_OK,
-        JOB_ERROR,
-        _1
+        JOB_ERROR
     }
 }
