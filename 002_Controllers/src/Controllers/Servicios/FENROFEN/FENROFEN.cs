@@ -5,6 +5,7 @@ using Controllers.Miscelanea;
 using Newtonsoft.Json.Linq;
 using samcore;
 using samm_logica;
+using Documento = samm_logica.Documento;
 using System;
 using System.Collections.Generic;
 using System.Data;
