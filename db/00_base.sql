@@ -10,6 +10,9 @@
 --  * The sel_Xs family (f_dttXs in the data layer) receives @p_filtro, @p_orden and @p_campos as SQL
 --    fragments that the callers build, and the _m variants also @p_eid; those procedures call
 --    sel_tabla below, which builds the query with PREPARE/EXECUTE.
+--  * A table-valued parameter arrives as JSON text: an array of rows, each an array of the column
+--    values in the table type's order (SqlClient sends no column names), e.g. [[5],[7]] for a
+--    typ_ids; read it with JSON_TABLE(p, '$[*]' COLUMNS (id INT PATH '$[0]')).
 
 -- ---------------------------------------------------------------------------------------------
 -- Helpers
@@ -18,7 +21,8 @@
 DELIMITER $$
 
 -- Turns a T-SQL fragment written by the callers into MariaDB SQL: [name] -> `name`,
--- getdate() -> now(), isnull( -> ifnull(, len( -> char_length(.
+-- getdate() -> now(), isnull( -> ifnull(, len( -> char_length(, dateadd(/datediff( ->
+-- timestampadd(/timestampdiff( (same arguments), 'text'+column -> CONCAT('text', column).
 DROP FUNCTION IF EXISTS tsql_fragmento $$
 CREATE FUNCTION tsql_fragmento(p_sql LONGTEXT) RETURNS LONGTEXT DETERMINISTIC
 BEGIN
@@ -30,6 +34,9 @@ BEGIN
     SET v_sql = REGEXP_REPLACE(v_sql, '(?i)getdate[[:space:]]*[(][[:space:]]*[)]', 'now()');
     SET v_sql = REGEXP_REPLACE(v_sql, '(?i)(^|[^_[:alnum:]])isnull[[:space:]]*[(]', CONCAT(CHAR(92), '1ifnull('));
     SET v_sql = REGEXP_REPLACE(v_sql, '(?i)(^|[^_[:alnum:]])len[[:space:]]*[(]', CONCAT(CHAR(92), '1char_length('));
+    SET v_sql = REGEXP_REPLACE(v_sql, '(?i)(^|[^_[:alnum:]])date(add|diff)[[:space:]]*[(]', CONCAT(CHAR(92), '1timestamp', CHAR(92), '2('));
+    SET v_sql = REGEXP_REPLACE(v_sql, '(''(?:[^'']|'''')*'')[[:space:]]*[+][[:space:]]*([_[:alnum:]`.]+)',
+                               CONCAT('CONCAT(', CHAR(92), '1, ', CHAR(92), '2)'));
     RETURN v_sql;
 END $$
 

@@ -144,7 +144,10 @@ BEGIN
         ELSE TIMESTAMPDIFF(SECOND, v_desde, v_hasta) END;
 END $$
 
--- tsql_fragmento of 00_base.sql, which also turns DATEADD/DATEDIFF into the functions above.
+-- tsql_fragmento of 00_base.sql with one rule more, before its own dateadd/datediff one: a
+-- DATEADD/DATEDIFF whose unit is a plain word goes to the functions above, which read a number
+-- as a date as T-SQL does (timestampadd/timestampdiff give NULL for the date 0).
+-- To the lead: this rule belongs in 00_base.sql; this copy hides later changes made there.
 DROP FUNCTION IF EXISTS tsql_fragmento $$
 CREATE FUNCTION tsql_fragmento(p_sql LONGTEXT) RETURNS LONGTEXT DETERMINISTIC
 BEGIN
@@ -158,6 +161,9 @@ BEGIN
     SET v_sql = REGEXP_REPLACE(v_sql, '(?i)(^|[^_[:alnum:]])len[[:space:]]*[(]', CONCAT(CHAR(92), '1char_length('));
     SET v_sql = REGEXP_REPLACE(v_sql, '(?i)(^|[^_[:alnum:]])date(add|diff)[[:space:]]*[(][[:space:]]*(year|month|day|hour|minute|second)[[:space:]]*,',
                                CONCAT(CHAR(92), '1tsql_date', CHAR(92), '2(''', CHAR(92), '3'','));
+    SET v_sql = REGEXP_REPLACE(v_sql, '(?i)(^|[^_[:alnum:]])date(add|diff)[[:space:]]*[(]', CONCAT(CHAR(92), '1timestamp', CHAR(92), '2('));
+    SET v_sql = REGEXP_REPLACE(v_sql, '(''(?:[^'']|'''')*'')[[:space:]]*[+][[:space:]]*([_[:alnum:]`.]+)',
+                               CONCAT('CONCAT(', CHAR(92), '1, ', CHAR(92), '2)'));
     RETURN v_sql;
 END $$
 

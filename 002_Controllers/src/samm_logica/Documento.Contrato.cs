@@ -5,21 +5,6 @@ namespace samm_logica
 {
     public partial class Documento
     {
-        /// <summary>
-        /// The state change as the API asks for it: that of f_str_cambiarEstadoDocumento with the
-        /// message p_str_mensaje. The notice, the recipients, the caller's session (the password of
-        /// its Basic login) and the last two flags are those of the caller; the change takes none of
-        /// them. "" when moved.
-        /// </summary>
-        public string f_str_cambiarEstadoDocumentoAPI(ref doc_documento p_doc_documento, int p_int_idEstado, string p_str_eid, string p_str_uid, int p_int_idUsuario,
-            string p_str_sede, string p_str_planta, bool p_bol_notificar, string p_str_mensaje, DateTime p_dat_fecha, bool p_bol_ejecutarFinal,
-            object p_obj_motivo, object p_obj_correos, object p_obj_archivos, bool p_bol_validarTransicion, string p_str_destinatarios,
-            string p_str_sesion, bool p_bol_historial, bool p_bol_masivo)
-        {
-            return f_str_cambiarEstadoDocumento(ref p_doc_documento, p_int_idEstado, p_str_eid, p_str_uid, p_int_idUsuario, p_str_sede, p_str_planta,
-                p_str_mensaje, p_dat_fecha, p_bol_ejecutarFinal, p_obj_motivo, p_obj_correos, p_obj_archivos, p_bol_validarTransicion);
-        }
-
         /// <summary>The catalogue items of the visit as planned items of the order. "" when inserted.</summary>
         public string f_str_insertarItemContrato(cnt_visitaFija p_obj_visitaFija, doc_documento_ot p_obj_ot, string p_str_uid, string p_str_eid, int p_int_idUsuario)
         {
