@@ -41,6 +41,7 @@ CREATE TABLE IF NOT EXISTS cnt_contratoEquipo (
     fechaModificacion   DATETIME NOT NULL DEFAULT CURRENT_TIMESTAMP
 );
 
+-- As db/58_llamadas.sql has it (this file loads first), with the reminder mail as text.
 CREATE TABLE IF NOT EXISTS cnt_visitaFija (
     id                  INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
     uid                 VARCHAR(50) NULL,
@@ -51,10 +52,10 @@ CREATE TABLE IF NOT EXISTS cnt_visitaFija (
     fecha_ff            DATETIME NULL,
     fechaCreada_ff      DATETIME NULL,
     horometro           DOUBLE NOT NULL DEFAULT 0,
-    `id_documento.ot`   INT NOT NULL DEFAULT 0,
+    id_documento_ot     INT NOT NULL DEFAULT 0,
     id_contratoEquipo   INT NOT NULL DEFAULT 0,
     id_contratoDetalleVisita INT NOT NULL DEFAULT 0,
-    `id_catalogo.tempario` INT NOT NULL DEFAULT 0,
+    id_catalogo_tempario INT NOT NULL DEFAULT 0,
     esPorTrabajo        TINYINT(1) NOT NULL DEFAULT 0,
     correoRecordatorio  VARCHAR(500) NULL,
     presupuesto         DOUBLE NOT NULL DEFAULT 0,
@@ -82,9 +83,10 @@ CREATE TABLE IF NOT EXISTS cnt_visitaFija_catalogo (
     fechaModificacion   DATETIME NOT NULL DEFAULT CURRENT_TIMESTAMP
 );
 
--- The readers ask for the columns of the rows a record points to as {table}_{column}.
+-- The readers ask for the columns of the rows a record points to as {table}_{column}, and for the
+-- visit's order and task as [id_documento.ot] and [id_catalogo.tempario].
 CREATE OR REPLACE VIEW v_cnt_visitaFija AS
-SELECT v.*, IFNULL(ce.id_equipo, 0) AS cnt_contratoEquipo_id_equipo, IFNULL(ce.id_contrato, 0) AS cnt_contratoEquipo_id_contrato
+SELECT v.*, v.id_documento_ot AS `id_documento.ot`, v.id_catalogo_tempario AS `id_catalogo.tempario`, IFNULL(ce.id_equipo, 0) AS cnt_contratoEquipo_id_equipo, IFNULL(ce.id_contrato, 0) AS cnt_contratoEquipo_id_contrato
 FROM cnt_visitaFija v
 LEFT JOIN cnt_contratoEquipo ce ON ce.id = v.id_contratoEquipo;
 
@@ -239,8 +241,8 @@ END $$
 DROP PROCEDURE IF EXISTS reg_cnt_visitaFija $$
 CREATE PROCEDURE reg_cnt_visitaFija(p_id INT)
 BEGIN
-    SELECT id, uid, eid, active, visitaFija, visitaFija_codigo, fecha_ff, fechaCreada_ff, horometro, `id_documento.ot`,
-           id_contratoEquipo, id_contratoDetalleVisita, `id_catalogo.tempario`, esPorTrabajo, correoRecordatorio, presupuesto,
+    SELECT id, uid, eid, active, visitaFija, visitaFija_codigo, fecha_ff, fechaCreada_ff, horometro, id_documento_ot AS `id_documento.ot`,
+           id_contratoEquipo, id_contratoDetalleVisita, id_catalogo_tempario AS `id_catalogo.tempario`, esPorTrabajo, correoRecordatorio, presupuesto,
            id_configContrato
     FROM cnt_visitaFija
     WHERE id = p_id;
@@ -259,10 +261,10 @@ BEGIN
         fecha_ff = IFNULL(p_fecha_ff, fecha_ff),
         fechaCreada_ff = IFNULL(p_fechaCreada_ff, fechaCreada_ff),
         horometro = IFNULL(p_horometro, horometro),
-        `id_documento.ot` = IFNULL(p_id_documento_ot, `id_documento.ot`),
+        id_documento_ot = IFNULL(p_id_documento_ot, id_documento_ot),
         id_contratoEquipo = IFNULL(p_id_contratoEquipo, id_contratoEquipo),
         id_contratoDetalleVisita = IFNULL(p_id_contratoDetalleVisita, id_contratoDetalleVisita),
-        `id_catalogo.tempario` = IFNULL(p_id_catalogo_tempario, `id_catalogo.tempario`),
+        id_catalogo_tempario = IFNULL(p_id_catalogo_tempario, id_catalogo_tempario),
         esPorTrabajo = IFNULL(p_esPorTrabajo, esPorTrabajo),
         correoRecordatorio = IFNULL(p_correoRecordatorio, correoRecordatorio),
         presupuesto = IFNULL(p_presupuesto, presupuesto),
@@ -290,7 +292,7 @@ DROP PROCEDURE IF EXISTS _asignarOTVisitasFijas $$
 CREATE PROCEDURE _asignarOTVisitasFijas(p_id_ot INT, p_visitas LONGTEXT, p_id_usuario INT)
 BEGIN
     UPDATE cnt_visitaFija
-    SET `id_documento.ot` = p_id_ot, id_usuario_modifico = p_id_usuario, fechaModificacion = NOW()
+    SET id_documento_ot = p_id_ot, id_usuario_modifico = p_id_usuario, fechaModificacion = NOW()
     WHERE FIND_IN_SET(id, REPLACE(IFNULL(p_visitas, ''), ' ', '')) > 0;
     SELECT ROW_COUNT() AS visitas;
 END $$
@@ -382,7 +384,7 @@ BEGIN
     FROM cnt_visitaFija v
     JOIN cnt_visitaFija_catalogo vc ON vc.id_visitaFija = v.id AND vc.active = 1
     JOIN doc_documento d ON d.id = p_id_ot
-    WHERE v.`id_documento.ot` = p_id_ot;
+    WHERE v.id_documento_ot = p_id_ot;
     SELECT ROW_COUNT() AS items;
 END $$
 
@@ -425,8 +427,8 @@ DROP PROCEDURE IF EXISTS _motivoServicioOTVisitas $$
 CREATE PROCEDURE _motivoServicioOTVisitas(p_id_ot INT)
 BEGIN
     UPDATE doc_documento_ot
-    SET motivoServicio = (SELECT GROUP_CONCAT(visitaFija ORDER BY fecha_ff, id SEPARATOR ', ') FROM cnt_visitaFija WHERE `id_documento.ot` = p_id_ot)
-    WHERE id = p_id_ot AND EXISTS (SELECT 1 FROM cnt_visitaFija WHERE `id_documento.ot` = p_id_ot);
+    SET motivoServicio = (SELECT GROUP_CONCAT(visitaFija ORDER BY fecha_ff, id SEPARATOR ', ') FROM cnt_visitaFija WHERE id_documento_ot = p_id_ot)
+    WHERE id = p_id_ot AND EXISTS (SELECT 1 FROM cnt_visitaFija WHERE id_documento_ot = p_id_ot);
     SELECT ROW_COUNT() AS ots;
 END $$
 
@@ -440,8 +442,8 @@ CREATE PROCEDURE ins_cnt_visitaFija(p_uid VARCHAR(50), p_eid VARCHAR(50), p_visi
     p_id_contratoDetalleVisita INT, p_id_catalogo_tempario INT, p_esPorTrabajo TINYINT(1), p_correoRecordatorio VARCHAR(500),
     p_presupuesto DOUBLE, p_id_configContrato INT, p_id_usuario_creo INT, p_id_usuario_modifico INT)
 BEGIN
-    INSERT INTO cnt_visitaFija (uid, eid, active, visitaFija, visitaFija_codigo, fecha_ff, fechaCreada_ff, horometro, `id_documento.ot`,
-        id_contratoEquipo, id_contratoDetalleVisita, `id_catalogo.tempario`, esPorTrabajo, correoRecordatorio, presupuesto,
+    INSERT INTO cnt_visitaFija (uid, eid, active, visitaFija, visitaFija_codigo, fecha_ff, fechaCreada_ff, horometro, id_documento_ot,
+        id_contratoEquipo, id_contratoDetalleVisita, id_catalogo_tempario, esPorTrabajo, correoRecordatorio, presupuesto,
         id_configContrato, id_usuario_creo, id_usuario_modifico)
     VALUES (p_uid, p_eid, 1, p_visitaFija, p_visitaFija_codigo, p_fecha_ff, p_fechaCreada_ff, IFNULL(p_horometro, 0),
         IFNULL(p_id_documento_ot, 0), IFNULL(p_id_contratoEquipo, 0), IFNULL(p_id_contratoDetalleVisita, 0),

@@ -70,7 +70,7 @@ namespace SAMMAPI.Tests
             Assert.Equal(200, (int)t_jtk["ots"][0]["respuesta"]);
             Assert.Equal(201, (int)t_jtk["ots"][1]["respuesta"]);
             Assert.Equal(t_int_ot, (int)t_jtk["ots"][1]["id"]);
-            Assert.Equal(2, Sql("SELECT COUNT(*) FROM cnt_visitaFija WHERE `id_documento.ot` = @p0", t_int_ot));
+            Assert.Equal(2, Sql("SELECT COUNT(*) FROM cnt_visitaFija WHERE id_documento_ot = @p0", t_int_ot));
             Assert.Equal(200, (int)t_jtk_detalle["respuesta"]);
             Assert.Equal(70, Sql("SELECT totalPlaneado FROM doc_documento WHERE id = @p0", t_int_ot));
             Assert.Equal("Preventivo, Preventivo", Texto("SELECT motivoServicio FROM doc_documento_ot WHERE id = @p0", t_int_ot));
@@ -90,11 +90,11 @@ namespace SAMMAPI.Tests
 
             JToken t_jtk = Ayudas.Llamar(HttpMethod.Get, "api/cli/fenrofen/otsMensuales", s_usuario);
 
-            int t_int_ot = Sql("SELECT `id_documento.ot` FROM cnt_visitaFija WHERE id = @p0", t_int_v1);
+            int t_int_ot = Sql("SELECT id_documento_ot FROM cnt_visitaFija WHERE id = @p0", t_int_v1);
             Assert.Equal("Creación exitosa", (string)t_jtk["descripcion"]);
             Assert.NotEqual(0, t_int_ot);
-            Assert.Equal(t_int_ot, Sql("SELECT `id_documento.ot` FROM cnt_visitaFija WHERE id = @p0", t_int_v2));
-            Assert.Equal(0, Sql("SELECT `id_documento.ot` FROM cnt_visitaFija WHERE id = @p0", t_int_fuera));
+            Assert.Equal(t_int_ot, Sql("SELECT id_documento_ot FROM cnt_visitaFija WHERE id = @p0", t_int_v2));
+            Assert.Equal(0, Sql("SELECT id_documento_ot FROM cnt_visitaFija WHERE id = @p0", t_int_fuera));
             Assert.Equal(s_int_subOt, Sql("SELECT id_subtipoDocumento FROM doc_documento WHERE id = @p0", t_int_ot));
         }
 
@@ -106,7 +106,7 @@ namespace SAMMAPI.Tests
             JToken t_jtk = Llamar("api/cnt/ot/visita", "{\"unificar\":false,\"visitas\":[" + t_int_visita + "],\"allVisitas\":[]}");
 
             Assert.StartsWith("No es valido crear la OT para el contrato Contrato " + s_sufijo, (string)t_jtk["ots"][0]["descripcion"]);
-            Assert.Equal(0, Sql("SELECT `id_documento.ot` FROM cnt_visitaFija WHERE id = @p0", t_int_visita));
+            Assert.Equal(0, Sql("SELECT id_documento_ot FROM cnt_visitaFija WHERE id = @p0", t_int_visita));
         }
 
         [Fact]
