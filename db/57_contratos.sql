@@ -365,7 +365,7 @@ CREATE PROCEDURE _insertarItemsVisitaFija(p_id_visitaFija INT, p_id_documento IN
 BEGIN
     INSERT INTO doc_itemDocumento (uid, eid, active, itemDocumento, itemDocumento_codigo, detalle, cantidadPlaneado,
         valorUnitarioPlaneado, totalPlaneado, id_documento, id_catalogo, id_usuario_creo, id_usuario_modifico)
-    SELECT p_uid, p_eid, 1, vc.visitaFija_catalogo, NULL, v.visitaFija, vc.cantidad, vc.precio, 0, p_id_documento,
+    SELECT p_uid, p_eid, 1, vc.visitaFija_catalogo, NULL, v.visitaFija, vc.cantidad, vc.precio, vc.cantidad * vc.precio, p_id_documento,
         vc.id_catalogo, p_id_usuario, p_id_usuario
     FROM cnt_visitaFija_catalogo vc
     JOIN cnt_visitaFija v ON v.id = vc.id_visitaFija
@@ -379,7 +379,7 @@ CREATE PROCEDURE _planearOTpreventiva(p_id_ot INT)
 BEGIN
     INSERT INTO doc_itemDocumento (uid, eid, active, itemDocumento, itemDocumento_codigo, detalle, cantidadPlaneado,
         valorUnitarioPlaneado, totalPlaneado, id_documento, id_catalogo, id_usuario_creo, id_usuario_modifico)
-    SELECT d.uid, d.eid, 1, vc.visitaFija_catalogo, NULL, v.visitaFija, vc.cantidad, vc.precio, 0, p_id_ot,
+    SELECT d.uid, d.eid, 1, vc.visitaFija_catalogo, NULL, v.visitaFija, vc.cantidad, vc.precio, vc.cantidad * vc.precio, p_id_ot,
         vc.id_catalogo, d.id_usuario_modifico, d.id_usuario_modifico
     FROM cnt_visitaFija v
     JOIN cnt_visitaFija_catalogo vc ON vc.id_visitaFija = v.id AND vc.active = 1
@@ -388,15 +388,15 @@ BEGIN
     SELECT ROW_COUNT() AS items;
 END $$
 
--- The value of each item of the document: its unit value by the planned quantity ('OT') or by the
--- executed one ('fact').
+-- The value of each item of the document: its unit value by the planned quantity ('OT'), or by the
+-- executed one for the items already executed ('fact').
 DROP PROCEDURE IF EXISTS _guardarDetalleDocumento $$
 CREATE PROCEDURE _guardarDetalleDocumento(p_id_documento INT, p_tipoDocumento VARCHAR(20), p_id_usuario INT)
 BEGIN
     UPDATE doc_itemDocumento
     SET totalPlaneado = IF(p_tipoDocumento = 'fact', cantidadEjecutado, cantidadPlaneado) * valorUnitarioPlaneado,
         id_usuario_modifico = p_id_usuario, fechaModificacion = NOW()
-    WHERE id_documento = p_id_documento AND active = 1;
+    WHERE id_documento = p_id_documento AND active = 1 AND (p_tipoDocumento <> 'fact' OR cantidadEjecutado > 0);
     SELECT ROW_COUNT() AS items;
 END $$
 

@@ -87,6 +87,7 @@ namespace SAMMAPI.Tests
             DateTime t_dat_mes = new DateTime(DateTime.Now.Year, DateTime.Now.Month, 1);
             int t_int_v1 = Visita(t_int_equipo, t_dat_mes.ToString("yyyy-MM-dd")), t_int_v2 = Visita(t_int_equipo, t_dat_mes.AddDays(20).ToString("yyyy-MM-dd"));
             int t_int_fuera = Visita(t_int_equipo, t_dat_mes.AddMonths(1).ToString("yyyy-MM-dd"));
+            Sql("INSERT INTO cnt_visitaFija_catalogo (eid, visitaFija_catalogo, cantidad, precio, id_visitaFija, id_catalogo) VALUES ('01', 'Filtro', 2, 15, @p0, 31)", t_int_v1);
 
             JToken t_jtk = Ayudas.Llamar(HttpMethod.Get, "api/cli/fenrofen/otsMensuales", s_usuario);
 
@@ -96,6 +97,7 @@ namespace SAMMAPI.Tests
             Assert.Equal(t_int_ot, Sql("SELECT id_documento_ot FROM cnt_visitaFija WHERE id = @p0", t_int_v2));
             Assert.Equal(0, Sql("SELECT id_documento_ot FROM cnt_visitaFija WHERE id = @p0", t_int_fuera));
             Assert.Equal(s_int_subOt, Sql("SELECT id_subtipoDocumento FROM doc_documento WHERE id = @p0", t_int_ot));
+            Assert.Equal(30, Sql("SELECT totalPlaneado FROM doc_documento WHERE id = @p0", t_int_ot));
         }
 
         [Fact]

@@ -15,7 +15,7 @@ namespace samm_logica
 
         /// <summary>
         /// The value of each item of the document: unit value by planned quantity for an order, by
-        /// executed quantity for an invoice. "" when saved.
+        /// executed quantity for the executed items of an invoice. "" when saved.
         /// </summary>
         public static string f_str_guardarDetalleDocumento(int p_int_idDocumento, string p_str_uid, string p_str_eid, int p_int_idUsuario, enu_tipoDocumento p_enu_tipoDocumento)
         {
