@@ -20,6 +20,48 @@
 
 DELIMITER $$
 
+-- ---------------------------------------------------------------------------------------------
+-- T-SQL date arithmetic in the callers' fragments: DATEADD(unit, n, date) and
+-- DATEDIFF(unit, from, to), where a number as a date counts days from 1900-01-01.
+-- ---------------------------------------------------------------------------------------------
+
+DROP FUNCTION IF EXISTS tsql_fecha $$
+CREATE FUNCTION tsql_fecha(p_fecha VARCHAR(40)) RETURNS DATETIME DETERMINISTIC
+BEGIN
+    IF p_fecha REGEXP '^[[:space:]]*-?[0-9]+[[:space:]]*$' THEN
+        RETURN TIMESTAMP('1900-01-01') + INTERVAL CAST(p_fecha AS SIGNED) DAY;
+    END IF;
+    RETURN CAST(p_fecha AS DATETIME);
+END $$
+
+DROP FUNCTION IF EXISTS tsql_dateadd $$
+CREATE FUNCTION tsql_dateadd(p_unidad VARCHAR(10), p_n BIGINT, p_fecha VARCHAR(40)) RETURNS DATETIME DETERMINISTIC
+BEGIN
+    DECLARE v_fecha DATETIME DEFAULT tsql_fecha(p_fecha);
+    RETURN CASE LOWER(p_unidad)
+        WHEN 'year' THEN v_fecha + INTERVAL p_n YEAR
+        WHEN 'month' THEN v_fecha + INTERVAL p_n MONTH
+        WHEN 'day' THEN v_fecha + INTERVAL p_n DAY
+        WHEN 'hour' THEN v_fecha + INTERVAL p_n HOUR
+        WHEN 'minute' THEN v_fecha + INTERVAL p_n MINUTE
+        ELSE v_fecha + INTERVAL p_n SECOND END;
+END $$
+
+-- T-SQL counts the unit boundaries crossed between the two dates.
+DROP FUNCTION IF EXISTS tsql_datediff $$
+CREATE FUNCTION tsql_datediff(p_unidad VARCHAR(10), p_desde VARCHAR(40), p_hasta VARCHAR(40)) RETURNS BIGINT DETERMINISTIC
+BEGIN
+    DECLARE v_desde DATETIME DEFAULT tsql_fecha(p_desde);
+    DECLARE v_hasta DATETIME DEFAULT tsql_fecha(p_hasta);
+    RETURN CASE LOWER(p_unidad)
+        WHEN 'year' THEN YEAR(v_hasta) - YEAR(v_desde)
+        WHEN 'month' THEN (YEAR(v_hasta) * 12 + MONTH(v_hasta)) - (YEAR(v_desde) * 12 + MONTH(v_desde))
+        WHEN 'day' THEN DATEDIFF(v_hasta, v_desde)
+        WHEN 'hour' THEN TIMESTAMPDIFF(HOUR, DATE_FORMAT(v_desde, '%Y-%m-%d %H:00:00'), DATE_FORMAT(v_hasta, '%Y-%m-%d %H:00:00'))
+        WHEN 'minute' THEN TIMESTAMPDIFF(MINUTE, DATE_FORMAT(v_desde, '%Y-%m-%d %H:%i:00'), DATE_FORMAT(v_hasta, '%Y-%m-%d %H:%i:00'))
+        ELSE TIMESTAMPDIFF(SECOND, v_desde, v_hasta) END;
+END $$
+
 -- Turns a T-SQL fragment written by the callers into MariaDB SQL: [name] -> `name`,
 -- getdate() -> now(), isnull( -> ifnull(, len( -> char_length(, dateadd(/datediff( ->
 -- timestampadd(/timestampdiff( (same arguments), 'text'+column -> CONCAT('text', column).
@@ -34,6 +76,10 @@ BEGIN
     SET v_sql = REGEXP_REPLACE(v_sql, '(?i)getdate[[:space:]]*[(][[:space:]]*[)]', 'now()');
     SET v_sql = REGEXP_REPLACE(v_sql, '(?i)(^|[^_[:alnum:]])isnull[[:space:]]*[(]', CONCAT(CHAR(92), '1ifnull('));
     SET v_sql = REGEXP_REPLACE(v_sql, '(?i)(^|[^_[:alnum:]])len[[:space:]]*[(]', CONCAT(CHAR(92), '1char_length('));
+    -- DATEADD/DATEDIFF with a plain unit go to the functions above, which read a number as a date
+    -- as T-SQL does (timestampadd/timestampdiff give NULL for the date 0).
+    SET v_sql = REGEXP_REPLACE(v_sql, '(?i)(^|[^_[:alnum:]])date(add|diff)[[:space:]]*[(][[:space:]]*(year|month|day|hour|minute|second)[[:space:]]*,',
+                               CONCAT(CHAR(92), '1tsql_date', CHAR(92), '2(''', CHAR(92), '3'','));
     SET v_sql = REGEXP_REPLACE(v_sql, '(?i)(^|[^_[:alnum:]])date(add|diff)[[:space:]]*[(]', CONCAT(CHAR(92), '1timestamp', CHAR(92), '2('));
     SET v_sql = REGEXP_REPLACE(v_sql, '(''(?:[^'']|'''')*'')[[:space:]]*[+][[:space:]]*([_[:alnum:]`.]+)',
                                CONCAT('CONCAT(', CHAR(92), '1, ', CHAR(92), '2)'));
