@@ -200,6 +200,20 @@ namespace SAMMAPI.Tests
             Assert.Empty(respuesta["SolicitudesAcercaQUAVAVAN"]);
         }
 
+        [Fact]
+        public void La_validacion_de_version_trae_los_cambios_de_la_version_del_cliente_a_la_liberada()
+        {
+            string cliente = "8.0." + new Random().Next(1000, 9999), liberada = cliente.Replace("8.0.", "8.1.");
+            Ayudas.Sql("INSERT INTO act_version (version, liberada, fechaLiberacion) SELECT @p0, 1, IFNULL(MAX(fechaLiberacion), NOW()) + INTERVAL 1 DAY FROM act_version; " +
+                       "INSERT INTO act_version (version, liberada, fechaLiberacion) SELECT @p1, 1, MAX(fechaLiberacion) + INTERVAL 1 DAY FROM act_version; " +
+                       "INSERT INTO act_version_cambio (id_version, cambio) SELECT id, version FROM act_version WHERE version IN (@p0, @p1); SELECT 0", cliente, liberada);
+
+            JObject respuesta = Enviar(HttpMethod.Get, "api/actualizacion/validarVersion/" + Convert.ToBase64String(Encoding.ASCII.GetBytes("SIN-LICENCIA|" + cliente))).Json;
+
+            Assert.Equal(liberada, (string)respuesta["VersionLiberada"]);
+            Assert.Equal(2, respuesta["SolicitudesAcercaQUAVAVAN"].Count());
+        }
+
         // ----------------------------------------------------------------------------------------
 
         private static JObject Clave(string antigua, string nueva, string confirmacion)

@@ -68,8 +68,8 @@ namespace Controllers.Actualizaciones {
 
             if (v_lis_solicitudesAcerca.Count > 0)
             {
-                int indexVersionCliente = v_lis_solicitudesAcerca.FindIndex(x => x.version == t_str_versionCliente);
-                int indexVersionLiberada = v_lis_solicitudesAcerca.FindIndex(x => x.version == t_str_versionLiberada);
+                int indexVersionCliente = v_lis_solicitudesAcerca.FindIndex(x => x.version == f_str_convertirVersion(t_str_versionCliente));
+                int indexVersionLiberada = v_lis_solicitudesAcerca.FindIndex(x => x.version == f_str_convertirVersion(t_str_versionLiberada));
                 // Because the list is newest first, this takes the versions from the released one
                 // down to the client's one, inclusive. With released at 0 and client at 2, the
                 // count is 2-(0-1)=3.
