@@ -73,7 +73,7 @@ namespace SAMMAPI.Tests
             JToken t_jtk = Ayudas.Llamar(HttpMethod.Post, "api/servicio/checklist/inicio/guardar", s_usuario, t_job.ToString());
 
             Assert.Equal(402, (int)t_jtk["respuesta"]);
-            Assert.Contains("Casco", (string)t_jtk["descripcion"]);
+            Assert.StartsWith("Es requerido el campo texto en checkList para el atributo Casco", (string)t_jtk["descripcion"]);
             Assert.Equal(0, Ayudas.Sql("SELECT COUNT(*) FROM equ_equipoAtributo WHERE id_atributo = @p0 AND equipoAtributo = ''", t_int_casco));
         }
 

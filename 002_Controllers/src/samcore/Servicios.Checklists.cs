@@ -41,7 +41,7 @@ namespace samcore
         {
             if (!(p_job_listaChequeo["checkList"] is JArray t_jar_checkList) || t_jar_checkList.Count == 0)
             {
-                return "schema|No existe el campo checkList";
+                return "No existe el campo checkList";
             }
             int.TryParse(p_job_listaChequeo["id_lista"]?.ToString(), out int t_int_idLista);
             ConsultaBD t_obj_consultaBD = new ConsultaBD();
@@ -50,7 +50,7 @@ namespace samcore
             {
                 if (!int.TryParse(t_job_item["id"]?.ToString(), out int t_int_idAtributo))
                 {
-                    return "schema|Falta el campo id en checkList";
+                    return "Falta el campo id en checkList";
                 }
                 DataTable t_dtt_atributo = t_obj_consultaBD.f_dtt_datosXtabla("cat_atributo", "id = " + t_int_idAtributo, "id, atributo, esObligatorio", m_str_eid);
                 if (t_dtt_atributo.Rows.Count != 1)
@@ -61,7 +61,7 @@ namespace samcore
                 JArray t_jar_seleccionados = t_job_item["seleccionados"] as JArray ?? new JArray();
                 if (t_str_texto == string.Empty && t_jar_seleccionados.Count == 0 && Convert.ToBoolean(t_dtt_atributo.Rows[0]["esObligatorio"]))
                 {
-                    return "schema|Es requerido el campo texto en checkList para el atributo " + t_dtt_atributo.Rows[0]["atributo"] + " con id = " + t_int_idAtributo;
+                    return "Es requerido el campo texto en checkList para el atributo " + t_dtt_atributo.Rows[0]["atributo"] + " con id = " + t_int_idAtributo;
                 }
                 if (t_jar_seleccionados.Count == 0)
                 {
