@@ -181,6 +181,12 @@ namespace SAMMAPI.Tests
             Assert.Empty((JArray)Llamar(HttpMethod.Get, "api/docs/flujosDocumento/" + s_int_tipoOt));
         }
 
+        [Fact]
+        public void Flujos_de_un_tipo_que_no_es_numero_responden_el_error_en_la_lista()
+        {
+            Assert.Equal(400, (int)Llamar(HttpMethod.Get, "api/docs/flujosDocumento/x")[0]["respuesta"]);
+        }
+
         // ---------------------------------------------------------------------------------------
         // J23 tray
         // ---------------------------------------------------------------------------------------

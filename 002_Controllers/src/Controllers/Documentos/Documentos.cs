@@ -883,7 +883,7 @@ namespace Controllers.Documentos
         {
             string m_str_res;
             // The document type id must parse as int. Otherwise a schema error object is returned
-            // instead of the list of workflows.
+            // (in an array, as the list is) instead of the list of workflows.
             if (int.TryParse(p_str_tipoDocumento, out int m_int_idTipDoc))
             {
                 samcore.IDocumentoServicio m_ids_docServicio = samcore.FabricaDocumentos.obtenerDocumentoServicio(this.m_int_idUsuario, this.m_str_eid, this.m_str_uid);
@@ -891,7 +891,7 @@ namespace Controllers.Documentos
             }
             else
             {
-                m_str_res = this.a_miscelanea.f_job_armarRespuesta(null, "schema|Es obligatorio el id_tipoDocumento (debe ser un valor tipo int)", 0).ToString();
+                m_str_res = "[" + this.a_miscelanea.f_job_armarRespuesta(null, "schema|Es obligatorio el id_tipoDocumento (debe ser un valor tipo int)", 0).ToString() + "]";
             }
             return m_str_res;
         }

@@ -717,9 +717,8 @@ namespace Controllers.Documentos
             }
             catch (Exception ex)
             {
-                // On error this builds a single message object with no brackets, while the
-                // method's return type is an array.
-                t_str_response = l_msws.f_job_armarRespuesta(null, ex.Message).ToString();
+                // The brackets keep the error response an array.
+                t_str_response = "[" + l_msws.f_job_armarRespuesta(null, ex.Message).ToString() + "]";
                 l_uss.s_marcarRespuestaPeticion(t_int_idWebService, false, respuesta.error.ToString() + "|" + ex.Message + "|" + ex.StackTrace);
             }
             // This parse expects the service's success text to be a JSON array.
