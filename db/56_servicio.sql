@@ -280,6 +280,25 @@ SELECT d.*, IFNULL(s.archivosAdjuntosApp, 0) AS doc_subtipoDocumento_archivosAdj
 FROM doc_documento d
 LEFT JOIN doc_subtipoDocumento s ON s.id = d.id_subtipoDocumento;
 
+-- Each kind of document with the number of its doc_documento row, named {table}_prefijo and
+-- {table}_documento_numero, as the bulk report download (Utilitario) asks for them.
+CREATE OR REPLACE VIEW v_doc_documento_ot AS
+SELECT x.*, d.eid, d.prefijo AS doc_documento_ot_prefijo, d.documento_numero AS doc_documento_ot_documento_numero FROM doc_documento_ot x JOIN doc_documento d ON d.id = x.id;
+CREATE OR REPLACE VIEW v_doc_documento_solicitud AS
+SELECT x.*, d.eid, d.prefijo AS doc_documento_solicitud_prefijo, d.documento_numero AS doc_documento_solicitud_documento_numero FROM doc_documento_solicitud x JOIN doc_documento d ON d.id = x.id;
+CREATE OR REPLACE VIEW v_doc_documento_entrada AS
+SELECT x.*, d.eid, d.prefijo AS doc_documento_entrada_prefijo, d.documento_numero AS doc_documento_entrada_documento_numero FROM doc_documento_entrada x JOIN doc_documento d ON d.id = x.id;
+CREATE OR REPLACE VIEW v_doc_documento_salida AS
+SELECT x.*, d.eid, d.prefijo AS doc_documento_salida_prefijo, d.documento_numero AS doc_documento_salida_documento_numero FROM doc_documento_salida x JOIN doc_documento d ON d.id = x.id;
+CREATE OR REPLACE VIEW v_doc_documento_gasto AS
+SELECT x.*, d.eid, d.prefijo AS doc_documento_gasto_prefijo, d.documento_numero AS doc_documento_gasto_documento_numero FROM doc_documento_gasto x JOIN doc_documento d ON d.id = x.id;
+CREATE OR REPLACE VIEW v_doc_documento_cotizacion AS
+SELECT x.*, d.eid, d.prefijo AS doc_documento_cotizacion_prefijo, d.documento_numero AS doc_documento_cotizacion_documento_numero FROM doc_documento_cotizacion x JOIN doc_documento d ON d.id = x.id;
+CREATE OR REPLACE VIEW v_doc_documento_ordenCompra AS
+SELECT x.*, d.eid, d.prefijo AS doc_documento_ordenCompra_prefijo, d.documento_numero AS doc_documento_ordenCompra_documento_numero FROM doc_documento_ordenCompra x JOIN doc_documento d ON d.id = x.id;
+CREATE OR REPLACE VIEW v_doc_documento_alquiler AS
+SELECT x.*, d.eid, d.prefijo AS doc_documento_alquiler_prefijo, d.documento_numero AS doc_documento_alquiler_documento_numero FROM doc_documento_alquiler x JOIN doc_documento d ON d.id = x.id;
+
 CREATE OR REPLACE VIEW v_equ_equipoAtributo AS
 SELECT e.*, IFNULL(a.id_tipoAtributo, 0) AS cat_atributo_id_tipoAtributo
 FROM equ_equipoAtributo e

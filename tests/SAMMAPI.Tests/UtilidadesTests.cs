@@ -141,6 +141,16 @@ namespace SAMMAPI.Tests
         }
 
         [Fact]
+        public void La_descarga_masiva_de_ordenes_cuenta_las_ordenes_del_filtro()
+        {
+            JObject respuesta = JObject.Parse(Enviar(HttpMethod.Post, "api/util/descargaMasiva", Usuario(),
+                new JObject { ["reporte_codigo"] = "R", ["campoReporte"] = "id", ["tabla"] = "doc_documento_ot", ["filtro"] = "id = -1" }).Item2);
+
+            Assert.Equal("0", (string)respuesta["resultado"]);
+            Assert.Equal("Inicia proceso", (string)respuesta["detalle"]);
+        }
+
+        [Fact]
         public void La_pasarela_de_procedimientos_rechaza_nombres_con_caracteres_especiales_y_ejecuta_con_parametros()
         {
             string usuario = Usuario();
