@@ -23,7 +23,7 @@ case "${1:-start}" in
     stop_api
     dotnet build "$site/SAMMAPI.csproj" -nologo -v q -clp:ErrorsOnly
     bash "$top/scripts/db.sh" start
-    [ -f "$run/xsp4fix/xsp4.exe" ] || bash "$top/stubs/xsp4fix/build.sh" "$run/xsp4fix" >/dev/null
+    [ "$run/xsp4fix/xsp4.exe" -nt "$top/stubs/xsp4fix/patch.cs" ] || bash "$top/stubs/xsp4fix/build.sh" "$run/xsp4fix" >/dev/null
     mkdir -p "$run/sitio"
     # the mail server, the report server and the exchange-rate service: their stand-ins
     bash "$top/stubs/iniciar.sh" start >/dev/null
