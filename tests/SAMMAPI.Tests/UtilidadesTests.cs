@@ -1,4 +1,5 @@
 using System;
+using System.Diagnostics;
 using System.Configuration;
 using System.Data.SqlClient;
 using System.IO;
@@ -116,9 +117,7 @@ namespace SAMMAPI.Tests
         [Fact]
         public void Los_pdf_vienen_del_servidor_de_reportes_con_lo_que_se_pidio()
         {
-            var servidor = new ServidorReportes(new Uri(ConfigurationManager.AppSettings["urlSAMMReportes"]).Port, ConfigurationManager.AppSettings["ubicacionSitioReportes"]);
-            servidor.Iniciar();
-            try
+            using (new Servidores(null))
             {
                 string codigo = "R" + Guid.NewGuid().ToString("N").Substring(0, 8);
                 int idReporte = Convert.ToInt32(Sql("INSERT INTO rep_reporte (eid, reporte, reporte_codigo, tabla) VALUES ('01', 'Orden', @v, 'doc_documento_ot'); SELECT LAST_INSERT_ID();", codigo));
@@ -133,10 +132,6 @@ namespace SAMMAPI.Tests
                 Assert.Contains("(p_int_idObjeto: 42)", pdf);
                 Assert.Contains("(p_int_idReporte: " + idReporte + ")", pdf);
                 Assert.Contains("(IdObjeto: 7)", Encoding.ASCII.GetString(Convert.FromBase64String((string)ssrs["base64"])));
-            }
-            finally
-            {
-                servidor.Detener();
             }
         }
 
@@ -181,9 +176,7 @@ namespace SAMMAPI.Tests
         {
             string tasas = Path.GetTempFileName();
             File.WriteAllText(tasas, DateTime.Now.AddDays(-3).ToString("yyyy-MM-dd") + " 4100.5\n");
-            var servidor = new ServidorTasaCambio(new Uri(ClienteTrm()).Port, tasas);
-            servidor.Iniciar();
-            try
+            using (new Servidores(tasas))
             {
                 int moneda = Convert.ToInt32(Sql("INSERT INTO gen_moneda (eid, moneda, moneda_codigo, cambio, fechaModificacion) VALUES ('01', 'Dólar', @v, 1, '2020-01-01'); SELECT LAST_INSERT_ID();", "USD"));
                 Sql("DELETE FROM gen_config WHERE config = 'superfinancieraTrm'; INSERT INTO gen_config (eid, config, modulo, valor) VALUES ('01', 'superfinancieraTrm', 'general', @v)", moneda.ToString());
@@ -191,10 +184,6 @@ namespace SAMMAPI.Tests
                 new global::Controllers.Utilitario.Utilitario(1, "01", "").s_actualizarTRM();
 
                 Assert.Equal(4100.5, Convert.ToDouble(Sql("SELECT cambio FROM gen_moneda WHERE id = @v", moneda)), 2);
-            }
-            finally
-            {
-                servidor.Detener();
             }
         }
 
@@ -235,6 +224,43 @@ namespace SAMMAPI.Tests
         }
 
         // ---------------------------------------------------------------------------------------
+
+        /// <summary>
+        /// The report server's and the exchange-rate service's stand-ins (stubs/iniciar.sh) on the ports
+        /// of the settings, the reports under the folder of ubicacionSitioReportes, in processes of
+        /// their own: an HttpListener inside the test process stops answering once some routes ran.
+        /// </summary>
+        private sealed class Servidores : IDisposable
+        {
+            private readonly string m_str_run = Path.GetDirectoryName(ConfigurationManager.AppSettings["ubicacionSitioReportes"].TrimEnd('/'));
+
+            public Servidores(string p_str_tasas)
+            {
+                var libre = new TcpListener(IPAddress.Loopback, 0);
+                libre.Start();
+                string smtp = ((IPEndPoint)libre.LocalEndpoint).Port.ToString();
+                libre.Stop();
+                Iniciar("start " + smtp + " " + new Uri(ConfigurationManager.AppSettings["urlSAMMReportes"]).Port + " " + new Uri(ClienteTrm()).Port +
+                        (p_str_tasas == null ? "" : " \"" + p_str_tasas + "\""));
+            }
+
+            public void Dispose()
+            {
+                Iniciar("stop");
+            }
+
+            private void Iniciar(string p_str_argumentos)
+            {
+                string guion = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../../stubs/iniciar.sh"));
+                var inicio = new ProcessStartInfo("bash", "\"" + guion + "\" " + p_str_argumentos) { UseShellExecute = false, RedirectStandardOutput = true };
+                inicio.EnvironmentVariables["SAMM_RUN"] = m_str_run;
+                using (Process proceso = Process.Start(inicio))
+                {
+                    proceso.StandardOutput.ReadToEnd();
+                    proceso.WaitForExit();
+                }
+            }
+        }
 
         /// <summary>The SMTP stand-in on a free port, its messages in a folder of its own.</summary>
         private sealed class Correo : IDisposable
