@@ -4,16 +4,11 @@ using System.Diagnostics;
 using System.IO;
 using System.Linq;
 using System.Net.Http;
-using System.Net.Http.Headers;
 using System.Net.Sockets;
-using System.Data.SqlClient;
-using System.Runtime.Remoting.Messaging;
-using System.Security.Principal;
 using System.Text;
 using System.Web;
 using System.Web.Hosting;
 using System.Web.Http;
-using System.Web.Http.Controllers;
 using Newtonsoft.Json.Linq;
 using Xunit;
 using static SAMMAPI.Tests.Ayudas;
@@ -154,18 +149,6 @@ namespace SAMMAPI.Tests
         private static int Insertar(string p_str_sql, params object[] p_objV_valores)
         {
             return Sql(p_str_sql + "; SELECT LAST_INSERT_ID()", p_objV_valores);
-        }
-
-        /// <summary>The first value of the first row as text.</summary>
-        private static string Texto(string p_str_sql, params object[] p_objV_valores)
-        {
-            using (var t_cnx = new SqlConnection(ConfigurationManager.ConnectionStrings["SAMM"].ConnectionString))
-            using (var t_cmd = new SqlCommand(p_str_sql, t_cnx))
-            {
-                for (int i = 0; i < p_objV_valores.Length; i++) t_cmd.Parameters.AddWithValue("@p" + i, p_objV_valores[i]);
-                t_cnx.Open();
-                return Convert.ToString(t_cmd.ExecuteScalar());
-            }
         }
 
         /// <summary>A user of ente 01 whose password is "clave" (SHA-256 hex, as the API's own hash), the one Ayudas.Llamar sends.</summary>
@@ -314,31 +297,8 @@ namespace SAMMAPI.Tests
         /// </summary>
         private static Tuple<int, string> LlamarEnElSitio(HttpMethod p_mtd_metodo, string p_str_ruta, string p_str_usuario, string p_str_cuerpo)
         {
-            var t_htc_contexto = new HttpContext(new PeticionDelSitio(new Uri("http://localhost/" + p_str_ruta)));
-            t_htc_contexto.User = new GenericPrincipal(new GenericIdentity(""), new string[0]);
-            CallContext.LogicalSetData("c", t_htc_contexto);
-            try
-            {
-                var t_msg_pedido = new HttpRequestMessage(p_mtd_metodo, p_str_ruta) { Content = new StringContent(p_str_cuerpo, Encoding.UTF8, "application/json") };
-                t_msg_pedido.Headers.Authorization = new AuthenticationHeaderValue("Basic", Convert.ToBase64String(Encoding.UTF8.GetBytes(p_str_usuario + ":clave")));
-                t_msg_pedido.SetRequestContext(new ContextoDelHost());
-                HttpResponseMessage t_msg_respuesta = Pipeline.Cliente().SendAsync(t_msg_pedido).Result;
-                return Tuple.Create((int)t_msg_respuesta.StatusCode, t_msg_respuesta.Content.ReadAsStringAsync().Result);
-            }
-            finally
-            {
-                CallContext.FreeNamedDataSlot("c");
-            }
-        }
-
-        /// <summary>As on the host, the caller is the ASP.NET context's user (set by TokenValidationHandler).</summary>
-        private class ContextoDelHost : HttpRequestContext
-        {
-            public override IPrincipal Principal
-            {
-                get { return HttpContext.Current.User; }
-                set { HttpContext.Current.User = value; }
-            }
+            Respuesta t_rsp = Enviar(p_mtd_metodo, p_str_ruta, Basic(p_str_usuario), p_str_cuerpo, null, new PeticionDelSitio(new Uri("http://localhost/" + p_str_ruta)));
+            return Tuple.Create((int)t_rsp.Estado, t_rsp.Texto);
         }
 
         private class PeticionDelSitio : SimpleWorkerRequest

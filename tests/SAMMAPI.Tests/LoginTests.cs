@@ -58,7 +58,7 @@ namespace SAMMAPI.Tests
             Assert.Equal("col", token.Claims.First(c => c.Type == "app").Value);
             Assert.Equal("2.1", token.Claims.First(c => c.Type == "version").Value);
             Assert.Equal(ConfigurationManager.AppSettings["JWT_ISSUER_TOKEN"], token.Issuer);
-            Assert.Equal("1:0", Sql("SELECT CONCAT(numeroIngresos, ':', intentosFallidos) FROM seg_usuario WHERE usuario = @v", usuario));
+            Assert.Equal("1:0", Ayudas.Valor("SELECT CONCAT(numeroIngresos, ':', intentosFallidos) FROM seg_usuario WHERE usuario = @p0", usuario));
         }
 
         [Fact]
@@ -71,7 +71,7 @@ namespace SAMMAPI.Tests
             Assert.Equal(HttpStatusCode.Unauthorized, errada.Estado);
             Assert.Equal("Usuario o clave incorrectos", (string)errada.Json["error"]);
             Assert.Equal(HttpStatusCode.Unauthorized, desconocido.Estado);
-            Assert.Equal("0:1", Sql("SELECT CONCAT(numeroIngresos, ':', intentosFallidos) FROM seg_usuario WHERE usuario = @v", usuario));
+            Assert.Equal("0:1", Ayudas.Valor("SELECT CONCAT(numeroIngresos, ':', intentosFallidos) FROM seg_usuario WHERE usuario = @p0", usuario));
         }
 
         [Fact]
@@ -114,7 +114,7 @@ namespace SAMMAPI.Tests
             Assert.Equal("El usuario ya existe", (string)creados[1]["descripcion"]);
             Assert.Equal(new[] { 200, 402 }, actualizados.Select(r => (int)r["respuesta"]));
             Assert.Equal("El usuario no existe", (string)actualizados[1]["descripcion"]);
-            Assert.Equal("555-0101", Sql("SELECT telefono FROM seg_usuario WHERE usuario = @v", nuevo));
+            Assert.Equal("555-0101", Ayudas.Valor("SELECT telefono FROM seg_usuario WHERE usuario = @p0", nuevo));
             Assert.Equal(HttpStatusCode.OK, Enviar(HttpMethod.Post, "api/login/authenticate", new JObject { { "Username", nuevo }, { "Password", "Nueva-1" } }).Estado);
         }
 
@@ -137,8 +137,8 @@ namespace SAMMAPI.Tests
         public void Cambiar_la_clave_por_Basic_valida_la_clave_del_encabezado()
         {
             string usuario = CrearUsuario();
-            var rechazada = Enviar(new HttpMethod("PATCH"), "api/seg/cambiarClave", Clave(c_str_clave, "Nueva-4", "Nueva-4"), Basic(usuario, "otra"));
-            var cambiada = Enviar(new HttpMethod("PATCH"), "api/seg/cambiarClave", Clave(c_str_clave, "Nueva-4", "Nueva-4"), Basic(usuario, c_str_clave));
+            var rechazada = Enviar(new HttpMethod("PATCH"), "api/seg/cambiarClave", Clave(c_str_clave, "Nueva-4", "Nueva-4"), Ayudas.Basic(usuario, "otra"));
+            var cambiada = Enviar(new HttpMethod("PATCH"), "api/seg/cambiarClave", Clave(c_str_clave, "Nueva-4", "Nueva-4"), Ayudas.Basic(usuario, c_str_clave));
 
             Assert.Equal(HttpStatusCode.Unauthorized, rechazada.Estado);
             Assert.Equal(200, (int)cambiada.Json["respuesta"]);
@@ -150,11 +150,11 @@ namespace SAMMAPI.Tests
         {
             string usuario = CrearUsuario();
             string codigo = "P" + usuario;
-            Sql("INSERT INTO seg_perfil (eid, perfil, perfil_codigo) VALUES ('01', 'Perfil de prueba', @v); " +
-                "UPDATE seg_usuario SET id_perfil = (SELECT id FROM seg_perfil WHERE perfil_codigo = @v) WHERE usuario = @v; " +
-                "INSERT INTO gui_funcionalidad (eid, funcionalidad, funcionalidad_codigo, id_aplicacion) VALUES ('01', 'Ver', CONCAT('P', @v), 0), ('01', 'Otra app', CONCAT('Q', @v), 1); " +
+            Ayudas.Valor("INSERT INTO seg_perfil (eid, perfil, perfil_codigo) VALUES ('01', 'Perfil de prueba', @p0); " +
+                "UPDATE seg_usuario SET id_perfil = (SELECT id FROM seg_perfil WHERE perfil_codigo = @p0) WHERE usuario = @p0; " +
+                "INSERT INTO gui_funcionalidad (eid, funcionalidad, funcionalidad_codigo, id_aplicacion) VALUES ('01', 'Ver', CONCAT('P', @p0), 0), ('01', 'Otra app', CONCAT('Q', @p0), 1); " +
                 "INSERT INTO seg_perfil_funcionalidad (eid, id_perfil, id_funcionalidad) SELECT '01', p.id, f.id FROM seg_perfil p, gui_funcionalidad f " +
-                "WHERE p.perfil_codigo = @v AND f.funcionalidad_codigo IN (CONCAT('P', @v), CONCAT('Q', @v))", usuario);
+                "WHERE p.perfil_codigo = @p0 AND f.funcionalidad_codigo IN (CONCAT('P', @p0), CONCAT('Q', @p0))", usuario);
             string bearer = "Bearer " + Token(usuario, "col");
 
             Assert.Equal(new[] { codigo }, Enviar(HttpMethod.Get, "api/seg/obtenerPermisos", null, bearer).Json["permisos"].Select(p => (string)p));
@@ -170,7 +170,7 @@ namespace SAMMAPI.Tests
             JObject solicitud = new JObject { { "SerialAnterior", "SIN-LICENCIA" }, { "Serial", "AAAA-BB-CCCC-DDDD" }, { "swl", "x" } };
             CrearUsuario(); // the superadministrator is user 1, so the common user is never the first
             JObject usuarioComun = Enviar(new HttpMethod("PATCH"), "api/lic/activar", solicitud, "Bearer " + Token(CrearUsuario(), "col")).Json;
-            JObject sinUsuario = Enviar(new HttpMethod("PATCH"), "api/lic/activar", solicitud, Basic("nadie", "x")).Json;
+            JObject sinUsuario = Enviar(new HttpMethod("PATCH"), "api/lic/activar", solicitud, Ayudas.Basic("nadie", "x")).Json;
 
             Assert.Equal("acción permitida solo al superadministrador", (string)usuarioComun["descripcion"]);
             Assert.Equal("El servidor de licencias rechazó la licencia (403)", (string)sinUsuario["descripcion"]);
@@ -221,11 +221,6 @@ namespace SAMMAPI.Tests
             return new JObject { { "ClaveAntigua", antigua }, { "ClaveNueva", nueva }, { "ClaveNuevaConfirmacion", confirmacion } };
         }
 
-        private static string Basic(string usuario, string clave)
-        {
-            return "Basic " + Convert.ToBase64String(Encoding.UTF8.GetBytes(usuario + ":" + clave));
-        }
-
         /// <summary>A user of ente 01 with the test password, as the README makes the first one.</summary>
         private static string CrearUsuario()
         {
@@ -252,67 +247,9 @@ namespace SAMMAPI.Tests
                 vence.AddMinutes(-10), vence, vence.AddMinutes(-10), credenciales));
         }
 
-        private class Respuesta
+        private static Ayudas.Respuesta Enviar(HttpMethod metodo, string ruta, JObject cuerpo = null, string autorizacion = null, string licencia = null)
         {
-            public HttpStatusCode Estado;
-            public string Texto;
-            public JObject Json => JObject.Parse(Texto);
-        }
-
-        /// <summary>
-        /// A request through the pipeline with the ASP.NET context the code reads
-        /// (HttpContext.Current), kept in the logical call context where Mono looks for it, with
-        /// the request's headers; the caller is that context's user, as on the host.
-        /// </summary>
-        private static Respuesta Enviar(HttpMethod metodo, string ruta, JObject cuerpo = null, string autorizacion = null, string licencia = null)
-        {
-            var url = new Uri("http://localhost/" + ruta);
-            var contexto = new HttpContext(new HttpRequest("", url.GetLeftPart(UriPartial.Path), url.Query.TrimStart('?')), new HttpResponse(TextWriter.Null));
-            contexto.User = new GenericPrincipal(new GenericIdentity(""), new string[0]);
-            var encabezados = contexto.Request.Headers;
-            typeof(System.Collections.Specialized.NameObjectCollectionBase).GetProperty("IsReadOnly", BindingFlags.NonPublic | BindingFlags.Instance).SetValue(encabezados, false);
-            if (autorizacion != null)
-                encabezados.Add("Authorization", autorizacion);
-            if (licencia != null)
-                encabezados.Add("licencia", licencia);
-            CallContext.LogicalSetData("c", contexto);
-            try
-            {
-                var peticion = new HttpRequestMessage(metodo, ruta);
-                peticion.SetRequestContext(new ContextoDelHost());
-                if (cuerpo != null)
-                    peticion.Content = new StringContent(cuerpo.ToString(), Encoding.UTF8, "application/json");
-                if (autorizacion != null)
-                    peticion.Headers.Authorization = AuthenticationHeaderValue.Parse(autorizacion);
-                if (licencia != null)
-                    peticion.Headers.Add("licencia", licencia);
-                HttpResponseMessage respuesta = Pipeline.Cliente().SendAsync(peticion).Result;
-                return new Respuesta { Estado = respuesta.StatusCode, Texto = respuesta.Content?.ReadAsStringAsync().Result ?? "" };
-            }
-            finally
-            {
-                CallContext.FreeNamedDataSlot("c");
-            }
-        }
-
-        private class ContextoDelHost : System.Web.Http.Controllers.HttpRequestContext
-        {
-            public override IPrincipal Principal
-            {
-                get { return HttpContext.Current.User; }
-                set { HttpContext.Current.User = value; }
-            }
-        }
-
-        private static object Sql(string sql, object valor)
-        {
-            using (var conexion = new SqlConnection(ConfigurationManager.ConnectionStrings["SAMM"].ConnectionString))
-            using (var comando = new SqlCommand(sql, conexion))
-            {
-                comando.Parameters.AddWithValue("@v", valor);
-                conexion.Open();
-                return comando.ExecuteScalar();
-            }
+            return Ayudas.Enviar(metodo, ruta, autorizacion, cuerpo?.ToString(), licencia);
         }
 
         /// <summary>
@@ -326,14 +263,7 @@ namespace SAMMAPI.Tests
 
             public ServidorLicencias()
             {
-                var campos = new[] { "configSystem", "configFactory" }
-                    .Select(n => typeof(ConfigurationManager).GetField(n, BindingFlags.NonPublic | BindingFlags.Static)).ToArray();
-                var _ = ConfigurationManager.ConnectionStrings;
-                object[] propios = campos.Select(c => c.GetValue(null)).ToArray();
-                var __ = System.Web.Configuration.WebConfigurationManager.AppSettings;
-                new HttpContext(new HttpRequest("", "http://localhost/", ""), new HttpResponse(TextWriter.Null));
-                for (int i = 0; i < campos.Length; i++)
-                    campos[i].SetValue(null, propios[i]);
+                Ayudas.s_configuracionAntesDelContexto();
 
                 int puerto = new Uri(ConfigurationManager.AppSettings["urlApiQUAVAVAN"]).Port;
                 string guion = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../../stubs/LicenciaServidor/licencia_servidor.py"));

@@ -1,17 +1,7 @@
 using System;
 using System.Configuration;
-using System.Data.SqlClient;
-using System.IO;
-using System.Linq;
 using System.Net.Http;
-using System.Reflection;
-using System.Net.Http.Headers;
-using System.Runtime.Remoting.Messaging;
-using System.Security.Principal;
-using System.Text;
-using System.Web;
 using System.Web.Http;
-using System.Web.Http.Controllers;
 using Controllers.Miscelanea;
 using Controllers.Seguridad;
 using Newtonsoft.Json.Linq;
@@ -58,7 +48,7 @@ namespace SAMMAPI.Tests
         public void Quien_llama_por_Basic_queda_en_la_respuesta_y_en_el_registro_de_la_peticion()
         {
             string usuario = "sonda" + Guid.NewGuid().ToString("N").Substring(0, 8);
-            int idUsuario = Convert.ToInt32(Sql("INSERT INTO seg_usuario (eid, usuario, nombre) VALUES ('07', @v, 'Sonda'); SELECT LAST_INSERT_ID();", usuario));
+            int idUsuario = Ayudas.Sql("INSERT INTO seg_usuario (eid, usuario, nombre) VALUES ('07', @p0, 'Sonda'); SELECT LAST_INSERT_ID();", usuario);
 
             JObject quien = JObject.Parse(Get("api/pruebas/sonda", usuario));
             Assert.Equal(idUsuario, (int)quien["id"]);
@@ -69,8 +59,8 @@ namespace SAMMAPI.Tests
             Assert.Equal(402, (int)error["respuesta"]);
             Assert.Equal("La sonda falló a propósito", (string)error["descripcion"]);
 
-            string marcas = (string)Sql("SELECT GROUP_CONCAT(CONCAT(esExitosa, ':', SUBSTRING_INDEX(mensajeRespuesta, '|', 1)) ORDER BY id SEPARATOR ',') " +
-                                        "FROM seg_registroPeticion WHERE id_usuario = @v AND modulo = 'pruebas' AND aplicacion = 'sonda'", idUsuario);
+            string marcas = (string)Ayudas.Valor("SELECT GROUP_CONCAT(CONCAT(esExitosa, ':', SUBSTRING_INDEX(mensajeRespuesta, '|', 1)) ORDER BY id SEPARATOR ',') " +
+                                        "FROM seg_registroPeticion WHERE id_usuario = @p0 AND modulo = 'pruebas' AND aplicacion = 'sonda'", idUsuario);
             Assert.Equal("1:Ok,0:NoOk ", marcas);
         }
 
@@ -81,71 +71,20 @@ namespace SAMMAPI.Tests
             JObject sobre = JObject.Parse(Get("api/actualizacion/validarVersion/" + valor, null));
             Assert.Equal(402, (int)sobre["respuesta"]);
 
-            string marca = (string)Sql("SELECT CONCAT(esExitosa, ':', SUBSTRING_INDEX(mensajeRespuesta, '|', 1)) FROM seg_registroPeticion " +
-                                       "WHERE aplicacion = 'f_str_validarVersion' AND registroPeticion = @v", valor);
+            string marca = (string)Ayudas.Valor("SELECT CONCAT(esExitosa, ':', SUBSTRING_INDEX(mensajeRespuesta, '|', 1)) FROM seg_registroPeticion " +
+                                       "WHERE aplicacion = 'f_str_validarVersion' AND registroPeticion = @p0", valor);
             Assert.Equal("0:fallido", marca);
         }
 
-        /// <summary>
-        /// Outside a host, Mono's System.Web would read the settings of a web site for each
-        /// ASP.NET context; the tests keep them read from their own App.config.
-        /// </summary>
         static PlumbingTests()
         {
-            var campos = new[] { "configSystem", "configFactory" }
-                .Select(n => typeof(ConfigurationManager).GetField(n, BindingFlags.NonPublic | BindingFlags.Static)).ToArray();
-            var _ = ConfigurationManager.ConnectionStrings;
-            object[] propios = campos.Select(c => c.GetValue(null)).ToArray();
-            var __ = System.Web.Configuration.WebConfigurationManager.AppSettings;
-            new HttpContext(new HttpRequest("", "http://localhost/", ""), new HttpResponse(TextWriter.Null));
-            for (int i = 0; i < campos.Length; i++)
-                campos[i].SetValue(null, propios[i]);
+            Ayudas.s_configuracionAntesDelContexto();
         }
 
-        /// <summary>
-        /// GET through the pipeline. The ASP.NET context the code reads (HttpContext.Current) is
-        /// put in the logical call context, where Mono's HttpContext looks for it, so it follows
-        /// the request across awaits as the host's own context does.
-        /// </summary>
+        /// <summary>GET through the pipeline as the user by Basic (none: anonymous); the reply's text.</summary>
         private static string Get(string ruta, string usuario)
         {
-            var url = new Uri("http://localhost/" + ruta);
-            var contexto = new HttpContext(new HttpRequest("", url.GetLeftPart(UriPartial.Path), url.Query.TrimStart('?')), new HttpResponse(TextWriter.Null));
-            contexto.User = new GenericPrincipal(new GenericIdentity(""), new string[0]);
-            CallContext.LogicalSetData("c", contexto);
-            try
-            {
-                var peticion = new HttpRequestMessage(HttpMethod.Get, ruta);
-                peticion.SetRequestContext(new ContextoDelHost());
-                if (usuario != null)
-                    peticion.Headers.Authorization = new AuthenticationHeaderValue("Basic", Convert.ToBase64String(Encoding.UTF8.GetBytes(usuario + ":clave")));
-                return Pipeline.Cliente().SendAsync(peticion).Result.Content.ReadAsStringAsync().Result;
-            }
-            finally
-            {
-                CallContext.FreeNamedDataSlot("c");
-            }
-        }
-
-        /// <summary>As on the host, the caller is the ASP.NET context's user.</summary>
-        private class ContextoDelHost : HttpRequestContext
-        {
-            public override IPrincipal Principal
-            {
-                get { return HttpContext.Current.User; }
-                set { HttpContext.Current.User = value; }
-            }
-        }
-
-        private static object Sql(string sql, object valor)
-        {
-            using (var conexion = new SqlConnection(ConfigurationManager.ConnectionStrings["SAMM"].ConnectionString))
-            using (var comando = new SqlCommand(sql, conexion))
-            {
-                comando.Parameters.AddWithValue("@v", valor);
-                conexion.Open();
-                return comando.ExecuteScalar();
-            }
+            return Ayudas.Enviar(HttpMethod.Get, ruta, usuario == null ? null : Ayudas.Basic(usuario)).Texto;
         }
     }
 }

@@ -162,14 +162,7 @@ namespace SAMMAPI.Tests
         /// <summary>"sincronizado:intentos" of the object at the point; "" when it was never sent.</summary>
         private static string Estado(int p_int_objeto, int p_int_punto)
         {
-            using (var t_cnx = new System.Data.SqlClient.SqlConnection(System.Configuration.ConfigurationManager.ConnectionStrings["SAMM"].ConnectionString))
-            using (var t_cmd = new System.Data.SqlClient.SqlCommand("SELECT CONCAT(sincronizado, ':', intentos) FROM syn_documentosASincronizar WHERE id_documento = @p0 AND id_puntoIntegracion = @p1", t_cnx))
-            {
-                t_cmd.Parameters.AddWithValue("@p0", p_int_objeto);
-                t_cmd.Parameters.AddWithValue("@p1", p_int_punto);
-                t_cnx.Open();
-                return (string)t_cmd.ExecuteScalar() ?? "";
-            }
+            return Ayudas.Texto("SELECT CONCAT(sincronizado, ':', intentos) FROM syn_documentosASincronizar WHERE id_documento = @p0 AND id_puntoIntegracion = @p1", p_int_objeto, p_int_punto);
         }
 
         /// <summary>

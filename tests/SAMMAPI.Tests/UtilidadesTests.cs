@@ -1,20 +1,13 @@
 using System;
 using System.Diagnostics;
 using System.Configuration;
-using System.Data.SqlClient;
 using System.IO;
 using System.Linq;
 using System.Net;
 using System.Net.Http;
-using System.Net.Http.Headers;
 using System.Net.Sockets;
-using System.Reflection;
-using System.Runtime.Remoting.Messaging;
 using System.Security.Cryptography;
-using System.Security.Principal;
 using System.Text;
-using System.Web;
-using System.Web.Http.Controllers;
 using Newtonsoft.Json.Linq;
 using Stubs;
 using Xunit;
@@ -64,15 +57,15 @@ namespace SAMMAPI.Tests
             using (var correo = new Correo())
             {
                 string tabla = "prueba_masivo_" + Guid.NewGuid().ToString("N").Substring(0, 8);
-                Sql($"CREATE TABLE {tabla} (id INT PRIMARY KEY, email VARCHAR(100), nombre VARCHAR(50)); " +
+                Ayudas.Valor($"CREATE TABLE {tabla} (id INT PRIMARY KEY, email VARCHAR(100), nombre VARCHAR(50)); " +
                     $"INSERT INTO {tabla} VALUES (1, 'uno@correo.example', 'Uno'), (2, '', 'Dos')");
                 int regla = Regla(correo.Remitente(), tabla, "<p>Hola {nombre}</p>");
 
                 JObject respuesta = JObject.Parse(Enviar(HttpMethod.Post, "api/notificaciones/correo/masivo/" + regla, Usuario(), null).Item2);
 
                 Assert.Equal(402, (int)respuesta["respuesta"]);
-                Assert.Equal("1:1:0,2:0:0", Sql("SELECT GROUP_CONCAT(CONCAT(d.idObjeto, ':', d.estado, ':', d.reintentar) ORDER BY d.idObjeto) " +
-                                                "FROM gen_detalleRegistroEnvio d JOIN gen_registroEnvio r ON r.id = d.id_registroEnvio WHERE r.id_envioCorreo = @v", regla));
+                Assert.Equal("1:1:0,2:0:0", Ayudas.Valor("SELECT GROUP_CONCAT(CONCAT(d.idObjeto, ':', d.estado, ':', d.reintentar) ORDER BY d.idObjeto) " +
+                                                "FROM gen_detalleRegistroEnvio d JOIN gen_registroEnvio r ON r.id = d.id_registroEnvio WHERE r.id_envioCorreo = @p0", regla));
                 string mensaje = correo.Mensajes().Single();
                 Assert.Contains("X-Envelope-To: uno@correo.example, copia@correo.example", mensaje);
                 Assert.Contains(B64("<p>Hola Uno</p>"), mensaje);
@@ -84,7 +77,7 @@ namespace SAMMAPI.Tests
         {
             using (var correo = new Correo())
             {
-                Sql("UPDATE gen_remitenteCorreo SET active = 0");
+                Ayudas.Valor("UPDATE gen_remitenteCorreo SET active = 0");
                 correo.Remitente();
                 string usuario = Usuario();
                 string p = ConfigurationManager.AppSettings["licencia"] + DateTime.UtcNow.ToString("yyyyMMddhh");
@@ -93,7 +86,7 @@ namespace SAMMAPI.Tests
                 JObject respuesta = JObject.Parse(Enviar(HttpMethod.Get, "api/notificaciones/correo/recordarContrasena?d=" + Uri.EscapeDataString(d) + "&k=" + Uri.EscapeDataString(k), null, null).Item2);
 
                 Assert.True(200 == (int)respuesta["respuesta"], respuesta.ToString());
-                Assert.Equal("1:0", Sql("SELECT CONCAT(cambiarClave, ':', clave = SHA2('clave', 256)) FROM seg_usuario WHERE usuario = @v", usuario));
+                Assert.Equal("1:0", Ayudas.Valor("SELECT CONCAT(cambiarClave, ':', clave = SHA2('clave', 256)) FROM seg_usuario WHERE usuario = @p0", usuario));
                 Assert.Contains("X-Envelope-To: " + usuario + "@correo.example", correo.Mensajes().Single());
             }
         }
@@ -120,7 +113,7 @@ namespace SAMMAPI.Tests
             using (new Servidores(null))
             {
                 string codigo = "R" + Guid.NewGuid().ToString("N").Substring(0, 8);
-                int idReporte = Convert.ToInt32(Sql("INSERT INTO rep_reporte (eid, reporte, reporte_codigo, tabla) VALUES ('01', 'Orden', @v, 'doc_documento_ot'); SELECT LAST_INSERT_ID();", codigo));
+                int idReporte = Convert.ToInt32(Ayudas.Valor("INSERT INTO rep_reporte (eid, reporte, reporte_codigo, tabla) VALUES ('01', 'Orden', @p0, 'doc_documento_ot'); SELECT LAST_INSERT_ID();", codigo));
                 string usuario = Usuario();
 
                 var documento = JObject.Parse(Enviar(HttpMethod.Post, "api/util/documentopdf", usuario,
@@ -164,7 +157,7 @@ namespace SAMMAPI.Tests
         [Fact]
         public void El_orden_de_secciones_sigue_la_configuracion_sin_firma_evaluacion_ni_gastos()
         {
-            Sql("DELETE FROM gen_config WHERE config = 'seccionesreporte'; INSERT INTO gen_config (eid, config, modulo, valor) VALUES ('01', 'seccionesreporte', 'ots', '3,8,1,9,11,6')");
+            Ayudas.Valor("DELETE FROM gen_config WHERE config = 'seccionesreporte'; INSERT INTO gen_config (eid, config, modulo, valor) VALUES ('01', 'seccionesreporte', 'ots', '3,8,1,9,11,6')");
 
             JArray secciones = JArray.Parse(Enviar(HttpMethod.Get, "api/util/mostrarOrden", Usuario(), null).Item2);
 
@@ -178,12 +171,12 @@ namespace SAMMAPI.Tests
             File.WriteAllText(tasas, DateTime.Now.AddDays(-3).ToString("yyyy-MM-dd") + " 4100.5\n");
             using (new Servidores(tasas))
             {
-                int moneda = Convert.ToInt32(Sql("INSERT INTO gen_moneda (eid, moneda, moneda_codigo, cambio, fechaModificacion) VALUES ('01', 'Dólar', @v, 1, '2020-01-01'); SELECT LAST_INSERT_ID();", "USD"));
-                Sql("DELETE FROM gen_config WHERE config = 'superfinancieraTrm'; INSERT INTO gen_config (eid, config, modulo, valor) VALUES ('01', 'superfinancieraTrm', 'general', @v)", moneda.ToString());
+                int moneda = Convert.ToInt32(Ayudas.Valor("INSERT INTO gen_moneda (eid, moneda, moneda_codigo, cambio, fechaModificacion) VALUES ('01', 'Dólar', @p0, 1, '2020-01-01'); SELECT LAST_INSERT_ID();", "USD"));
+                Ayudas.Valor("DELETE FROM gen_config WHERE config = 'superfinancieraTrm'; INSERT INTO gen_config (eid, config, modulo, valor) VALUES ('01', 'superfinancieraTrm', 'general', @p0)", moneda.ToString());
 
                 new global::Controllers.Utilitario.Utilitario(1, "01", "").s_actualizarTRM();
 
-                Assert.Equal(4100.5, Convert.ToDouble(Sql("SELECT cambio FROM gen_moneda WHERE id = @v", moneda)), 2);
+                Assert.Equal(4100.5, Convert.ToDouble(Ayudas.Valor("SELECT cambio FROM gen_moneda WHERE id = @p0", moneda)), 2);
             }
         }
 
@@ -199,7 +192,7 @@ namespace SAMMAPI.Tests
 
             JArray subida = JArray.Parse(Enviar(HttpMethod.Post, "api/util/adjunto", usuario, adjuntos).Item2);
             JObject lista = JObject.Parse(Enviar(HttpMethod.Get, $"api/util/adjuntos/doc_documento_ot/{id}", usuario, null).Item2);
-            int idArchivo = Convert.ToInt32(Sql("SELECT id FROM gen_archivo WHERE tabla = 'doc_documento_ot' AND idObjeto = @v AND principal = 1", id));
+            int idArchivo = Convert.ToInt32(Ayudas.Valor("SELECT id FROM gen_archivo WHERE tabla = 'doc_documento_ot' AND idObjeto = @p0 AND principal = 1", id));
             var descarga = Enviar(HttpMethod.Get, "api/util/adjuntos/idArchivo/" + idArchivo, usuario, null);
 
             Assert.Equal(new[] { 200, 200, 402 }, subida.Select(r => (int)r["respuesta"]));
@@ -220,7 +213,7 @@ namespace SAMMAPI.Tests
             JObject respuesta = JObject.Parse(Enviar(HttpMethod.Post, "api/util/adjunto/calcularTamano", usuario, null).Item2);
 
             Assert.Equal(200, (int)respuesta["respuesta"]);
-            Assert.Equal(5L, Convert.ToInt64(Sql("SELECT tamano FROM gen_archivo WHERE tabla = 'equ_equipo' AND idObjeto = @v", id)));
+            Assert.Equal(5L, Convert.ToInt64(Ayudas.Valor("SELECT tamano FROM gen_archivo WHERE tabla = 'equ_equipo' AND idObjeto = @p0", id)));
         }
 
         // ---------------------------------------------------------------------------------------
@@ -281,7 +274,7 @@ namespace SAMMAPI.Tests
             /// <summary>An active sender row pointing at this stand-in; its id.</summary>
             public int Remitente()
             {
-                return Convert.ToInt32(Sql("INSERT INTO gen_remitenteCorreo (eid, remitenteCorreo, servidor, puerto, credenciales) VALUES ('01', 'avisos@empresa.example', '127.0.0.1', @v, 'secreto'); SELECT LAST_INSERT_ID();", m_servidor.Puerto.ToString()));
+                return Convert.ToInt32(Ayudas.Valor("INSERT INTO gen_remitenteCorreo (eid, remitenteCorreo, servidor, puerto, credenciales) VALUES ('01', 'avisos@empresa.example', '127.0.0.1', @p0, 'secreto'); SELECT LAST_INSERT_ID();", m_servidor.Puerto.ToString()));
             }
 
             public string[] Mensajes()
@@ -330,68 +323,16 @@ namespace SAMMAPI.Tests
             }
         }
 
-        /// <summary>
-        /// Outside a host, Mono's System.Web would read the settings of a web site for each ASP.NET
-        /// context; the tests keep them read from their own App.config (as PlumbingTests does).
-        /// </summary>
         static UtilidadesTests()
         {
-            var campos = new[] { "configSystem", "configFactory" }
-                .Select(n => typeof(ConfigurationManager).GetField(n, BindingFlags.NonPublic | BindingFlags.Static)).ToArray();
-            var _ = ConfigurationManager.ConnectionStrings;
-            object[] propios = campos.Select(c => c.GetValue(null)).ToArray();
-            var __ = System.Web.Configuration.WebConfigurationManager.AppSettings;
-            new HttpContext(new HttpRequest("", "http://localhost/", ""), new HttpResponse(TextWriter.Null));
-            for (int i = 0; i < campos.Length; i++)
-                campos[i].SetValue(null, propios[i]);
+            Ayudas.s_configuracionAntesDelContexto();
         }
 
-        /// <summary>
-        /// A call through the pipeline, as the user with password "clave" (none: anonymous), with the
-        /// ASP.NET context in the logical call context as the host has it. Status, text and bytes.
-        /// </summary>
+        /// <summary>A call through the pipeline, as the user with password "clave" (none: anonymous). Status, text and bytes.</summary>
         private static Tuple<HttpStatusCode, string, byte[]> Enviar(HttpMethod p_metodo, string p_str_ruta, string p_str_usuario, JToken p_jtk_cuerpo)
         {
-            var url = new Uri("http://localhost/" + p_str_ruta);
-            var contexto = new HttpContext(new HttpRequest("", url.AbsoluteUri, url.Query.TrimStart('?')), new HttpResponse(TextWriter.Null));
-            contexto.User = new GenericPrincipal(new GenericIdentity(""), new string[0]);
-            CallContext.LogicalSetData("c", contexto);
-            try
-            {
-                var peticion = new HttpRequestMessage(p_metodo, p_str_ruta);
-                peticion.SetRequestContext(new ContextoDelHost());
-                if (p_str_usuario != null)
-                    peticion.Headers.Authorization = new AuthenticationHeaderValue("Basic", Convert.ToBase64String(Encoding.UTF8.GetBytes(p_str_usuario + ":clave")));
-                if (p_jtk_cuerpo != null)
-                    peticion.Content = new StringContent(p_jtk_cuerpo.ToString(), Encoding.UTF8, "application/json");
-                HttpResponseMessage respuesta = Pipeline.Cliente().SendAsync(peticion).Result;
-                byte[] bytes = respuesta.Content.ReadAsByteArrayAsync().Result;
-                return Tuple.Create(respuesta.StatusCode, Encoding.UTF8.GetString(bytes), bytes);
-            }
-            finally
-            {
-                CallContext.FreeNamedDataSlot("c");
-            }
-        }
-
-        private class ContextoDelHost : HttpRequestContext
-        {
-            public override IPrincipal Principal
-            {
-                get { return HttpContext.Current.User; }
-                set { HttpContext.Current.User = value; }
-            }
-        }
-
-        private static object Sql(string p_str_sql, object p_obj_valor = null)
-        {
-            using (var conexion = new SqlConnection(ConfigurationManager.ConnectionStrings["SAMM"].ConnectionString))
-            using (var comando = new SqlCommand(p_str_sql, conexion))
-            {
-                comando.Parameters.AddWithValue("@v", p_obj_valor ?? DBNull.Value);
-                conexion.Open();
-                return comando.ExecuteScalar();
-            }
+            Ayudas.Respuesta respuesta = Ayudas.Enviar(p_metodo, p_str_ruta, p_str_usuario == null ? null : Ayudas.Basic(p_str_usuario), p_jtk_cuerpo?.ToString());
+            return Tuple.Create(respuesta.Estado, respuesta.Texto, respuesta.Bytes);
         }
     }
 }
