@@ -3,6 +3,7 @@ using System.Configuration;
 using System.Net.Http;
 using Newtonsoft.Json.Linq;
 using Xunit;
+using static SAMMAPI.Tests.Ayudas;
 
 namespace SAMMAPI.Tests
 {
@@ -50,7 +51,7 @@ namespace SAMMAPI.Tests
             Assert.Equal(1, Sql("SELECT COUNT(*) FROM cnt_contrato WHERE numero = @p0 AND contrato = 'Compresores de planta'", "N" + s_sufijo));
             Assert.StartsWith("ok|4 visitas", (string)t_jtk["log"][0]);
             Assert.StartsWith("schema|", (string)t_jtk["log"][1]);
-            Assert.Equal("2031-01-01,2031-01-11,2031-01-21,2031-01-31", Ayudas.Texto("SELECT GROUP_CONCAT(DATE(fecha_ff) ORDER BY fecha_ff) FROM cnt_visitaFija WHERE id_contratoEquipo = @p0", t_int_equipo));
+            Assert.Equal("2031-01-01,2031-01-11,2031-01-21,2031-01-31", Texto("SELECT GROUP_CONCAT(DATE(fecha_ff) ORDER BY fecha_ff) FROM cnt_visitaFija WHERE id_contratoEquipo = @p0", t_int_equipo));
         }
 
         [Fact]
@@ -73,7 +74,7 @@ namespace SAMMAPI.Tests
             Assert.Equal(2, Sql("SELECT COUNT(*) FROM cnt_visitaFija WHERE id_documento_ot = @p0", t_int_ot));
             Assert.Equal(200, (int)t_jtk_detalle["respuesta"]);
             Assert.Equal(70, Sql("SELECT totalPlaneado FROM doc_documento WHERE id = @p0", t_int_ot));
-            Assert.Equal("Preventivo, Preventivo", Ayudas.Texto("SELECT motivoServicio FROM doc_documento_ot WHERE id = @p0", t_int_ot));
+            Assert.Equal("Preventivo, Preventivo", Texto("SELECT motivoServicio FROM doc_documento_ot WHERE id = @p0", t_int_ot));
             Assert.Equal(200, (int)t_jtk_sol["respuesta"]);
             Assert.Equal(s_int_subSol, Sql("SELECT s.id_subtipoDocumento FROM doc_documento o JOIN doc_documento s ON s.id = o.id_documento WHERE o.id = @p0", t_int_ot));
             Assert.Equal("", (string)t_jtk_estado["descripcion"]);
@@ -156,11 +157,6 @@ namespace SAMMAPI.Tests
         private static int Visita(int p_int_contratoEquipo, string p_str_fecha)
         {
             return Sql("INSERT INTO cnt_visitaFija (eid, visitaFija, fecha_ff, id_contratoEquipo) VALUES ('01', 'Preventivo', @p0, @p1); SELECT LAST_INSERT_ID()", p_str_fecha, p_int_contratoEquipo);
-        }
-
-        private static int Sql(string p_str_sql, params object[] p_objV_valores)
-        {
-            return Ayudas.Sql(p_str_sql, p_objV_valores);
         }
 
         private static JToken Llamar(string p_str_ruta, string p_str_cuerpo)

@@ -3,6 +3,7 @@ using System.Linq;
 using System.Net.Http;
 using Newtonsoft.Json.Linq;
 using Xunit;
+using static SAMMAPI.Tests.Ayudas;
 
 namespace SAMMAPI.Tests
 {
@@ -312,11 +313,6 @@ namespace SAMMAPI.Tests
         private static string Cuerpo(string p_str_raiz, JObject p_job_registro)
         {
             return new JObject { { p_str_raiz, new JArray(p_job_registro) } }.ToString();
-        }
-
-        private static int Sql(string p_str_sql, params object[] p_objV_valores)
-        {
-            return Ayudas.Sql(p_str_sql, p_objV_valores);
         }
 
         private static JToken Llamar(HttpMethod p_mtd_metodo, string p_str_ruta, string p_str_cuerpo = null)

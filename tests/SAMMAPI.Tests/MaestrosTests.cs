@@ -13,6 +13,7 @@ using System.Web;
 using System.Web.Http.Controllers;
 using Newtonsoft.Json.Linq;
 using Xunit;
+using static SAMMAPI.Tests.Ayudas;
 
 namespace SAMMAPI.Tests
 {
@@ -233,11 +234,6 @@ namespace SAMMAPI.Tests
         {
             return Sql("INSERT INTO ter_sucursal (eid, sucursal, sucursal_codigo, id_tercero, id_sucursal) VALUES ('01', @p0, @p1, @p2, @p3); SELECT LAST_INSERT_ID()",
                 "Sucursal " + p_str_nombre, p_str_nombre + s_sufijo, p_int_tercero, p_int_madre);
-        }
-
-        private static int Sql(string p_str_sql, params object[] p_objV_valores)
-        {
-            return Ayudas.Sql(p_str_sql, p_objV_valores);
         }
 
         /// <summary>
