@@ -165,6 +165,21 @@ namespace SAMMAPI.Tests
         }
 
         [Fact]
+        public void Comprimir_logs_lleva_al_zip_los_logs_de_las_subcarpetas()
+        {
+            string sitio = Path.Combine(Path.GetTempPath(), "sitio-" + Guid.NewGuid().ToString("N"));
+            string carpeta = Path.Combine(sitio, "plantillas", "logs", "sincronizacion");
+            Directory.CreateDirectory(carpeta);
+            File.WriteAllText(Path.Combine(carpeta, "uno.txt"), "a");
+
+            new global::Controllers.Utilitario.Utilitario(1, "01", "").f_vd_logComprimir(sitio, "2020-01-01");
+
+            string zip = Directory.GetFiles(Path.Combine(sitio, "plantillas", "ziplogs")).Single();
+            using (var archivo = System.IO.Compression.ZipFile.OpenRead(zip))
+                Assert.Equal(new[] { "uno.txt" }, archivo.Entries.Select(e => e.Name));
+        }
+
+        [Fact]
         public void La_TRM_del_dia_actualiza_el_cambio_de_la_moneda_configurada()
         {
             string tasas = Path.GetTempFileName();

@@ -1098,7 +1098,8 @@ namespace Controllers.Utilitario
                         if (dateFile > dateCompresion)
                         {
                             dir = dateTimePath + "\\" + parentDir;
-                            string fileFinalPath = dir + fileName;
+                            Directory.CreateDirectory(dir);
+                            string fileFinalPath = dir + "\\" + fileName;
                             File.Move(file, fileFinalPath);
                         }
                     }
@@ -1140,7 +1141,7 @@ namespace Controllers.Utilitario
 
             foreach (string directory in directoryList)
             {
-                File.Delete(directory);
+                Directory.Delete(directory, true);
             }
         }
 
