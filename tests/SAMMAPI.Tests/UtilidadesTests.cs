@@ -168,15 +168,17 @@ namespace SAMMAPI.Tests
         public void Comprimir_logs_lleva_al_zip_los_logs_de_las_subcarpetas()
         {
             string sitio = Path.Combine(Path.GetTempPath(), "sitio-" + Guid.NewGuid().ToString("N"));
-            string carpeta = Path.Combine(sitio, "plantillas", "logs", "sincronizacion");
-            Directory.CreateDirectory(carpeta);
-            File.WriteAllText(Path.Combine(carpeta, "uno.txt"), "a");
+            foreach (string carpeta in new[] { "a", "b" })
+            {
+                Directory.CreateDirectory(Path.Combine(sitio, "plantillas", "logs", carpeta));
+                File.WriteAllText(Path.Combine(sitio, "plantillas", "logs", carpeta, carpeta + ".txt"), carpeta);
+            }
 
             new global::Controllers.Utilitario.Utilitario(1, "01", "").f_vd_logComprimir(sitio, "2020-01-01");
 
             string zip = Directory.GetFiles(Path.Combine(sitio, "plantillas", "ziplogs")).Single();
             using (var archivo = System.IO.Compression.ZipFile.OpenRead(zip))
-                Assert.Equal(new[] { "uno.txt" }, archivo.Entries.Select(e => e.Name));
+                Assert.Equal(new[] { "a.txt", "b.txt" }, archivo.Entries.Select(e => e.Name).OrderBy(n => n));
         }
 
         [Fact]

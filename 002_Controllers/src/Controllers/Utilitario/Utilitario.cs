@@ -1120,7 +1120,7 @@ namespace Controllers.Utilitario
                     }
                 }
 
-                ZipFile.CreateFromDirectory(dir, namePath);
+                ZipFile.CreateFromDirectory(dateTimePath, namePath);
                 eliminarLogs(dateTimePath);
             }
             catch (Exception ex)
