@@ -102,6 +102,19 @@ namespace SAMMAPI.Tests
         }
 
         [Fact]
+        public void J34_OTs_mensuales_de_un_subtipo_sin_movimiento_a_su_estado_inicial_dos_veces_la_visita_tiene_su_OT_y_no_se_crea_otra()
+        {
+            int t_int_sub = Sql("INSERT INTO doc_subtipoDocumento (eid, subtipoDocumento, subtipoDocumento_codigo, prefijo, id_tipoDocumento) SELECT '01', 'OT', @p0, @p0, id_tipoDocumento FROM doc_subtipoDocumento WHERE id = @p1; SELECT LAST_INSERT_ID()", "M" + s_sufijo, s_int_subOt);
+            int t_int_visita = Visita(ContratoEquipo(t_int_sub), DateTime.Now.ToString("yyyy-MM-01"));
+
+            Ayudas.Llamar(HttpMethod.Get, "api/cli/fenrofen/otsMensuales", s_usuario);
+            Ayudas.Llamar(HttpMethod.Get, "api/cli/fenrofen/otsMensuales", s_usuario);
+
+            Assert.NotEqual(0, Sql("SELECT id_documento_ot FROM cnt_visitaFija WHERE id = @p0", t_int_visita));
+            Assert.Equal(1, Sql("SELECT COUNT(*) FROM doc_documento WHERE id_subtipoDocumento = @p0", t_int_sub));
+        }
+
+        [Fact]
         public void Una_visita_de_un_contrato_sin_subtipo_de_OT_no_crea_OT_y_nombra_el_contrato()
         {
             int t_int_visita = Visita(ContratoEquipo(0), "2033-03-01");
@@ -113,14 +126,14 @@ namespace SAMMAPI.Tests
         }
 
         [Fact]
-        public void El_cambio_de_estado_de_una_OT_sin_ese_movimiento_en_su_subtipo_responde_el_error_y_no_la_mueve()
+        public void El_cambio_de_una_OT_a_su_mismo_estado_sin_ese_movimiento_en_su_subtipo_no_se_rechaza()
         {
             int t_int_ot = Sql("INSERT INTO doc_documento (eid, prefijo, documento_numero, id_subtipoDocumento, id_estadoTipoDocumento) VALUES ('01', 'X', 1, @p0, @p1); SELECT LAST_INSERT_ID()", s_int_subOt, s_int_aprOt);
 
             JToken t_jtk = Llamar("api/cnt/cambiarEstado", "{\"id_doc\":" + t_int_ot + "}");
 
-            Assert.StartsWith("error|El documento X-1 no puede pasar", (string)t_jtk["descripcion"]);
-            Assert.Equal(0, Sql("SELECT COUNT(*) FROM doc_documento_estadoTipoDocumento WHERE id_documento = @p0", t_int_ot));
+            Assert.Equal("", (string)t_jtk["descripcion"]);
+            Assert.Equal(1, Sql("SELECT COUNT(*) FROM doc_documento_estadoTipoDocumento WHERE id_documento = @p0 AND id_estadoTipoDocumento = @p1", t_int_ot, s_int_aprOt));
         }
 
         [Fact]

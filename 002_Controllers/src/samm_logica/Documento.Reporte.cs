@@ -8,7 +8,7 @@ namespace samm_logica
         /// <summary>
         /// Moves the document to the state p_int_idEstado (its history keeps the message and the
         /// moment, now when p_dat_fecha is not set), running the move's final procedure when
-        /// p_bol_ejecutarFinal; p_bol_validarTransicion allows only the moves of its subtype. The site
+        /// p_bol_ejecutarFinal; p_bol_validarTransicion allows only the moves of its subtype (and to the state it has). The site
         /// and plant, the reason, the mails and the files are those of the caller's screen; the
         /// change takes none of them. "" when moved.
         /// </summary>

@@ -11,7 +11,7 @@ namespace samcore
         /// <summary>
         /// Moves the document to the state p_int_idEstadoTipoDocumento and leaves the change in its
         /// history with the message and the moment; with p_bol_validarTransicion only along a move
-        /// its subtype allows. "" when moved, otherwise why not.
+        /// its subtype allows or to the state it has. "" when moved, otherwise why not.
         /// </summary>
         string f_str_cambiarEstadoDocumento(ref doc_documento p_doc_documento, int p_int_idEstadoTipoDocumento, DateTime p_dat_fecha, bool p_bol_ejecutarFinal, string p_str_mensaje, bool p_bol_validarTransicion);
 
@@ -30,7 +30,7 @@ namespace samcore
             string t_str_documento = p_doc_documento.a_str_prefijo + "-" + p_doc_documento.a_int_documento_numero;
             DataTable t_dtt_transicion = f_dts_ejecutar("_transicionEstadoDocumento", p("p_id_subtipoDocumento", p_doc_documento.a_int_id_subtipoDocumento),
                 p("p_id_estadoActual", p_doc_documento.a_int_id_estadoTipoDocumento), p("p_id_estadoDestino", p_int_idEstadoTipoDocumento)).Tables[0];
-            if (p_bol_validarTransicion && t_dtt_transicion.Rows.Count == 0)
+            if (p_bol_validarTransicion && t_dtt_transicion.Rows.Count == 0 && p_doc_documento.a_int_id_estadoTipoDocumento != p_int_idEstadoTipoDocumento)
             {
                 return "error|El documento " + t_str_documento + " no puede pasar al estado " + p_int_idEstadoTipoDocumento + " desde su estado actual";
             }
