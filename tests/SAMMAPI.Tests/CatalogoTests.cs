@@ -68,6 +68,20 @@ namespace SAMMAPI.Tests
         }
 
         [Fact]
+        public void El_codigo_de_un_producto_enviado_como_equipo_no_existe_para_el_equipo_y_no_escribe_nada()
+        {
+            string t_str_codigo = "PXE-" + s_sufijo;
+            int t_int_id = (int)Crear("producto", new JObject { { "codigoInventario", t_str_codigo }, { "catalogo_producto", "Aceite" } })[0]["id"];
+
+            JArray t_jar = Crear("equipo", new JObject { { "codigoInventario", t_str_codigo }, { "catalogo_equipo", "Compresor" } });
+
+            Assert.Equal(404, (int)t_jar[0]["respuesta"]);
+            Assert.Equal("No existe el código de inventario " + t_str_codigo, (string)t_jar[0]["descripcion"]);
+            Assert.Equal("Aceite", Texto("SELECT catalogo FROM cat_catalogo WHERE id = @p0", t_int_id));
+            Assert.Equal(0, Sql("SELECT COUNT(*) FROM cat_catalogo_equipo WHERE id = @p0", t_int_id));
+        }
+
+        [Fact]
         public void Un_item_sin_codigo_o_con_un_valor_que_no_es_del_tipo_se_rechaza_y_el_resto_se_escribe()
         {
             string t_str_codigo = "PRO-" + s_sufijo;

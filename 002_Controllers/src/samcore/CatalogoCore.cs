@@ -8,7 +8,7 @@ namespace samcore
 {
     /// <summary>
     /// Catalogue items of every subtype. Adding makes a new item of the subtype from the JSON
-    /// record; updating finds the item by codigoInventario, loads it and writes the keys the record
+    /// record; updating finds the item of the subtype by codigoInventario, loads it and writes the keys the record
     /// carries over it. The subtype procedures write the cat_catalogo row and the subtype row
     /// together.
     /// </summary>
@@ -33,7 +33,7 @@ namespace samcore
 
         public string f_str_actualizarRepuesto(JObject p_job_registro, ref cat_catalogo_repuesto p_obj_registro)
         {
-            int t_int_id = f_int_idCatalogo(p_job_registro);
+            int t_int_id = f_int_idCatalogo(p_job_registro, "repuesto");
             p_obj_registro = t_int_id == 0 ? new cat_catalogo_repuesto(m_int_idUsuario) : new cat_catalogo_repuesto(t_int_id, m_int_idUsuario);
             return f_str_actualizar(p_job_registro, p_obj_registro, p_obj_registro.f_strActualizar);
         }
@@ -46,7 +46,7 @@ namespace samcore
 
         public string f_str_actualizarEquipo(JObject p_job_registro, ref cat_catalogo_equipo p_obj_registro)
         {
-            int t_int_id = f_int_idCatalogo(p_job_registro);
+            int t_int_id = f_int_idCatalogo(p_job_registro, "equipo");
             p_obj_registro = t_int_id == 0 ? new cat_catalogo_equipo(m_int_idUsuario) : new cat_catalogo_equipo(t_int_id, m_int_idUsuario);
             return f_str_actualizar(p_job_registro, p_obj_registro, p_obj_registro.f_strActualizar);
         }
@@ -59,7 +59,7 @@ namespace samcore
 
         public string f_str_actualizarActividad(JObject p_job_registro, ref cat_catalogo_actividad p_obj_registro)
         {
-            int t_int_id = f_int_idCatalogo(p_job_registro);
+            int t_int_id = f_int_idCatalogo(p_job_registro, "actividad");
             p_obj_registro = t_int_id == 0 ? new cat_catalogo_actividad(m_int_idUsuario) : new cat_catalogo_actividad(t_int_id, m_int_idUsuario);
             return f_str_actualizar(p_job_registro, p_obj_registro, p_obj_registro.f_strActualizar);
         }
@@ -72,7 +72,7 @@ namespace samcore
 
         public string f_str_actualizarTempario(JObject p_job_registro, ref cat_catalogo_tempario p_obj_registro)
         {
-            int t_int_id = f_int_idCatalogo(p_job_registro);
+            int t_int_id = f_int_idCatalogo(p_job_registro, "tempario");
             p_obj_registro = t_int_id == 0 ? new cat_catalogo_tempario(m_int_idUsuario) : new cat_catalogo_tempario(t_int_id, m_int_idUsuario);
             return f_str_actualizar(p_job_registro, p_obj_registro, p_obj_registro.f_strActualizar);
         }
@@ -85,7 +85,7 @@ namespace samcore
 
         public string f_str_actualizarProducto(JObject p_job_registro, ref cat_catalogo_producto p_obj_registro)
         {
-            int t_int_id = f_int_idCatalogo(p_job_registro);
+            int t_int_id = f_int_idCatalogo(p_job_registro, "producto");
             p_obj_registro = t_int_id == 0 ? new cat_catalogo_producto(m_int_idUsuario) : new cat_catalogo_producto(t_int_id, m_int_idUsuario);
             return f_str_actualizar(p_job_registro, p_obj_registro, p_obj_registro.f_strActualizar);
         }
@@ -98,7 +98,7 @@ namespace samcore
 
         public string f_str_actualizarOtro(JObject p_job_registro, ref cat_catalogo_otro p_obj_registro)
         {
-            int t_int_id = f_int_idCatalogo(p_job_registro);
+            int t_int_id = f_int_idCatalogo(p_job_registro, "otro");
             p_obj_registro = t_int_id == 0 ? new cat_catalogo_otro(m_int_idUsuario) : new cat_catalogo_otro(t_int_id, m_int_idUsuario);
             return f_str_actualizar(p_job_registro, p_obj_registro, p_obj_registro.f_strActualizar);
         }
@@ -147,9 +147,9 @@ namespace samcore
             return p_fun_actualizar(null);
         }
 
-        private int f_int_idCatalogo(JObject p_job_registro)
+        private int f_int_idCatalogo(JObject p_job_registro, string p_str_subtipo)
         {
-            return new ConsultaBD().f_int_buscarValor("codigoInventario", f_str_codigoInventario(p_job_registro), "cat_catalogo");
+            return new ConsultaBD().f_int_buscarValor("cat_catalogo_" + p_str_subtipo + "_codigoInventario", f_str_codigoInventario(p_job_registro), "vw_cat_catalogo_" + p_str_subtipo);
         }
 
         private static string f_str_codigoInventario(JObject p_job_registro)
