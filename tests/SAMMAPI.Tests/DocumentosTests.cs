@@ -125,6 +125,25 @@ namespace SAMMAPI.Tests
             Assert.Equal(1, Sql("SELECT COUNT(*) FROM doc_documento_estadoTipoDocumento WHERE id_documento = @p0 AND notas = 'Aprobada'", t_int_ot));
         }
 
+        [Fact]
+        public void Confirmar_con_email_envia_el_correo_del_cambio_de_estado()
+        {
+            string t_str_carpeta = System.IO.Path.Combine(System.IO.Path.GetTempPath(), "correo-" + s_sufijo);
+            var t_srv_correo = new Stubs.ServidorCorreo(0, t_str_carpeta);
+            t_srv_correo.Iniciar();
+            Sql("UPDATE gen_remitenteCorreo SET active = 0; INSERT INTO gen_remitenteCorreo (eid, remitenteCorreo, servidor, puerto) VALUES ('01', 'avisos@empresa.example', '127.0.0.1', @p0)", t_srv_correo.Puerto.ToString());
+            string t_str_doc = "O" + s_sufijo + "-" + Sql("SELECT documento_numero FROM doc_documento WHERE id = @p0", Ot());
+
+            JToken t_jtk = Llamar(HttpMethod.Post, "api/docs/confirma", new JObject { { "documentos", new JArray(
+                new JObject { { "documento_samm", t_str_doc }, { "codigo_estado", "APR" }, { "mensaje", "listo" }, { "email", "jefe@ejemplo.test" } }) } }.ToString());
+            t_srv_correo.Detener();
+
+            Assert.Equal(t_str_doc, (string)t_jtk["confirmaciones_ok"].Single()["documento_samm"]);
+            string t_str_mensaje = System.IO.File.ReadAllText(System.IO.Directory.GetFiles(t_str_carpeta, "*.eml").Single());
+            Assert.Contains("X-Envelope-To: jefe@ejemplo.test", t_str_mensaje);
+            Assert.Contains(Convert.ToBase64String(System.Text.Encoding.UTF8.GetBytes("El documento " + t_str_doc + " pasó al estado APR.<br/>listo")), t_str_mensaje);
+        }
+
         // ---------------------------------------------------------------------------------------
         // J22 metadata
         // ---------------------------------------------------------------------------------------

@@ -101,12 +101,20 @@ namespace samcore
             CorreoModel t_obj_correo = new CorreoModel
             {
                 m_str_asunto = "Documento " + p_str_documento + ": " + p_str_codigoEstado,
-                m_str_cuerpo = "El documento " + p_str_documento + " pasó al estado " + p_str_codigoEstado + "." + (string.IsNullOrEmpty(p_str_mensaje) ? "" : "<br/>" + System.Net.WebUtility.HtmlEncode(p_str_mensaje)),
+                m_str_cuerpo = samm_logica.Miscelanea.f_str_stringToBase64("El documento " + p_str_documento + " pasó al estado " + p_str_codigoEstado + "." + (string.IsNullOrEmpty(p_str_mensaje) ? "" : "<br/>" + System.Net.WebUtility.HtmlEncode(p_str_mensaje)), System.Text.Encoding.UTF8),
                 m_str_receptores = t_lst_receptores,
                 m_str_bcc = new List<string>(),
                 m_str_archivos = new List<ArchivoCorreoModel>()
             };
-            respuesta t_enu_envio = Notificacion.FabricaNotificacion.obtenerDatosNotificacion(m_int_idUsuario, m_str_eid, m_str_uid).f_enviarCorreo(t_obj_correo);
+            respuesta t_enu_envio;
+            try
+            {
+                t_enu_envio = Notificacion.FabricaNotificacion.obtenerDatosNotificacion(m_int_idUsuario, m_str_eid, m_str_uid).f_enviarCorreo(t_obj_correo);
+            }
+            catch (Exception)
+            {
+                t_enu_envio = respuesta.error;
+            }
             return t_enu_envio == respuesta.error ? "Se cambió el estado del documento " + p_str_documento + " pero no se pudo enviar el correo" : "";
         }
 
