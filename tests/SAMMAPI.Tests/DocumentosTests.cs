@@ -273,15 +273,15 @@ namespace SAMMAPI.Tests
         }
 
         [Fact]
-        public void Reportes_por_categorias_se_leen_de_la_base_con_Datawarehouse_y_otro_valor_no_esta_implementado()
+        public void Reportes_por_categorias_se_leen_de_la_base_con_el_ajuste_entregado_y_otro_valor_no_esta_implementado()
         {
             int t_int_padre = Sql("INSERT INTO rep_categoria (eid, categoria, id_categoria) VALUES ('01', @p0, 0); SELECT LAST_INSERT_ID()", "Cat " + s_sufijo);
             int t_int_hija = Sql("INSERT INTO rep_categoria (eid, categoria, id_categoria) VALUES ('01', 'Hija', @p0); SELECT LAST_INSERT_ID()", t_int_padre);
             int t_int_reporte = Sql("INSERT INTO rep_reporte (eid, reporte, reporte_codigo, tabla) VALUES ('01', 'En la hija', @p0, @p0); SELECT LAST_INSERT_ID()", "C" + s_sufijo);
             Sql("INSERT INTO rep_reporte_categoria (eid, id_categoria, id_reporte) VALUES ('01', @p0, @p1); SELECT LAST_INSERT_ID()", t_int_hija, t_int_reporte);
 
-            JToken t_jtk_no = Llamar(HttpMethod.Get, "api/rep/obtenerReportesXCategorias?codigo=C" + s_sufijo);
-            JToken t_jtk = ConTipoReportServices("Datawarehouse", () => Llamar(HttpMethod.Get, "api/rep/obtenerReportesXCategorias?codigo=C" + s_sufijo));
+            JToken t_jtk_no = ConTipoReportServices("0", () => Llamar(HttpMethod.Get, "api/rep/obtenerReportesXCategorias?codigo=C" + s_sufijo));
+            JToken t_jtk = Llamar(HttpMethod.Get, "api/rep/obtenerReportesXCategorias?codigo=C" + s_sufijo);
 
             Assert.Equal(500, (int)t_jtk_no["StatusCode"]);
             JToken t_jtk_padre = t_jtk["Data"]["Categorias"].Single(x => (int)x["Id"] == t_int_padre);
