@@ -83,13 +83,13 @@ END $$
 DROP PROCEDURE IF EXISTS sel_seg_registroPeticiones $$
 CREATE PROCEDURE sel_seg_registroPeticiones(p_filtro LONGTEXT, p_orden LONGTEXT, p_campos LONGTEXT)
 BEGIN
-    CALL sel_tabla('seg_registroPeticion', p_filtro, p_orden, p_campos, NULL);
+    CALL sel_tabla('v_seg_registroPeticion', p_filtro, p_orden, p_campos, NULL);
 END $$
 
 DROP PROCEDURE IF EXISTS sel_seg_registroPeticiones_m $$
 CREATE PROCEDURE sel_seg_registroPeticiones_m(p_eid VARCHAR(50), p_filtro LONGTEXT, p_orden LONGTEXT, p_campos LONGTEXT)
 BEGIN
-    CALL sel_tabla('seg_registroPeticion', p_filtro, p_orden, p_campos, p_eid);
+    CALL sel_tabla('v_seg_registroPeticion', p_filtro, p_orden, p_campos, p_eid);
 END $$
 
 DELIMITER ;
@@ -154,6 +154,12 @@ CREATE TABLE seg_usuario (
     fechaModificacion         DATETIME NOT NULL DEFAULT CURRENT_TIMESTAMP,
     UNIQUE KEY ux_seg_usuario_usuario (usuario)
 );
+
+-- A request with the name of its user (the join column of sel_seg_registroPeticiones).
+CREATE OR REPLACE VIEW v_seg_registroPeticion AS
+SELECT r.*, u.nombre AS seg_usuario_nombre
+FROM seg_registroPeticion r
+LEFT JOIN seg_usuario u ON u.id = r.id_usuario;
 
 -- A session token of a user (id_usuario_creo); Basic callers send "token@...:<sesion>".
 CREATE TABLE seg_sesion (

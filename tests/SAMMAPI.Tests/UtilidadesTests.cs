@@ -139,6 +139,27 @@ namespace SAMMAPI.Tests
         }
 
         [Fact]
+        public void El_reporte_masivo_se_rechaza_mientras_otro_usuario_tiene_uno_pendiente_y_lo_nombra()
+        {
+            string otro = Usuario();
+            Ayudas.Sql("UPDATE seg_usuario SET nombre = @p0 WHERE usuario = @p0", otro);
+            int pendiente = Ayudas.Sql("INSERT INTO seg_registroPeticion (eid, registroPeticion_codigo, esExitosa, id_usuario) SELECT '01', 'reporteMasivo', 0, id FROM seg_usuario WHERE usuario = @p0; SELECT LAST_INSERT_ID()", otro);
+            // The resource texts are read from the site's folder, as on the host.
+            AppDomain.CurrentDomain.SetData(".appPath", Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../../002_Controllers/src/")));
+            try
+            {
+                JObject respuesta = JObject.Parse(Enviar(HttpMethod.Post, "api/util/documentoMasivoZip", Usuario(),
+                    new JObject { ["reporte_codigo"] = "R", ["campoReporte"] = "id", ["tabla"] = "doc_documento_ot", ["filtro"] = "id = -1" }).Item2);
+
+                Assert.Equal("El usuario " + otro + " tiene un reporte masivo en proceso; intente de nuevo cuando termine.", (string)respuesta["detalle"]);
+            }
+            finally
+            {
+                Ayudas.Sql("UPDATE seg_registroPeticion SET active = 0 WHERE id = @p0", pendiente);
+            }
+        }
+
+        [Fact]
         public void La_pasarela_de_procedimientos_rechaza_nombres_con_caracteres_especiales_y_ejecuta_con_parametros()
         {
             string usuario = Usuario();

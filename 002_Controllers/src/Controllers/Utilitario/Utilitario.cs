@@ -457,7 +457,7 @@ namespace Controllers.Utilitario
         private DataSet fp_ds_generarDetalleReporteMasivo(JObject p_job_json)
         {
             string v_str_rutaServer = m_str_ubicacionSitioReportes;
-            string v_str_rutaComprension = v_str_rutaServer + "\\Archivos\\Temp\\" + DateTime.Now.ToString("yyyyMMddHHmmss");
+            string v_str_rutaComprension = v_str_rutaServer + "\\archivos\\temp\\" + DateTime.Now.ToString("yyyyMMddHHmmss");
             string v_str_xmlxonfiguracionReg = string.Empty;
             string v_str_filtroxConfig = string.Empty;
             DataSet v_ds_respuesta = new DataSet();
