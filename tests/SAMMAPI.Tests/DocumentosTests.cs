@@ -125,6 +125,25 @@ namespace SAMMAPI.Tests
             Assert.Equal(1, Sql("SELECT COUNT(*) FROM doc_documento_estadoTipoDocumento WHERE id_documento = @p0 AND notas = 'Aprobada'", t_int_ot));
         }
 
+        [Fact]
+        public void Confirmar_con_email_envia_el_correo_del_cambio_de_estado()
+        {
+            string t_str_carpeta = System.IO.Path.Combine(System.IO.Path.GetTempPath(), "correo-" + s_sufijo);
+            var t_srv_correo = new Stubs.ServidorCorreo(0, t_str_carpeta);
+            t_srv_correo.Iniciar();
+            Sql("UPDATE gen_remitenteCorreo SET active = 0; INSERT INTO gen_remitenteCorreo (eid, remitenteCorreo, servidor, puerto) VALUES ('01', 'avisos@empresa.example', '127.0.0.1', @p0)", t_srv_correo.Puerto.ToString());
+            string t_str_doc = "O" + s_sufijo + "-" + Sql("SELECT documento_numero FROM doc_documento WHERE id = @p0", Ot());
+
+            JToken t_jtk = Llamar(HttpMethod.Post, "api/docs/confirma", new JObject { { "documentos", new JArray(
+                new JObject { { "documento_samm", t_str_doc }, { "codigo_estado", "APR" }, { "mensaje", "listo" }, { "email", "jefe@ejemplo.test" } }) } }.ToString());
+            t_srv_correo.Detener();
+
+            Assert.Equal(t_str_doc, (string)t_jtk["confirmaciones_ok"].Single()["documento_samm"]);
+            string t_str_mensaje = System.IO.File.ReadAllText(System.IO.Directory.GetFiles(t_str_carpeta, "*.eml").Single());
+            Assert.Contains("X-Envelope-To: jefe@ejemplo.test", t_str_mensaje);
+            Assert.Contains(Convert.ToBase64String(System.Text.Encoding.UTF8.GetBytes("El documento " + t_str_doc + " pasó al estado APR.<br/>listo")), t_str_mensaje);
+        }
+
         // ---------------------------------------------------------------------------------------
         // J22 metadata
         // ---------------------------------------------------------------------------------------
@@ -254,15 +273,15 @@ namespace SAMMAPI.Tests
         }
 
         [Fact]
-        public void Reportes_por_categorias_se_leen_de_la_base_con_Datawarehouse_y_otro_valor_no_esta_implementado()
+        public void Reportes_por_categorias_se_leen_de_la_base_con_el_ajuste_entregado_y_otro_valor_no_esta_implementado()
         {
             int t_int_padre = Sql("INSERT INTO rep_categoria (eid, categoria, id_categoria) VALUES ('01', @p0, 0); SELECT LAST_INSERT_ID()", "Cat " + s_sufijo);
             int t_int_hija = Sql("INSERT INTO rep_categoria (eid, categoria, id_categoria) VALUES ('01', 'Hija', @p0); SELECT LAST_INSERT_ID()", t_int_padre);
             int t_int_reporte = Sql("INSERT INTO rep_reporte (eid, reporte, reporte_codigo, tabla) VALUES ('01', 'En la hija', @p0, @p0); SELECT LAST_INSERT_ID()", "C" + s_sufijo);
             Sql("INSERT INTO rep_reporte_categoria (eid, id_categoria, id_reporte) VALUES ('01', @p0, @p1); SELECT LAST_INSERT_ID()", t_int_hija, t_int_reporte);
 
-            JToken t_jtk_no = Llamar(HttpMethod.Get, "api/rep/obtenerReportesXCategorias?codigo=C" + s_sufijo);
-            JToken t_jtk = ConTipoReportServices("Datawarehouse", () => Llamar(HttpMethod.Get, "api/rep/obtenerReportesXCategorias?codigo=C" + s_sufijo));
+            JToken t_jtk_no = ConTipoReportServices("0", () => Llamar(HttpMethod.Get, "api/rep/obtenerReportesXCategorias?codigo=C" + s_sufijo));
+            JToken t_jtk = Llamar(HttpMethod.Get, "api/rep/obtenerReportesXCategorias?codigo=C" + s_sufijo);
 
             Assert.Equal(500, (int)t_jtk_no["StatusCode"]);
             JToken t_jtk_padre = t_jtk["Data"]["Categorias"].Single(x => (int)x["Id"] == t_int_padre);
