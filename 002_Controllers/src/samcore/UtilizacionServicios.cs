@@ -1,5 +1,4 @@
 using System.Configuration;
-using System.IO;
 using System.Text;
 using capadatos.samm_datos;
 
@@ -17,7 +16,10 @@ namespace samcore
         private int m_int_idPeticion;
         private int m_int_idUsuario;
 
-        /// <summary>Returns the id of the new row, 0 when it could not be written.</summary>
+        /// <summary>
+        /// Returns the id of the new row, 0 when it could not be written. The content is also kept
+        /// as ~/plantillas/logs/&lt;nombre&gt;/&lt;id&gt;_request.txt in the site.
+        /// </summary>
         public int f_int_registrarPeticion(int p_int_idUsuario, string p_str_ip, string p_str_modulo, string p_str_nombre, string p_str_contenido)
         {
             seg_registroPeticion obj_peticion = new seg_registroPeticion(p_int_idUsuario)
@@ -34,13 +36,15 @@ namespace samcore
             obj_peticion.f_strInsertar(ConfigurationManager.AppSettings["licencia"], c_str_eid);
             m_int_idPeticion = obj_peticion.a_int_id;
             m_int_idUsuario = p_int_idUsuario;
+            if (obj_peticion.a_int_id > 0)
+                FabricaArchivo.f_obj_obtenerArchivo().f_str_crearYalamacenarTxt(obj_peticion.a_int_id + "_request.txt", @"plantillas\logs\" + p_str_nombre, p_str_contenido ?? "", false);
             return obj_peticion.a_int_id;
         }
 
         /// <summary>
         /// Marks the row with the outcome and the answer; <paramref name="p_str_codigoPeticion"/>,
         /// when given, becomes the row's code. With <paramref name="p_bol_respuestaEnArchivo"/> the
-        /// answer is also written to plantillas/logs/registroPeticion/&lt;id&gt;.txt in the site.
+        /// answer is also written to ~/plantillas/logs/&lt;aplicacion&gt;/&lt;id&gt;_response.txt in the site.
         /// </summary>
         public void s_marcarRespuestaPeticion(int IdDetallePeticion, bool Estado, string Respuesta, bool p_bol_respuestaEnArchivo = false, string p_str_codigoPeticion = "")
         {
@@ -52,11 +56,7 @@ namespace samcore
             obj_peticion.f_strActualizar();
 
             if (p_bol_respuestaEnArchivo && obj_peticion.a_int_id > 0)
-            {
-                string str_carpeta = Path.Combine(ConfigurationManager.AppSettings["ubicacionSitioPrincipal"] ?? "", "plantillas", "logs", "registroPeticion");
-                Directory.CreateDirectory(str_carpeta);
-                File.WriteAllText(Path.Combine(str_carpeta, obj_peticion.a_int_id + ".txt"), Respuesta ?? "");
-            }
+                FabricaArchivo.f_obj_obtenerArchivo().f_str_crearYalamacenarTxt(obj_peticion.a_int_id + "_response.txt", @"plantillas\logs\" + obj_peticion.a_str_aplicacion, Respuesta ?? "", false);
         }
 
         public void s_marcarRespuestaPeticion(bool Estado, string Respuesta, bool p_bol_respuestaEnArchivo = false, string p_str_codigoPeticion = "")
