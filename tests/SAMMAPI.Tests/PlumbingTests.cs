@@ -76,6 +76,25 @@ namespace SAMMAPI.Tests
             Assert.Equal("0:fallido", marca);
         }
 
+        [Fact]
+        public void El_detalle_de_un_reporte_trae_la_foto_que_la_app_envio()
+        {
+            string usuario = "foto" + Guid.NewGuid().ToString("N").Substring(0, 8);
+            Ayudas.Sql("INSERT INTO seg_usuario (uid, eid, usuario, nombre, clave, cambiarClave) VALUES ('SIN-LICENCIA', '01', @p0, @p0, SHA2('clave', 256), 0); SELECT LAST_INSERT_ID()", usuario);
+            int tipo = Ayudas.Sql("INSERT INTO doc_tipoDocumento (eid, tipoDocumento, tipoDocumento_codigo) VALUES ('01', 'OT', @p0); SELECT LAST_INSERT_ID()", usuario);
+            int subtipo = Ayudas.Sql("INSERT INTO doc_subtipoDocumento (eid, subtipoDocumento, subtipoDocumento_codigo, prefijo, id_tipoDocumento, archivosAdjuntosApp) VALUES ('01', 'Servicio', @p0, @p0, @p1, 1); SELECT LAST_INSERT_ID()", usuario, tipo);
+            int ot = Ayudas.Sql("INSERT INTO doc_documento (eid, documento, id_subtipoDocumento) VALUES ('01', 'OT', @p0); SELECT LAST_INSERT_ID()", subtipo);
+            int reporte = Ayudas.Sql("INSERT INTO ort_reporteTecnico (eid, reporteTecnico) VALUES ('01', 'Reporte'); SELECT LAST_INSERT_ID()");
+            string foto = "{'reporteServicioArchivo': {'id_ot': " + ot + ", 'id_reporte': " + reporte + ", 'id_programacion': 1, 'descripcion': 'Tablero', 'imagen': {'base64': 'iVBORw0KGgoAAAANSUhEUgAAAAQAAAAECAIAAAAmkwkpAAAAEElEQVR4nGP4z8AARwzEcQCukw/x0F8jngAAAABJRU5ErkJggg=='}}}";
+
+            JToken enviada = Ayudas.Llamar(HttpMethod.Post, "api/servicio/actArcSer", usuario, foto);
+            JToken detalle = Ayudas.Llamar(HttpMethod.Get, "api/servicio/detalleCli/" + reporte, usuario);
+
+            Assert.Equal(200, (int)enviada["respuesta"]);
+            Assert.Equal(reporte, (int)detalle["reporte"]["id"]);
+            Assert.Equal("Tablero", (string)detalle["archivos"][0]["descripcion"]);
+        }
+
         static PlumbingTests()
         {
             Ayudas.s_configuracionAntesDelContexto();
