@@ -16,10 +16,7 @@ namespace samcore
         private int m_int_idPeticion;
         private int m_int_idUsuario;
 
-        /// <summary>
-        /// Returns the id of the new row, 0 when it could not be written. The content is also kept
-        /// as ~/plantillas/logs/&lt;nombre&gt;/&lt;id&gt;_request.txt in the site.
-        /// </summary>
+        /// <summary>Returns the id of the new row, 0 when it could not be written.</summary>
         public int f_int_registrarPeticion(int p_int_idUsuario, string p_str_ip, string p_str_modulo, string p_str_nombre, string p_str_contenido)
         {
             seg_registroPeticion obj_peticion = new seg_registroPeticion(p_int_idUsuario)
@@ -36,8 +33,6 @@ namespace samcore
             obj_peticion.f_strInsertar(ConfigurationManager.AppSettings["licencia"], c_str_eid);
             m_int_idPeticion = obj_peticion.a_int_id;
             m_int_idUsuario = p_int_idUsuario;
-            if (obj_peticion.a_int_id > 0)
-                FabricaArchivo.f_obj_obtenerArchivo().f_str_crearYalamacenarTxt(obj_peticion.a_int_id + "_request.txt", @"plantillas\logs\" + p_str_nombre, p_str_contenido ?? "", false);
             return obj_peticion.a_int_id;
         }
 

@@ -80,14 +80,18 @@ namespace SAMMAPI.ActionFilters
             // appear in the log.
             if (_permitirRegistrarLog)
             {
-
-                this._utilizacion.f_int_registrarPeticion(
+                string v_str_url = MiscelaneaWS.f_str_obtenerUrlServicio();
+                string v_str_body = await MiscelaneaWS.f_str_obtenerBodyRequest();
+                int v_int_idPeticion = this._utilizacion.f_int_registrarPeticion(
                     this.m_int_idUsuario,
-                    MiscelaneaWS.f_str_obtenerUrlServicio(),
+                    v_str_url,
                     this._modulo,
                     this._aplicacion,
-                    await MiscelaneaWS.f_str_obtenerBodyRequest());
-
+                    v_str_body);
+                // The body is kept as ~/plantillas/logs/<aplicacion>/<id>_request.txt, where the
+                // report detail reads the photos the app sent.
+                if (v_int_idPeticion > 0)
+                    FabricaArchivo.f_obj_obtenerArchivo().f_str_crearYalamacenarTxt(v_int_idPeticion + "_request.txt", @"plantillas\logs\" + this._aplicacion, v_str_body ?? "", false);
 
             }
             // An id of 0 means no user was found. Actions built with p_bol_esUsuarioRequerido
