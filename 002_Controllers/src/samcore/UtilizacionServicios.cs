@@ -1,5 +1,4 @@
 using System.Configuration;
-using System.IO;
 using System.Text;
 using capadatos.samm_datos;
 
@@ -40,7 +39,7 @@ namespace samcore
         /// <summary>
         /// Marks the row with the outcome and the answer; <paramref name="p_str_codigoPeticion"/>,
         /// when given, becomes the row's code. With <paramref name="p_bol_respuestaEnArchivo"/> the
-        /// answer is also written to plantillas/logs/registroPeticion/&lt;id&gt;.txt in the site.
+        /// answer is also written to ~/plantillas/logs/&lt;aplicacion&gt;/&lt;id&gt;_response.txt in the site.
         /// </summary>
         public void s_marcarRespuestaPeticion(int IdDetallePeticion, bool Estado, string Respuesta, bool p_bol_respuestaEnArchivo = false, string p_str_codigoPeticion = "")
         {
@@ -52,11 +51,7 @@ namespace samcore
             obj_peticion.f_strActualizar();
 
             if (p_bol_respuestaEnArchivo && obj_peticion.a_int_id > 0)
-            {
-                string str_carpeta = Path.Combine(ConfigurationManager.AppSettings["ubicacionSitioPrincipal"] ?? "", "plantillas", "logs", "registroPeticion");
-                Directory.CreateDirectory(str_carpeta);
-                File.WriteAllText(Path.Combine(str_carpeta, obj_peticion.a_int_id + ".txt"), Respuesta ?? "");
-            }
+                FabricaArchivo.f_obj_obtenerArchivo().f_str_crearYalamacenarTxt(obj_peticion.a_int_id + "_response.txt", @"plantillas\logs\" + obj_peticion.a_str_aplicacion, Respuesta ?? "", false);
         }
 
         public void s_marcarRespuestaPeticion(bool Estado, string Respuesta, bool p_bol_respuestaEnArchivo = false, string p_str_codigoPeticion = "")
