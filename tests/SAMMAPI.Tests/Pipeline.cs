@@ -1,3 +1,4 @@
+using System.Globalization;
 using System.Net.Http;
 using System.Web.Http;
 using SAMMAPI.App_Start;
@@ -11,6 +12,12 @@ namespace SAMMAPI.Tests
     /// <summary>The API's pipeline in memory, configured as Global.Application_Start does.</summary>
     public static class Pipeline
     {
+        /// <summary>As the site's Web.config (globalization) has it, the API runs in the culture of Colombia.</summary>
+        static Pipeline()
+        {
+            CultureInfo.DefaultThreadCurrentCulture = CultureInfo.DefaultThreadCurrentUICulture = new CultureInfo("es-CO");
+        }
+
         public static HttpClient Cliente()
         {
             var config = new HttpConfiguration();

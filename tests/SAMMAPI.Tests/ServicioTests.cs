@@ -177,6 +177,18 @@ namespace SAMMAPI.Tests
             Assert.Equal(0, Ayudas.Sql("SELECT COUNT(*) FROM ort_programacion WHERE `id_documento.ot` = @p0 AND id_reporteTecnico > 0", t_int_ot));
         }
 
+        [Fact]
+        public void Reporte_con_una_actividad_de_hora_y_media_guarda_hora_y_media()
+        {
+            int t_int_ot = Orden();
+            JObject t_job_reporte = Reporte(t_int_ot, Programacion(t_int_ot), DateTime.Now.AddHours(-3));
+            t_job_reporte["actividades"] = new JArray(new JObject { { "id", 5 }, { "duracion", 1.5 }, { "orden", 1 } });
+
+            int t_int_reporte = (int)Ayudas.Llamar(HttpMethod.Post, "api/servicio/reporte", s_usuario, t_job_reporte.ToString())["id"];
+
+            Assert.Equal(1.5, Convert.ToDouble(Ayudas.Valor("SELECT duracion FROM ort_programacion WHERE id_reporteTecnico = @p0 AND `id_documento.ot` = @p1", t_int_reporte, t_int_ot)));
+        }
+
         // ---------------------------------------------------------------------------------------
         // J26 customer view and signatures
         // ---------------------------------------------------------------------------------------
