@@ -31,7 +31,7 @@ namespace samcore
 
         private static object f_obj_convertir(JToken p_jtk_valor, Type p_typ_destino, string p_str_columna)
         {
-            string t_str_valor = p_jtk_valor.ToString();
+            string t_str_valor = p_jtk_valor.Type == JTokenType.Float ? Convert.ToString(((JValue)p_jtk_valor).Value, CultureInfo.InvariantCulture) : p_jtk_valor.ToString();
             try
             {
                 if (p_typ_destino == typeof(string)) return t_str_valor;
