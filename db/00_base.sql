@@ -64,11 +64,17 @@ END $$
 
 -- Turns a T-SQL fragment written by the callers into MariaDB SQL: [name] -> `name`,
 -- getdate() -> now(), isnull( -> ifnull(, len( -> char_length(, dateadd(/datediff( ->
--- timestampadd(/timestampdiff( (same arguments), 'text'+column -> CONCAT('text', column).
+-- timestampadd(/timestampdiff( (same arguments), 'text'+column -> CONCAT('text', column),
+-- text + text (literals, convert(varchar..., x)) -> CONCAT, convert(varchar(n), x) -> CAST(x AS CHAR(n)).
 DROP FUNCTION IF EXISTS tsql_fragmento $$
 CREATE FUNCTION tsql_fragmento(p_sql LONGTEXT) RETURNS LONGTEXT DETERMINISTIC
 BEGIN
     DECLARE v_sql LONGTEXT DEFAULT p_sql;
+    DECLARE v_antes LONGTEXT;
+    -- (?&p): a parenthesis with its nested parentheses and strings; v_texto: an operand that is text.
+    DECLARE v_parentesis VARCHAR(200) DEFAULT '(?(DEFINE)(?<p>[(](?:[^()'']++|''(?:[^'']|'''')*''|(?&p))*[)]))';
+    DECLARE v_texto VARCHAR(200) DEFAULT
+        '(?:''(?:[^'']|'''')*''|(?<![_[:alnum:]])(?:convert[[:space:]]*(?=[(][[:space:]]*n?(?:var)?char(?![_[:alnum:]]))|concat[[:space:]]*)(?&p))';
     IF v_sql IS NULL THEN
         RETURN NULL;
     END IF;
@@ -81,6 +87,14 @@ BEGIN
     SET v_sql = REGEXP_REPLACE(v_sql, '(?i)(^|[^_[:alnum:]])date(add|diff)[[:space:]]*[(][[:space:]]*(year|month|day|hour|minute|second)[[:space:]]*,',
                                CONCAT(CHAR(92), '1tsql_date', CHAR(92), '2(''', CHAR(92), '3'','));
     SET v_sql = REGEXP_REPLACE(v_sql, '(?i)(^|[^_[:alnum:]])date(add|diff)[[:space:]]*[(]', CONCAT(CHAR(92), '1timestamp', CHAR(92), '2('));
+    REPEAT
+        SET v_antes = v_sql;
+        SET v_sql = REGEXP_REPLACE(v_sql, CONCAT('(?i)(', v_texto, ')[[:space:]]*[+][[:space:]]*(', v_texto, ')', v_parentesis),
+                                   CONCAT('CONCAT(', CHAR(92), '1, ', CHAR(92), '2)'));
+    UNTIL v_sql = v_antes END REPEAT;
+    SET v_sql = REGEXP_REPLACE(v_sql, CONCAT('(?i)(?<![_[:alnum:]])convert[[:space:]]*[(][[:space:]]*n?(?:var)?char[[:space:]]*([(][[:space:]]*[0-9]+[[:space:]]*[)])?',
+                                             '(?:[(][[:space:]]*max[[:space:]]*[)])?[[:space:]]*,((?:[^(),'']++|''(?:[^'']|'''')*''|(?&p))+)[)]', v_parentesis),
+                               CONCAT('CAST(', CHAR(92), '2 AS CHAR', CHAR(92), '1)'));
     SET v_sql = REGEXP_REPLACE(v_sql, '(''(?:[^'']|'''')*'')[[:space:]]*[+][[:space:]]*([_[:alnum:]`.]+)',
                                CONCAT('CONCAT(', CHAR(92), '1, ', CHAR(92), '2)'));
     RETURN v_sql;

@@ -94,6 +94,21 @@ namespace SAMMAPI.Tests
             Assert.Equal("", Estado(tercero, punto));
         }
 
+        [Fact]
+        public void Un_campo_de_dos_columnas_llega_como_un_solo_valor()
+        {
+            using (var externo = new SistemaExterno())
+            {
+                int tercero = Ayudas.Sql("INSERT INTO ter_tercero (eid, tercero, tercero_codigo, tercero_nit) VALUES ('01', @p0, @p1, @p2); SELECT LAST_INSERT_ID()", "Tercero " + s_sufijo, "CA" + s_sufijo, "NA" + s_sufijo);
+                int punto = Punto(externo.Url + "/terceros", "");
+                Ayudas.Sql("INSERT INTO syn_campoIntegracion (eid, campoIntegracion, campoLocal, tipoDato, esLlave, orden, id_puntoIntegracion) VALUES ('01', 'codigoNit', 'tercero_codigo/tercero_nit', 0, 0, 4, @p0)", punto);
+
+                Llamar("api/syn/sincronizar", new JArray(new JObject { ["idObjeto"] = tercero, ["id_puntoIntegracion"] = punto }));
+
+                Assert.Equal("CA" + s_sufijo + "NA" + s_sufijo, (string)externo.Recibidos()[0]["cuerpo"]["codigoNit"]);
+            }
+        }
+
         // ---------------------------------------------------------------------------------------
         // J43 Click inbound
         // ---------------------------------------------------------------------------------------
