@@ -4,7 +4,10 @@
 # It listens on 127.0.0.1 and answers from what it receives:
 #   POST <any path> with a JSON object or array: 200 {"state": true, "codigo": 0, "datos": ...}, the
 #        object (or each object of the array) echoed with a new "id"; a body that is not JSON: 400
-#        {"state": false, "message": ...}.
+#        {"state": false, "message": ...}. The first part of the path picks the shape that each
+#        connector reads, with the echoed records as an array:
+#        /siesa/...    {"codigo": 0, "detalle": {"Table": [...]}}
+#        /taltavel/... {"state": true, "message": "recibido", "data": [...]}
 #   GET  /recibidos: what it received so far (method, path, user of the Basic credentials, body).
 #   GET  <other path>: 200 {"state": true, "codigo": 0, "path": ..., "datos": []}.
 # Usage: python3 sistema_externo.py PORT
@@ -59,7 +62,14 @@ class Manejador(BaseHTTPRequestHandler):
             datos = dict(cuerpo, id=nuevo_id())
         else:
             datos = cuerpo
-        self.responder(200, {"state": True, "codigo": 0, "message": "recibido", "datos": datos})
+        registros = datos if isinstance(datos, list) else [datos]
+        conector = self.path.lstrip("/").split("/")[0].lower()
+        if conector == "siesa":
+            self.responder(200, {"codigo": 0, "detalle": {"Table": registros}})
+        elif conector == "taltavel":
+            self.responder(200, {"state": True, "message": "recibido", "data": registros})
+        else:
+            self.responder(200, {"state": True, "codigo": 0, "message": "recibido", "datos": datos})
 
     def log_message(self, *args):
         pass

@@ -109,6 +109,24 @@ namespace SAMMAPI.Tests
             }
         }
 
+        [Fact]
+        public void Un_get_de_Siesa_agrega_el_tercero_que_el_sistema_responde()
+        {
+            using (var externo = new SistemaExterno())
+            {
+                int tercero = Tercero("500" + s_sufijo);
+                int sistema = Ayudas.Sql("INSERT INTO syn_sistemaIntegrar (eid, sistemaIntegrar, sistemaIntegrar_codigo, usuario, clave) VALUES ('01', 'Siesa', 'siesa', 'erp', 'clave.erp'); SELECT LAST_INSERT_ID()");
+                int punto = Ayudas.Sql("INSERT INTO syn_puntoIntegracion (eid, puntoIntegracion, puntoIntegracion_codigo, id_puntoIntegracion, id_sistemaIntegrar, tablaLocal, condicion, urlConsumir) " +
+                                       "VALUES ('01', @p0, 'getterceros', 0, @p1, 'ter_tercero', '', @p2); SELECT LAST_INSERT_ID()", "siesa_" + s_sufijo, sistema, externo.Url + "/siesa/terceros");
+                Ayudas.Sql("INSERT INTO syn_campoIntegracion (eid, campoIntegracion, campoLocal, valorXDefecto, tipoDato, esLlave, orden, id_puntoIntegracion) VALUES " +
+                           "('01', 'tercero', NULL, @p1, 0, 0, 1, @p0), ('01', 'tercero_nit', NULL, @p2, 0, 0, 2, @p0), ('01', 'id', 'id', NULL, 1, 1, -1, @p0)", punto, "Siesa " + s_sufijo, "SI" + s_sufijo);
+
+                Llamar("api/syn/sincronizar", new JArray(new JObject { ["idObjeto"] = tercero, ["id_puntoIntegracion"] = punto }));
+
+                Assert.Equal("Siesa " + s_sufijo, Ayudas.Texto("SELECT tercero FROM ter_tercero WHERE tercero_nit = @p0", "SI" + s_sufijo));
+            }
+        }
+
         // ---------------------------------------------------------------------------------------
         // J43 Click inbound
         // ---------------------------------------------------------------------------------------
