@@ -94,6 +94,39 @@ namespace SAMMAPI.Tests
             Assert.Equal("", Estado(tercero, punto));
         }
 
+        [Fact]
+        public void Un_campo_de_dos_columnas_llega_como_un_solo_valor()
+        {
+            using (var externo = new SistemaExterno())
+            {
+                int tercero = Ayudas.Sql("INSERT INTO ter_tercero (eid, tercero, tercero_codigo, tercero_nit) VALUES ('01', @p0, @p1, @p2); SELECT LAST_INSERT_ID()", "Tercero " + s_sufijo, "CA" + s_sufijo, "NA" + s_sufijo);
+                int punto = Punto(externo.Url + "/terceros", "");
+                Ayudas.Sql("INSERT INTO syn_campoIntegracion (eid, campoIntegracion, campoLocal, tipoDato, esLlave, orden, id_puntoIntegracion) VALUES ('01', 'codigoNit', 'tercero_codigo/tercero_nit', 0, 0, 4, @p0)", punto);
+
+                Llamar("api/syn/sincronizar", new JArray(new JObject { ["idObjeto"] = tercero, ["id_puntoIntegracion"] = punto }));
+
+                Assert.Equal("CA" + s_sufijo + "NA" + s_sufijo, (string)externo.Recibidos()[0]["cuerpo"]["codigoNit"]);
+            }
+        }
+
+        [Fact]
+        public void Un_get_de_Siesa_agrega_el_tercero_que_el_sistema_responde()
+        {
+            using (var externo = new SistemaExterno())
+            {
+                int tercero = Tercero("500" + s_sufijo);
+                int sistema = Ayudas.Sql("INSERT INTO syn_sistemaIntegrar (eid, sistemaIntegrar, sistemaIntegrar_codigo, usuario, clave) VALUES ('01', 'Siesa', 'siesa', 'erp', 'clave.erp'); SELECT LAST_INSERT_ID()");
+                int punto = Ayudas.Sql("INSERT INTO syn_puntoIntegracion (eid, puntoIntegracion, puntoIntegracion_codigo, id_puntoIntegracion, id_sistemaIntegrar, tablaLocal, condicion, urlConsumir) " +
+                                       "VALUES ('01', @p0, 'getterceros', 0, @p1, 'ter_tercero', '', @p2); SELECT LAST_INSERT_ID()", "siesa_" + s_sufijo, sistema, externo.Url + "/siesa/terceros");
+                Ayudas.Sql("INSERT INTO syn_campoIntegracion (eid, campoIntegracion, campoLocal, valorXDefecto, tipoDato, esLlave, orden, id_puntoIntegracion) VALUES " +
+                           "('01', 'tercero', NULL, @p1, 0, 0, 1, @p0), ('01', 'tercero_nit', NULL, @p2, 0, 0, 2, @p0), ('01', 'id', 'id', NULL, 1, 1, -1, @p0)", punto, "Siesa " + s_sufijo, "SI" + s_sufijo);
+
+                Llamar("api/syn/sincronizar", new JArray(new JObject { ["idObjeto"] = tercero, ["id_puntoIntegracion"] = punto }));
+
+                Assert.Equal("Siesa " + s_sufijo, Ayudas.Texto("SELECT tercero FROM ter_tercero WHERE tercero_nit = @p0", "SI" + s_sufijo));
+            }
+        }
+
         // ---------------------------------------------------------------------------------------
         // J43 Click inbound
         // ---------------------------------------------------------------------------------------
