@@ -1,6 +1,7 @@
 using System;
 using System.Linq;
 using System.Net.Http;
+using Newtonsoft.Json;
 using Newtonsoft.Json.Linq;
 using Xunit;
 using static SAMMAPI.Tests.Ayudas;
@@ -48,7 +49,7 @@ namespace SAMMAPI.Tests
 
             JArray t_jar = Crear("repuesto", new JObject { { "CodigoInventario", t_str_codigo }, { "Peso", 2.5 } });
 
-            Assert.Equal(new JArray(200, t_int_id), new JArray(t_jar[0]["respuesta"], t_jar[0]["id"]));
+            Assert.Equal(new JArray(200, t_int_id).ToString(Formatting.None), new JArray(t_jar[0]["respuesta"], t_jar[0]["id"]).ToString(Formatting.None));
             Assert.Equal(t_int_id, Sql("SELECT id FROM cat_catalogo_repuesto WHERE peso = 2.5 AND `catalogo.repuesto` = 'Filtro' AND id = @p0", t_int_id));
             Assert.Equal(1, Sql("SELECT COUNT(*) FROM cat_catalogo WHERE codigoInventario = @p0", t_str_codigo));
         }
@@ -61,7 +62,7 @@ namespace SAMMAPI.Tests
 
             JArray t_jar = Llamar(HttpMethod.Put, "api/cat/tempario", s_admin, Cuerpo("tempario", new JObject { { "codigoInventario", t_str_codigo }, { "periodoHoras", 500 } }, new JObject { { "codigoInventario", "NO-" + s_sufijo } })) as JArray;
 
-            Assert.Equal(new JArray(200, t_int_id), new JArray(t_jar[0]["respuesta"], t_jar[0]["id"]));
+            Assert.Equal(new JArray(200, t_int_id).ToString(Formatting.None), new JArray(t_jar[0]["respuesta"], t_jar[0]["id"]).ToString(Formatting.None));
             Assert.Equal(t_int_id, Sql("SELECT id FROM cat_catalogo_tempario WHERE periodoHoras = 500 AND `catalogo.tempario` = '250h' AND id = @p0", t_int_id));
             Assert.Equal(404, (int)t_jar[1]["respuesta"]);
             Assert.Equal("No existe el código de inventario NO-" + s_sufijo, (string)t_jar[1]["descripcion"]);
@@ -125,7 +126,7 @@ namespace SAMMAPI.Tests
             Assert.Equal((int)t_jar1[0]["id"], (int)t_jar2[0]["id"]);
             Assert.Equal("No existe la bodega NO" + s_sufijo, (string)t_jar2[1]["descripcion"]);
             Assert.Single(t_jar);
-            Assert.Equal(new JArray(t_str_codigo, t_str_bodega, 12.0, 7.5), new JArray(t_jar[0]["id_catalogo"], t_jar[0]["id_bodega"], t_jar[0]["existencia"], t_jar[0]["costo"]));
+            Assert.Equal(new JArray(t_str_codigo, t_str_bodega, 12.0, 7.5).ToString(Formatting.None), new JArray(t_jar[0]["id_catalogo"], t_jar[0]["id_bodega"], t_jar[0]["existencia"], t_jar[0]["costo"]).ToString(Formatting.None));
             Assert.Equal("No se encontraron resultados", (string)(Llamar(HttpMethod.Get, "api/cat/inventario/NO" + s_sufijo, s_admin)[0]["Mensaje"]));
         }
 
@@ -138,7 +139,7 @@ namespace SAMMAPI.Tests
             JArray t_jar = Llamar(HttpMethod.Get, "api/cat/equipo/" + t_str_codigo, s_admin) as JArray;
 
             JObject t_job = (JObject)Assert.Single(t_jar);
-            Assert.Equal(new JArray(t_int_id, "Compresor", 12, t_str_codigo), new JArray(t_job["id"], t_job["catalogo.equipo"], t_job["garantiaMeses"], t_job["codigoInventario"]));
+            Assert.Equal(new JArray(t_int_id, "Compresor", 12, t_str_codigo).ToString(Formatting.None), new JArray(t_job["id"], t_job["catalogo.equipo"], t_job["garantiaMeses"], t_job["codigoInventario"]).ToString(Formatting.None));
             Assert.Null(t_job["uid"]);
             Assert.Contains(Llamar(HttpMethod.Get, "api/cat/equipo", s_admin), x => (string)x["codigoInventario"] == t_str_codigo);
         }
@@ -171,7 +172,7 @@ namespace SAMMAPI.Tests
             JToken t_jtk = Llamar(HttpMethod.Get, "api/gas/catalogo", s_admin);
 
             JToken t_jtk_gasto = Assert.Single(t_jtk["cat_catalogo_gasto"], x => (string)x["codigoInventario"] == t_str_codigo);
-            Assert.Equal(new JArray("Peaje", t_int_id.ToString()), new JArray(t_jtk_gasto["gasto"], t_jtk_gasto["id"]));
+            Assert.Equal(new JArray("Peaje", t_int_id.ToString()).ToString(Formatting.None), new JArray(t_jtk_gasto["gasto"], t_jtk_gasto["id"]).ToString(Formatting.None));
         }
 
         // -------------------------------------------------------------------------------------
