@@ -178,15 +178,20 @@ namespace SAMMAPI.Tests
         }
 
         [Fact]
-        public void Reporte_con_una_actividad_de_hora_y_media_guarda_hora_y_media()
+        public void Reporte_con_una_actividad_de_hora_y_media_y_su_posicion_guarda_hora_y_media_y_la_posicion()
         {
             int t_int_ot = Orden();
             JObject t_job_reporte = Reporte(t_int_ot, Programacion(t_int_ot), DateTime.Now.AddHours(-3));
             t_job_reporte["actividades"] = new JArray(new JObject { { "id", 5 }, { "duracion", 1.5 }, { "orden", 1 } });
+            t_job_reporte["reporte"]["latitude"] = 4.6097;
+            t_job_reporte["reporte"]["longitude"] = -74.0817;
 
-            int t_int_reporte = (int)Ayudas.Llamar(HttpMethod.Post, "api/servicio/reporte", s_usuario, t_job_reporte.ToString())["id"];
+            JToken t_jtk_respuesta = Ayudas.Llamar(HttpMethod.Post, "api/servicio/reporte", s_usuario, t_job_reporte.ToString());
+            int t_int_reporte = (int)t_jtk_respuesta["id"];
 
+            Assert.Equal(200, (int)t_jtk_respuesta["respuesta"]);
             Assert.Equal(1.5, Convert.ToDouble(Ayudas.Valor("SELECT duracion FROM ort_programacion WHERE id_reporteTecnico = @p0 AND `id_documento.ot` = @p1", t_int_reporte, t_int_ot)));
+            Assert.Equal(4.6097, Convert.ToDouble(Ayudas.Valor("SELECT latitud FROM geo_ubicacion WHERE tabla = 'ort_reporteTecnico' AND idObjeto = @p0", t_int_reporte)), 4);
         }
 
         // ---------------------------------------------------------------------------------------

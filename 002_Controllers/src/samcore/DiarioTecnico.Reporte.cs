@@ -117,7 +117,7 @@ namespace samcore
                 && double.TryParse(p_str_longitud?.Replace(',', '.'), NumberStyles.Float, CultureInfo.InvariantCulture, out double t_dbl_longitud))
             {
                 t_str_resultado = FabricaGeolocalizacion.f_str_obtenerGeolocalizacion(m_str_eid, m_int_idUsuario)
-                    .f_str_registrarUbicacion(t_dbl_latitud, t_dbl_longitud, typeof(ort_reporteTecnico).Name, t_obj_reporte.a_int_id, DateTime.Now, out geo_ubicacion _, string.Empty);
+                    .f_str_registrarUbicacion(t_dbl_latitud, t_dbl_longitud, typeof(ort_reporteTecnico).Name, t_obj_reporte.a_int_id, DateTime.Now, out geo_ubicacion _, null);
             }
             return t_str_resultado == string.Empty ? "ok|" + t_obj_reporte.a_int_id : t_str_resultado;
         }
