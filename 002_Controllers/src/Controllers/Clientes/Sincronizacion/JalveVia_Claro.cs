@@ -219,8 +219,8 @@ namespace Controllers.Clientes.Sincronizacion
                         foreach (string str_archivo in ar_archivos)
                         {
                             var attachInfo = new AttachmentCreationInformation();
-                            // The full path is used as the attachment file name.
-                            attachInfo.FileName = str_archivo;
+                            // The file name without its folder is used as the attachment file name.
+                            attachInfo.FileName = Path.GetFileName(str_archivo.Replace('\\', '/'));
                             attachInfo.ContentStream = new MemoryStream(System.IO.File.ReadAllBytes(str_archivo));
                             item.AttachmentFiles.Add(attachInfo);
                             AttachmentCollection attachments = item.AttachmentFiles;
@@ -305,7 +305,7 @@ namespace Controllers.Clientes.Sincronizacion
                         foreach (string str_archivo in ar_archivos)
                         {
                             var attachInfo = new AttachmentCreationInformation();
-                            attachInfo.FileName = str_archivo;
+                            attachInfo.FileName = Path.GetFileName(str_archivo.Replace('\\', '/'));
                             attachInfo.ContentStream = new MemoryStream(System.IO.File.ReadAllBytes(str_archivo));
                             item.AttachmentFiles.Add(attachInfo);
                             AttachmentCollection attachments = item.AttachmentFiles;
