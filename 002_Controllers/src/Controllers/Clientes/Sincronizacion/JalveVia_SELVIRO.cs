@@ -68,10 +68,10 @@ namespace Controllers.Clientes.Sincronizacion
                     // becomes "{a},{}]".
                     t_str_json = t_str_json.Substring(t_str_json.IndexOf("[") + 1, t_str_json.Length - t_str_json.IndexOf("[") - 1);
                     // Cuts at a position taken from the untrimmed original text, so the result
-                    // depends on the "[" sitting at index 0. JObject.Parse then reads only the
-                    // first object.
+                    // depends on the "[" sitting at index 0. The objects are read back as an array
+                    // and only the first one is used.
                     t_str_json = t_str_json.Substring(0, m_str_resultadoEnvioDatos.LastIndexOf("]") - 1);
-                    t_jso_respuesta = JObject.Parse(t_str_json);
+                    t_jso_respuesta = (JObject)JArray.Parse("[" + t_str_json + "]")[0];
                 }
             }
             catch (Exception)
