@@ -110,6 +110,22 @@ namespace SAMMAPI.Tests
         }
 
         [Fact]
+        public void Un_punto_con_tabla_local_de_esquema_y_punto_se_sincroniza()
+        {
+            using (var externo = new SistemaExterno())
+            {
+                int tercero = Tercero("400" + s_sufijo);
+                int punto = Punto(externo.Url + "/terceros", "");
+                Ayudas.Sql("UPDATE syn_puntoIntegracion SET tablaLocal = 'ter.tercero' WHERE id = @p0", punto);
+
+                JArray respuesta = (JArray)Llamar("api/syn/sincronizar", new JArray(new JObject { ["idObjeto"] = tercero, ["id_puntoIntegracion"] = punto }));
+
+                Assert.Equal("OK", (string)respuesta[0]["rta"]);
+                Assert.Equal("1:1", Estado(tercero, punto));
+            }
+        }
+
+        [Fact]
         public void Un_get_de_Siesa_agrega_el_tercero_que_el_sistema_responde()
         {
             using (var externo = new SistemaExterno())

@@ -113,7 +113,7 @@ namespace Controllers.Clientes.Sincronizacion
                     // The optional "condicion" is SQL text appended to the filter, so it must be a
                     // valid boolean expression over tablaLocal. The point passes only when exactly
                     // one row matches; zero or several rows both count as a failed condition.
-                    if (a_consultaBD.f_dtt_datosXtabla(v_dtt_datos.Rows[0]["tablaLocal"].ToString().Trim(), "id = " + m_int_idObjetoSAMM.ToString() + v_str_condiciones, "id", m_str_eid).Rows.Count == 1)
+                    if (a_consultaBD.f_dtt_datosXtabla(v_dtt_datos.Rows[0]["tablaLocal"].ToString().Trim().Replace('.', '_'), "id = " + m_int_idObjetoSAMM.ToString() + v_str_condiciones, "id", m_str_eid).Rows.Count == 1)
                     {
                         // Loads the main point together with its direct children, for example id 7
                         // and every point with id_puntoIntegracion = 7. Grandchildren are not
