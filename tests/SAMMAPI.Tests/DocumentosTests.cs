@@ -144,6 +144,25 @@ namespace SAMMAPI.Tests
             Assert.Contains(Convert.ToBase64String(System.Text.Encoding.UTF8.GetBytes("El documento " + t_str_doc + " pasó al estado APR.<br/>listo")), t_str_mensaje);
         }
 
+        [Fact]
+        public void Confirmar_un_documento_sin_email_tras_otro_con_email_no_le_envia_correo()
+        {
+            string t_str_carpeta = System.IO.Path.Combine(System.IO.Path.GetTempPath(), "correo2-" + s_sufijo);
+            var t_srv_correo = new Stubs.ServidorCorreo(0, t_str_carpeta);
+            t_srv_correo.Iniciar();
+            Sql("UPDATE gen_remitenteCorreo SET active = 0; INSERT INTO gen_remitenteCorreo (eid, remitenteCorreo, servidor, puerto) VALUES ('01', 'avisos@empresa.example', '127.0.0.1', @p0)", t_srv_correo.Puerto.ToString());
+            string t_str_doc1 = "O" + s_sufijo + "-" + Sql("SELECT documento_numero FROM doc_documento WHERE id = @p0", Ot());
+            string t_str_doc2 = "O" + s_sufijo + "-" + Sql("SELECT documento_numero FROM doc_documento WHERE id = @p0", Ot());
+
+            JToken t_jtk = Llamar(HttpMethod.Post, "api/docs/confirma", new JObject { { "documentos", new JArray(
+                new JObject { { "documento_samm", t_str_doc1 }, { "codigo_estado", "APR" }, { "mensaje", "listo" }, { "email", "jefe@ejemplo.test" } },
+                new JObject { { "documento_samm", t_str_doc2 }, { "codigo_estado", "APR" }, { "mensaje", "listo" } }) } }.ToString());
+            t_srv_correo.Detener();
+
+            Assert.Equal(2, t_jtk["confirmaciones_ok"].Count());
+            Assert.Single(System.IO.Directory.GetFiles(t_str_carpeta, "*.eml"));
+        }
+
         // ---------------------------------------------------------------------------------------
         // J22 metadata
         // ---------------------------------------------------------------------------------------

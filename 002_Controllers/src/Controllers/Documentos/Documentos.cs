@@ -390,6 +390,7 @@ namespace Controllers.Documentos
             {
                 string m_str_documentoSamm = null, m_str_res = null, m_str_codigoDocumento = null, m_str_motivoEstado = null, m_str_correos = null;
                 string m_str_numeroDoc = "", m_str_prefijoDoc = "", m_str_estado = "";
+                dtCorreos = null;
                 // A missing or empty codigo_estado sets an error, which skips every later step for
                 // this item. The item still appears in confirmaciones_error.
                 if (confirmacion.SelectToken("codigo_estado") == null || confirmacion.SelectToken("codigo_estado").ToString() == "") m_str_res = "Es requerido el campo codigo_estado, debe ser no null/vacio";
@@ -446,12 +447,12 @@ namespace Controllers.Documentos
                         samcore.IDocumentoServicio m_ids_docServicio = samcore.FabricaDocumentos.obtenerDocumentoServicio(this.m_int_idUsuario, this.m_str_eid, this.m_str_uid);
                         // Every id, prefix and state passed here comes from
                         // f_str_deconstruirDocSAMM above, so this line runs only after a document
-                        // reference was resolved with an empty result. "mensaje" and
-                        // "codigo_estado" are read without a null check, and "codigo_estado" was
-                        // already required non-empty at the top of the loop.
+                        // reference was resolved with an empty result. "mensaje" is optional and
+                        // passed as null when absent; "codigo_estado" was already required
+                        // non-empty at the top of the loop.
                         // m_int_idEstadoTipoDocumento is filled by ref and used later as the id
                         // for the state-change geolocation.
-                        m_str_res = m_ids_docServicio.f_str_cambiarEstadoDocumento(m_str_prefijoDoc, m_str_numeroDoc, m_str_estado, confirmacion.SelectToken("mensaje").ToString(), confirmacion.SelectToken("codigo_estado").ToString(), m_str_codigoDocumento, m_str_motivoEstado, dtCorreos, ref m_int_idEstadoTipoDocumento);
+                        m_str_res = m_ids_docServicio.f_str_cambiarEstadoDocumento(m_str_prefijoDoc, m_str_numeroDoc, m_str_estado, confirmacion.SelectToken("mensaje")?.ToString(), confirmacion.SelectToken("codigo_estado").ToString(), m_str_codigoDocumento, m_str_motivoEstado, dtCorreos, ref m_int_idEstadoTipoDocumento);
                         // The SELVIRO document is created only after a successful change to this
                         // exact state code. The comparison is exact and case-sensitive. The
                         // document id is looked up again from prefix, number and state because the
@@ -468,7 +469,7 @@ namespace Controllers.Documentos
                         // Geolocation is recorded only when the state change succeeded and the
                         // item carries a non-null "ubicacionFecha". This token is later cast to
                         // DateTime, so it must hold a value Newtonsoft can convert to a date.
-                        if (m_str_res == "" && confirmacion.TryGetValue("ubicacionFecha", out ubicacionFecha) && ubicacionFecha != null)
+                        if (m_str_res == "" && confirmacion.TryGetValue("ubicacionFecha", out ubicacionFecha) && ubicacionFecha != null && ubicacionFecha.Type != JTokenType.Null)
                         {
                             var m_ige_geolocalizacion = samcore.FabricaGeolocalizacion.f_str_obtenerGeolocalizacion(m_str_eid, m_int_idUsuario);
                             // The same coordinates are saved twice, once against the state-change
