@@ -74,6 +74,20 @@ namespace SAMMAPI.Tests
         }
 
         [Fact]
+        public void Un_usuario_cliente_con_un_filtro_con_or_no_ve_la_sucursal_de_otro_tercero()
+        {
+            int t_int_suyo = Tercero("O1"), t_int_otro = Tercero("O2");
+            Sucursal("O1", t_int_suyo, 0);
+            Sucursal("O2", t_int_otro, 0);
+            string t_str_cliente = "clienteo_" + s_sufijo;
+            int t_int_usuario = Sql("INSERT INTO seg_usuario (eid, usuario, nombre) VALUES ('01', @p0, @p1); SELECT LAST_INSERT_ID()", t_str_cliente, t_str_cliente);
+            Sql("INSERT INTO ter_contacto (eid, contacto, id_tercero, id_usuario) VALUES ('01', @p0, @p1, @p2); SELECT LAST_INSERT_ID()", t_str_cliente, t_int_suyo, t_int_usuario);
+            string t_str_filtro = Uri.EscapeDataString("sucursal_codigo = 'O1" + s_sufijo + "' or sucursal_codigo = 'O2" + s_sufijo + "'");
+
+            Assert.Equal(new[] { "Sucursal O1" }, Llamar(HttpMethod.Get, "api/buscar/sucursal/" + t_str_filtro, t_str_cliente).Select(x => (string)x["sucursal"]));
+        }
+
+        [Fact]
         public void Identado_pone_cada_hija_bajo_su_madre_con_un_identador_por_nivel()
         {
             int t_int_tercero = Tercero("I");

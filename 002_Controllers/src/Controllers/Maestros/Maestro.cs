@@ -47,8 +47,12 @@ namespace Controllers.Maestros
                     int t_int_idTercero = samm_logica.Seguridad.f_int_terceroClienteAutenticado(m_int_idUsuario, "01");
                     if (t_int_idTercero > 0)
                     {
+                        if (!f_bln_parentesisBalanceados(p_str_filtro))
+                        {
+                            throw new ApplicationException("schema|El filtro no es valido");
+                        }
                         p_str_filtro = "id_tercero=" + t_int_idTercero.ToString()
-                            + (p_str_filtro == "" ? "" : " and " + p_str_filtro);
+                            + (p_str_filtro == "" ? "" : " and (" + p_str_filtro + ")");
                     }
                 }
             }
@@ -56,6 +60,23 @@ namespace Controllers.Maestros
             strResultado = mis.f_jar_listarForanea(p_str_tabla, p_str_filtro, p_lst_filtrosDinamicos).ToString();
 
             return strResultado;
+        }
+
+        private static bool f_bln_parentesisBalanceados(string p_str_texto)
+        {
+            int t_int_nivel = 0;
+            char t_chr_comilla = '\0';
+            for (int t_int_i = 0; t_int_i < p_str_texto.Length; t_int_i++)
+            {
+                char t_chr_caracter = p_str_texto[t_int_i];
+                string t_str_par = p_str_texto.Substring(t_int_i, Math.Min(2, p_str_texto.Length - t_int_i));
+                if (t_chr_comilla != '\0') { if (t_chr_caracter == t_chr_comilla) t_chr_comilla = '\0'; }
+                else if (t_chr_caracter == '\'' || t_chr_caracter == '"' || t_chr_caracter == '`') t_chr_comilla = t_chr_caracter;
+                else if (t_chr_caracter == '#' || t_str_par == "--" || t_str_par == "/*") return false;
+                else if (t_chr_caracter == '(') t_int_nivel++;
+                else if (t_chr_caracter == ')' && --t_int_nivel < 0) return false;
+            }
+            return t_int_nivel == 0 && t_chr_comilla == '\0';
         }
 
         public string f_str_listarMaestro(string p_str_request)
@@ -78,8 +99,12 @@ namespace Controllers.Maestros
                 int t_int_idTercero = samm_logica.Seguridad.f_int_terceroClienteAutenticado(m_int_idUsuario, "01");
                 if (t_int_idTercero > 0)
                 {
+                    if (!f_bln_parentesisBalanceados(t_str_filtro))
+                    {
+                        throw new ApplicationException("schema|El filtro no es valido");
+                    }
                     t_str_filtro = "id_tercero=" + t_int_idTercero.ToString()
-                        + (t_str_filtro == string.Empty ? string.Empty : " and " + t_str_filtro);
+                        + (t_str_filtro == string.Empty ? string.Empty : " and (" + t_str_filtro + ")");
                 }
             }
 
