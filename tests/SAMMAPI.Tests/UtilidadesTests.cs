@@ -73,6 +73,24 @@ namespace SAMMAPI.Tests
         }
 
         [Fact]
+        public void El_envio_masivo_avisa_un_destinatario_fallido_aunque_el_siguiente_salga_bien()
+        {
+            using (var correo = new Correo())
+            {
+                string tabla = "prueba_masivo_" + Guid.NewGuid().ToString("N").Substring(0, 8);
+                Ayudas.Valor($"CREATE TABLE {tabla} (id INT PRIMARY KEY, email VARCHAR(100), nombre VARCHAR(50)); " +
+                    $"INSERT INTO {tabla} VALUES (1, '', 'Uno'), (2, 'dos@correo.example', 'Dos')");
+                int regla = Regla(correo.Remitente(), tabla, "<p>Hola {nombre}</p>");
+
+                JObject respuesta = JObject.Parse(Enviar(HttpMethod.Post, "api/notificaciones/correo/masivo/" + regla, Usuario(), null).Item2);
+
+                Assert.Equal(402, (int)respuesta["respuesta"]);
+                Assert.Equal("1:0:0,2:1:0", Ayudas.Valor("SELECT GROUP_CONCAT(CONCAT(d.idObjeto, ':', d.estado, ':', d.reintentar) ORDER BY d.idObjeto) " +
+                                                "FROM gen_detalleRegistroEnvio d JOIN gen_registroEnvio r ON r.id = d.id_registroEnvio WHERE r.id_envioCorreo = @p0", regla));
+            }
+        }
+
+        [Fact]
         public void Recordar_la_clave_descifra_el_enlace_envia_una_clave_temporal_y_obliga_a_cambiarla()
         {
             using (var correo = new Correo())

@@ -240,18 +240,19 @@ namespace Controllers.Notificaciones
                                 f_esperarEnvioCorreo(Convert.ToInt32(drwEnvioCorreo["tiempo_por_mensajes"]));
                             }
                             contador++;
+                            string retornaDestinatario;
                             if (drwEnvioCorreo["id_reporte"].ToString() != "0")
                             {
                                 string[] list_archivos = f_str_obtenerRutaReportes(drwEnvioCorreo["rep_reporte_reporte_codigo"].ToString(), drw["id"].ToString());
-                                retorna += cCorreo.f_strenviarCorreoAlquileres(drwEnvioCorreo, Convert.ToInt32(drw["id"]), "01", idRegistroEnvioActual, null, list_archivos, null, "");
+                                retornaDestinatario = cCorreo.f_strenviarCorreoAlquileres(drwEnvioCorreo, Convert.ToInt32(drw["id"]), "01", idRegistroEnvioActual, null, list_archivos, null, "");
                             }
                             else
                             {
 
-                                retorna = cCorreo.f_strenviarCorreoAlquileres(drwEnvioCorreo, Convert.ToInt32(drw["id"]), "01", idRegistroEnvioActual, null, null, null, "");
+                                retornaDestinatario = cCorreo.f_strenviarCorreoAlquileres(drwEnvioCorreo, Convert.ToInt32(drw["id"]), "01", idRegistroEnvioActual, null, null, null, "");
                             }
                             bool estado, email;
-                            if (retorna == "")
+                            if (retornaDestinatario == "")
                             {
                                 estado = true;
                                 email = false;
@@ -263,14 +264,15 @@ namespace Controllers.Notificaciones
                                 if (string.IsNullOrEmpty(drw["email"].ToString()))
                                 {
                                     email = false;
-                                    retorna += "El destinatario no puede ser null o vacío";
+                                    retornaDestinatario += "El destinatario no puede ser null o vacío";
                                 }
                                 else
                                 {
                                     email = true;
                                 }
                             }
-                            msgRegistroEnvio = cCorreo.f_str_actualizarDetalleRegistroEnvio(Convert.ToInt32(drw["id"]), idRegistroEnvioActual, retorna, estado, email, idUsuario, m_str_eid);
+                            msgRegistroEnvio = cCorreo.f_str_actualizarDetalleRegistroEnvio(Convert.ToInt32(drw["id"]), idRegistroEnvioActual, retornaDestinatario, estado, email, idUsuario, m_str_eid);
+                            retorna += retornaDestinatario;
                         }
                     }
                     gen_registroEnvio registroEnvio = new gen_registroEnvio(idRegistroEnvioActual, idUsuario);
