@@ -194,6 +194,49 @@ namespace SAMMAPI.Tests
             Assert.Equal(4.6097, Convert.ToDouble(Ayudas.Valor("SELECT latitud FROM geo_ubicacion WHERE tabla = 'ort_reporteTecnico' AND idObjeto = @p0", t_int_reporte)), 4);
         }
 
+        [Fact]
+        public void Reporte_sin_checkList_responde_ok_y_pasa_la_OT_a_curso()
+        {
+            int t_int_ot = Orden();
+            JObject t_job_reporte = Reporte(t_int_ot, Programacion(t_int_ot), DateTime.Now.AddHours(-3));
+            t_job_reporte.Remove("checkList");
+
+            JToken t_jtk = Ayudas.Llamar(HttpMethod.Post, "api/servicio/reporte", s_usuario, t_job_reporte.ToString());
+
+            Assert.Equal(200, (int)t_jtk["respuesta"]);
+            Assert.Equal(s_int_cur, Ayudas.Sql("SELECT id_estadoTipoDocumento FROM doc_documento WHERE id = @p0", t_int_ot));
+        }
+
+        [Fact]
+        public void Reporte_con_su_unico_item_de_checklist_sin_texto_obligatorio_responde_error()
+        {
+            int t_int_ot = Orden();
+            JObject t_job_reporte = Reporte(t_int_ot, Programacion(t_int_ot), DateTime.Now.AddHours(-3));
+            t_job_reporte["checkList"][0]["texto"] = "";
+
+            JToken t_jtk = Ayudas.Llamar(HttpMethod.Post, "api/servicio/reporte", s_usuario, t_job_reporte.ToString());
+
+            Assert.Equal(400, (int)t_jtk["respuesta"]);
+            Assert.StartsWith("Es requerido el campo texto en checklist para el atributo Presion", (string)t_jtk["descripcion"]);
+        }
+
+        [Fact]
+        public void Archivo_de_un_atributo_del_reporte_enviado_dos_veces_actualiza_su_registro_y_da_su_id()
+        {
+            int t_int_ot = Orden();
+            int t_int_reporte = (int)Ayudas.Llamar(HttpMethod.Post, "api/servicio/reporte", s_usuario, Reporte(t_int_ot, Programacion(t_int_ot), DateTime.Now.AddHours(-3)).ToString())["id"];
+            string t_str_cuerpo = new JObject { { "reporteServicioArchivo", new JObject { { "id_ot", t_int_ot }, { "id_reporte", t_int_reporte }, { "id_programacion", 1 },
+                { "id_atributo", s_int_atributoOt }, { "descripcion", "Manometro" }, { "imagen", new JObject { { "base64", c_str_imagen } } } } } }.ToString();
+
+            JToken t_jtk = Ayudas.Llamar(HttpMethod.Post, "api/servicio/actArcSer", s_usuario, t_str_cuerpo);
+            JToken t_jtk_otraVez = Ayudas.Llamar(HttpMethod.Post, "api/servicio/actArcSer", s_usuario, t_str_cuerpo);
+
+            Assert.Equal(200, (int)t_jtk["respuesta"]);
+            Assert.NotEqual(0, (int)t_jtk["id"]);
+            Assert.Equal((int)t_jtk["id"], (int)t_jtk_otraVez["id"]);
+            Assert.Equal(1, Ayudas.Sql("SELECT COUNT(*) FROM equ_equipoAtributo WHERE id_reporteTecnico = @p0 AND id_atributo = @p1", t_int_reporte, s_int_atributoOt));
+        }
+
         // ---------------------------------------------------------------------------------------
         // J26 customer view and signatures
         // ---------------------------------------------------------------------------------------

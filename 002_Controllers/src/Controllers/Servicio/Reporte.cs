@@ -308,6 +308,7 @@ namespace Controllers.Servicio
                     a_int_id_reporteTecnico = this.a_int_idReporte,
                     a_dat_fecha_ff = t_dat_fecha,
                     a_int_id_equipo = t_obj_ot.a_int_id_equipo,
+                    a_int_id = t_int_idTablaInventario,
                     a_str_equipoAtributo = p_obj_atributo.a_str_atributo,
                     a_int_id_atributo = p_obj_atributo.a_int_id,
                     a_int_id_pruebaCheckList = p_int_idLista
@@ -319,6 +320,7 @@ namespace Controllers.Servicio
                 {
                     inventarioArchivoContenido.f_strActualizar(null);
                 }
+                t_int_idreporte = inventarioArchivoContenido.a_int_id;
                 rta = "ok|" + t_int_idreporte;
             }
             return rta;
@@ -1188,7 +1190,7 @@ namespace Controllers.Servicio
 
 
             // Guardar archivo si es enviada la propiedad adjuntos
-            if (!string.IsNullOrWhiteSpace(p_str_nombreCarpetaArchivos))
+            if (rta == "" && !string.IsNullOrWhiteSpace(p_str_nombreCarpetaArchivos))
             {
                 rta = this.f_str_cargarArchivoAtributo(p_str_nombreCarpetaArchivos);
             }
@@ -1362,7 +1364,7 @@ namespace Controllers.Servicio
 
             bool t_bol_otroFirma = false;
             //firma en el checklist firma
-            foreach (JObject t_job_checkList in p_jar_checkList)
+            foreach (JObject t_job_checkList in p_jar_checkList ?? new JArray())
             {
                 if (t_job_checkList.SelectToken("item") != null && t_job_checkList.SelectToken("item").ToString().Contains("Firma") && t_job_checkList.SelectToken("path") != null && t_job_checkList.SelectToken("path").ToString() != "")
                 {
