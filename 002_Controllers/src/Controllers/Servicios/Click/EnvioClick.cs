@@ -1,5 +1,6 @@
 using Controllers.Miscelanea;
 using Controllers.Seguridad;
+using Newtonsoft.Json;
 using Newtonsoft.Json.Linq;
 using samcore;
 using System;
@@ -71,7 +72,8 @@ namespace Controllers.Servicios.Click
                     break;
             }
 
-            return datoReturn;
+            string l_str_json = JsonConvert.ToString(datoReturn);
+            return l_str_json.Substring(1, l_str_json.Length - 2);
         }
 
         /// <summary>
@@ -87,7 +89,7 @@ namespace Controllers.Servicios.Click
             if (p_tipo == m_tipoConfirmacion.CONF_SERVICIO)
             {
                 // Marks the task, identified by CallID and Number, as integrated. The values go
-                // into the JSON text exactly as read.
+                // into the JSON text escaped as string content.
                 l_str_peticion = "{\"Task\": {" +
                                     "\"@Update\": true," +
                                     "\"@objectType\": \"Task\"," +
@@ -161,10 +163,11 @@ namespace Controllers.Servicios.Click
                 request.ContentLength = cadenaTexto.Length;
                 request.Headers.Add("Authorization", "Basic " + Convert.ToBase64String(Encoding.Default.GetBytes(m_str_usuarioRest)));
 
-                // The server is asked for gzip or deflate, but the success path below only
-                // decompresses gzip.
+                // The server is asked for gzip or deflate, and the response is decompressed
+                // automatically.
                 request.Headers.Add("Accept-Encoding", "gzip, deflate");
                 request.UseDefaultCredentials = false;
+                ((HttpWebRequest)request).AutomaticDecompression = DecompressionMethods.GZip | DecompressionMethods.Deflate;
 
                 // Writing the body happens outside the try, so a connection failure here
                 // propagates to the caller and the logged request is never marked.
@@ -183,10 +186,8 @@ namespace Controllers.Servicios.Click
                         {
                             if (strReader != null)
                             {
-                                // A response body that is not gzip makes GZipStream throw. The
-                                // general catch then records it as "Error en SAMM" with no status
-                                // code.
-                                using (MemoryStream decompressedFileStream = new MemoryStream(DecompressData(ReadFullyStream(strReader))))
+                                // The body arrives already decompressed by the request.
+                                using (MemoryStream decompressedFileStream = new MemoryStream(ReadFullyStream(strReader)))
                                 {
                                     using (StreamReader objReader = new StreamReader(decompressedFileStream))
                                     {
@@ -209,7 +210,7 @@ namespace Controllers.Servicios.Click
                     if (ex.Response != null)
                     {
                         var exResponse = (HttpWebResponse)ex.Response;
-                        // Error bodies are read as plain text with no decompression.
+                        // Error bodies are read as plain text.
                         l_str_responseValue = new StreamReader(exResponse?.GetResponseStream())?.ReadToEnd();
                         l_int_codigoRetorno = ((int)exResponse.StatusCode);
                     }
