@@ -62,6 +62,7 @@ namespace Controllers.Servicios.Clientes.GestionOnLine
                 l_str_response = iMiscelanea.f_job_armarRespuesta(null, e.Message, 0).ToString();
 
                 l_usa_utilizacion.s_marcarRespuestaPeticion(l_int_idPeticion, false, respuesta.ERROR + "|" + e.Message + "|" + e.StackTrace, false);
+                return JObject.Parse(l_str_response);
             }
 
             // A null or empty result counts as no data, not as success.
@@ -127,6 +128,7 @@ namespace Controllers.Servicios.Clientes.GestionOnLine
                 l_str_response = iMiscelanea.f_job_armarRespuesta(null, e.Message, 0).ToString();
 
                 l_usa_utilizacion.s_marcarRespuestaPeticion(l_int_idPeticion, false, respuesta.ERROR + "|" + e.Message + "|" + e.StackTrace, false);
+                return JObject.Parse(l_str_response);
             }
 
             // A null or empty result counts as no data, not as success.
