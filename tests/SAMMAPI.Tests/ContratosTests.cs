@@ -115,6 +115,26 @@ namespace SAMMAPI.Tests
         }
 
         [Fact]
+        public void J34_OTs_mensuales_con_un_contrato_no_valido_antes_de_uno_bueno_crea_la_OT_del_bueno_y_responde_el_fallo()
+        {
+            int t_int_mala = Visita(ContratoEquipo(0), DateTime.Now.ToString("yyyy-MM-01"));
+            int t_int_buena = Visita(ContratoEquipo(s_int_subOt), DateTime.Now.ToString("yyyy-MM-01"));
+            JToken t_jtk;
+            try
+            {
+                t_jtk = Ayudas.Llamar(HttpMethod.Get, "api/cli/fenrofen/otsMensuales", s_usuario);
+            }
+            finally
+            {
+                // Left in the month, the invalid contract's visit would fail every later run of the route.
+                Sql("DELETE FROM cnt_visitaFija WHERE id = @p0", t_int_mala);
+            }
+
+            Assert.NotEqual(0, Sql("SELECT id_documento_ot FROM cnt_visitaFija WHERE id = @p0", t_int_buena));
+            Assert.Contains("Contrato no valido", (string)t_jtk["descripcion"]);
+        }
+
+        [Fact]
         public void Una_visita_de_un_contrato_sin_subtipo_de_OT_no_crea_OT_y_nombra_el_contrato()
         {
             int t_int_visita = Visita(ContratoEquipo(0), "2033-03-01");

@@ -131,12 +131,12 @@ namespace Controllers.Servicios.FENROFEN
                             l_cnt_otrol.s_planearOT(l_doc_documento_ot.a_int_id);
                             l_cnt_otrol.s_setMotivoServicio(l_doc_documento_ot);
 
-                            l_str_respuesta = Documento.f_str_guardarDetalleDocumento(l_doc_documento_ot.a_int_id, a_str_uid, a_str_eid, a_int_idUsuario, enu_tipoDocumento.fact);
-                            l_str_respuesta += Documento.f_str_totalizarDocumento(l_doc_documento_ot.a_int_id, true, a_str_eid, a_int_idUsuario);
+                            string l_str_respuestaDetalle = Documento.f_str_guardarDetalleDocumento(l_doc_documento_ot.a_int_id, a_str_uid, a_str_eid, a_int_idUsuario, enu_tipoDocumento.fact);
+                            l_str_respuestaDetalle += Documento.f_str_totalizarDocumento(l_doc_documento_ot.a_int_id, true, a_str_eid, a_int_idUsuario);
 
-                            if (l_str_respuesta != "")
+                            if (l_str_respuestaDetalle != "")
                             {
-                                l_str_respuesta += $"[{l_str_respuestaCambioEstado}] id_ot = {l_doc_documento_ot.a_int_id}.{Environment.NewLine}";
+                                l_str_respuesta += l_str_respuestaDetalle + $"[{l_str_respuestaCambioEstado}] id_ot = {l_doc_documento_ot.a_int_id}.{Environment.NewLine}";
                                 continue;
                             }
                         }
