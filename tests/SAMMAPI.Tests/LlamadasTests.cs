@@ -146,6 +146,21 @@ namespace SAMMAPI.Tests
             Assert.Equal("Fecha fin invalida", (string)t_jtk_fin["descripcion"]);
         }
 
+        [Fact]
+        public void Una_llamada_sin_telefono_de_origen_crea_la_solicitud()
+        {
+            s_maestrosDeLlamadas();
+            var t_jar = new JArray
+            {
+                new JObject { { "id", "LO" + s_sufijo }, { "nit", "no" + s_sufijo }, { "extension", "no" }, { "inicio", "2026-12-15 10:00:00" } }
+            };
+
+            JToken t_jtk_inicio = Llamar(HttpMethod.Post, "api/cli/pritalio/llamada", s_usuario, new JObject { { "llamada", t_jar } }.ToString())["llamadas"][0];
+
+            Assert.Equal(200, (int)t_jtk_inicio["respuesta"]);
+            Assert.True((int)t_jtk_inicio["id"] > 0);
+        }
+
         private static int Insertar(string p_str_sql, params object[] p_objV_valores)
         {
             return Sql(p_str_sql + "; SELECT LAST_INSERT_ID()", p_objV_valores);

@@ -105,7 +105,7 @@ namespace Controllers.Servicios.PRITALIO
                         l_str_telefonoOrigen = jllamada["origen"] != null && jllamada["origen"].ToString() != "" ? jllamada["origen"].ToString() : string.Empty;
 
                         ///Obtener la sucursal del cliente
-                        l_dtt_sucursal = ter_sucursal.f_dttter_sucursales("id_tercero = " + l_dtt_terceroXDefecto.Rows[0]["id"].ToString() + " and telefono = '" + f_str_escaparTexto(jllamada["origen"].ToString()) + "'", "", "id, sucursal, telefono, Direccion, contacto", m_str_eid);
+                        l_dtt_sucursal = ter_sucursal.f_dttter_sucursales("id_tercero = " + l_dtt_terceroXDefecto.Rows[0]["id"].ToString() + " and telefono = '" + f_str_escaparTexto(l_str_telefonoOrigen) + "'", "", "id, sucursal, telefono, Direccion, contacto", m_str_eid);
 
                         int llm_int_sucursal;
                         ///definir la informacion de contacto en base a si encuentra un cliente, sucursal.
