@@ -119,6 +119,24 @@ namespace SAMMAPI.Tests
         }
 
         [Fact]
+        public void Crear_y_actualizar_un_usuario_no_deja_sus_claves_en_el_registro_de_peticiones()
+        {
+            string usuario = CrearUsuario(), nuevo = "n" + usuario;
+            string bearer = "Bearer " + Token(usuario, "col");
+            string clave = "Alta-" + Guid.NewGuid().ToString("N"), otra = "Cambio-" + Guid.NewGuid().ToString("N");
+
+            JArray creados = JArray.Parse(Enviar(HttpMethod.Post, "api/seg/usuario", new JObject { { "seg_usuario", new JArray(
+                new JObject { { "usuario", nuevo }, { "nombre", "Nuevo" }, { "clave", clave } }) } }, bearer).Texto);
+            JArray actualizados = JArray.Parse(Enviar(HttpMethod.Put, "api/seg/usuario", new JObject { { "seg_usuario", new JArray(
+                new JObject { { "usuario", nuevo }, { "clave", otra } }) } }, bearer).Texto);
+
+            Assert.Equal(200, (int)creados[0]["respuesta"]);
+            Assert.Equal(200, (int)actualizados[0]["respuesta"]);
+            Assert.Equal(0, Ayudas.Sql("SELECT COUNT(*) FROM seg_registroPeticion WHERE aplicacion IN ('f_str_crearUsuario', 'f_str_actualizarUsuario') " +
+                                       "AND (CONCAT_WS('|', registroPeticion, mensajeRespuesta) LIKE CONCAT('%', @p0, '%') OR CONCAT_WS('|', registroPeticion, mensajeRespuesta) LIKE CONCAT('%', @p1, '%'))", clave, otra));
+        }
+
+        [Fact]
         public void Cambiar_la_clave_pide_la_antigua_y_la_nueva_confirmada()
         {
             string usuario = CrearUsuario();

@@ -51,12 +51,12 @@ namespace Controllers.Servicios.Seguridad
         public async Task<JArray> f_str_crearUsuario()
         {
             // The body is read as raw text instead of being bound to a model, so it reaches the
-            // user service unvalidated and is logged in full.
+            // user service unvalidated.
             var mensaje = await Request.Content.ReadAsStringAsync();
             var url = HttpContext.Current.Request.Url.AbsoluteUri;
-            // The raw body is logged before processing, so anything sent in the create request,
-            // including any password field, is stored in the request log.
-            var idPeticion = a_utilizacion.f_int_registrarPeticion(a_int_idUsuario, $"[{a_miscelanea.GetUserIP()}] [{url}]", "seg", "f_str_crearUsuario", mensaje);
+            // An empty string is logged here instead of the body, so the create request's
+            // credentials are not written to the request log.
+            var idPeticion = a_utilizacion.f_int_registrarPeticion(a_int_idUsuario, $"[{a_miscelanea.GetUserIP()}] [{url}]", "seg", "f_str_crearUsuario", String.Empty);
             String respuesta;
 
             try
@@ -89,8 +89,9 @@ namespace Controllers.Servicios.Seguridad
         {
             var mensaje = await Request.Content.ReadAsStringAsync();
             var url = HttpContext.Current.Request.Url.AbsoluteUri;
-            // As with creation, the full raw body is logged before the update runs.
-            var idPeticion = a_utilizacion.f_int_registrarPeticion(a_int_idUsuario, $"[{a_miscelanea.GetUserIP()}] [{url}]", "seg", "f_str_actualizarUsuario", mensaje);
+            // As with creation, an empty string is logged instead of the body, so the update
+            // request's credentials are not written to the request log.
+            var idPeticion = a_utilizacion.f_int_registrarPeticion(a_int_idUsuario, $"[{a_miscelanea.GetUserIP()}] [{url}]", "seg", "f_str_actualizarUsuario", String.Empty);
             String respuesta;
 
             try
