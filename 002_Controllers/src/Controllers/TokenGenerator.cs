@@ -138,7 +138,7 @@ namespace Controllers
                 ValidIssuer = str_iss,
                 ValidateAudience = true,
                 ValidAudience = str_aud,
-                ValidateLifetime = false
+                ValidateLifetime = true
             };
 
             var principal = tokenHandler.ValidateToken(t_str_tokenActual, valParam, out Microsoft.IdentityModel.Tokens.SecurityToken securityToken);
