@@ -9,11 +9,19 @@ namespace SAMMAPI
     /// </summary>
     public class Global : HttpApplication
     {
-        /// <summary>Encabezado de autorizacion ("esquema token") de la ultima peticion autenticada.</summary>
-        public static string g_str_token = "";
+        /// <summary>Encabezado de autorizacion ("esquema token") de la peticion en curso.</summary>
+        public static string g_str_token
+        {
+            get { return HttpContext.Current?.Items["g_str_token"] as string ?? ""; }
+            set { HttpContext.Current.Items["g_str_token"] = value; }
+        }
 
-        /// <summary>Id de la ultima peticion registrada por los servicios de Click.</summary>
-        public static int g_int_idPeticion = 0;
+        /// <summary>Id de la peticion en curso registrada por los servicios de Click.</summary>
+        public static int g_int_idPeticion
+        {
+            get { return HttpContext.Current?.Items["g_int_idPeticion"] as int? ?? 0; }
+            set { HttpContext.Current.Items["g_int_idPeticion"] = value; }
+        }
 
         protected void Application_Start()
         {

@@ -18,7 +18,8 @@ namespace Controllers
 {
     internal class TokenValidationHandler : DelegatingHandler
     {
-        private string token = "";
+        [ThreadStatic]
+        private static string token = "";
         private enum enu_autenticacion { Bearer , Basic}
 
         private bool TryRetrieveToken(HttpRequestMessage request, ref enu_autenticacion? tipoAuth)

@@ -65,8 +65,7 @@ namespace SAMMAPI.Controllers.Reporte
                 throw new NotImplementedException("El valor configurado para tipoReportServices no está implementado.");
             }
 
-            // Uses the shared Global.g_str_token, so the external service sees whatever token that
-            // field holds when this call runs.
+            // The external service gets the authorization header of the current request (Global.g_str_token).
             IReportService reportService = FabricaReportService.obtenerDatosReportService(m_int_idUsuario, m_str_eid, m_str_uid, Global.g_str_token, m_str_ubicacionSitioPrincipal, m_str_urlReportService);
             string t_str_respuesta = reportService.f_str_obtenerReportesXCategorias(p_str_codigo, p_int_idObjeto);
 
