@@ -157,6 +157,26 @@ namespace SAMMAPI.Tests
         }
 
         [Fact]
+        public void El_reenvio_responde_con_el_error_de_una_peticion_cuyo_archivo_no_existe()
+        {
+            string ruta = Path.Combine(Path.GetTempPath(), "no-existe-" + Guid.NewGuid().ToString("N") + ".json");
+            int peticion = Ayudas.Sql("INSERT INTO gen_peticionReenviar (url, rutaJSON) VALUES ('http://127.0.0.1:1/api', @p0); SELECT LAST_INSERT_ID()", ruta);
+            try
+            {
+                var respuesta = Enviar(HttpMethod.Get, "api/util/reenvio", Usuario(), null);
+
+                Assert.Equal(HttpStatusCode.OK, respuesta.Item1);
+                JObject error = (JObject)JArray.Parse(respuesta.Item2).Single();
+                Assert.Equal(402, (int)error["respuesta"]);
+                Assert.Contains(ruta, (string)error["descripcion"]);
+            }
+            finally
+            {
+                Ayudas.Sql("UPDATE gen_peticionReenviar SET active = 0 WHERE id = @p0", peticion);
+            }
+        }
+
+        [Fact]
         public void El_reporte_masivo_se_rechaza_mientras_otro_usuario_tiene_uno_pendiente_y_lo_nombra()
         {
             string otro = Usuario();

@@ -157,7 +157,7 @@ namespace Controllers.Utilitario
             }
             catch (Exception ex)
             {
-                resp = a_miscelanea.f_job_armarRespuesta(null, ex.Message, Respuestas.ERROR).ToString();
+                resp = MiscelaneaWS.f_jar_armarRespuestaError(ex.Message).ToString();
             }
 
             return JArray.Parse(resp);
