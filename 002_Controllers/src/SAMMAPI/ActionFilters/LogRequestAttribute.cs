@@ -26,8 +26,6 @@ namespace SAMMAPI.ActionFilters
         private readonly bool _respuestaFallidaEnArchivo;
         private readonly bool _esUsuarioRequerido;
         private readonly bool _permitirRegistrarLog;
-        private readonly IUtilizacionServicios _utilizacion;
-        private int m_int_idUsuario { get; set; }
         public LogRequestAttribute(string p_str_modulo,
             string p_str_aplicacion,
             bool p_bol_esJObject = true,
@@ -43,7 +41,6 @@ namespace SAMMAPI.ActionFilters
             this._esUsuarioRequerido = p_bol_esUsuarioRequerido;
             // The log switch is read once, when the attribute is built, not on each request.
             this._permitirRegistrarLog = MiscelaneaWS.f_bol_permitirLog(p_str_aplicacion);
-            _utilizacion = FabricaUtilizacionServicios.f_obtenerUtilizacionServicios();
         }
 
         public LogRequestAttribute(string modulo, string metodo) : this(modulo, metodo, true)
@@ -63,7 +60,7 @@ namespace SAMMAPI.ActionFilters
 
         public override async Task OnActionExecutingAsync(HttpActionContext actionContext, System.Threading.CancellationToken cancellationToken)
         {
-            await f_registrarRequest();
+            await f_registrarRequest(actionContext.Request);
         }
         public override async Task OnActionExecutedAsync(HttpActionExecutedContext context, System.Threading.CancellationToken cancellationToken)
         {
@@ -73,17 +70,21 @@ namespace SAMMAPI.ActionFilters
             f_controlarRespuestaFallida(context);
         }
 
-        private async Task f_registrarRequest()
+        private async Task f_registrarRequest(HttpRequestMessage p_obj_request)
         {
-            m_int_idUsuario = new Usuario().f_int_obtenerIdUsuario();
+            int v_int_idUsuario = new Usuario().f_int_obtenerIdUsuario();
             // The request is logged before the user check, so calls from unknown users still
             // appear in the log.
             if (_permitirRegistrarLog)
             {
+                // Web API shares the attribute between requests, so each request keeps its own log
+                // object, which remembers the id of its row.
+                IUtilizacionServicios v_utilizacion = FabricaUtilizacionServicios.f_obtenerUtilizacionServicios();
+                p_obj_request.Properties["__utilizacion"] = v_utilizacion;
                 string v_str_url = MiscelaneaWS.f_str_obtenerUrlServicio();
                 string v_str_body = await MiscelaneaWS.f_str_obtenerBodyRequest();
-                int v_int_idPeticion = this._utilizacion.f_int_registrarPeticion(
-                    this.m_int_idUsuario,
+                int v_int_idPeticion = v_utilizacion.f_int_registrarPeticion(
+                    v_int_idUsuario,
                     v_str_url,
                     this._modulo,
                     this._aplicacion,
@@ -96,7 +97,7 @@ namespace SAMMAPI.ActionFilters
             }
             // An id of 0 means no user was found. Actions built with p_bol_esUsuarioRequerido
             // false skip this check.
-            if (_esUsuarioRequerido && m_int_idUsuario == 0)
+            if (_esUsuarioRequerido && v_int_idUsuario == 0)
             {
                 throw new System.Exception("No Existe el usuario " + HttpContext.Current.User.Identity.Name);
             }
@@ -143,7 +144,7 @@ namespace SAMMAPI.ActionFilters
                 if (v_obj_request.Properties.ContainsKey("__codigoPeticion"))
                     v_str_codigoPeticion = (string)v_obj_request.Properties["__codigoPeticion"];
 
-                this._utilizacion.s_marcarRespuestaPeticion(
+                ((IUtilizacionServicios)v_obj_request.Properties["__utilizacion"]).s_marcarRespuestaPeticion(
                     _bol_exitosa,
                     _str_status + "|" + _str_nombreArchivo,
                     _bol_logToFile,
