@@ -19,6 +19,7 @@ namespace SAMMAPI.ActionFilters
         /// counters and they reset when the app restarts.
         /// </summary>
         private static readonly MemoryCache Cache = MemoryCache.Default;
+        private static readonly object CacheLock = new object();
         private readonly int _maxRequests;
         private readonly int _minutes;
 
@@ -40,12 +41,12 @@ namespace SAMMAPI.ActionFilters
             // others.
             string key = $"RateLimit_{clientIp}_{actionContext.Request.RequestUri.AbsolutePath}";
 
-            if (Cache.Contains(key))
+            object requests = Cache.Get(key);
+            if (requests != null)
             {
-                int requests = (int)Cache.Get(key);
                 // Example: with maxRequests 5, after five counted failures the sixth call gets 429
                 // without running the action.
-                if (requests >= _maxRequests)
+                if ((int)requests >= _maxRequests)
                 {
                     actionContext.Response = actionContext.Request.CreateResponse((System.Net.HttpStatusCode)429, MiscelaneaWS.f_job_armarRespuestaError("Demasiados intentos fallidos. Por favor, intenta de nuevo más tarde."));
                     return;
@@ -79,15 +80,19 @@ namespace SAMMAPI.ActionFilters
                 string clientIp = GetClientIp(actionExecutedContext.ActionContext);
                 string key = $"RateLimit_{clientIp}_{actionExecutedContext.ActionContext.Request.RequestUri.AbsolutePath}";
                 
-                int count = 1;
-                if (Cache.Contains(key))
+                lock (CacheLock)
                 {
-                    count = ((int)Cache.Get(key)) + 1;
-                }
+                    int count = 1;
+                    object existing = Cache.Get(key);
+                    if (existing != null)
+                    {
+                        count = ((int)existing) + 1;
+                    }
 
-                // Each failure resets the expiry to _minutes from now, so the block ends _minutes
-                // after the last failure. Successes never lower the count.
-                Cache.Set(key, count, DateTimeOffset.Now.AddMinutes(_minutes));
+                    // Each failure resets the expiry to _minutes from now, so the block ends _minutes
+                    // after the last failure. Successes never lower the count.
+                    Cache.Set(key, count, DateTimeOffset.Now.AddMinutes(_minutes));
+                }
             }
 
             base.OnActionExecuted(actionExecutedContext);
