@@ -1,4 +1,4 @@
--- Tables and procedures for the C# classes in 001_capadatos/src/CapaDatos/ (rental of buildings,
+-- Tables and procedures for the C# classes in capadatos/src/CapaDatos/ (rental of buildings,
 -- offices, commercial premises and plots). Procedure and parameter names are those the classes
 -- send. Tables carry the prefix inm_ so they stay apart from the rest of the schema.
 -- Parameters that share a column's name shadow it inside a procedure, so every column there is

@@ -6,7 +6,7 @@ set -e
 top=$(cd "$(dirname "$0")/.." && pwd)
 run=${SAMM_RUN:-/tmp/samm-run}
 port=${SAMM_PORT:-18080}
-site=$top/002_Controllers/src
+site=$top/SAMMAPI/src
 mkdir -p "$run"
 
 stop_api() {

@@ -10,7 +10,7 @@ top=$(cd "$(dirname "$0")/.." && pwd)
 run=${SAMM_RUN:-/tmp/samm-run}
 out=$run/stubs
 mkdir -p "$out"
-newtonsoft=$(ls "$top"/002_Controllers/src/bin/Newtonsoft.Json.dll)
+newtonsoft=$(ls "$top"/SAMMAPI/src/bin/Newtonsoft.Json.dll)
 
 stop_all() {
   for name in correo servidorreportes tasacambio; do

@@ -318,7 +318,7 @@ namespace SAMMAPI.Tests
 
         private class PeticionDelSitio : SimpleWorkerRequest
         {
-            private static readonly string s_str_sitio = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../../002_Controllers/src/"));
+            private static readonly string s_str_sitio = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../../SAMMAPI/src/"));
 
             static PeticionDelSitio()
             {

@@ -183,7 +183,7 @@ namespace SAMMAPI.Tests
             Ayudas.Sql("UPDATE seg_usuario SET nombre = @p0 WHERE usuario = @p0", otro);
             int pendiente = Ayudas.Sql("INSERT INTO seg_registroPeticion (eid, registroPeticion_codigo, esExitosa, id_usuario) SELECT '01', 'reporteMasivo', 0, id FROM seg_usuario WHERE usuario = @p0; SELECT LAST_INSERT_ID()", otro);
             // The resource texts are read from the site's folder, as on the host.
-            AppDomain.CurrentDomain.SetData(".appPath", Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../../002_Controllers/src/")));
+            AppDomain.CurrentDomain.SetData(".appPath", Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../../SAMMAPI/src/")));
             try
             {
                 JObject respuesta = JObject.Parse(Enviar(HttpMethod.Post, "api/util/documentoMasivoZip", Usuario(),
