@@ -19,8 +19,8 @@ namespace Controllers.Miscelanea
         /// <summary>
         /// Returns the file text and also hands back an error string through an out parameter.
         /// </summary>
-        string f_str_leerArchivo(string v, out string p_str_error);
-        bool f_bol_permitirRegistrarLog(string s);
-        JArray f_jar_convertirMinusculasNombresAtributos(JArray j, string t);
+        string f_str_leerArchivo(string p_str_ruta, out string p_str_error);
+        bool f_bol_permitirRegistrarLog(string p_str_aplicacion);
+        JArray f_jar_convertirMinusculasNombresAtributos(JArray p_jar_objetos, string p_str_propiedadHijos);
     }
 }

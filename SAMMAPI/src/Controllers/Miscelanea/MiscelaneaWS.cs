@@ -148,12 +148,13 @@ namespace Controllers.Miscelanea
         /// <summary>
         /// The objects of the array with the first letter of each property name in lower case
         /// ("CodigoInventario" becomes "codigoInventario", the column's name); the array held
-        /// under the property <paramref name="t"/> of each object, when given, is converted too.
+        /// under the property <paramref name="p_str_propiedadHijos"/> of each object, when given,
+        /// is converted too.
         /// </summary>
-        public JArray f_jar_convertirMinusculasNombresAtributos(JArray j, string t)
+        public JArray f_jar_convertirMinusculasNombresAtributos(JArray p_jar_objetos, string p_str_propiedadHijos)
         {
             JArray jar_resultado = new JArray();
-            foreach (JToken jtk_item in j)
+            foreach (JToken jtk_item in p_jar_objetos)
             {
                 if (!(jtk_item is JObject job_item))
                 {
@@ -164,8 +165,8 @@ namespace Controllers.Miscelanea
                 foreach (JProperty jpr_propiedad in job_item.Properties())
                 {
                     JToken jtk_valor = jpr_propiedad.Value;
-                    if (!string.IsNullOrEmpty(t) && jpr_propiedad.Name == t && jtk_valor is JArray jar_hijos)
-                        jtk_valor = f_jar_convertirMinusculasNombresAtributos(jar_hijos, t);
+                    if (!string.IsNullOrEmpty(p_str_propiedadHijos) && jpr_propiedad.Name == p_str_propiedadHijos && jtk_valor is JArray jar_hijos)
+                        jtk_valor = f_jar_convertirMinusculasNombresAtributos(jar_hijos, p_str_propiedadHijos);
                     job_nuevo[char.ToLowerInvariant(jpr_propiedad.Name[0]) + jpr_propiedad.Name.Substring(1)] = jtk_valor;
                 }
                 jar_resultado.Add(job_nuevo);
@@ -278,12 +279,12 @@ namespace Controllers.Miscelanea
             f_cargarArchivoResponse(ref p_hrm_respuesta, File.ReadAllBytes(p_str_ruta), p_str_nombre, p_str_tipoMime, p_bol_enLinea);
         }
 
-        public string f_str_leerArchivo(string v, out string p_str_error)
+        public string f_str_leerArchivo(string p_str_ruta, out string p_str_error)
         {
             p_str_error = "";
             try
             {
-                return File.ReadAllText(v);
+                return File.ReadAllText(p_str_ruta);
             }
             catch (Exception ex)
             {
@@ -324,9 +325,9 @@ namespace Controllers.Miscelanea
             return !str_sinLog.Split(',').Select(a => a.Trim()).Contains(p_str_aplicacion, StringComparer.OrdinalIgnoreCase);
         }
 
-        public bool f_bol_permitirRegistrarLog(string s)
+        public bool f_bol_permitirRegistrarLog(string p_str_aplicacion)
         {
-            return f_bol_permitirLog(s);
+            return f_bol_permitirLog(p_str_aplicacion);
         }
 
         /// <summary>Writes an error the app reports to the request log, marked failed.</summary>

@@ -363,11 +363,11 @@ namespace Controllers.Clientes.Sincronizacion
         /// Retorna el alias que se utilizará en la consulta de los datos
         /// (si está vacío retorna el nombre de la columna en la tabla)
         /// </summary>
-        private string f_alias(string v1, object v2)
+        private string f_alias(string p_str_campoIntegracion, object p_obj_orden)
         {
             // For example "codigo" with orden -1 gives " as [#ocultar#codigo]", and with any other
             // orden gives " as [codigo]".
-            return " as [" + (v2.ToString() == "-1" ? M_OMITE : "") + v1 + "]";//v1 = "campoIntegracion" (alias)
+            return " as [" + (p_obj_orden.ToString() == "-1" ? M_OMITE : "") + p_str_campoIntegracion + "]";
         }
 
         /// <summary>
