@@ -19,6 +19,7 @@ using System.Web.Services;
 using System.Resources;
 using Controllers.Miscelanea;
 using Controllers.Maestros;
+using Models.Miscelanea;
 using SAMMAPI.Controllers.Clientes;
 
 namespace Controllers.Documentos
@@ -501,7 +502,7 @@ namespace Controllers.Documentos
 
             // The reply always reports 200. Success or failure is reported per item in the two
             // arrays, never for the request as a whole.
-            result.Add("respuesta", 200);
+            result.Add("respuesta", (int)enu_tipoRespuestaWS.exitoso);
             result.Add("confirmaciones_ok", buenosMensajes);
             result.Add("confirmaciones_error", malosMensajes);
             return result.ToString();

@@ -27,6 +27,7 @@ using Newtonsoft.Json.Converters;
 using System.Drawing;
 using System.Drawing.Imaging;
 using Controllers.Miscelanea;
+using Models.Miscelanea;
 
 namespace Controllers.Servicio
 {
@@ -1280,7 +1281,7 @@ namespace Controllers.Servicio
                     if (!string.IsNullOrEmpty(jsonFile) && string.IsNullOrEmpty(strResults))
                     {
                         JObject job_result = JObject.Parse(this.f_str_actualizarArchivoServicio(jsonFile));
-                        if (job_result.SelectToken("respuesta") != null && job_result.SelectToken("respuesta").ToString() != "200")
+                        if (job_result.SelectToken("respuesta") != null && job_result.SelectToken("respuesta").ToString() != ((int)enu_tipoRespuestaWS.exitoso).ToString())
                         {
                             strResults = strResults + job_result.ToString();
                         }

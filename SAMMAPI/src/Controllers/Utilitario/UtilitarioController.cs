@@ -443,7 +443,7 @@ namespace Controllers.Utilitario
                     l_str_respuesta = JObject.FromObject(new ReportServiceBaseReponse()
                     {
                         Status = HttpStatusCode.NotFound.ToString(),
-                        StatusCode = 404
+                        StatusCode = (int)HttpStatusCode.NotFound
                     }).ToString();
 
                     response.StatusCode = HttpStatusCode.NotFound;
@@ -462,7 +462,7 @@ namespace Controllers.Utilitario
                     JObject.FromObject(
                         new ReportServiceBaseReponse()
                         {
-                            StatusCode = 500,
+                            StatusCode = (int)HttpStatusCode.InternalServerError,
                             Status = HttpStatusCode.InternalServerError.ToString(),
                             Message = ex.Message
                         }
@@ -510,7 +510,7 @@ namespace Controllers.Utilitario
                     l_str_respuesta = JObject.FromObject(new ReportServiceBaseReponse()
                     {
                         Status = HttpStatusCode.NotFound.ToString(),
-                        StatusCode = 404
+                        StatusCode = (int)HttpStatusCode.NotFound
                     }).ToString();
 
                     response.StatusCode = HttpStatusCode.NotFound;
@@ -529,7 +529,7 @@ namespace Controllers.Utilitario
                     JObject.FromObject(
                         new ReportServiceBaseReponse()
                         {
-                            StatusCode = 500,
+                            StatusCode = (int)HttpStatusCode.InternalServerError,
                             Status = HttpStatusCode.InternalServerError.ToString(),
                             Message = ex.Message
                         }
