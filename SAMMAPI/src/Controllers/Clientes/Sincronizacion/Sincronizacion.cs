@@ -8,6 +8,7 @@ using System.Net.Http;
 using Newtonsoft.Json.Linq;
 using Newtonsoft.Json;
 using samcore;
+using Models.Miscelanea;
 
 namespace Controllers.Clientes.Sincronizacion
 {
@@ -197,7 +198,7 @@ namespace Controllers.Clientes.Sincronizacion
 
                 // Only text (0) and decimal (3) fields set MaxLength from "longitud". int.Parse
                 // throws if "longitud" is empty.
-                if (int.Parse(v_dtr_datos["tipoDato"].ToString()) == 0 || int.Parse(v_dtr_datos["tipoDato"].ToString()) == 3)
+                if (int.Parse(v_dtr_datos["tipoDato"].ToString()) == (int)enu_tipoDato._string || int.Parse(v_dtr_datos["tipoDato"].ToString()) == (int)enu_tipoDato._double)
                     v_dtc_columna.MaxLength = int.Parse(v_dtr_datos["longitud"].ToString());
 
                 v_dtt_estructura.Columns.Add(v_dtc_columna);
@@ -215,17 +216,17 @@ namespace Controllers.Clientes.Sincronizacion
         {
             switch (p_int_tipoDato)
             {
-                case 0:
+                case (int)enu_tipoDato._string:
                     return typeof(string);
-                case 1:
+                case (int)enu_tipoDato._integer:
                     return typeof(int);
-                case 4:
+                case (int)enu_tipoDato._boolean:
                     return typeof(bool);
-                case 2:///FECHA y HORA
+                case (int)enu_tipoDato._datetime:///FECHA y HORA
                     return typeof(string);
-                case 3:
+                case (int)enu_tipoDato._double:
                     return typeof(double);
-                case 5:
+                case (int)enu_tipoDato._foranea:
                     return typeof(int);
                 default:
                     return typeof(string);
@@ -324,7 +325,7 @@ namespace Controllers.Clientes.Sincronizacion
                         else
                             v_cadena = v_cadena + "[" + v_dtr_datos["campoLocal"].ToString() + "] " + this.f_alias(v_dtr_datos["campoIntegracion"].ToString(), v_dtr_datos["orden"]) + ",";
                     }
-                    else if (int.Parse(v_dtr_datos["tipoDato"].ToString()) == 5)
+                    else if (int.Parse(v_dtr_datos["tipoDato"].ToString()) == (int)enu_tipoDato._foranea)
                     {
                         v_cadena = v_cadena + "[" + v_dtr_datos["campoLocal"].ToString() + "] " + this.f_alias(v_dtr_datos["campoIntegracion"].ToString(), v_dtr_datos["orden"]) + ",";
                     }
