@@ -1179,17 +1179,17 @@ namespace Controllers.Utilitario
                                 .Select(x => string.Join(" ; ", x.ItemArray)));
             var ordenSeccion = parametrosSec.Split(',').ToList();
             var ordenSeccionesint = ordenSeccion.Select(int.Parse).ToList();
-            int posElement1 = ordenSeccionesint.IndexOf(8);
+            int posElement1 = ordenSeccionesint.IndexOf((int)enu_seccionesReporte.firma);
             if (posElement1 != -1)
             {
                 ordenSeccionesint.RemoveAt(posElement1);
             }
-            int posElement2 = ordenSeccionesint.IndexOf(9);
+            int posElement2 = ordenSeccionesint.IndexOf((int)enu_seccionesReporte.evaluacion);
             if (posElement2 != -1)
             {
                 ordenSeccionesint.RemoveAt(posElement2);
             }
-            int posElement3 = ordenSeccionesint.IndexOf(11);
+            int posElement3 = ordenSeccionesint.IndexOf((int)enu_seccionesReporte.gastos);
             if (posElement3 != -1)
             {
                 ordenSeccionesint.RemoveAt(posElement3);
