@@ -59,7 +59,6 @@ namespace Controllers.Inventario
             // reaches the catalogue layer unchanged. That text is both logged and passed on as the
             // payload.
             String body = await Request.Content.ReadAsStringAsync();
-            String exeute_json = body;
             String return_json = "";
 
             // The usage log is opened before the user check, so every call leaves a trace,
@@ -74,7 +73,7 @@ namespace Controllers.Inventario
 
             IMiscelaneaWS misceláneaWS = new MiscelaneaWS();
 
-            int id_registro = InterfaceUtilizacionServicios.f_int_registrarPeticion(id_user, "[" + misceláneaWS.GetUserIP() + "] [" + url + "]", "cat", "f_str_crearRepuestos", exeute_json);
+            int id_registro = InterfaceUtilizacionServicios.f_int_registrarPeticion(id_user, "[" + misceláneaWS.GetUserIP() + "] [" + url + "]", "cat", "f_str_crearRepuestos", body);
             if (id_user > 0)
             {
                 try
@@ -85,7 +84,7 @@ namespace Controllers.Inventario
                     // The text returned here is later passed to JArray.Parse outside the try
                     // block. It must therefore already be a JSON array; anything else throws after
                     // the log entry has been marked as succeeded.
-                    return_json = catObj.f_str_crearRepuestos(exeute_json);
+                    return_json = catObj.f_str_crearRepuestos(body);
                     // A success entry is stored as "Exito|" followed by the full response text.
                     InterfaceUtilizacionServicios.s_marcarRespuestaPeticion(id_registro, true, respuesta.Exito.ToString() + "|" + return_json);
                 }
@@ -145,7 +144,6 @@ namespace Controllers.Inventario
             // The update mirrors the create flow. Only the HTTP verb (PUT vs POST) on the shared
             // "repuesto" route separates them.
             String body = await Request.Content.ReadAsStringAsync();
-            String exeute_json = body;
             String return_json = "";
 
             IUtilizacionServicios InterfaceUtilizacionServicios = FabricaUtilizacionServicios.f_obtenerUtilizacionServicios();
@@ -158,14 +156,14 @@ namespace Controllers.Inventario
 
             // The function name logged here is what tells an update apart from a create in the
             // usage log, because both share the same URL.
-            int id_registro = InterfaceUtilizacionServicios.f_int_registrarPeticion(id_user, "[" + misceláneaWS.GetUserIP() + "] [" + url + "]", "cat", "f_str_actualizarRepuestos", exeute_json);
+            int id_registro = InterfaceUtilizacionServicios.f_int_registrarPeticion(id_user, "[" + misceláneaWS.GetUserIP() + "] [" + url + "]", "cat", "f_str_actualizarRepuestos", body);
             if (id_user > 0)
             {
                 try
                 {
                     ICatalogo catObj = new Catalogo(Usuario.f_int_obtenerIdUsuario(), Usuario.f_str_obtenerEid(), Usuario.f_str_obtenerUid());
                     // Returned text must be a JSON array for the parse at the end to succeed.
-                    return_json = catObj.f_str_actualizarRepuestos(exeute_json);
+                    return_json = catObj.f_str_actualizarRepuestos(body);
                     InterfaceUtilizacionServicios.s_marcarRespuestaPeticion(id_registro, true, respuesta.Exito.ToString() + "|" + return_json);
                 }
                 catch (Exception e)
@@ -219,7 +217,6 @@ namespace Controllers.Inventario
             // POST, PUT and GET all share the "equipo" route, and only the verb selects the
             // action.
             String body = await Request.Content.ReadAsStringAsync();
-            String exeute_json = body;
             String return_json = "";
 
             IUtilizacionServicios InterfaceUtilizacionServicios = FabricaUtilizacionServicios.f_obtenerUtilizacionServicios();
@@ -231,14 +228,14 @@ namespace Controllers.Inventario
             IMiscelaneaWS misceláneaWS = new MiscelaneaWS();
 
             // The request is logged before the user check, as in every action of this controller.
-            int id_registro = InterfaceUtilizacionServicios.f_int_registrarPeticion(id_user, "[" + misceláneaWS.GetUserIP() + "] [" + url + "]", "cat", "f_str_crearEquipos", exeute_json);
+            int id_registro = InterfaceUtilizacionServicios.f_int_registrarPeticion(id_user, "[" + misceláneaWS.GetUserIP() + "] [" + url + "]", "cat", "f_str_crearEquipos", body);
             if (id_user > 0)
             {
                 try
                 {
                     ICatalogo catObj = new Catalogo(Usuario.f_int_obtenerIdUsuario(), Usuario.f_str_obtenerEid(), Usuario.f_str_obtenerUid());
                     // Returned text must be a JSON array for the parse at the end to succeed.
-                    return_json = catObj.f_str_crearEquipos(exeute_json);
+                    return_json = catObj.f_str_crearEquipos(body);
                     InterfaceUtilizacionServicios.s_marcarRespuestaPeticion(id_registro, true, respuesta.Exito.ToString() + "|" + return_json);
                 }
                 catch (Exception e)
@@ -284,7 +281,6 @@ namespace Controllers.Inventario
         public async Task<JArray> f_str_actualizarEquipos()
         {
             String body = await Request.Content.ReadAsStringAsync();
-            String exeute_json = body;
             String return_json = "";
 
             IUtilizacionServicios InterfaceUtilizacionServicios = FabricaUtilizacionServicios.f_obtenerUtilizacionServicios();
@@ -297,14 +293,14 @@ namespace Controllers.Inventario
 
             // The name "f_str_actualizarEquipos" separates this PUT from the POST on the same URL
             // in the log.
-            int id_registro = InterfaceUtilizacionServicios.f_int_registrarPeticion(id_user, "[" + misceláneaWS.GetUserIP() + "] [" + url + "]", "cat", "f_str_actualizarEquipos", exeute_json);
+            int id_registro = InterfaceUtilizacionServicios.f_int_registrarPeticion(id_user, "[" + misceláneaWS.GetUserIP() + "] [" + url + "]", "cat", "f_str_actualizarEquipos", body);
             if (id_user > 0)
             {
                 try
                 {
                     ICatalogo catObj = new Catalogo(Usuario.f_int_obtenerIdUsuario(), Usuario.f_str_obtenerEid(), Usuario.f_str_obtenerUid());
                     // Returned text must be a JSON array for the final parse.
-                    return_json = catObj.f_str_actualizarEquipos(exeute_json);
+                    return_json = catObj.f_str_actualizarEquipos(body);
                     InterfaceUtilizacionServicios.s_marcarRespuestaPeticion(id_registro, true, respuesta.Exito.ToString() + "|" + return_json);
                 }
                 catch (Exception e)
@@ -352,7 +348,6 @@ namespace Controllers.Inventario
         public async Task<JArray> f_str_crearActividades()
         {
             String body = await Request.Content.ReadAsStringAsync();
-            String exeute_json = body;
             String return_json = "";
 
             IUtilizacionServicios InterfaceUtilizacionServicios = FabricaUtilizacionServicios.f_obtenerUtilizacionServicios();
@@ -364,14 +359,14 @@ namespace Controllers.Inventario
             IMiscelaneaWS misceláneaWS = new MiscelaneaWS();
 
             // The request is logged with the raw body before any validation.
-            int id_registro = InterfaceUtilizacionServicios.f_int_registrarPeticion(id_user, "[" + misceláneaWS.GetUserIP() + "] [" + url + "]", "cat", "f_str_crearActividades", exeute_json);
+            int id_registro = InterfaceUtilizacionServicios.f_int_registrarPeticion(id_user, "[" + misceláneaWS.GetUserIP() + "] [" + url + "]", "cat", "f_str_crearActividades", body);
             if (id_user > 0)
             {
                 try
                 {
                     ICatalogo catObj = new Catalogo(Usuario.f_int_obtenerIdUsuario(), Usuario.f_str_obtenerEid(), Usuario.f_str_obtenerUid());
                     // Returned text must be a JSON array for the final parse.
-                    return_json = catObj.f_str_crearActividades(exeute_json);
+                    return_json = catObj.f_str_crearActividades(body);
                     InterfaceUtilizacionServicios.s_marcarRespuestaPeticion(id_registro, true, respuesta.Exito.ToString() + "|" + return_json);
                 }
                 catch (Exception e)
@@ -417,7 +412,6 @@ namespace Controllers.Inventario
         public async Task<JArray> f_str_actualizarActividades()
         {
             String body = await Request.Content.ReadAsStringAsync();
-            String exeute_json = body;
             String return_json = "";
 
             IUtilizacionServicios InterfaceUtilizacionServicios = FabricaUtilizacionServicios.f_obtenerUtilizacionServicios();
@@ -429,14 +423,14 @@ namespace Controllers.Inventario
             IMiscelaneaWS misceláneaWS = new MiscelaneaWS();
 
             // The function name in the log separates this PUT from the POST on "actividad".
-            int id_registro = InterfaceUtilizacionServicios.f_int_registrarPeticion(id_user, "[" + misceláneaWS.GetUserIP() + "] [" + url + "]", "cat", "f_str_actualizarActividades", exeute_json);
+            int id_registro = InterfaceUtilizacionServicios.f_int_registrarPeticion(id_user, "[" + misceláneaWS.GetUserIP() + "] [" + url + "]", "cat", "f_str_actualizarActividades", body);
             if (id_user > 0)
             {
                 try
                 {
                     ICatalogo catObj = new Catalogo(Usuario.f_int_obtenerIdUsuario(), Usuario.f_str_obtenerEid(), Usuario.f_str_obtenerUid());
                     // Returned text must be a JSON array for the final parse.
-                    return_json = catObj.f_str_actualizarActividades(exeute_json);
+                    return_json = catObj.f_str_actualizarActividades(body);
                     InterfaceUtilizacionServicios.s_marcarRespuestaPeticion(id_registro, true, respuesta.Exito.ToString() + "|" + return_json);
                 }
                 catch (Exception e)
@@ -483,7 +477,6 @@ namespace Controllers.Inventario
         public async Task<JArray> f_str_crearTemparios()
         {
             String body = await Request.Content.ReadAsStringAsync();
-            String exeute_json = body;
             String return_json = "";
 
             IUtilizacionServicios InterfaceUtilizacionServicios = FabricaUtilizacionServicios.f_obtenerUtilizacionServicios();
@@ -495,14 +488,14 @@ namespace Controllers.Inventario
             IMiscelaneaWS misceláneaWS = new MiscelaneaWS();
 
             // The request is logged with the raw body before the user check.
-            int id_registro = InterfaceUtilizacionServicios.f_int_registrarPeticion(id_user, "[" + misceláneaWS.GetUserIP() + "] [" + url + "]", "cat", "f_str_crearTemparios", exeute_json);
+            int id_registro = InterfaceUtilizacionServicios.f_int_registrarPeticion(id_user, "[" + misceláneaWS.GetUserIP() + "] [" + url + "]", "cat", "f_str_crearTemparios", body);
             if (id_user > 0)
             {
                 try
                 {
                     ICatalogo catObj = new Catalogo(Usuario.f_int_obtenerIdUsuario(), Usuario.f_str_obtenerEid(), Usuario.f_str_obtenerUid());
                     // Returned text must be a JSON array for the final parse.
-                    return_json = catObj.f_str_crearTemparios(exeute_json);
+                    return_json = catObj.f_str_crearTemparios(body);
                     InterfaceUtilizacionServicios.s_marcarRespuestaPeticion(id_registro, true, respuesta.Exito.ToString() + "|" + return_json);
                 }
                 catch (Exception e)
@@ -548,7 +541,6 @@ namespace Controllers.Inventario
         public async Task<JArray> f_str_actualizarTemparios()
         {
             String body = await Request.Content.ReadAsStringAsync();
-            String exeute_json = body;
             String return_json = "";
 
             IUtilizacionServicios InterfaceUtilizacionServicios = FabricaUtilizacionServicios.f_obtenerUtilizacionServicios();
@@ -559,14 +551,14 @@ namespace Controllers.Inventario
 
             IMiscelaneaWS misceláneaWS = new MiscelaneaWS();
 
-            int id_registro = InterfaceUtilizacionServicios.f_int_registrarPeticion(id_user, "[" + misceláneaWS.GetUserIP() + "] [" + url + "]", "cat", "f_str_actualizarTemparios", exeute_json);
+            int id_registro = InterfaceUtilizacionServicios.f_int_registrarPeticion(id_user, "[" + misceláneaWS.GetUserIP() + "] [" + url + "]", "cat", "f_str_actualizarTemparios", body);
             if (id_user > 0)
             {
                 try
                 {
                     ICatalogo catObj = new Catalogo(Usuario.f_int_obtenerIdUsuario(), Usuario.f_str_obtenerEid(), Usuario.f_str_obtenerUid());
                     // Returned text must be a JSON array for the final parse.
-                    return_json = catObj.f_str_actualizarTemparios(exeute_json);
+                    return_json = catObj.f_str_actualizarTemparios(body);
                     InterfaceUtilizacionServicios.s_marcarRespuestaPeticion(id_registro, true, respuesta.Exito.ToString() + "|" + return_json);
                 }
                 catch (Exception e)
@@ -612,7 +604,6 @@ namespace Controllers.Inventario
         public async Task<JArray> f_str_crearProductos()
         {
             String body = await Request.Content.ReadAsStringAsync();
-            String exeute_json = body;
             String return_json = "";
 
             IUtilizacionServicios InterfaceUtilizacionServicios = FabricaUtilizacionServicios.f_obtenerUtilizacionServicios();
@@ -623,14 +614,14 @@ namespace Controllers.Inventario
 
             IMiscelaneaWS misceláneaWS = new MiscelaneaWS();
 
-            int id_registro = InterfaceUtilizacionServicios.f_int_registrarPeticion(id_user, "[" + misceláneaWS.GetUserIP() + "] [" + url + "]", "cat", "f_str_crearProductos", exeute_json);
+            int id_registro = InterfaceUtilizacionServicios.f_int_registrarPeticion(id_user, "[" + misceláneaWS.GetUserIP() + "] [" + url + "]", "cat", "f_str_crearProductos", body);
             if (id_user > 0)
             {
                 try
                 {
                     ICatalogo catObj = new Catalogo(Usuario.f_int_obtenerIdUsuario(), Usuario.f_str_obtenerEid(), Usuario.f_str_obtenerUid());
                     // Returned text must be a JSON array for the final parse.
-                    return_json = catObj.f_str_crearProductos(exeute_json);
+                    return_json = catObj.f_str_crearProductos(body);
                     InterfaceUtilizacionServicios.s_marcarRespuestaPeticion(id_registro, true, respuesta.Exito.ToString() + "|" + return_json);
                 }
                 catch (Exception e)
@@ -675,7 +666,6 @@ namespace Controllers.Inventario
         public async Task<JArray> f_str_actualizarProductos()
         {
             String body = await Request.Content.ReadAsStringAsync();
-            String exeute_json = body;
             String return_json = "";
 
             IUtilizacionServicios InterfaceUtilizacionServicios = FabricaUtilizacionServicios.f_obtenerUtilizacionServicios();
@@ -686,14 +676,14 @@ namespace Controllers.Inventario
 
             IMiscelaneaWS misceláneaWS = new MiscelaneaWS();
 
-            int id_registro = InterfaceUtilizacionServicios.f_int_registrarPeticion(id_user, "[" + misceláneaWS.GetUserIP() + "] [" + url + "]", "cat", "f_str_actualizarProductos", exeute_json);
+            int id_registro = InterfaceUtilizacionServicios.f_int_registrarPeticion(id_user, "[" + misceláneaWS.GetUserIP() + "] [" + url + "]", "cat", "f_str_actualizarProductos", body);
             if (id_user > 0)
             {
                 try
                 {
                     ICatalogo catObj = new Catalogo(Usuario.f_int_obtenerIdUsuario(), Usuario.f_str_obtenerEid(), Usuario.f_str_obtenerUid());
                     // Returned text must be a JSON array for the final parse.
-                    return_json = catObj.f_str_actualizarProductos(exeute_json);
+                    return_json = catObj.f_str_actualizarProductos(body);
                     InterfaceUtilizacionServicios.s_marcarRespuestaPeticion(id_registro, true, respuesta.Exito.ToString() + "|" + return_json);
                     }
                 catch (Exception e)
@@ -741,7 +731,6 @@ namespace Controllers.Inventario
         public async Task<JArray> f_str_crearOtros()
         {
             String body = await Request.Content.ReadAsStringAsync();
-            String exeute_json = body;
             String return_json = "";
 
             IUtilizacionServicios InterfaceUtilizacionServicios = FabricaUtilizacionServicios.f_obtenerUtilizacionServicios();
@@ -752,14 +741,14 @@ namespace Controllers.Inventario
 
             IMiscelaneaWS misceláneaWS = new MiscelaneaWS();
 
-            int id_registro = InterfaceUtilizacionServicios.f_int_registrarPeticion(id_user, "[" + misceláneaWS.GetUserIP() + "] [" + url + "]", "cat", "f_str_crearOtros", exeute_json);
+            int id_registro = InterfaceUtilizacionServicios.f_int_registrarPeticion(id_user, "[" + misceláneaWS.GetUserIP() + "] [" + url + "]", "cat", "f_str_crearOtros", body);
             if (id_user > 0)
             {
                 try
                 {
                     ICatalogo catObj = new Catalogo(Usuario.f_int_obtenerIdUsuario(), Usuario.f_str_obtenerEid(), Usuario.f_str_obtenerUid());
                     // Returned text must be a JSON array for the final parse.
-                    return_json = catObj.f_str_crearOtros(exeute_json);
+                    return_json = catObj.f_str_crearOtros(body);
                     InterfaceUtilizacionServicios.s_marcarRespuestaPeticion(id_registro, true, respuesta.Exito.ToString() + "|" + return_json);
                 }
                 catch (Exception e)
@@ -807,7 +796,6 @@ namespace Controllers.Inventario
         public async Task<JArray> f_str_actualizarOtros()
         {
             String body = await Request.Content.ReadAsStringAsync();
-            String exeute_json = body;
             String return_json = "";
 
             IUtilizacionServicios InterfaceUtilizacionServicios = FabricaUtilizacionServicios.f_obtenerUtilizacionServicios();
@@ -818,14 +806,14 @@ namespace Controllers.Inventario
 
             IMiscelaneaWS misceláneaWS = new MiscelaneaWS();
 
-            int id_registro = InterfaceUtilizacionServicios.f_int_registrarPeticion(id_user, "[" + misceláneaWS.GetUserIP() + "] [" + url + "]", "cat", "f_str_actualizarOtros", exeute_json);
+            int id_registro = InterfaceUtilizacionServicios.f_int_registrarPeticion(id_user, "[" + misceláneaWS.GetUserIP() + "] [" + url + "]", "cat", "f_str_actualizarOtros", body);
             if (id_user > 0)
             {
                 try
                 {
                     ICatalogo catObj = new Catalogo(Usuario.f_int_obtenerIdUsuario(), Usuario.f_str_obtenerEid(), Usuario.f_str_obtenerUid());
                     // Returned text must be a JSON array for the final parse.
-                    return_json = catObj.f_str_actualizarOtros(exeute_json);
+                    return_json = catObj.f_str_actualizarOtros(body);
                     InterfaceUtilizacionServicios.s_marcarRespuestaPeticion(id_registro, true, respuesta.Exito.ToString() + "|" + return_json);
                 }
                 catch (Exception e)
@@ -872,7 +860,6 @@ namespace Controllers.Inventario
             // Stock is added through PUT on "inventario", while the GET on
             // "inventario/{codigoInventario}" reads it back.
             String body = await Request.Content.ReadAsStringAsync();
-            String exeute_json = body;
             String return_json = "";
 
             IUtilizacionServicios InterfaceUtilizacionServicios = FabricaUtilizacionServicios.f_obtenerUtilizacionServicios();
@@ -883,14 +870,14 @@ namespace Controllers.Inventario
 
             IMiscelaneaWS misceláneaWS = new MiscelaneaWS();
 
-            int id_registro = InterfaceUtilizacionServicios.f_int_registrarPeticion(id_user, "[" + misceláneaWS.GetUserIP() + "] [" + url + "]", "cat", "f_str_agregarInventario", exeute_json);
+            int id_registro = InterfaceUtilizacionServicios.f_int_registrarPeticion(id_user, "[" + misceláneaWS.GetUserIP() + "] [" + url + "]", "cat", "f_str_agregarInventario", body);
             if (id_user > 0)
             {
                 try
                 {
                     ICatalogo catObj = new Catalogo(Usuario.f_int_obtenerIdUsuario(), Usuario.f_str_obtenerEid(), Usuario.f_str_obtenerUid());
                     // Returned text must be a JSON array for the final parse.
-                    return_json = catObj.f_str_agregarInventario(exeute_json);
+                    return_json = catObj.f_str_agregarInventario(body);
                     InterfaceUtilizacionServicios.s_marcarRespuestaPeticion(id_registro, true, respuesta.Exito.ToString() + "|" + return_json);
                 }
                 catch (Exception e)

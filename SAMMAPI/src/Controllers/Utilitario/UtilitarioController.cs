@@ -68,8 +68,7 @@ namespace Controllers.Utilitario
         {
             var json = await MiscelaneaWS.f_str_obtenerBodyRequest();
 
-            var strRequest = json;
-            var body = a_util.f_str_obtenerReportePDF(strRequest);
+            var body = a_util.f_str_obtenerReportePDF(json);
             return JsonConvert.DeserializeObject<ReporteDTO>(body);
 
         }
@@ -90,9 +89,8 @@ namespace Controllers.Utilitario
         public async Task<ReporteDTO> f_job_obtenerReportePdfSsrs(int idReporte, int idObjeto)
         {
             var respuesta = await a_util.f_job_obtenerReportePdfSsrs(idReporte, idObjeto);
-            string jsonString = respuesta;
 
-            return JsonConvert.DeserializeObject<ReporteDTO>(jsonString);
+            return JsonConvert.DeserializeObject<ReporteDTO>(respuesta);
         }
 
         /// <summary>
@@ -106,7 +104,6 @@ namespace Controllers.Utilitario
         {
             var json = await Request.Content.ReadAsStringAsync();
 
-            var strRequest = json;
 
             var utiServ = FabricaUtilizacionServicios.f_obtenerUtilizacionServicios();
 
@@ -116,7 +113,7 @@ namespace Controllers.Utilitario
             var a_int_idUsuario = a_usuario.f_int_obtenerIdUsuario();
 
             var a_miscelanea = new MiscelaneaWS();
-            int reqId = utiServ.f_int_registrarPeticion(a_int_idUsuario, "[" + a_miscelanea.GetUserIP() + "] [" + url + "]", c_str_modulo, "f_job_obtenerReportePDF", strRequest);
+            int reqId = utiServ.f_int_registrarPeticion(a_int_idUsuario, "[" + a_miscelanea.GetUserIP() + "] [" + url + "]", c_str_modulo, "f_job_obtenerReportePDF", json);
 
             var resp = "";
 
@@ -177,7 +174,6 @@ namespace Controllers.Utilitario
         {
             var json = await Request.Content.ReadAsStringAsync();
 
-            var strRequest = json;
 
             var utiServ = FabricaUtilizacionServicios.f_obtenerUtilizacionServicios();
 
@@ -187,7 +183,7 @@ namespace Controllers.Utilitario
             var a_int_idUsuario = a_usuario.f_int_obtenerIdUsuario();
 
             var a_miscelanea = new MiscelaneaWS();
-            int reqId = utiServ.f_int_registrarPeticion(a_int_idUsuario, "[" + a_miscelanea.GetUserIP() + "] [" + url + "]", c_str_modulo, "f_job_documentoMasivoZip", strRequest);
+            int reqId = utiServ.f_int_registrarPeticion(a_int_idUsuario, "[" + a_miscelanea.GetUserIP() + "] [" + url + "]", c_str_modulo, "f_job_documentoMasivoZip", json);
 
             var resp = "";
 
@@ -216,7 +212,6 @@ namespace Controllers.Utilitario
         {
             var json = await Request.Content.ReadAsStringAsync();
 
-            var strRequest = json;
 
             var utilizacion = FabricaUtilizacionServicios.f_obtenerUtilizacionServicios();
 
@@ -226,7 +221,7 @@ namespace Controllers.Utilitario
             var a_int_idUsuario = a_usuario.f_int_obtenerIdUsuario();
 
             var t_miscelanea = new MiscelaneaWS();
-            int t_int_idRpeticion = utilizacion.f_int_registrarPeticion(a_int_idUsuario, "[" + t_miscelanea.GetUserIP() + "] [" + url + "]", c_str_modulo, "f_job_descargaMasiva", strRequest);
+            int t_int_idRpeticion = utilizacion.f_int_registrarPeticion(a_int_idUsuario, "[" + t_miscelanea.GetUserIP() + "] [" + url + "]", c_str_modulo, "f_job_descargaMasiva", json);
 
             var t_str_respuesta = string.Empty;
 

@@ -391,8 +391,7 @@ namespace Controllers.Servicios.SELVIRO
         public async System.Threading.Tasks.Task<JObject> f_str_crearCausas()
         {
             // The raw body is read once and used for both the request log and processing.
-            var actualRequest = await Request.Content.ReadAsStringAsync();
-            string str_pet = actualRequest;
+            string str_pet = await Request.Content.ReadAsStringAsync();
             IUtilizacionServicios utilizacion = FabricaUtilizacionServicios.f_obtenerUtilizacionServicios();
             string url = System.Web.HttpContext.Current.Request.Url.AbsoluteUri;
 
@@ -428,8 +427,7 @@ namespace Controllers.Servicios.SELVIRO
         [Route("servicios")]
         public async System.Threading.Tasks.Task<JObject> f_str_crearServicios()
         {
-            var actualRequest = await Request.Content.ReadAsStringAsync();
-            string str_pet = actualRequest;
+            string str_pet = await Request.Content.ReadAsStringAsync();
             IUtilizacionServicios utilizacion = FabricaUtilizacionServicios.f_obtenerUtilizacionServicios();
             string url = System.Web.HttpContext.Current.Request.Url.AbsoluteUri;
 

@@ -67,8 +67,7 @@ namespace Controllers.Servicios.SELVIRO
         [Route("estado")]
         public async Task<JArray> f_job_cambiarEstado()
         {
-            var actualRequest = await Request.Content.ReadAsStringAsync();
-            var str_pet = actualRequest;
+            var str_pet = await Request.Content.ReadAsStringAsync();
             int pet_id = a_utilizacion.f_int_registrarPeticion(this.a_usuario.m_int_idUsuario
                 , $"[{MiscelaneaWS.f_str_getUserIP()} [{this.a_str_url}]"
                 , "syn", "f_job_cambiarEstado", str_pet);
@@ -98,8 +97,7 @@ namespace Controllers.Servicios.SELVIRO
         [Route("sincronizar")]
         public async Task<IHttpActionResult> f_jar_sincronizar()
         {
-            var actualRequest = await Request.Content.ReadAsStringAsync();
-            var str_pet = actualRequest;
+            var str_pet = await Request.Content.ReadAsStringAsync();
             int pet_id = a_utilizacion.f_int_registrarPeticion(this.a_usuario.m_int_idUsuario
                 , $"[{MiscelaneaWS.f_str_getUserIP()} [{this.a_str_url}]"
                 , "syn", "f_jar_sincronizar", str_pet);
@@ -127,8 +125,7 @@ namespace Controllers.Servicios.SELVIRO
         [Route("sincronizar/{codigoPuntoIntegracion}")]
         public async Task<IHttpActionResult> f_jar_sincronizar(string codigoPuntoIntegracion)
         {
-            var actualRequest = await Request.Content.ReadAsStringAsync();
-            var str_pet = actualRequest;
+            var str_pet = await Request.Content.ReadAsStringAsync();
             int pet_id = a_utilizacion.f_int_registrarPeticion(this.a_usuario.m_int_idUsuario
                 , $"[{MiscelaneaWS.f_str_getUserIP()} [{this.a_str_url}]"
                 , "syn", "f_jar_sincronizar", str_pet);
