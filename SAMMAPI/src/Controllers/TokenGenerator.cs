@@ -33,12 +33,11 @@ namespace Controllers
 
             var tokenHandler = new JwtSecurityTokenHandler();
 
-            JwtSecurityTokenHandler jwtSecurityTokenHandler = tokenHandler;
             string str_aud = ConfigurationManager.AppSettings["JWT_AUDIENCE_TOKEN"];
             string str_iss = ConfigurationManager.AppSettings["JWT_ISSUER_TOKEN"];
             var expire = ConfigurationManager.AppSettings["JWT_EXPIRE_MINUTES"];
 
-            var jwtSecurityToken = jwtSecurityTokenHandler.CreateJwtSecurityToken(
+            var jwtSecurityToken = tokenHandler.CreateJwtSecurityToken(
                 audience: str_aud,
                 issuer: str_iss,
                 subject: claimsIdentity,

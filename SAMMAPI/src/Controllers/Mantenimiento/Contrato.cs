@@ -74,8 +74,7 @@ namespace Controllers.Mantenimiento
                 var ids = string.Join(",", JArray.Parse(jso_visita["allVisitas"].ToString()).ToObject<int[]>().ToArray());
                 
                 var visitas = cnt_visitaFija.f_dttcnt_visitaFijas("id in (" + ids + ")", "", "id, cnt_contratoEquipo_id_equipo id_equipo, cnt_contratoEquipo_id_contrato id_contrato", m_str_eid);
-                var view= new DataView(visitas, "", "", DataViewRowState.CurrentRows);
-                viewVisitas = view;
+                viewVisitas = new DataView(visitas, "", "", DataViewRowState.CurrentRows);
             }
             var jar_respuestas = new JArray();
             foreach (var id in JArray.Parse(jso_visita["visitas"].ToString()))

@@ -221,10 +221,8 @@ namespace Controllers.Servicio
         //guarda archivo adjunto servicio
         private string fp_str_guardarArchivoAdjunto(string p_strImagen, string p_strDescripcion)
         {
-            var (strTablaRep, id) = this.f_str_obtenerTablaYIDGuardarArchivosReporte();
+            var (t_str_tabla, t_int_idTabla) = this.f_str_obtenerTablaYIDGuardarArchivosReporte();
             string rta;
-            string t_str_tabla = strTablaRep;
-            int t_int_idTabla = id;
             string t_str_ArchivoNombre = p_strDescripcion + "_" + DateTime.Now.Ticks + ".png";
             string t_str_ArchivoUbicacion = WebConfigurationManager.AppSettings["ubicacionSitioPrincipal"] + @"\archivos\" + t_str_tabla + @"\" + t_int_idTabla + @"\";
             IArchivo t_obj_funciones = FabricaArchivo.f_obj_obtenerArchivo();
@@ -280,10 +278,8 @@ namespace Controllers.Servicio
         private string f_str_guardarArchivoAtributoNoFirma(string p_str_imagen, cat_atributo p_obj_atributo, string p_str_descripcion, int p_int_idLista)
         {
 
-            var (strTablaRep, id) = this.f_str_obtenerTablaYIDGuardarArchivosReporte();
+            var (t_str_tabla, t_int_idTabla) = this.f_str_obtenerTablaYIDGuardarArchivosReporte();
             string rta;
-            string t_str_tabla = strTablaRep;
-            int t_int_idTabla = id;
             int t_int_idTablaInventario = 0;
             int t_int_idreporte = 0;
             DateTime t_dat_fecha = DateTime.Now;

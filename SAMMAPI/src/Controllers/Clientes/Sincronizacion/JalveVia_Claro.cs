@@ -363,7 +363,6 @@ namespace Controllers.Clientes.Sincronizacion
             string path = service.f_str_pathReporteDocumento(p_int_idOT, IDREPORTE,m_str_eid);
             if (System.IO.File.Exists(path))
             {
-                string originalIndividual = path;
                 string nombreSharepoint = new capadatos.samm_datos.syn_puntoIntegracion(IDPUNTOINTEGRACION, -1).a_str_puntoIntegracion;
                 capadatos.samm_datos.doc_documento objDocumento = new capadatos.samm_datos.doc_documento(p_int_idOT, -1);
                 if (objDocumento.a_int_id_documento > 0)
@@ -387,10 +386,10 @@ namespace Controllers.Clientes.Sincronizacion
                     // description, so repeated runs do not attach it again.
                     if (documentoClaroCod != "" && solicitud_samm > 0 && !f_bln_existePDF(solicitud_samm))
                     {
-                        s_adjuntarEnSol(originalIndividual, solicitud_samm);
+                        s_adjuntarEnSol(path, solicitud_samm);
                         // Everything before \archivos\temp is cut off, so the path must contain
                         // that segment or Remove fails with a negative index.
-                        return originalIndividual.Remove(0, originalIndividual.IndexOf(@"\archivos\temp"));
+                        return path.Remove(0, path.IndexOf(@"\archivos\temp"));
                     }
                 }
             }

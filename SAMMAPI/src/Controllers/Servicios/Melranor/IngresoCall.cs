@@ -34,9 +34,8 @@ namespace Controllers.Servicios.Melranor
         #region Métodos/Funciones
         public string f_str_infoUsuario()
         {
-            int t_int_idCliente = m_int_idUsuario;
             string t_str_respuesta = f_str_consultarInfo("seg_usuario",
-                        String.Format("id = {0}", t_int_idCliente));
+                        String.Format("id = {0}", m_int_idUsuario));
             return t_str_respuesta;
         }
 
