@@ -320,7 +320,7 @@ namespace Controllers.Notificaciones
             while (!esperar)
             {
                 tiempoActual = DateTime.Now;
-                if (tiempoActual >= tiempoInicial.AddMinutes((double)p_int_tiempo))
+                if (tiempoActual >= tiempoInicial.AddMinutes(p_int_tiempo))
                 {
                     esperar = true;
                 }

@@ -983,7 +983,7 @@ namespace Controllers.Servicio
                             a_dat_fecha_ff = fecha_hora_inicio
 
                         };
-                        if (bool.Parse((samm_logica.Equipo.f_bln_esUltimoHorometro(t_equEquipo, horometro)).ToString()))
+                        if (samm_logica.Equipo.f_bln_esUltimoHorometro(t_equEquipo, horometro))
                         {
                             t_equEquipo.a_dbl_horometroActual = horometro;
                             t_equEquipo.a_dat_ultimaLectura_fh = fecha_hora_inicio;
