@@ -445,7 +445,6 @@ namespace Controllers.Servicio
                         {
                             this.f_str_cargarAdjuntosAutoguardado(t_str_identificadorArchivos);
                         }
-                        //v 1.2.8 
                         if (reporteJson.SelectToken("checkList") != null && reporteJson.SelectToken("checkList").ToString() != "" && t_str_mensaje == "")
                         {
                             t_str_mensaje += this.f_str_guardarCheckList((JArray)reporteJson["checkList"], t_str_identificadorArchivos);
@@ -456,7 +455,7 @@ namespace Controllers.Servicio
                         }
                         if (!t_str_mensaje.StartsWith("error"))
                         {
-                            //v 1.2.15 Guardar el estado del equipo si no es tipo servicio horometro
+                            //Guardar el estado del equipo si no es tipo servicio horometro
                             t_str_mensaje += this.f_str_guardarEstadoEquipo(job_reporte, job_programacion);
                         }
 
@@ -466,7 +465,7 @@ namespace Controllers.Servicio
                         }
                         if (!t_str_mensaje.StartsWith("error") )
                         {
-                            //v 1.2.16 Guardar pendientes del documento padre
+                            //Guardar pendientes del documento padre
                             if (!string.IsNullOrWhiteSpace(reporteJson["repuestosPendientes"]?.ToString()))
                             {
                                 t_str_mensaje += this.f_str_repuestosPendientes(JArray.Parse(reporteJson["repuestosPendientes"].ToString()));
@@ -474,7 +473,7 @@ namespace Controllers.Servicio
                         }
                         if (!t_str_mensaje.StartsWith("error"))
                         {
-                            //v 1.2.16 Guardar entrega del documento padre
+                            //Guardar entrega del documento padre
                             if (!string.IsNullOrWhiteSpace(reporteJson["repuestosEjecutados"]?.ToString()))
                             {
                                 t_str_mensaje += m_diarioTecnico.f_str_entregarElementos(this.a_int_idOT, JArray.Parse(reporteJson["repuestosEjecutados"].ToString()));
@@ -517,7 +516,7 @@ namespace Controllers.Servicio
                             this.s_marcarAutoguardado(job_reporte.SelectToken("idmob").ToString());
                         }
 
-                        //v 1.2.15 cambiar estado por código en la tabla:doc_estadoDocumento
+                        //cambiar estado por código en la tabla:doc_estadoDocumento
                         if (!t_str_mensaje.StartsWith("error") && !t_bol_cambiaEstado)
                         {
                             samm_logica.Reporte.s_cambiarEstado(this.a_int_idOT, enu_estadoDocumentoCodigo.CUR.ToString(), this.m_int_idUsuario, this.m_str_eid, this.m_str_uid);
@@ -1003,7 +1002,6 @@ namespace Controllers.Servicio
             return t_str_horometro;
         }
 
-        //v 1.2.15
         private string f_str_guardarEstadoEquipo(JObject p_job_reporte, JObject p_job_programacion)
         {
             string resultado = "";
