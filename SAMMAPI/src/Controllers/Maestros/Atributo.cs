@@ -32,43 +32,43 @@ namespace Controllers.Maestros
             IMiscelaneaWS mis = new MiscelaneaWS(m_int_idUsuario, m_str_eid, m_str_uid);
             JObject obj_jsonResultado = JObject.Parse(p_str_request);
             JArray jarr_respuesta = new JArray();
-            JArray jarr_productos = JArray.Parse(obj_jsonResultado
+            JArray jarr_atributos = JArray.Parse(obj_jsonResultado
                                   .SelectToken("cat_atributo").ToString());
-            foreach (JObject json1 in jarr_productos)
+            foreach (JObject json1 in jarr_atributos)
             {
                 int intId = 0;
-                string t_entregaAlegra = null;
+                string t_str_codigo = null;
                 if (json1.SelectToken(APIws) != null && json1.SelectToken(APIws).ToString() != "")
                 {
-                    t_entregaAlegra = json1.SelectToken(APIws).ToString() == null ? null : json1.SelectToken(APIws).ToString();
+                    t_str_codigo = json1.SelectToken(APIws).ToString() == null ? null : json1.SelectToken(APIws).ToString();
                     samcore.IAtributo atri = FabricaAtributo.f_obj_obtenerAtributo(m_int_idUsuario, m_str_eid, m_str_uid);
-                    cat_atributo prod;
-                    DataTable dr = a_consultaBD.f_dtt_datosXtabla("cat_atributo"
+                    cat_atributo obj_atributo;
+                    DataTable dtt_atributo = a_consultaBD.f_dtt_datosXtabla("cat_atributo"
                                                                     , APIws + " = '" + json1.SelectToken(APIws).ToString().Replace("'", "''") + "'"
                                                                     , "id"
                                                                     , m_str_eid);
-                    if (dr.Rows.Count == 0)
+                    if (dtt_atributo.Rows.Count == 0)
                     {
-                        stre = atri.f_str_crearAtributo(json1, out prod);
+                        stre = atri.f_str_crearAtributo(json1, out obj_atributo);
                     }
                     else
                     {
-                        stre = atri.f_str_actualizarAtributo(json1, out prod);
+                        stre = atri.f_str_actualizarAtributo(json1, out obj_atributo);
                     }
 
 
                     if ((stre.ToLower().StartsWith("ok|")) || (stre == ""))
                     {
-                        stre = "ok|" + prod.a_str_atributo;
+                        stre = "ok|" + obj_atributo.a_str_atributo;
                     }
-                    intId = prod.a_int_id;
+                    intId = obj_atributo.a_int_id;
 
                 }
                 else
                 {
                     stre = "schema|El campo " + APIws + " es obligatorio";
                 }
-                jarr_respuesta.Add(mis.f_job_armarRespuesta(t_entregaAlegra, stre, intId));
+                jarr_respuesta.Add(mis.f_job_armarRespuesta(t_str_codigo, stre, intId));
             }
 
             return jarr_respuesta.ToString();

@@ -48,10 +48,10 @@ namespace Controllers.Maestros
             {
                 try
                 {
-                    IAtributo iTercero = new Atributo(iUsuario.f_int_obtenerIdUsuario()
+                    IAtributo iAtributo = new Atributo(iUsuario.f_int_obtenerIdUsuario()
                                             , iUsuario.f_str_obtenerEid()
                                             , iUsuario.f_str_obtenerUid());
-                    strRetorno = iTercero.f_str_crearAtributo(strData);
+                    strRetorno = iAtributo.f_str_crearAtributo(strData);
                     iUtilizacionServicios.s_marcarRespuestaPeticion(IntIdPeticion, true, respuesta.exitoso.ToString() + "|" + strRetorno);
                 }
                 catch (Exception ex)

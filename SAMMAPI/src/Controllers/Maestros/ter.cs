@@ -43,22 +43,22 @@ namespace Controllers.Maestros
             IMiscelaneaWS mis = new MiscelaneaWS(m_int_idUsuario, m_str_eid, m_str_uid);
             JObject obj_jsonResultado = JObject.Parse(p_str_request);
             JArray jarr_respuesta = new JArray();
-            JArray jarr_productos = JArray.Parse(obj_jsonResultado
+            JArray jarr_terceros = JArray.Parse(obj_jsonResultado
                                   .SelectToken("ter_tercero").ToString());
-            foreach (JObject json1 in jarr_productos)
+            foreach (JObject json1 in jarr_terceros)
             {
                 int intId = 0;
-                string t_entregaAlegra = null;
+                string t_str_codigo = null;
                 if (json1.SelectToken(APIws) != null && json1.SelectToken(APIws).ToString() != "")
                 {
-                    t_entregaAlegra = json1.SelectToken(APIws).ToString() == null ? null : json1.SelectToken(APIws).ToString();
+                    t_str_codigo = json1.SelectToken(APIws).ToString() == null ? null : json1.SelectToken(APIws).ToString();
                     samcore.Iclientes cli = Fabricacliente.obtenerCliente(m_int_idUsuario, m_str_eid, m_str_uid);
                     ter_tercero tercero;
-                    DataTable dr = a_consultaBD.f_dtt_datosXtabla("ter_tercero"
+                    DataTable dtt_tercero = a_consultaBD.f_dtt_datosXtabla("ter_tercero"
                                                                     , "tercero_nit = '" + json1.SelectToken(APIws).ToString().Replace("'", "''") + "'"
                                                                     , "id"
                                                                     , m_str_eid);
-                    if (dr.Rows.Count == 0)
+                    if (dtt_tercero.Rows.Count == 0)
                     {
                         stre = cli.f_str_agregarTerceros(json1, out tercero);
                     }
@@ -79,7 +79,7 @@ namespace Controllers.Maestros
                 {
                     stre = "schema|El campo tercero_nit es obligatorio";
                 }
-                jarr_respuesta.Add(mis.f_job_armarRespuesta(t_entregaAlegra, stre, intId));
+                jarr_respuesta.Add(mis.f_job_armarRespuesta(t_str_codigo, stre, intId));
             }
 
             return jarr_respuesta.ToString();
@@ -92,12 +92,12 @@ namespace Controllers.Maestros
             IMiscelaneaWS mis = new MiscelaneaWS(m_int_idUsuario, m_str_eid, m_str_uid);
             JObject obj_jsonResultado = JObject.Parse(p_str_request);
             JArray jarr_respuesta = new JArray();
-            JArray jarr_productos = JArray.Parse(obj_jsonResultado
+            JArray jarr_terceros = JArray.Parse(obj_jsonResultado
                                   .SelectToken("ter_tercero").ToString());
-            foreach (JObject json1 in jarr_productos)
+            foreach (JObject json1 in jarr_terceros)
             {
                 int intId = 0;
-                string t_entregaAlegra = null;
+                string t_str_codigo = null;
                 if (json1.SelectToken(APIws) != null && json1.SelectToken(APIws).ToString() != "")
                 {
                     samcore.Iclientes cli = Fabricacliente.obtenerCliente(m_int_idUsuario, m_str_eid, m_str_uid);
@@ -108,13 +108,13 @@ namespace Controllers.Maestros
                         stre = "ok|" + tercero.a_str_tercero;
                     }
                     intId = tercero.a_int_id;
-                    t_entregaAlegra = json1.SelectToken(APIws).ToString() == null ? null : json1.SelectToken(APIws).ToString();
+                    t_str_codigo = json1.SelectToken(APIws).ToString() == null ? null : json1.SelectToken(APIws).ToString();
                 }
                 else
                 {
                     stre = "schema|El campo tercero_nit es obligatorio";
                 }
-                jarr_respuesta.Add(mis.f_job_armarRespuesta(t_entregaAlegra, stre, intId));
+                jarr_respuesta.Add(mis.f_job_armarRespuesta(t_str_codigo, stre, intId));
             }
 
             return jarr_respuesta.ToString();
@@ -147,8 +147,8 @@ namespace Controllers.Maestros
                 {
                     stre = "schema|El campo listaPrecio_codigo es obligatorio";
                 }
-                String t_entregaAlegra = json1.SelectToken("listaPrecio_codigo") != null ? json1.SelectToken("listaPrecio_codigo").ToString() : null;
-                jarr_respuesta.Add(mis.f_job_armarRespuesta(t_entregaAlegra, stre, intId));
+                String t_str_codigo = json1.SelectToken("listaPrecio_codigo") != null ? json1.SelectToken("listaPrecio_codigo").ToString() : null;
+                jarr_respuesta.Add(mis.f_job_armarRespuesta(t_str_codigo, stre, intId));
             }
 
             return jarr_respuesta.ToString();
@@ -181,8 +181,8 @@ namespace Controllers.Maestros
                 {
                     stre = "schema|El campo listaPrecio_codigo es obligatorio";
                 }
-                String t_entregaAlegra = json1.SelectToken("listaPrecio_codigo") != null ? json1.SelectToken("listaPrecio_codigo").ToString() : null;
-                jarr_respuesta.Add(mis.f_job_armarRespuesta(t_entregaAlegra, stre, intId));
+                String t_str_codigo = json1.SelectToken("listaPrecio_codigo") != null ? json1.SelectToken("listaPrecio_codigo").ToString() : null;
+                jarr_respuesta.Add(mis.f_job_armarRespuesta(t_str_codigo, stre, intId));
             }
 
             return jarr_respuesta.ToString();
