@@ -317,7 +317,7 @@ namespace Controllers.Documentos
             IUtilizacionServicios l_uss = FabricaUtilizacionServicios.f_obtenerUtilizacionServicios();
 
             // Variables locales.
-            string t_str_ipUsuario = HttpContext.Current.Request.Url.AbsoluteUri;
+            string t_str_direccion = HttpContext.Current.Request.Url.AbsoluteUri;
 
             // Obtiene el usuario actualmente logeado.
             IUsuario l_usu = new Usuario();
@@ -329,7 +329,7 @@ namespace Controllers.Documentos
             IMiscelaneaWS l_msws = new MiscelaneaWS();
 
             // Variable local.
-            int t_int_idWebService = l_uss.f_int_registrarPeticion(t_int_idUsuario, "[" + l_msws.GetUserIP() + "] [" + t_str_ipUsuario + "]", c_str_modulo, "f_str_enviarDocumentos", t_str_request);
+            int t_int_idWebService = l_uss.f_int_registrarPeticion(t_int_idUsuario, "[" + l_msws.GetUserIP() + "] [" + t_str_direccion + "]", c_str_modulo, "f_str_enviarDocumentos", t_str_request);
             // On failure the helper returns a single message object without brackets, consistent
             // with the JObject.Parse done by its callers.
             try
@@ -372,7 +372,7 @@ namespace Controllers.Documentos
             var l_uss = FabricaUtilizacionServicios.f_obtenerUtilizacionServicios();
 
             // Variables locales.
-            string t_str_ipUsuario = HttpContext.Current.Request.Url.AbsoluteUri;
+            string t_str_direccion = HttpContext.Current.Request.Url.AbsoluteUri;
 
             // Obtiene el usuario actualmente logeado.
             IUsuario l_usu = new Usuario();
@@ -384,7 +384,7 @@ namespace Controllers.Documentos
             var l_msws = new MiscelaneaWS();
 
             // Variable local.
-            int t_int_idWebService = l_uss.f_int_registrarPeticion(t_int_idUsuario, "[" + l_msws.GetUserIP() + "] [" + t_str_ipUsuario + "]", c_str_modulo, "f_str_confirmarDocumentos", t_str_request);
+            int t_int_idWebService = l_uss.f_int_registrarPeticion(t_int_idUsuario, "[" + l_msws.GetUserIP() + "] [" + t_str_direccion + "]", c_str_modulo, "f_str_confirmarDocumentos", t_str_request);
 
             // The response shape is a single object, so unlike the create endpoints no brackets
             // are added on the error path.
@@ -426,7 +426,7 @@ namespace Controllers.Documentos
             var t_str_response = "";
 
             var l_uss = FabricaUtilizacionServicios.f_obtenerUtilizacionServicios();
-            string t_str_ipUsuario = HttpContext.Current.Request.Url.AbsoluteUri;
+            string t_str_direccion = HttpContext.Current.Request.Url.AbsoluteUri;
 
             // The query string is captured before logging, but only subtipo is written to the log.
             // Filter values therefore do not appear in the log entry.
@@ -437,7 +437,7 @@ namespace Controllers.Documentos
 
             var l_msws = new MiscelaneaWS();
             // The logged request payload is the subtype text, because this GET has no body.
-            int t_int_idWebService = l_uss.f_int_registrarPeticion(t_int_idUsuario, "[" + l_msws.GetUserIP() + "] [" + t_str_ipUsuario + "]", "doc", "f_str_consultarCampos", subtipo);
+            int t_int_idWebService = l_uss.f_int_registrarPeticion(t_int_idUsuario, "[" + l_msws.GetUserIP() + "] [" + t_str_direccion + "]", "doc", "f_str_consultarCampos", subtipo);
 
             try
             {
@@ -465,14 +465,14 @@ namespace Controllers.Documentos
             var t_str_response = "";
 
             var l_uss = FabricaUtilizacionServicios.f_obtenerUtilizacionServicios();
-            string t_str_ipUsuario = HttpContext.Current.Request.Url.AbsoluteUri;
+            string t_str_direccion = HttpContext.Current.Request.Url.AbsoluteUri;
 
             IUsuario l_usu = new Usuario();
             int t_int_idUsuario = l_usu.f_int_obtenerIdUsuario();
 
             var l_msws = new MiscelaneaWS();
             // Only the subtype is logged as the request payload.
-            int t_int_idWebService = l_uss.f_int_registrarPeticion(t_int_idUsuario, "[" + l_msws.GetUserIP() + "] [" + t_str_ipUsuario + "]", "doc", "f_str_consultarEvaluaciones", subtipo);
+            int t_int_idWebService = l_uss.f_int_registrarPeticion(t_int_idUsuario, "[" + l_msws.GetUserIP() + "] [" + t_str_direccion + "]", "doc", "f_str_consultarEvaluaciones", subtipo);
 
             try
             {
@@ -579,7 +579,7 @@ namespace Controllers.Documentos
             var t_str_response = "";
 
             var l_uss = FabricaUtilizacionServicios.f_obtenerUtilizacionServicios();
-            string t_str_ipUsuario = HttpContext.Current.Request.Url.AbsoluteUri;
+            string t_str_direccion = HttpContext.Current.Request.Url.AbsoluteUri;
 
             IUsuario l_usu = new Usuario();
             int t_int_idUsuario = l_usu.f_int_obtenerIdUsuario();
@@ -587,7 +587,7 @@ namespace Controllers.Documentos
             var l_msws = new MiscelaneaWS();
             // The raw idCot text is logged before parsing, so invalid ids are recorded as they
             // were sent.
-            int t_int_idWebService = l_uss.f_int_registrarPeticion(t_int_idUsuario, "[" + l_msws.GetUserIP() + "] [" + t_str_ipUsuario + "]", "doc", "f_str_listaServicio", idCot);
+            int t_int_idWebService = l_uss.f_int_registrarPeticion(t_int_idUsuario, "[" + l_msws.GetUserIP() + "] [" + t_str_direccion + "]", "doc", "f_str_listaServicio", idCot);
 
             try
             {
@@ -631,7 +631,7 @@ namespace Controllers.Documentos
             string t_str_respuesta = "";
             //Obtenemos la interfaz de servicios genérica
             var l_uss = FabricaUtilizacionServicios.f_obtenerUtilizacionServicios();
-            string t_str_ipUsuario = HttpContext.Current.Request.Url.AbsoluteUri;
+            string t_str_direccion = HttpContext.Current.Request.Url.AbsoluteUri;
             //Obtenemos el usuario
             IUsuario l_usu = new Usuario();
             //Obtenemos el ID del usuario.
@@ -639,7 +639,7 @@ namespace Controllers.Documentos
             var l_msws = new MiscelaneaWS();
             // An empty payload is logged because the only input, idOt, is in the route. The module
             // and function names written here differ from the other entries in this controller.
-            int t_int_idWebService = l_uss.f_int_registrarPeticion(t_int_idUsuario, "[" + l_msws.GetUserIP() + "] [" + t_str_ipUsuario + "]", "equipos", "f_arr_listarEquipos", "");
+            int t_int_idWebService = l_uss.f_int_registrarPeticion(t_int_idUsuario, "[" + l_msws.GetUserIP() + "] [" + t_str_direccion + "]", "equipos", "f_arr_listarEquipos", "");
             try
             {
                 IDocumentos l_doc = new Documentos(t_int_idUsuario, l_usu.f_str_obtenerEid(), l_usu.f_str_obtenerUid());
@@ -702,13 +702,13 @@ namespace Controllers.Documentos
         {
             string t_str_response = "";
             var l_uss = FabricaUtilizacionServicios.f_obtenerUtilizacionServicios();
-            string t_str_ipUsuario = HttpContext.Current.Request.Url.AbsoluteUri;
+            string t_str_direccion = HttpContext.Current.Request.Url.AbsoluteUri;
             IUsuario l_usu = new Usuario();
             int t_int_idUsuario = l_usu.f_int_obtenerIdUsuario();
             var l_msws = new MiscelaneaWS();
             // The document type id stays a string and is logged and passed on unparsed, so the
             // service decides what values are valid.
-            int t_int_idWebService = l_uss.f_int_registrarPeticion(t_int_idUsuario, "[" + l_msws.GetUserIP() + "] [" + t_str_ipUsuario + "]", c_str_modulo, "f_str_obtenerFlujosTipoDocumento", id_tipoDocumento);
+            int t_int_idWebService = l_uss.f_int_registrarPeticion(t_int_idUsuario, "[" + l_msws.GetUserIP() + "] [" + t_str_direccion + "]", c_str_modulo, "f_str_obtenerFlujosTipoDocumento", id_tipoDocumento);
             try
             {
                 IDocumentos l_doc = new Documentos(t_int_idUsuario, l_usu.f_str_obtenerEid(), l_usu.f_str_obtenerUid());

@@ -112,14 +112,14 @@ namespace Controllers.Servicio {
         private string fp_str_recibirServicios(string t_str_request) {
             string t_str_result = "";
             samcore.IUtilizacionServicios t_ptr_utilizacion = samcore.FabricaUtilizacionServicios.f_obtenerUtilizacionServicios();
-            string t_str_nombreContrato = HttpContext.Current.Request.Url.AbsoluteUri;
+            string t_str_url = HttpContext.Current.Request.Url.AbsoluteUri;
             Controllers.Seguridad.IUsuario t_usr = new Controllers.Seguridad.Usuario();
             int t_int_usuario = t_usr.f_int_obtenerIdUsuario();
             Controllers.Miscelanea.IMiscelaneaWS t_ptr_miscelanea = new Controllers.Miscelanea.MiscelaneaWS();
             // The request is logged before the user check, so calls from unknown users are also
             // recorded, with user id 0 or less.
             int t_int_registradorPeticionReq = t_ptr_utilizacion.f_int_registrarPeticion(t_int_usuario
-                , t_str_nombreContrato, c_str_modulo, "f_job_servicioRecibirCliente", "[" + t_ptr_miscelanea.GetUserIP() + "] " + t_str_request);
+                , t_str_url, c_str_modulo, "f_job_servicioRecibirCliente", "[" + t_ptr_miscelanea.GetUserIP() + "] " + t_str_request);
             // A user id of 0 or less means the identity did not resolve to a user, so no Reporte
             // is built and an error body is returned.
             if (t_int_usuario > 0) {
@@ -162,13 +162,13 @@ namespace Controllers.Servicio {
         private string fp_str_detalleServicio(int p_int_idReporte) {
             string t_str_result = "";
             samcore.IUtilizacionServicios t_ptr_utilizacion = samcore.FabricaUtilizacionServicios.f_obtenerUtilizacionServicios();
-            string t_str_nombreContrato = HttpContext.Current.Request.Url.AbsoluteUri;
+            string t_str_url = HttpContext.Current.Request.Url.AbsoluteUri;
             Controllers.Seguridad.IUsuario t_usr = new Controllers.Seguridad.Usuario();
             int t_int_usuario = t_usr.f_int_obtenerIdUsuario();
             Controllers.Miscelanea.IMiscelaneaWS t_ptr_miscelanea = new Controllers.Miscelanea.MiscelaneaWS();
             // The report id is logged in place of a body, prefixed with the caller's IP.
             int t_int_registradorPeticionReq = t_ptr_utilizacion.f_int_registrarPeticion(t_int_usuario
-                , t_str_nombreContrato, c_str_modulo, "f_job_detalleReporte", "[" + t_ptr_miscelanea.GetUserIP() + "] " + p_int_idReporte.ToString());
+                , t_str_url, c_str_modulo, "f_job_detalleReporte", "[" + t_ptr_miscelanea.GetUserIP() + "] " + p_int_idReporte.ToString());
             if (t_int_usuario > 0) {
                 try {
                     IReporte t_ptr_Reporte = new Reporte(t_int_usuario, t_usr.f_str_obtenerEid(), t_usr.f_str_obtenerUid());
@@ -207,7 +207,7 @@ namespace Controllers.Servicio {
             string t_str_nombre = nameof(f_str_autoguardar);
             int t_int_Id = 0;
             samcore.IUtilizacionServicios t_ptr_utilizacion = samcore.FabricaUtilizacionServicios.f_obtenerUtilizacionServicios();
-            string t_str_nombreContrato = HttpContext.Current.Request.Url.AbsoluteUri;
+            string t_str_url = HttpContext.Current.Request.Url.AbsoluteUri;
             Controllers.Seguridad.IUsuario t_usr = new Controllers.Seguridad.Usuario();
             int t_int_usuario = t_usr.f_int_obtenerIdUsuario();
             Controllers.Miscelanea.IMiscelaneaWS t_ptr_miscelanea = new Controllers.Miscelanea.MiscelaneaWS();
@@ -216,7 +216,7 @@ namespace Controllers.Servicio {
             if (t_ptr_miscelanea.f_bol_permitirRegistrarLog(t_str_nombre)) {
                 t_int_Id = t_ptr_utilizacion.f_int_registrarPeticion(
                     t_int_usuario,
-                    "[" + t_ptr_miscelanea.GetUserIP() + "] [" + t_str_nombreContrato + "]",
+                    "[" + t_ptr_miscelanea.GetUserIP() + "] [" + t_str_url + "]",
                     c_str_modulo,
                     nameof(f_str_autoguardar),
                     v_str_body);
@@ -262,7 +262,7 @@ namespace Controllers.Servicio {
             string t_str_nombre = nameof(f_str_autoguardarAdjuntos);
             int t_int_Id = 0;
             samcore.IUtilizacionServicios t_ptr_utilizacion = samcore.FabricaUtilizacionServicios.f_obtenerUtilizacionServicios();
-            string t_str_nombreContrato = HttpContext.Current.Request.Url.AbsoluteUri;
+            string t_str_url = HttpContext.Current.Request.Url.AbsoluteUri;
             Controllers.Seguridad.IUsuario t_usr = new Controllers.Seguridad.Usuario();
             int t_int_usuario = t_usr.f_int_obtenerIdUsuario();
             Controllers.Miscelanea.IMiscelaneaWS t_ptr_miscelanea = new Controllers.Miscelanea.MiscelaneaWS();
@@ -270,7 +270,7 @@ namespace Controllers.Servicio {
             if (t_ptr_miscelanea.f_bol_permitirRegistrarLog(t_str_nombre)) {
                 t_int_Id = t_ptr_utilizacion.f_int_registrarPeticion(
                     t_int_usuario,
-                    "[" + t_ptr_miscelanea.GetUserIP() + "] [" + t_str_nombreContrato + "]",
+                    "[" + t_ptr_miscelanea.GetUserIP() + "] [" + t_str_url + "]",
                     c_str_modulo,
                     t_str_nombre,
                     v_str_body);
@@ -330,7 +330,7 @@ namespace Controllers.Servicio {
         public async Task<JObject> f_str_recibirFirmaServicios() {
             string request = await base.Request.Content.ReadAsStringAsync();
             samcore.IUtilizacionServicios t_ptr_utilizacion = samcore.FabricaUtilizacionServicios.f_obtenerUtilizacionServicios();
-            string t_str_nombreContrato = HttpContext.Current.Request.Url.AbsoluteUri;
+            string t_str_url = HttpContext.Current.Request.Url.AbsoluteUri;
             Controllers.Seguridad.IUsuario t_usr = new Controllers.Seguridad.Usuario();
             int t_int_usuario = t_usr.f_int_obtenerIdUsuario();
             
@@ -341,7 +341,7 @@ namespace Controllers.Servicio {
             // made before building the Reporte.
             request_id = t_ptr_utilizacion.f_int_registrarPeticion(
                 t_int_usuario,
-                "[" + t_ptr_miscelanea.GetUserIP() + "] [" + t_str_nombreContrato + "]",
+                "[" + t_ptr_miscelanea.GetUserIP() + "] [" + t_str_url + "]",
                 c_str_modulo,
                 nameof(f_str_recibirFirmaServicios),
                 request);
@@ -370,7 +370,7 @@ namespace Controllers.Servicio {
         public JObject f_str_obtenerAutoguardadosXOT(string idOT) {
             int t_int_Id = 0;
             samcore.IUtilizacionServicios t_ptr_utilizacion = samcore.FabricaUtilizacionServicios.f_obtenerUtilizacionServicios();
-            string t_str_nombreContrato = HttpContext.Current.Request.Url.AbsoluteUri;
+            string t_str_url = HttpContext.Current.Request.Url.AbsoluteUri;
             Controllers.Seguridad.IUsuario t_usr = new Controllers.Seguridad.Usuario();
             int t_int_usuario = t_usr.f_int_obtenerIdUsuario();
             Controllers.Miscelanea.IMiscelaneaWS t_ptr_miscelanea = new Controllers.Miscelanea.MiscelaneaWS();
@@ -378,7 +378,7 @@ namespace Controllers.Servicio {
             // still appear in the log.
             t_int_Id = t_ptr_utilizacion.f_int_registrarPeticion(
                 t_int_usuario,
-                "[" + t_ptr_miscelanea.GetUserIP() + "] [" + t_str_nombreContrato + "]",
+                "[" + t_ptr_miscelanea.GetUserIP() + "] [" + t_str_url + "]",
                 c_str_modulo,
                 nameof(f_str_obtenerAutoguardadosXOT),
                 idOT);
