@@ -318,7 +318,7 @@ namespace Controllers.Mantenimiento
 
         public string f_str_postCrearOtCronograma(string request)
         {
-            var response = JObject.Parse(request);
+            var json_request = JObject.Parse(request);
             string respuestaDetalles = "";
             // When the stored-procedure flag is "1", contract items are not inserted from visits;
             // each order is planned by s_planearOT instead.
@@ -326,7 +326,7 @@ namespace Controllers.Mantenimiento
 
             if (!habilitarProcesoAutomatico)
             {
-                foreach (var jo_id in JArray.Parse(response["visitas"].ToString()))
+                foreach (var jo_id in JArray.Parse(json_request["visitas"].ToString()))
                 {                    
                     int int_id = (int) jo_id;
                     var obj_visita = new cnt_visitaFija(int_id, m_int_idUsuario);
@@ -339,7 +339,7 @@ namespace Controllers.Mantenimiento
 
             // Order matters: planning comes before the service reason, then details are saved and
             // the document is totaled last. Each step's message is concatenated into the response.
-            foreach (var jo_item in JArray.Parse(response["ots"].ToString()))
+            foreach (var jo_item in JArray.Parse(json_request["ots"].ToString()))
             {
                 int int_id = (int)jo_item;
 

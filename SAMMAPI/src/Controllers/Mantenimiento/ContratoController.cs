@@ -51,10 +51,10 @@ namespace Controllers.Mantenimiento
                 t_str_payload);
             try
             {
-                IContrato t_csr_ctrUsuarios =
+                IContrato t_csr_contrato =
                     new Controllers.Mantenimiento.Contrato(t_int_idUsuario, t_csr_ctrUsuario.f_str_obtenerEid(),
                         t_csr_ctrUsuario.f_str_obtenerUid());
-                t_str_response = t_csr_ctrUsuarios.f_str_crearOTVista(t_str_payload);
+                t_str_response = t_csr_contrato.f_str_crearOTVista(t_str_payload);
                 // The recorded outcome is the status name joined to the response with "|", so log
                 // readers split on that character.
                 t_csr_utilizacion.s_marcarRespuestaPeticion(t_int_idRpeticion, true,
@@ -94,10 +94,10 @@ namespace Controllers.Mantenimiento
                 t_str_payload);
             try
             {
-                IContrato t_csr_ctrUsuarios =
+                IContrato t_csr_contrato =
                     new Controllers.Mantenimiento.Contrato(t_int_idUsuario, t_csr_ctrUsuario.f_str_obtenerEid(),
                         t_csr_ctrUsuario.f_str_obtenerUid());
-                t_str_response = t_csr_ctrUsuarios.f_str_cambiarEstadoDocumentoAPI(t_str_payload);
+                t_str_response = t_csr_contrato.f_str_cambiarEstadoDocumentoAPI(t_str_payload);
                 t_csr_utilizacion.s_marcarRespuestaPeticion(t_int_idRpeticion, true,
                     samcore.respuesta.Exito.ToString() + "|" + t_str_response);
             }
@@ -130,10 +130,10 @@ namespace Controllers.Mantenimiento
                 t_str_payload);
             try
             {
-                IContrato t_csr_ctrUsuarios =
+                IContrato t_csr_contrato =
                     new Controllers.Mantenimiento.Contrato(t_int_idUsuario, t_csr_ctrUsuario.f_str_obtenerEid(),
                         t_csr_ctrUsuario.f_str_obtenerUid());
-                t_str_response = t_csr_ctrUsuarios.f_str_agruparOTsXSol(t_str_payload);
+                t_str_response = t_csr_contrato.f_str_agruparOTsXSol(t_str_payload);
                 t_csr_utilizacion.s_marcarRespuestaPeticion(t_int_idRpeticion, true,
                     samcore.respuesta.Exito.ToString() + "|" + t_str_response);
             }
@@ -166,10 +166,10 @@ namespace Controllers.Mantenimiento
                 t_str_payload);
             try
             {
-                IContrato t_csr_ctrUsuarios =
+                IContrato t_csr_contrato =
                     new Controllers.Mantenimiento.Contrato(t_int_idUsuario, t_csr_ctrUsuario.f_str_obtenerEid(),
                         t_csr_ctrUsuario.f_str_obtenerUid());
-                t_str_response = t_csr_ctrUsuarios.f_str_postCrearOtCronograma(t_str_payload);
+                t_str_response = t_csr_contrato.f_str_postCrearOtCronograma(t_str_payload);
                 t_csr_utilizacion.s_marcarRespuestaPeticion(t_int_idRpeticion, true,
                     samcore.respuesta.Exito.ToString() + "|" + t_str_response);
             }
@@ -208,10 +208,10 @@ namespace Controllers.Mantenimiento
                 JsonConvert.SerializeObject(proyectarVisitasPeriodicasRequests));
             try
             {
-                IContrato t_ctrMantenimientos = new Contrato(t_int_idUsuario, t_csr_ctrUsuario.f_str_obtenerEid(),
+                IContrato t_csr_contrato = new Contrato(t_int_idUsuario, t_csr_ctrUsuario.f_str_obtenerEid(),
                     t_csr_ctrUsuario.f_str_obtenerUid());
                 JObject resultado =
-                    await t_ctrMantenimientos.f_proyectarVisitasPeriodicas(proyectarVisitasPeriodicasRequests);
+                    await t_csr_contrato.f_proyectarVisitasPeriodicas(proyectarVisitasPeriodicasRequests);
                 return Ok(resultado);
             }
             catch (Exception ex)
@@ -248,10 +248,10 @@ namespace Controllers.Mantenimiento
             {
                 try
                 {
-                    IContrato t_csr_ctrUsuarios =
+                    IContrato t_csr_contrato =
                         new Controllers.Mantenimiento.Contrato(t_csr_ctrUsuario.f_int_obtenerIdUsuario(),
                             t_csr_ctrUsuario.f_str_obtenerEid(), t_csr_ctrUsuario.f_str_obtenerUid());
-                    t_str_response = t_csr_ctrUsuarios.f_str_guardarContrato(t_str_payload);
+                    t_str_response = t_csr_contrato.f_str_guardarContrato(t_str_payload);
                     t_csr_utilizacion.s_marcarRespuestaPeticion(t_int_idRpeticion, true,
                         respuesta.Exito + "|" + t_str_response);
                 }
