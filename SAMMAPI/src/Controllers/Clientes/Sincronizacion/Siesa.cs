@@ -270,7 +270,7 @@ namespace Controllers.Clientes.Sincronizacion
             {
                 try
                 {
-                    bool nuevo = true;
+                    bool existe = true;
                     job_catalogo["duracionEstimada"] = f_dbl_ajustarDecimal(job_catalogo, "duracionEstimada");
                     job_catalogo["garantiaDias"] = f_dbl_ajustarDecimal(job_catalogo, "garantiaDias");
                     job_catalogo["garantiaHoras"] = f_dbl_ajustarDecimal(job_catalogo, "garantiaHoras");
@@ -306,39 +306,39 @@ namespace Controllers.Clientes.Sincronizacion
 
                     var drsCatalogo = dttCatalogo.Select($"codigoInventario = '{job_catalogo["codigoInventario"]}'");
                     if (drsCatalogo.Length == 0)
-                        nuevo = false;
+                        existe = false;
 
                     object idSubtidoCatalogo = null;
                     switch ((enu_tipoCatalogo)drs[0]["id_tipoCatalogo"])
                     {
                         case enu_tipoCatalogo.Equipo:
                             job_catalogo["catalogo_equipo"] = job_catalogo["catalogo"];
-                            resultado = nuevo ? t_i_catalogo.f_str_actualizarEquipo(job_catalogo, ref t_cc_cateqipo) : t_i_catalogo.f_str_agregarEquipo(job_catalogo, ref t_cc_cateqipo);
+                            resultado = existe ? t_i_catalogo.f_str_actualizarEquipo(job_catalogo, ref t_cc_cateqipo) : t_i_catalogo.f_str_agregarEquipo(job_catalogo, ref t_cc_cateqipo);
                             idSubtidoCatalogo = t_cc_cateqipo.a_int_id;
                             break;
                         case enu_tipoCatalogo.Repuesto:
                             job_catalogo["catalogo_repuesto"] = job_catalogo["catalogo"];
-                            resultado = nuevo ? t_i_catalogo.f_str_actualizarRepuesto(job_catalogo, ref t_cc_catrepuesto) : t_i_catalogo.f_str_agregarRepuesto(job_catalogo, ref t_cc_catrepuesto);
+                            resultado = existe ? t_i_catalogo.f_str_actualizarRepuesto(job_catalogo, ref t_cc_catrepuesto) : t_i_catalogo.f_str_agregarRepuesto(job_catalogo, ref t_cc_catrepuesto);
                             idSubtidoCatalogo = t_cc_catrepuesto.a_int_id;
                             break;
                         case enu_tipoCatalogo.Actividad:
                             job_catalogo["catalogo_actividad"] = job_catalogo["catalogo"];
-                            resultado = nuevo ? t_i_catalogo.f_str_actualizarActividad(job_catalogo, ref t_cc_catrealizar) : t_i_catalogo.f_str_agregarActividad(job_catalogo, ref t_cc_catrealizar);
+                            resultado = existe ? t_i_catalogo.f_str_actualizarActividad(job_catalogo, ref t_cc_catrealizar) : t_i_catalogo.f_str_agregarActividad(job_catalogo, ref t_cc_catrealizar);
                             idSubtidoCatalogo = t_cc_catrealizar.a_int_id;
                             break;
                         case enu_tipoCatalogo.Tempario:
                             job_catalogo["catalogo_tempario"] = job_catalogo["catalogo"];
-                            resultado = nuevo ? t_i_catalogo.f_str_actualizarTempario(job_catalogo, ref t_cc_catmanodeobra) : t_i_catalogo.f_str_agregarTempario(job_catalogo, ref t_cc_catmanodeobra);
+                            resultado = existe ? t_i_catalogo.f_str_actualizarTempario(job_catalogo, ref t_cc_catmanodeobra) : t_i_catalogo.f_str_agregarTempario(job_catalogo, ref t_cc_catmanodeobra);
                             idSubtidoCatalogo = t_cc_catmanodeobra.a_int_id;
                             break;
                         case enu_tipoCatalogo.Producto:
                             job_catalogo["catalogo_producto"] = job_catalogo["catalogo"];
-                            resultado = nuevo ? t_i_catalogo.f_str_actualizarProducto(job_catalogo, ref t_cc_catproducto) : t_i_catalogo.f_str_agregarProducto(job_catalogo, ref t_cc_catproducto);
+                            resultado = existe ? t_i_catalogo.f_str_actualizarProducto(job_catalogo, ref t_cc_catproducto) : t_i_catalogo.f_str_agregarProducto(job_catalogo, ref t_cc_catproducto);
                             idSubtidoCatalogo = t_cc_catproducto.a_int_id;
                             break;
                         case enu_tipoCatalogo.Otros:
                             job_catalogo["catalogo_otro"] = job_catalogo["catalogo"];
-                            resultado = nuevo ? t_i_catalogo.f_str_actualizarOtro(job_catalogo, ref t_cc_catotros) : t_i_catalogo.f_str_agregarOtro(job_catalogo, ref t_cc_catotros);
+                            resultado = existe ? t_i_catalogo.f_str_actualizarOtro(job_catalogo, ref t_cc_catotros) : t_i_catalogo.f_str_agregarOtro(job_catalogo, ref t_cc_catotros);
                             idSubtidoCatalogo = t_cc_catotros.a_int_id;
                             break;
                         default:
