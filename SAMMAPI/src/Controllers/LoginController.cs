@@ -211,10 +211,10 @@ namespace Controllers
             {
                 objUtilizacionServicios.s_marcarRespuestaPeticion(_int_id_peticion, false, respuesta.fallido.ToString() + "|" + str_version_valida);
                 
-                JObject joTerceros = new JObject();
-                joTerceros.Add("error" , str_version_valida);
+                JObject joError = new JObject();
+                joError.Add("error" , str_version_valida);
 
-                return Content(HttpStatusCode.Unauthorized, joTerceros);
+                return Content(HttpStatusCode.Unauthorized, joError);
             }
         }
 

@@ -40,7 +40,7 @@ namespace Controllers.Servicios.Click
             // The raw body is read once and kept, so the same text is both logged with the request
             // and passed to the report.
             var v_str_parametros = await Request.Content.ReadAsStringAsync();
-            var j_clicksoftware = FabricaUtilizacionServicios.f_obtenerUtilizacionServicios();
+            var v_utilizacion = FabricaUtilizacionServicios.f_obtenerUtilizacionServicios();
             var o_ruta = HttpContext.Current.Request.Url.AbsoluteUri;
             IUsuario v_iusuario = new Usuario();
             var v_id_usuario = v_iusuario.f_int_obtenerIdUsuario();
@@ -48,7 +48,7 @@ namespace Controllers.Servicios.Click
             MiscelaneaWS v_OMisWS = new MiscelaneaWS();
             // The request is logged before any processing, so even a call that throws later still
             // has a log row to mark.
-            v_int_id_peticion = j_clicksoftware.f_int_registrarPeticion(v_id_usuario, "[" + v_OMisWS.GetUserIP() + "] [" +
+            v_int_id_peticion = v_utilizacion.f_int_registrarPeticion(v_id_usuario, "[" + v_OMisWS.GetUserIP() + "] [" +
                 o_ruta + "]", "ort", "f_str_reportar-clickSoftware", v_str_parametros);
 
             // The request id is kept globally so later code in the same call can refer to this log
@@ -75,11 +75,11 @@ namespace Controllers.Servicios.Click
                 // to the client as success.
                 if (respuesta.StartsWith("ok|"))
                 {
-                    j_clicksoftware.s_marcarRespuestaPeticion(v_int_id_peticion, true, samcore.respuesta.MensajeOkSimple.ToString() + "|" + respuesta, false, t_str_idTransaccion);
+                    v_utilizacion.s_marcarRespuestaPeticion(v_int_id_peticion, true, samcore.respuesta.MensajeOkSimple.ToString() + "|" + respuesta, false, t_str_idTransaccion);
                 }
                 else
                 {
-                    j_clicksoftware.s_marcarRespuestaPeticion(v_int_id_peticion, false, samcore.respuesta.ErrorNegocio.ToString() + "|" + respuesta, false, t_str_idTransaccion);
+                    v_utilizacion.s_marcarRespuestaPeticion(v_int_id_peticion, false, samcore.respuesta.ErrorNegocio.ToString() + "|" + respuesta, false, t_str_idTransaccion);
                 }
 
             }
@@ -88,7 +88,7 @@ namespace Controllers.Servicios.Click
                 // An exception message becomes the reply text, and the final check turns it into
                 // an escaped Error element.
                 respuesta = ex.Message;
-                j_clicksoftware.s_marcarRespuestaPeticion(v_int_id_peticion, false, (samcore.respuesta.ErrorNegocio.ToString() + "|" + ex.Message + "|" + ex.StackTrace), false, t_str_idTransaccion); 
+                v_utilizacion.s_marcarRespuestaPeticion(v_int_id_peticion, false, (samcore.respuesta.ErrorNegocio.ToString() + "|" + ex.Message + "|" + ex.StackTrace), false, t_str_idTransaccion); 
             }
             // The client receives only a one-line XML status. The detail stays in the request log.
             if (respuesta.ToLower().StartsWith("ok|"))
@@ -111,13 +111,13 @@ namespace Controllers.Servicios.Click
         public async Task<string> f_str_reportarArchivo()
         {
             var v_str_parametros = await Request.Content.ReadAsStringAsync();
-            var j_clicksoftware = FabricaUtilizacionServicios.f_obtenerUtilizacionServicios();
+            var v_utilizacion = FabricaUtilizacionServicios.f_obtenerUtilizacionServicios();
             var o_ruta = HttpContext.Current.Request.Url.AbsoluteUri;
             IUsuario v_iusuario = new Usuario();
             var v_id_usuario = v_iusuario.f_int_obtenerIdUsuario();
             int v_int_id_peticion = 0;
             MiscelaneaWS v_OMisWS = new MiscelaneaWS();
-            v_int_id_peticion = j_clicksoftware.f_int_registrarPeticion(v_id_usuario, "[" + v_OMisWS.GetUserIP() + "] [" +
+            v_int_id_peticion = v_utilizacion.f_int_registrarPeticion(v_id_usuario, "[" + v_OMisWS.GetUserIP() + "] [" +
                 o_ruta + "]", "gen", "f_str_reportarArchivo-clickSoftware", v_str_parametros);
 
             Global.g_int_idPeticion = v_int_id_peticion;
@@ -137,18 +137,18 @@ namespace Controllers.Servicios.Click
 
                 if (respuesta.ToLower().StartsWith("ok|"))
                 {
-                    j_clicksoftware.s_marcarRespuestaPeticion(v_int_id_peticion, true, samcore.respuesta.MensajeOkSimple.ToString() + "|" + respuesta, false, t_str_idTransaccion);
+                    v_utilizacion.s_marcarRespuestaPeticion(v_int_id_peticion, true, samcore.respuesta.MensajeOkSimple.ToString() + "|" + respuesta, false, t_str_idTransaccion);
                 }
                 else
                 {
-                    j_clicksoftware.s_marcarRespuestaPeticion(v_int_id_peticion, false, samcore.respuesta.ErrorNegocio.ToString() + "|" + respuesta, false, t_str_idTransaccion);
+                    v_utilizacion.s_marcarRespuestaPeticion(v_int_id_peticion, false, samcore.respuesta.ErrorNegocio.ToString() + "|" + respuesta, false, t_str_idTransaccion);
                 }
 
             }
             catch (Exception ex)
             {
                 respuesta = ex.Message;
-                j_clicksoftware.s_marcarRespuestaPeticion(v_int_id_peticion, false, (samcore.respuesta.ErrorNegocio.ToString() + "|" + ex.Message + "|" + ex.StackTrace), false, t_str_idTransaccion);
+                v_utilizacion.s_marcarRespuestaPeticion(v_int_id_peticion, false, (samcore.respuesta.ErrorNegocio.ToString() + "|" + ex.Message + "|" + ex.StackTrace), false, t_str_idTransaccion);
             }
             if (respuesta.ToLower().StartsWith("ok|"))
                 respuesta = "<MessageResult Status='1'/>";
@@ -186,12 +186,12 @@ namespace Controllers.Servicios.Click
             // A missing query value yields null, which is passed on unchanged.
             var v_str_llave = HttpUtility.ParseQueryString(v_url.Query).Get("t");
             var v_str_idArchivo = HttpUtility.ParseQueryString(v_url.Query).Get("id");
-            var j_clicksoftware = FabricaUtilizacionServicios.f_obtenerUtilizacionServicios();
+            var v_utilizacion = FabricaUtilizacionServicios.f_obtenerUtilizacionServicios();
             MiscelaneaWS v_OMisWS = new MiscelaneaWS();
 
 
             // User id 1 is logged because this endpoint has no authenticated user to record.
-            int v_int_id_peticion = j_clicksoftware.f_int_registrarPeticion(1, "[" + v_OMisWS.GetUserIP() + "] [" +
+            int v_int_id_peticion = v_utilizacion.f_int_registrarPeticion(1, "[" + v_OMisWS.GetUserIP() + "] [" +
                 v_str_url + "]", "gen", "f_obtenerArchivo", string.Empty);
 
             Global.g_int_idPeticion = v_int_id_peticion;
@@ -202,14 +202,14 @@ namespace Controllers.Servicios.Click
                 IArchivos v_iArchivos = new Archivos();
                 v_str_respuesta = v_iArchivos.f_str_obtenerArchivo(v_str_idArchivo, v_str_llave);
                 // The returned file text is logged along with the success mark.
-                j_clicksoftware.s_marcarRespuestaPeticion(v_int_id_peticion, true, respuesta.MensajeOkSimple.ToString() + "|" + v_str_respuesta);
+                v_utilizacion.s_marcarRespuestaPeticion(v_int_id_peticion, true, respuesta.MensajeOkSimple.ToString() + "|" + v_str_respuesta);
             }
             catch (Exception ex)
             {
                 // Errors are wrapped in the standard response object so the reply can still be
                 // parsed as JSON below.
                 v_str_respuesta = v_OMisWS.f_job_armarRespuesta(null, ex.Message, 0).ToString();
-                j_clicksoftware.s_marcarRespuestaPeticion(v_int_id_peticion, false, respuesta.ErrorNegocio.ToString() + "|" + ex.Message + "|" + ex.StackTrace);
+                v_utilizacion.s_marcarRespuestaPeticion(v_int_id_peticion, false, respuesta.ErrorNegocio.ToString() + "|" + ex.Message + "|" + ex.StackTrace);
             }
 
 

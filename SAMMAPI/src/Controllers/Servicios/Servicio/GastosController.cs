@@ -39,15 +39,15 @@ namespace Controllers.Servicios.Servicio
             // The caller's IP and URL are logged with the request before any work is done, so
             // failed calls are recorded too.
             string v_str_urlpeticion = System.Web.HttpContext.Current.Request.Url.AbsoluteUri;
-            IUsuario codigoUsuario = new Usuario();
-            int usuario = codigoUsuario.f_int_obtenerIdUsuario();
+            IUsuario v_obj_usuario = new Usuario();
+            int v_int_idUsuario = v_obj_usuario.f_int_obtenerIdUsuario();
 
             IMiscelaneaWS miscelaneaWS = new MiscelaneaWS();
-            int int_peticionReg = cmdServiciosUtilizacion.f_int_registrarPeticion(usuario, "[" + miscelaneaWS.GetUserIP() + "] [" + v_str_urlpeticion + "]", "gas", "f_job_obtenerCatalogoGasto", "");
+            int int_peticionReg = cmdServiciosUtilizacion.f_int_registrarPeticion(v_int_idUsuario, "[" + miscelaneaWS.GetUserIP() + "] [" + v_str_urlpeticion + "]", "gas", "f_job_obtenerCatalogoGasto", "");
 
             try
             {
-                IGasto v_obj_gasto = new Gasto(usuario, codigoUsuario.f_str_obtenerEid(), codigoUsuario.f_str_obtenerUid());
+                IGasto v_obj_gasto = new Gasto(v_int_idUsuario, v_obj_usuario.f_str_obtenerEid(), v_obj_usuario.f_str_obtenerUid());
                 v_str_jsonRespuesta = v_obj_gasto.f_str_obtenerCatalogoGasto();
                 cmdServiciosUtilizacion.s_marcarRespuestaPeticion(int_peticionReg, true, respuesta.exitosa.ToString() + "|" + v_str_jsonRespuesta);
             }
