@@ -59,13 +59,13 @@ namespace Controllers.Documentos
         public string f_str_crearSolicitud(string p_str_request)
         {
             string m_str_codigoDocCreado = "", m_str_mensaje = "";
-            JObject predicate = JObject.Parse(p_str_request);
+            JObject m_job_request = JObject.Parse(p_str_request);
             JArray result = new JArray();
             capadatos.samm_datos.doc_documento_solicitud m_doc_documento_solicitud = new capadatos.samm_datos.doc_documento_solicitud(this.m_int_idUsuario);
-            JArray m_arr_doc_documento_solicitud = JArray.Parse(predicate.SelectToken("doc_documento_solicitud").ToString());
+            JArray m_arr_doc_documento_solicitud = JArray.Parse(m_job_request.SelectToken("doc_documento_solicitud").ToString());
             JArray m_arr_atributos = null;
-            if (predicate.ContainsKey("atributos"))
-                m_arr_atributos = JArray.Parse(predicate.SelectToken("atributos").ToString());
+            if (m_job_request.ContainsKey("atributos"))
+                m_arr_atributos = JArray.Parse(m_job_request.SelectToken("atributos").ToString());
             capadatos.samm_datos.doc_documento_solicitud m_obj_tabla = null;
             foreach (JObject m_job_solicitud in m_arr_doc_documento_solicitud)
             {
@@ -126,10 +126,10 @@ namespace Controllers.Documentos
             int m_id_documento = 0;
             string m_str_codigoDocCreado = "";
             string m_str_mensaje = "";
-            JObject predicate = JObject.Parse(p_str_request);
+            JObject m_job_request = JObject.Parse(p_str_request);
             JArray result = new JArray();
 
-            JArray m_arr_doc_documento_entrada = JArray.Parse(predicate.SelectToken("doc_documento_entrada").ToString());
+            JArray m_arr_doc_documento_entrada = JArray.Parse(m_job_request.SelectToken("doc_documento_entrada").ToString());
             capadatos.samm_datos.doc_documento_entrada m_obj_tabla = null;
             foreach (JObject m_job_entrada in m_arr_doc_documento_entrada)
             {
@@ -160,10 +160,10 @@ namespace Controllers.Documentos
             int m_id_documento = 0;
             string m_str_codigoDocCreado = "";
             string m_str_mensaje = "";
-            JObject predicate = JObject.Parse(p_str_request);
+            JObject m_job_request = JObject.Parse(p_str_request);
             JArray result = new JArray();
 
-            JArray m_arr_doc_documento_salida = JArray.Parse(predicate.SelectToken("doc_documento_salida").ToString());
+            JArray m_arr_doc_documento_salida = JArray.Parse(m_job_request.SelectToken("doc_documento_salida").ToString());
             capadatos.samm_datos.doc_documento_salida m_obj_tabla = null;
             foreach (JObject m_job_salida in m_arr_doc_documento_salida)
             {
@@ -191,10 +191,10 @@ namespace Controllers.Documentos
             int m_id_documento = 0;
             string m_str_codigoDocCreado = "";
             string m_str_mensaje = "";
-            JObject predicate = JObject.Parse(p_str_request);
+            JObject m_job_request = JObject.Parse(p_str_request);
             JArray result = new JArray();
 
-            JArray m_arr_doc_documento_gasto = JArray.Parse(predicate.SelectToken("doc_documento_gasto").ToString());
+            JArray m_arr_doc_documento_gasto = JArray.Parse(m_job_request.SelectToken("doc_documento_gasto").ToString());
             capadatos.samm_datos.doc_documento_gasto m_obj_tabla = null;
             foreach (JObject m_job_gasto in m_arr_doc_documento_gasto)
             {
@@ -222,9 +222,9 @@ namespace Controllers.Documentos
             // create methods get a new one per item.
             samcore.IDocumentoOrdenTrabajo m_ida_ot = samcore.FabricaDocumentos.obtenerOrdenTrabajo(this.m_int_idUsuario, this.m_str_eid, this.m_str_uid);
             string m_str_codigoDocCreado, m_str_docOT, m_str_mensaje;
-            JObject predicate = JObject.Parse(p_str_request);
+            JObject m_job_request = JObject.Parse(p_str_request);
             JArray result = new JArray();
-            JArray m_arr_doc_documento_ot = JArray.Parse(predicate["doc_documento_ot"].ToString());
+            JArray m_arr_doc_documento_ot = JArray.Parse(m_job_request["doc_documento_ot"].ToString());
             capadatos.samm_datos.doc_documento_ot m_doc_documento_ot = null;
             foreach (JObject m_job_doc_documento_ot in m_arr_doc_documento_ot.Cast<JObject>())
             {
@@ -255,9 +255,9 @@ namespace Controllers.Documentos
         public string f_str_crearOrdenCompra(string p_str_request)
         {
             string m_str_codigoDocCreado, m_str_res;
-            JObject predicate = JObject.Parse(p_str_request);
+            JObject m_job_request = JObject.Parse(p_str_request);
             JArray result = new JArray();
-            JArray m_arr_documento = JArray.Parse(predicate["doc_documento_ordenCompra"].ToString());
+            JArray m_arr_documento = JArray.Parse(m_job_request["doc_documento_ordenCompra"].ToString());
 
             samcore.IDocumentoOrdenCompra m_ioc_ordenCompra;
             capadatos.samm_datos.doc_documento_ordenCompra m_doc_documento_ordenCompra = null;
@@ -286,10 +286,10 @@ namespace Controllers.Documentos
             int m_id_documento = 0;
             string m_str_codigoDocCreado = "";
             string m_str_mensaje = "";
-            JObject predicate = JObject.Parse(p_str_request);
+            JObject m_job_request = JObject.Parse(p_str_request);
             JArray result = new JArray();
 
-            JArray m_arr_doc_documento_cotizacion = JArray.Parse(predicate.SelectToken("doc_documento_cotizacion").ToString());
+            JArray m_arr_doc_documento_cotizacion = JArray.Parse(m_job_request.SelectToken("doc_documento_cotizacion").ToString());
             capadatos.samm_datos.doc_documento_cotizacion m_obj_tabla = null;
             foreach (JObject m_job_salida in m_arr_doc_documento_cotizacion)
             {
@@ -375,12 +375,12 @@ namespace Controllers.Documentos
         /// <returns></returns>
         public string f_str_confirmarDocumentos(string p_str_request)
         {
-            JObject respuestaGeneral = JObject.Parse(p_str_request);
-            if (respuestaGeneral.SelectToken("documentos") == null) return this.a_miscelanea.f_job_armarRespuesta(null, "schema|No esta el campo principal documentos", 0).ToString();
+            JObject m_job_request = JObject.Parse(p_str_request);
+            if (m_job_request.SelectToken("documentos") == null) return this.a_miscelanea.f_job_armarRespuesta(null, "schema|No esta el campo principal documentos", 0).ToString();
             JObject result = new JObject();
             JArray buenosMensajes = new JArray();
             JArray malosMensajes = new JArray();
-            JArray documentos = JArray.Parse(respuestaGeneral.SelectToken("documentos").ToString());
+            JArray documentos = JArray.Parse(m_job_request.SelectToken("documentos").ToString());
             DataTable dtCorreos = null;
             Controllers.Miscelanea.IMiscelaneaWS m_Miscelanea = new Controllers.Miscelanea.MiscelaneaWS(this.m_int_idUsuario, this.m_str_eid, this.m_str_uid);
             int m_int_idEstadoTipoDocumento = 0;
@@ -615,7 +615,7 @@ namespace Controllers.Documentos
             JArray jsonServicios = new JArray();
             JObject dato_Servicio = null;
             string _str_archivoRP = "plantillas\\soporte\\autoguardadoapp\\{0}.txt";
-            string _strRemplazos = System.Web.HttpContext.Current.Server.MapPath("~/");
+            string _strRutaSitio = System.Web.HttpContext.Current.Server.MapPath("~/");
             bool m_bol_enviarAutosguardado;
             bool.TryParse(ConfigurationManager.AppSettings["enviarAutoguardado"], out m_bol_enviarAutosguardado);
 
@@ -635,8 +635,8 @@ namespace Controllers.Documentos
             foreach (DataRow fila in m_dtt_servicios.Rows)
             {
                 dato_Servicio = new JObject();
-                bool m_boolToTT = false;
-                string m_strPathArchivo = "{}";
+                bool m_bolReporteTerminado = false;
+                string m_strAutoguardado = "{}";
                 string m_strErrorLectura = string.Empty;
                 foreach (DataColumn columna in m_dtt_servicios.Columns)
                 {
@@ -657,39 +657,39 @@ namespace Controllers.Documentos
                     // Files are checked in this order: "<id>rp.txt", then "<id>att.txt", then
                     // "<id>.txt". Only a readable rp file marks reporteTerminado true. The att and
                     // plain files are read only when enviarAutoguardado is true.
-                    if (System.IO.File.Exists(_strRemplazos + string.Format(_str_archivoRP, dato_Servicio["id_programacion"]?.ToString() + "rp")))
+                    if (System.IO.File.Exists(_strRutaSitio + string.Format(_str_archivoRP, dato_Servicio["id_programacion"]?.ToString() + "rp")))
                     {
-                        m_strPathArchivo = a_miscelanea.f_str_leerArchivo(string.Format(_str_archivoRP, dato_Servicio["id_programacion"]?.ToString() + "rp"), out m_strErrorLectura);
-                        m_boolToTT = string.IsNullOrEmpty(m_strErrorLectura);
+                        m_strAutoguardado = a_miscelanea.f_str_leerArchivo(string.Format(_str_archivoRP, dato_Servicio["id_programacion"]?.ToString() + "rp"), out m_strErrorLectura);
+                        m_bolReporteTerminado = string.IsNullOrEmpty(m_strErrorLectura);
                     }
-                    else if (m_bol_enviarAutosguardado && System.IO.File.Exists(_strRemplazos + string.Format(_str_archivoRP, dato_Servicio["id_programacion"]?.ToString() + "att")))
+                    else if (m_bol_enviarAutosguardado && System.IO.File.Exists(_strRutaSitio + string.Format(_str_archivoRP, dato_Servicio["id_programacion"]?.ToString() + "att")))
                     {
-                        m_strPathArchivo = a_miscelanea.f_str_leerArchivo(string.Format(_str_archivoRP, dato_Servicio["id_programacion"]?.ToString() + "att"), out m_strErrorLectura);
+                        m_strAutoguardado = a_miscelanea.f_str_leerArchivo(string.Format(_str_archivoRP, dato_Servicio["id_programacion"]?.ToString() + "att"), out m_strErrorLectura);
                     }
                     else if (m_bol_enviarAutosguardado)
                     {
-                        m_strPathArchivo = a_miscelanea.f_str_leerArchivo(string.Format(_str_archivoRP, dato_Servicio["id_programacion"]), out m_strErrorLectura);
+                        m_strAutoguardado = a_miscelanea.f_str_leerArchivo(string.Format(_str_archivoRP, dato_Servicio["id_programacion"]), out m_strErrorLectura);
                     }
 
-                    dato_Servicio.Add("reporteTerminado", m_boolToTT);
+                    dato_Servicio.Add("reporteTerminado", m_bolReporteTerminado);
                     if (m_bol_enviarAutosguardado)
                     {
                         // Text that is not a valid JSON object is replaced by "" before it is
                         // sent. When the read reported an error, the text is sent as it is. If no
                         // file was read at all, the default "{}" is sent.
-                        if (String.IsNullOrEmpty(m_strErrorLectura) && !String.IsNullOrEmpty(m_strPathArchivo))
+                        if (String.IsNullOrEmpty(m_strErrorLectura) && !String.IsNullOrEmpty(m_strAutoguardado))
                         {
                             //validar que el JSON del archivo sea valido para enviarlo en el autoguardado
                             try
                             {
-                                JObject m_jbjAutosGuardado = JObject.Parse(m_strPathArchivo);
+                                JObject m_jbjAutosGuardado = JObject.Parse(m_strAutoguardado);
                             }
                             catch (Exception)
                             {
-                                m_strPathArchivo = "";
+                                m_strAutoguardado = "";
                             }
                         }
-                        dato_Servicio.Add("autoguardado", m_strPathArchivo);
+                        dato_Servicio.Add("autoguardado", m_strAutoguardado);
                     }
                 }
                 jsonServicios.Add(dato_Servicio);
@@ -727,7 +727,7 @@ namespace Controllers.Documentos
             // Options are loaded in one batch for all type 9 and 10 attributes, then looked up row
             // by row. This avoids a query per row, and it assumes "tipo" and "id" are never null.
             List<int> idAtributos = m_dtt_lsitaChequeo.AsEnumerable().Where(x => (int)x["tipo"] == 9 || (int)x["tipo"] == 10).Select(x => (int)x["id"]).ToList();
-            var t = this.a_atributo.f_dpl_obtenerOpcionesAtributo(idAtributos);
+            var dpl_opcionesAtributo = this.a_atributo.f_dpl_obtenerOpcionesAtributo(idAtributos);
             #endregion
 
             foreach (DataRow fila in m_dtt_lsitaChequeo.Rows)
@@ -762,7 +762,7 @@ namespace Controllers.Documentos
                 if (fila["tipo"].ToString() == "9" || fila["tipo"].ToString() == "10")
                 {
                     dato_Servicio.Add("opciones",
-                        this.a_atributo.f_jar_obtenerOpciones(fila.Field<int>("id"), t));
+                        this.a_atributo.f_jar_obtenerOpciones(fila.Field<int>("id"), dpl_opcionesAtributo));
                 }
 
                 jsonServicios.Add(dato_Servicio);
@@ -807,10 +807,10 @@ namespace Controllers.Documentos
             int m_id_documento = 0;
             string m_str_codigoDocCreado = "";
             string m_str_mensaje = "";
-            JObject predicate = JObject.Parse(p_str_request);
+            JObject m_job_request = JObject.Parse(p_str_request);
             JArray result = new JArray();
 
-            JArray m_arr_doc_documento_alquiler = JArray.Parse(predicate.SelectToken("doc_documento_alquiler").ToString());
+            JArray m_arr_doc_documento_alquiler = JArray.Parse(m_job_request.SelectToken("doc_documento_alquiler").ToString());
             capadatos.samm_datos.doc_documento_alquiler m_obj_tabla = null;
             foreach (JObject m_job_alquiler in m_arr_doc_documento_alquiler)
             {
@@ -836,20 +836,20 @@ namespace Controllers.Documentos
         public string f_str_listarEquipos(int idOt)
         {
 
-            DataTable resulp;
-            string resulto = "";
+            DataTable dtt_resultado;
+            string str_resultado = "";
             try
             {
                 // The OT id is an int, so the formatted command always receives a number.
-                resulp = capadatos.samm_datos.tablas.f_dtt_ejecutarcomando(String.Format("mob_repuestosSugeridos  {0} ", idOt));
-                resulto = JsonConvert.SerializeObject(resulp, Newtonsoft.Json.Formatting.Indented);
+                dtt_resultado = capadatos.samm_datos.tablas.f_dtt_ejecutarcomando(String.Format("mob_repuestosSugeridos  {0} ", idOt));
+                str_resultado = JsonConvert.SerializeObject(dtt_resultado, Newtonsoft.Json.Formatting.Indented);
             }
             catch (Exception ex)
             {
                 // Rethrowing with "throw ex" resets the exception's stack trace to this line.
                 throw ex;
             }
-            return resulto;
+            return str_resultado;
         }
 
         /// <summary>
