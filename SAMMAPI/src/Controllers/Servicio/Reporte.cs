@@ -258,7 +258,7 @@ namespace Controllers.Servicio
         //guarda archivo atributo servicio
         private string fp_str_guardarArchivoAtributo(string p_str_imagen, int p_int_idAtributo, string p_str_descripcion, cat_atributo p_obj_atributo, int p_int_idLista)
         {
-            string t_dtt_rta = string.Empty;
+            string t_str_rta = string.Empty;
             cat_atributo atributo = p_obj_atributo;
             if (p_obj_atributo == null)
             {
@@ -341,14 +341,14 @@ namespace Controllers.Servicio
                 t_obj_contenidoArchivo.f_strActualizar(null);
                 IArchivo t_obj_funciones = FabricaArchivo.f_obj_obtenerArchivo();
                 IFirmas t_obj_firma = FabricaFirmas.f_obj_obtenerFirma(this.m_str_eid, this.m_int_idUsuario);
-                string t_dtt_rta = t_obj_firma.f_str_firmarObjeto(t_obj_contenidoArchivo.a_int_id, typeof(equ_equipoAtributo).Name, "", t_obj_funciones.f_bte_decodificarArchivo(p_str_firmaImagen, t_tipoCodificado), false, t_tabla, string.Empty, t_obj_contenidoArchivo.a_dat_fecha_ff);
-                if (!t_dtt_rta.ToLower().StartsWith("ok|"))
+                string t_str_rta = t_obj_firma.f_str_firmarObjeto(t_obj_contenidoArchivo.a_int_id, typeof(equ_equipoAtributo).Name, "", t_obj_funciones.f_bte_decodificarArchivo(p_str_firmaImagen, t_tipoCodificado), false, t_tabla, string.Empty, t_obj_contenidoArchivo.a_dat_fecha_ff);
+                if (!t_str_rta.ToLower().StartsWith("ok|"))
                 {
-                    return "error|" + t_dtt_rta.Split('|')[1].ToString();
+                    return "error|" + t_str_rta.Split('|')[1].ToString();
                 }
                 else
                 {
-                    return t_dtt_rta;
+                    return t_str_rta;
                 }
 
 
@@ -883,11 +883,11 @@ namespace Controllers.Servicio
 
                 if (opcionesAtributo != null && opcionesAtributo.Type == JTokenType.Array && opcionesAtributo.HasValues)
                 {
-                    JArray t_dtt = JArray.Parse(opcionesAtributo.ToString());
+                    JArray t_jar_opciones = JArray.Parse(opcionesAtributo.ToString());
 
-                    foreach (var t_dtr_item in t_dtt)
+                    foreach (var t_jtk_opcion in t_jar_opciones)
                     {
-                        int t_int_opcionAtributo = (int)t_dtr_item;
+                        int t_int_opcionAtributo = (int)t_jtk_opcion;
                         t_obj_equipoAtributo.a_int_id_opcionAtributo = t_int_opcionAtributo;
                         result.Append(t_obj_equipoAtributo.f_strInsertar(this.m_str_uid, this.m_str_eid, null));
                     }
@@ -1319,11 +1319,11 @@ namespace Controllers.Servicio
         {
             //guardar firma
             string t_str_respuesta = "";
-            DateTime t_str_fecha = DateTime.Now;
+            DateTime t_dat_fecha = DateTime.Now;
             if (p_job_reporte.SelectToken("fechaFirma") != null)
             {
                 if (p_job_reporte.SelectToken("fechaFirma")?.ToString() != "")
-                    DateTime.TryParse(p_job_reporte.SelectToken("fechaFirma")?.ToString(), out t_str_fecha);
+                    DateTime.TryParse(p_job_reporte.SelectToken("fechaFirma")?.ToString(), out t_dat_fecha);
             }
 
 
@@ -1351,7 +1351,7 @@ namespace Controllers.Servicio
                 {
                     IArchivo t_obj_funciones = FabricaArchivo.f_obj_obtenerArchivo();
                     IFirmas t_obj_firma = FabricaFirmas.f_obj_obtenerFirma(this.m_str_eid, this.m_int_idUsuario);
-                    t_str_respuesta = t_obj_firma.f_str_firmarObjeto(this.a_int_idReporte, typeof(ort_reporteTecnico).Name, "", t_obj_funciones.f_bte_decodificarArchivo(t_strFirma, codificacion), false, "appsamm", tipoImagen, t_str_fecha);
+                    t_str_respuesta = t_obj_firma.f_str_firmarObjeto(this.a_int_idReporte, typeof(ort_reporteTecnico).Name, "", t_obj_funciones.f_bte_decodificarArchivo(t_strFirma, codificacion), false, "appsamm", tipoImagen, t_dat_fecha);
                     t_str_respuesta = t_str_respuesta.ToLower().StartsWith("ok|") ? "" : "error|" + t_str_respuesta.Split('|')[1].ToString();
                 }
             }
@@ -1364,12 +1364,12 @@ namespace Controllers.Servicio
                 if (t_job_checkList.SelectToken("item") != null && t_job_checkList.SelectToken("item").ToString().Contains("Firma") && t_job_checkList.SelectToken("path") != null && t_job_checkList.SelectToken("path").ToString() != "")
                 {
                     doc_documento_ot t_obj_ot = new doc_documento_ot(this.a_int_idOT, this.m_int_idUsuario);
-                    t_str_fecha = t_str_fecha.Year > 1900 ? t_str_fecha : DateTime.Now;
+                    t_dat_fecha = t_dat_fecha.Year > 1900 ? t_dat_fecha : DateTime.Now;
                     equ_equipoAtributo inventarioArchivoContenido = new equ_equipoAtributo(this.m_int_idUsuario)
                     {
                         a_int_id_documento_ot = t_obj_ot.a_int_id,
                         a_int_id_reporteTecnico = this.a_int_idReporte,
-                        a_dat_fecha_ff = t_str_fecha,
+                        a_dat_fecha_ff = t_dat_fecha,
                         a_int_id_equipo = t_obj_ot.a_int_id_equipo,
                         a_str_equipoAtributo = t_job_checkList.SelectToken("item").ToString(),
                         a_int_id_atributo = Convert.ToInt32(t_job_checkList.SelectToken("id").ToString()),
@@ -1388,7 +1388,7 @@ namespace Controllers.Servicio
                     {
                         IArchivo t_obj_funciones = FabricaArchivo.f_obj_obtenerArchivo();
                         IFirmas t_obj_firma = FabricaFirmas.f_obj_obtenerFirma(this.m_str_eid, this.m_int_idUsuario);
-                        t_str_respuesta = t_obj_firma.f_str_firmarObjeto(inventarioArchivoContenido.a_int_id, typeof(equ_equipoAtributo).Name, "", t_obj_funciones.f_bte_decodificarArchivo(t_str_imagen, t_str_tipoImagen), false, "appsamm", t_str_tipoArchivo, t_str_fecha);
+                        t_str_respuesta = t_obj_firma.f_str_firmarObjeto(inventarioArchivoContenido.a_int_id, typeof(equ_equipoAtributo).Name, "", t_obj_funciones.f_bte_decodificarArchivo(t_str_imagen, t_str_tipoImagen), false, "appsamm", t_str_tipoArchivo, t_dat_fecha);
                         t_str_respuesta = t_str_respuesta.ToLower().StartsWith("ok|") ? "" : "error|" + t_str_respuesta.Split('|')[1].ToString();
                     }
                     t_bol_otroFirma = true;
@@ -1401,12 +1401,12 @@ namespace Controllers.Servicio
                 if (t_int_cantidadFirmas > 0)
                 {
                     doc_documento_ot t_obj_ot = new doc_documento_ot(this.a_int_idOT, this.m_int_idUsuario);
-                    t_str_fecha = t_str_fecha.Year > 1900 ? t_str_fecha : DateTime.Now;
+                    t_dat_fecha = t_dat_fecha.Year > 1900 ? t_dat_fecha : DateTime.Now;
                     equ_equipoAtributo inventarioArchivoContenido = new equ_equipoAtributo(this.m_int_idUsuario)
                     {
                         a_int_id_documento_ot = t_obj_ot.a_int_id,
                         a_int_id_reporteTecnico = this.a_int_idReporte,
-                        a_dat_fecha_ff = t_str_fecha,
+                        a_dat_fecha_ff = t_dat_fecha,
                         a_int_id_equipo = t_obj_ot.a_int_id_equipo,
                         a_str_equipoAtributo = "Firma"
                     };
@@ -1453,9 +1453,9 @@ namespace Controllers.Servicio
 
             if (p_job_request.SelectToken("tecnicos") != null && p_job_request.SelectToken("tecnicos").ToString() != "")
             {
-                JArray t_dtt = JArray.Parse(p_job_request.SelectToken("tecnicos").ToString());
+                JArray t_jar_tecnicos = JArray.Parse(p_job_request.SelectToken("tecnicos").ToString());
 
-                foreach (JObject t_job in t_dtt)
+                foreach (JObject t_job in t_jar_tecnicos)
                 {
                     if (t_job.SelectToken("id") != null && t_job.SelectToken("id").ToString() != "")
                     {
@@ -1670,15 +1670,15 @@ namespace Controllers.Servicio
             JObject t_job_respuesta = new JObject();
             if (dttServicio != null)
             {
-                JArray t_dtt_array = new JArray();
+                JArray t_jar_servicios = new JArray();
                 foreach (DataRow t_dtr_fila in dttServicio.Rows)
                 {
                     JObject t_job_fila = m_miscelanea.f_job_dataRowToJObject(t_dtr_fila);
-                    t_dtt_array.Add(t_job_fila);
+                    t_jar_servicios.Add(t_job_fila);
                 }
-                if (t_dtt_array.Count > 0)
+                if (t_jar_servicios.Count > 0)
                 {
-                    t_job_respuesta.Add(typeof(doc_documento).Name, t_dtt_array);
+                    t_job_respuesta.Add(typeof(doc_documento).Name, t_jar_servicios);
                 }
                 else
                 {
@@ -1748,10 +1748,10 @@ namespace Controllers.Servicio
 
             IArchivo t_obj_funciones = FabricaArchivo.f_obj_obtenerArchivo();
             string rta = string.IsNullOrEmpty(p_str_request) ? "" : t_obj_funciones.f_str_crearYalamacenarTxt(t_str_nombre, t_str_ruta, p_str_request, false);
-            string t_ListEnvio = f_str_cambiarEstadoDocumentoXReporte(job_autoguardados);
+            string t_str_rtaCambioEstado = f_str_cambiarEstadoDocumentoXReporte(job_autoguardados);
 
             string strRespuesta = "'rtaArchivo': '{0}', 'rtaCambioEstado': '{1}'";
-            if (rta.StartsWith("ok|") && string.IsNullOrWhiteSpace(t_ListEnvio))
+            if (rta.StartsWith("ok|") && string.IsNullOrWhiteSpace(t_str_rtaCambioEstado))
             {
                 strRespuesta = $@"ok|{strRespuesta}";
             }
@@ -1759,7 +1759,7 @@ namespace Controllers.Servicio
             {
                 strRespuesta = $@"error|{strRespuesta}";
             }
-            return m_miscelanea.f_job_armarRespuesta(null, string.Format(strRespuesta, rta, t_ListEnvio), id_programacion).ToString();
+            return m_miscelanea.f_job_armarRespuesta(null, string.Format(strRespuesta, rta, t_str_rtaCambioEstado), id_programacion).ToString();
 
 
         }
