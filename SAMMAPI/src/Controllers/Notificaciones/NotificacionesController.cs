@@ -129,14 +129,14 @@ namespace Controllers.Notificaciones
             {
                 str_respuesta = a_notificaciones.f_str_enviarCorreoMasivo(idReglaEnvioCorreo);
 
-                string p_str_respuesta = string.IsNullOrEmpty(str_respuesta) ? samcore.respuesta.exito.ToString() : samcore.respuesta.error.ToString();
+                string str_resultado = string.IsNullOrEmpty(str_respuesta) ? samcore.respuesta.exito.ToString() : samcore.respuesta.error.ToString();
 
-                a_utilizacion.s_marcarRespuestaPeticion(int_idPeticion, p_str_respuesta == samcore.respuesta.exito.ToString(), $"{p_str_respuesta}|{str_respuesta}", true, idReglaEnvioCorreo.ToString());
+                a_utilizacion.s_marcarRespuestaPeticion(int_idPeticion, str_resultado == samcore.respuesta.exito.ToString(), $"{str_resultado}|{str_respuesta}", true, idReglaEnvioCorreo.ToString());
             }
             catch (Exception Ex)
             {
-                string p_str_innerException = Ex.InnerException == null ? string.Empty : "-//-" + Ex.InnerException.Message;
-                str_respuesta = a_miscelanea.f_job_armarRespuesta(null, Ex.Message + p_str_innerException, 0).ToString();
+                string str_innerException = Ex.InnerException == null ? string.Empty : "-//-" + Ex.InnerException.Message;
+                str_respuesta = a_miscelanea.f_job_armarRespuesta(null, Ex.Message + str_innerException, 0).ToString();
                 a_utilizacion.s_marcarRespuestaPeticion(int_idPeticion, false, $"{samcore.respuesta.error}|{Ex.Message}|{Ex.StackTrace}", true, idReglaEnvioCorreo.ToString());
             }
 

@@ -75,15 +75,15 @@ namespace Controllers.Reporte
             string l_str_contenido = await Request.Content.ReadAsStringAsync(), l_str_url = HttpContext.Current.Request.Url.AbsoluteUri;
             IUtilizacionServicios l_obj_utilizacionServicios = FabricaUtilizacionServicios.f_obtenerUtilizacionServicios();
             IUsuario l_obj_usuario = new Usuario();
-            int p_int_idUsuario = l_obj_usuario.f_int_obtenerIdUsuario(), l_int_peticion = 0;
+            int l_int_idUsuario = l_obj_usuario.f_int_obtenerIdUsuario(), l_int_peticion = 0;
             string l_str_respuesta = "";
-            IIndicador l_obj_indicador = FabricaReportes.f_obj_obtenerReportes(l_obj_usuario.f_str_obtenerEid(), p_int_idUsuario);
+            IIndicador l_obj_indicador = FabricaReportes.f_obj_obtenerReportes(l_obj_usuario.f_str_obtenerEid(), l_int_idUsuario);
             IMiscelaneaWS l_obj_miscelanea = new MiscelaneaWS();
             #endregion
 
             // The request is registered before any processing, so a failure still leaves a record.
             // The returned id links the outcome recorded later to this entry.
-            l_int_peticion = l_obj_utilizacionServicios.f_int_registrarPeticion(p_int_idUsuario, "[" + l_obj_miscelanea.GetUserIP() + "] [" + l_str_url + "]", c_str_modulo, "f_str_obtenerReporte", l_str_contenido);
+            l_int_peticion = l_obj_utilizacionServicios.f_int_registrarPeticion(l_int_idUsuario, "[" + l_obj_miscelanea.GetUserIP() + "] [" + l_str_url + "]", c_str_modulo, "f_str_obtenerReporte", l_str_contenido);
 
             #region "Procesamiento"
             try
@@ -124,15 +124,15 @@ namespace Controllers.Reporte
             string l_str_contenido = await Request.Content.ReadAsStringAsync(), l_str_url = HttpContext.Current.Request.Url.AbsoluteUri;
             IUtilizacionServicios l_obj_utilizacionServicios = FabricaUtilizacionServicios.f_obtenerUtilizacionServicios();
             IUsuario l_obj_usuario = new Usuario();
-            int p_int_idUsuario = l_obj_usuario.f_int_obtenerIdUsuario(), l_int_peticion = 0;
+            int l_int_idUsuario = l_obj_usuario.f_int_obtenerIdUsuario(), l_int_peticion = 0;
             string l_str_respuesta = "";
-            IIndicador l_obj_indicador = FabricaReportes.f_obj_obtenerReportes(l_obj_usuario.f_str_obtenerEid(), p_int_idUsuario);
+            IIndicador l_obj_indicador = FabricaReportes.f_obj_obtenerReportes(l_obj_usuario.f_str_obtenerEid(), l_int_idUsuario);
             IMiscelaneaWS l_obj_miscelanea = new MiscelaneaWS();
             #endregion
 
             // As with the listing endpoint, the request is registered first, with the raw body, so
             // failures are traceable by this id.
-            l_int_peticion = l_obj_utilizacionServicios.f_int_registrarPeticion(p_int_idUsuario, "[" + l_obj_miscelanea.GetUserIP() + "] [" + l_str_url + "]", c_str_modulo, "f_jar_ejecutarIndicadores", l_str_contenido);
+            l_int_peticion = l_obj_utilizacionServicios.f_int_registrarPeticion(l_int_idUsuario, "[" + l_obj_miscelanea.GetUserIP() + "] [" + l_str_url + "]", c_str_modulo, "f_jar_ejecutarIndicadores", l_str_contenido);
 
             #region "Procesamiento"
             try

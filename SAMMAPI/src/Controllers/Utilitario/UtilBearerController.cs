@@ -60,21 +60,21 @@ namespace Controllers.Utilitario
             string l_str_contenido = await Request.Content.ReadAsStringAsync(), l_str_url = HttpContext.Current.Request.Url.AbsoluteUri;
             IUtilizacionServicios l_obj_utilizacionServicios = FabricaUtilizacionServicios.f_obtenerUtilizacionServicios();
             IUsuario l_obj_usuario = new Usuario();
-            int p_int_idUsuario = l_obj_usuario.f_int_obtenerIdUsuario(), l_int_peticion = 0;
+            int l_int_idUsuario = l_obj_usuario.f_int_obtenerIdUsuario(), l_int_peticion = 0;
             string l_str_respuesta = "";
             IMiscelaneaWS l_obj_miscelanea = new MiscelaneaWS();
             #endregion
 
             // The upload is registered with its full raw body before processing, so the id can
             // link the outcome back to this request.
-            l_int_peticion = l_obj_utilizacionServicios.f_int_registrarPeticion(p_int_idUsuario, "[" + l_obj_miscelanea.GetUserIP() + "] [" + l_str_url + "]", c_str_modulo, "f_job_procesarAdjunto", l_str_contenido);
+            l_int_peticion = l_obj_utilizacionServicios.f_int_registrarPeticion(l_int_idUsuario, "[" + l_obj_miscelanea.GetUserIP() + "] [" + l_str_url + "]", c_str_modulo, "f_job_procesarAdjunto", l_str_contenido);
 
             #region "Procesamiento"
             try
             {
                 // Built from the same caller identity that was used to register the request, so
                 // the log and the upload refer to the same user.
-                IUtilitario l_obj_utilitario = new Utilitario(p_int_idUsuario: p_int_idUsuario, p_str_eid: l_obj_usuario.f_str_obtenerEid(), p_str_uid: l_obj_usuario.f_str_obtenerUid());
+                IUtilitario l_obj_utilitario = new Utilitario(p_int_idUsuario: l_int_idUsuario, p_str_eid: l_obj_usuario.f_str_obtenerEid(), p_str_uid: l_obj_usuario.f_str_obtenerUid());
 
                 // Procesamos solicitud
                 l_str_respuesta = l_obj_utilitario.f_str_subirAdjunto(l_str_contenido);

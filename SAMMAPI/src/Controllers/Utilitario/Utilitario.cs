@@ -102,8 +102,8 @@ namespace Controllers.Utilitario
         {
 
 
-            JObject p_job_reporte = JObject.Parse(p_str_request);
-            string v_str_Mensaje = f_str_validarCamposPrincipalesReportePDF(p_job_reporte);
+            JObject v_job_reporte = JObject.Parse(p_str_request);
+            string v_str_Mensaje = f_str_validarCamposPrincipalesReportePDF(v_job_reporte);
 
             if (v_str_Mensaje == "")
             {
@@ -111,7 +111,7 @@ namespace Controllers.Utilitario
                 {
                     var t_ser_ReportService = FabricaReportService.obtenerDatosReportService(m_int_idUsuario, m_str_eid, m_str_uid,
                         Global.g_str_token, m_str_ubicacionSitioPrincipal, m_str_urlReportService);
-                    ArchivoBaseModel t_ser_Archivo = t_ser_ReportService.f_obj_generarReporte(f_obj_extraerDatosReporte(p_job_reporte));
+                    ArchivoBaseModel t_ser_Archivo = t_ser_ReportService.f_obj_generarReporte(f_obj_extraerDatosReporte(v_job_reporte));
                     return new JObject() { { "nombre", t_ser_Archivo.Nombre}, { "ubicacion", t_ser_Archivo.Ubicacion }, { "base64", Convert.ToBase64String(t_ser_Archivo.Archivo) } }.ToString();
                 }
                 else
@@ -153,8 +153,8 @@ namespace Controllers.Utilitario
 
         public string f_str_obtenerDocumentoPDF(string p_str_request)
         {
-            JObject p_job_reporte = JObject.Parse(p_str_request);
-            string v_str_Mensaje = f_str_validarCamposPrincipalesReportePDF(p_job_reporte);
+            JObject v_job_reporte = JObject.Parse(p_str_request);
+            string v_str_Mensaje = f_str_validarCamposPrincipalesReportePDF(v_job_reporte);
             if (v_str_Mensaje == "")
             {
                 ArchivoBaseModel reporte = fp_str_generarReporte(p_str_request);
@@ -603,9 +603,9 @@ namespace Controllers.Utilitario
 
         private ArchivoBaseModel fp_str_generarReporte(string p_str_request)
         {
-            JObject p_job_reporte = JObject.Parse(p_str_request);
-            int v_int_idObjeto = (int)p_job_reporte.SelectToken("campoReporte")[0].SelectToken("valor");
-            int v_int_idReporte = a_consultaBD.f_int_buscarValor("reporte_codigo", p_job_reporte.SelectToken("reporte_codigo").ToString(), "rep_reporte");
+            JObject v_job_reporte = JObject.Parse(p_str_request);
+            int v_int_idObjeto = (int)v_job_reporte.SelectToken("campoReporte")[0].SelectToken("valor");
+            int v_int_idReporte = a_consultaBD.f_int_buscarValor("reporte_codigo", v_job_reporte.SelectToken("reporte_codigo").ToString(), "rep_reporte");
             try
             {
                 ArchivoBaseModel objArchivo;
@@ -620,7 +620,7 @@ namespace Controllers.Utilitario
                         m_str_urlReportService
                     );
 
-                    objArchivo = reportService.f_obj_generarReporte(f_obj_extraerDatosReporte(p_job_reporte));
+                    objArchivo = reportService.f_obj_generarReporte(f_obj_extraerDatosReporte(v_job_reporte));
                 }
                 else
                 {
@@ -673,13 +673,13 @@ namespace Controllers.Utilitario
             }
             iDSet.ReadXml(xmlSR(i_strLog), XmlReadMode.Auto);
 
-            JObject p_job_reporte = JObject.Parse(p_str_request);
+            JObject v_job_reporte = JObject.Parse(p_str_request);
             SAMMAPI.SAMM_info.info_sammWeb i_ws;
             i_ws = new SAMMAPI.SAMM_info.info_sammWeb();
             i_ws.Url = m_str_sitioSammReportes + "servicios/cli/info_sammWeb.asmx";
-            int i_intId = (int)p_job_reporte.SelectToken("campoReporte")[0].SelectToken("valor");
+            int i_intId = (int)v_job_reporte.SelectToken("campoReporte")[0].SelectToken("valor");
             var consulta = new ConsultaBD();
-            int i_intReportcodigo = consulta.f_int_buscarValor("reporte_codigo", p_job_reporte.SelectToken("reporte_codigo").ToString(), "rep_reporte");
+            int i_intReportcodigo = consulta.f_int_buscarValor("reporte_codigo", v_job_reporte.SelectToken("reporte_codigo").ToString(), "rep_reporte");
             string i_strReporteRuta = string.Empty;
             try
             {
@@ -714,8 +714,8 @@ namespace Controllers.Utilitario
             }
             iDSet.ReadXml(xmlSR(i_strLog), XmlReadMode.Auto);
 
-            JObject p_job_reporte = JObject.Parse(p_str_request);
-            int i_intId = (int)p_job_reporte.SelectToken("campoReporte")[0].SelectToken("valor");
+            JObject v_job_reporte = JObject.Parse(p_str_request);
+            int i_intId = (int)v_job_reporte.SelectToken("campoReporte")[0].SelectToken("valor");
 
             string i_strUrlGenerarPDF = WebConfigurationManager.AppSettings["urlAPI"] + "/api/util/documentopdf";
             HttpWebRequest request = (HttpWebRequest)WebRequest.Create(i_strUrlGenerarPDF);
@@ -725,7 +725,7 @@ namespace Controllers.Utilitario
             request.Accept = "application/json";
             using (StreamWriter sw = new StreamWriter(request.GetRequestStream()))
             {
-                sw.Write("{\"reporte_codigo\": \"" + p_job_reporte.SelectToken("reporte_codigo").ToString() + "\",\"campoReporte\": [" +
+                sw.Write("{\"reporte_codigo\": \"" + v_job_reporte.SelectToken("reporte_codigo").ToString() + "\",\"campoReporte\": [" +
                          "{\"campo\": \"id\",\"valor\": \"" + i_intId + "\"}]}");
                 sw.Flush();
                 sw.Close();
@@ -870,22 +870,22 @@ namespace Controllers.Utilitario
         
         public string f_str_ejecutarReporteMasivo(string p_str_request)
         {
-            JObject p_job_reporte = JObject.Parse(p_str_request);
-            string v_str_Mensaje = f_str_validarCamposPrincipalesReporteMasivo(p_job_reporte);
+            JObject v_job_reporte = JObject.Parse(p_str_request);
+            string v_str_Mensaje = f_str_validarCamposPrincipalesReporteMasivo(v_job_reporte);
             string v_str_formato = "|reporte_codigo:'{0}',campoReporte:[|campo:'id',valor:'{1}'-]-";
             if (string.IsNullOrEmpty(v_str_Mensaje))
             {
                 v_str_Mensaje= fp_str_validarReporteMasivoOtrosUsuario();
                 if (string.IsNullOrEmpty(v_str_Mensaje))
                 {
-                    DataSet v_ds_detalleReporteMasivoEnProceso = fp_ds_generarDetalleReporteMasivo(p_job_reporte);
+                    DataSet v_ds_detalleReporteMasivoEnProceso = fp_ds_generarDetalleReporteMasivo(v_job_reporte);
                     foreach (DataRow v_dtt_reporte in v_ds_detalleReporteMasivoEnProceso.Tables["registro"].Rows)
                     {
                         if (!fp_bol_reporteMasivoCancelado())
                         {
                             try
                             {
-                                v_str_Mensaje = fp_str_generarReporte(string.Format(v_str_formato, p_job_reporte["reporte_codigo"], v_dtt_reporte["id"]).Replace("|", "{").Replace("-", "}")).Ubicacion;
+                                v_str_Mensaje = fp_str_generarReporte(string.Format(v_str_formato, v_job_reporte["reporte_codigo"], v_dtt_reporte["id"]).Replace("|", "{").Replace("-", "}")).Ubicacion;
                             }
                             catch (Exception e)
                             {
@@ -1295,9 +1295,9 @@ namespace Controllers.Utilitario
                 }
 
                 string v_str_idUsuario = long.TryParse(p_str_idUsuario, out long v_lng_idUsuario) ? v_lng_idUsuario.ToString() : "NULL";
-                var p_dtt_consulta = capadatos.samm_datos.tablas.f_dtt_mobsp("Exec " + p_str_nombreSP + " @p_id_usuario = " + v_str_idUsuario + ";");
+                var v_dtt_consulta = capadatos.samm_datos.tablas.f_dtt_mobsp("Exec " + p_str_nombreSP + " @p_id_usuario = " + v_str_idUsuario + ";");
 
-                v_json = JsonConvert.SerializeObject(p_dtt_consulta);
+                v_json = JsonConvert.SerializeObject(v_dtt_consulta);
 
             }
             catch (Exception wa)
@@ -1325,16 +1325,16 @@ namespace Controllers.Utilitario
                     .ToList();
                 parametros.Add(new KeyValuePair<string, string>("@p_id_usuario", p_str_idUsuario));
                 
-                var p_dts_consulta = capadatos.samm_datos.tablas.f_dts_ejecutarDataSet(p_str_nombreSP, parametros);
+                var v_dts_consulta = capadatos.samm_datos.tablas.f_dts_ejecutarDataSet(p_str_nombreSP, parametros);
 
 
-                if (p_dts_consulta == null)
+                if (v_dts_consulta == null)
                 {
                     throw new System.InvalidOperationException("Error al ejecutar el procedimiento almacenado. Verifique que exista y que los parámetros enviados coincidan con los que espera");
                 }
                 // Usamos el primer DataTable del DataSet
-                var p_dtt_consulta = p_dts_consulta.Tables.Count > 0 ? p_dts_consulta.Tables[0] : new System.Data.DataTable();
-                v_json = JsonConvert.SerializeObject(p_dtt_consulta);
+                var v_dtt_consulta = v_dts_consulta.Tables.Count > 0 ? v_dts_consulta.Tables[0] : new System.Data.DataTable();
+                v_json = JsonConvert.SerializeObject(v_dtt_consulta);
             }
             catch (Exception wa)
             {

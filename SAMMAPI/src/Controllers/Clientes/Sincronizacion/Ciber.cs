@@ -19,8 +19,8 @@ namespace Controllers.Clientes.Sincronizacion
         private const string GET_EQUIPOS_AND_UPDATE_ATRIBUTOS = "get_equipos_and_update_atributos";
         private const string GET_ALL_EQUIPOS = "get_all_equipos";
 
-        public Ciber(capadatos.samm_datos.syn_sistemaIntegrar p_obj_sistemaIntegrar, int p_int_idUsuario, string p_str_eid, string p_str_uid, string p_str_urlConsumir, int p_int_idObjetoSAMM, capadatos.samm_datos.syn_puntoIntegracion m_obj_puntoIntegracion)
-            : base(p_obj_sistemaIntegrar, p_int_idUsuario, p_str_eid, p_str_uid, p_str_urlConsumir, p_int_idObjetoSAMM, m_obj_puntoIntegracion)
+        public Ciber(capadatos.samm_datos.syn_sistemaIntegrar p_obj_sistemaIntegrar, int p_int_idUsuario, string p_str_eid, string p_str_uid, string p_str_urlConsumir, int p_int_idObjetoSAMM, capadatos.samm_datos.syn_puntoIntegracion p_obj_puntoIntegracion)
+            : base(p_obj_sistemaIntegrar, p_int_idUsuario, p_str_eid, p_str_uid, p_str_urlConsumir, p_int_idObjetoSAMM, p_obj_puntoIntegracion)
         {
         }
 
