@@ -28,7 +28,7 @@ namespace Controllers.Maestros
         public string f_str_crearAtributo(string p_str_request)
         {
             string stre;
-            string APIws = "atributo_codigo";
+            string str_campoCodigo = "atributo_codigo";
             IMiscelaneaWS mis = new MiscelaneaWS(m_int_idUsuario, m_str_eid, m_str_uid);
             JObject obj_jsonResultado = JObject.Parse(p_str_request);
             JArray jarr_respuesta = new JArray();
@@ -38,13 +38,13 @@ namespace Controllers.Maestros
             {
                 int intId = 0;
                 string t_str_codigo = null;
-                if (json1.SelectToken(APIws) != null && json1.SelectToken(APIws).ToString() != "")
+                if (json1.SelectToken(str_campoCodigo) != null && json1.SelectToken(str_campoCodigo).ToString() != "")
                 {
-                    t_str_codigo = json1.SelectToken(APIws).ToString() == null ? null : json1.SelectToken(APIws).ToString();
+                    t_str_codigo = json1.SelectToken(str_campoCodigo).ToString() == null ? null : json1.SelectToken(str_campoCodigo).ToString();
                     samcore.IAtributo atri = FabricaAtributo.f_obj_obtenerAtributo(m_int_idUsuario, m_str_eid, m_str_uid);
                     cat_atributo obj_atributo;
                     DataTable dtt_atributo = a_consultaBD.f_dtt_datosXtabla("cat_atributo"
-                                                                    , APIws + " = '" + json1.SelectToken(APIws).ToString().Replace("'", "''") + "'"
+                                                                    , str_campoCodigo + " = '" + json1.SelectToken(str_campoCodigo).ToString().Replace("'", "''") + "'"
                                                                     , "id"
                                                                     , m_str_eid);
                     if (dtt_atributo.Rows.Count == 0)
@@ -66,7 +66,7 @@ namespace Controllers.Maestros
                 }
                 else
                 {
-                    stre = "schema|El campo " + APIws + " es obligatorio";
+                    stre = "schema|El campo " + str_campoCodigo + " es obligatorio";
                 }
                 jarr_respuesta.Add(mis.f_job_armarRespuesta(t_str_codigo, stre, intId));
             }

@@ -60,7 +60,7 @@ namespace Controllers.Maestros
         {
             string JSONresponse = "";
 
-            string lc = "sucursal_codigo";
+            string t_str_campoCodigo = "sucursal_codigo";
             Controllers.Miscelanea.IMiscelaneaWS t_miscelanea = new Controllers.Miscelanea.MiscelaneaWS(m_int_idUsuario, m_str_eid, m_str_uid);
 
             JObject t_array = JObject.Parse(p_str_request);
@@ -74,14 +74,14 @@ namespace Controllers.Maestros
 
                 int t_int_idSucursal = 0;
                 string t_str_nSucursal = null;
-                if (t_job_registro.SelectToken(lc) != null && t_job_registro.SelectToken(lc).ToString() != "")
+                if (t_job_registro.SelectToken(t_str_campoCodigo) != null && t_job_registro.SelectToken(t_str_campoCodigo).ToString() != "")
                 {
                    
-                    t_str_nSucursal = t_job_registro.SelectToken(lc) == null ? null : t_job_registro.SelectToken(lc).ToString();
+                    t_str_nSucursal = t_job_registro.SelectToken(t_str_campoCodigo) == null ? null : t_job_registro.SelectToken(t_str_campoCodigo).ToString();
                     
                     samcore.Isucursal t_sucursal_obtenerSucursal = Fabricasucursal.obtenerSucursal(m_int_idUsuario, m_str_eid);
 
-                    DataTable t_dtt_sucursal = a_consultaBD.f_dtt_datosXtabla("ter_sucursal", "sucursal_codigo = '" + t_job_registro.SelectToken(lc).ToString().Replace("'", "''") + "'", "id", m_str_eid);
+                    DataTable t_dtt_sucursal = a_consultaBD.f_dtt_datosXtabla("ter_sucursal", "sucursal_codigo = '" + t_job_registro.SelectToken(t_str_campoCodigo).ToString().Replace("'", "''") + "'", "id", m_str_eid);
                     if (t_dtt_sucursal.Rows.Count == 0)
                     {
                         JSONresponse = t_sucursal_obtenerSucursal.f_str_agregarSucursal(t_job_registro, ref r_ter_sucursal);
@@ -100,7 +100,7 @@ namespace Controllers.Maestros
                 }
                 else
                 {
-                    JSONresponse = "schema|" + "El campo " + lc + " es obligatorio";
+                    JSONresponse = "schema|" + "El campo " + t_str_campoCodigo + " es obligatorio";
                 }
 
                 t_jar_respuesta.Add(t_miscelanea.f_job_armarRespuesta(t_str_nSucursal, JSONresponse, t_int_idSucursal));
@@ -112,7 +112,7 @@ namespace Controllers.Maestros
         public string f_str_actualizarSucursal(string p_str_request)
         {
             string JSONresponse = "";
-            string lc = "sucursal_codigo";
+            string t_str_campoCodigo = "sucursal_codigo";
             Controllers.Miscelanea.IMiscelaneaWS t_miscelanea = new Controllers.Miscelanea.MiscelaneaWS(m_int_idUsuario, m_str_eid, m_str_uid);
 
             JObject t_array = JObject.Parse(p_str_request);
@@ -126,10 +126,10 @@ namespace Controllers.Maestros
 
                 int t_int_idSucursal = 0;
                 string t_str_nSucursal = null;
-                if (t_job_registro.SelectToken(lc) != null && t_job_registro.SelectToken(lc).ToString() != "")
+                if (t_job_registro.SelectToken(t_str_campoCodigo) != null && t_job_registro.SelectToken(t_str_campoCodigo).ToString() != "")
                 {
 
-                    t_str_nSucursal = t_job_registro.SelectToken(lc) == null ? null : t_job_registro.SelectToken(lc).ToString();
+                    t_str_nSucursal = t_job_registro.SelectToken(t_str_campoCodigo) == null ? null : t_job_registro.SelectToken(t_str_campoCodigo).ToString();
 
                     samcore.Isucursal t_sucursal_obtenerSucursal = Fabricasucursal.obtenerSucursal(m_int_idUsuario, m_str_eid);
 
@@ -144,7 +144,7 @@ namespace Controllers.Maestros
                 }
                 else
                 {
-                    JSONresponse = "schema|" + "El campo " + lc + " es obligatorio";
+                    JSONresponse = "schema|" + "El campo " + t_str_campoCodigo + " es obligatorio";
                 }
 
                 t_jar_respuesta.Add(t_miscelanea.f_job_armarRespuesta(t_str_nSucursal, JSONresponse, t_int_idSucursal));

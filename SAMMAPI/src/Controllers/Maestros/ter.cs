@@ -39,7 +39,7 @@ namespace Controllers.Maestros
         public string f_str_agregarTerceros(string p_str_request)
         {
             string stre = "";
-            string APIws = "tercero_nit";
+            string str_campoCodigo = "tercero_nit";
             IMiscelaneaWS mis = new MiscelaneaWS(m_int_idUsuario, m_str_eid, m_str_uid);
             JObject obj_jsonResultado = JObject.Parse(p_str_request);
             JArray jarr_respuesta = new JArray();
@@ -49,13 +49,13 @@ namespace Controllers.Maestros
             {
                 int intId = 0;
                 string t_str_codigo = null;
-                if (json1.SelectToken(APIws) != null && json1.SelectToken(APIws).ToString() != "")
+                if (json1.SelectToken(str_campoCodigo) != null && json1.SelectToken(str_campoCodigo).ToString() != "")
                 {
-                    t_str_codigo = json1.SelectToken(APIws).ToString() == null ? null : json1.SelectToken(APIws).ToString();
+                    t_str_codigo = json1.SelectToken(str_campoCodigo).ToString() == null ? null : json1.SelectToken(str_campoCodigo).ToString();
                     samcore.Iclientes cli = Fabricacliente.obtenerCliente(m_int_idUsuario, m_str_eid, m_str_uid);
                     ter_tercero tercero;
                     DataTable dtt_tercero = a_consultaBD.f_dtt_datosXtabla("ter_tercero"
-                                                                    , "tercero_nit = '" + json1.SelectToken(APIws).ToString().Replace("'", "''") + "'"
+                                                                    , "tercero_nit = '" + json1.SelectToken(str_campoCodigo).ToString().Replace("'", "''") + "'"
                                                                     , "id"
                                                                     , m_str_eid);
                     if (dtt_tercero.Rows.Count == 0)
@@ -88,7 +88,7 @@ namespace Controllers.Maestros
         public string f_str_actualizarTerceros(string p_str_request)
         {
             string stre = "";
-            string APIws = "tercero_nit";
+            string str_campoCodigo = "tercero_nit";
             IMiscelaneaWS mis = new MiscelaneaWS(m_int_idUsuario, m_str_eid, m_str_uid);
             JObject obj_jsonResultado = JObject.Parse(p_str_request);
             JArray jarr_respuesta = new JArray();
@@ -98,7 +98,7 @@ namespace Controllers.Maestros
             {
                 int intId = 0;
                 string t_str_codigo = null;
-                if (json1.SelectToken(APIws) != null && json1.SelectToken(APIws).ToString() != "")
+                if (json1.SelectToken(str_campoCodigo) != null && json1.SelectToken(str_campoCodigo).ToString() != "")
                 {
                     samcore.Iclientes cli = Fabricacliente.obtenerCliente(m_int_idUsuario, m_str_eid, m_str_uid);
                     ter_tercero tercero;
@@ -108,7 +108,7 @@ namespace Controllers.Maestros
                         stre = "ok|" + tercero.a_str_tercero;
                     }
                     intId = tercero.a_int_id;
-                    t_str_codigo = json1.SelectToken(APIws).ToString() == null ? null : json1.SelectToken(APIws).ToString();
+                    t_str_codigo = json1.SelectToken(str_campoCodigo).ToString() == null ? null : json1.SelectToken(str_campoCodigo).ToString();
                 }
                 else
                 {

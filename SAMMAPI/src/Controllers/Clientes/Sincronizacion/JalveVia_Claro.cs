@@ -25,8 +25,8 @@ namespace Controllers.Clientes.Sincronizacion
         }
         public override void f_enviarInformacion(System.Data.DataSet p_dts_datos)
         {
-            string cd = "ID";
-            if (p_dts_datos.Tables.Count > 0 && p_dts_datos.Tables[0].Columns.Contains(cd))
+            string str_campoId = "ID";
+            if (p_dts_datos.Tables.Count > 0 && p_dts_datos.Tables[0].Columns.Contains(str_campoId))
             {
                 DataTable dtbTabla = p_dts_datos.Tables[0];
                 string str_sitioSammPrincipal = ConfigurationManager.AppSettings["ubicacionSitioPrincipal"];
@@ -45,7 +45,7 @@ namespace Controllers.Clientes.Sincronizacion
                     {
                         // Each row is located by its ID column value, so the query matches on the
                         // same key the list uses; the value goes into the XML as is.
-                        string caml = "<View><Query><Where><Eq><FieldRef Name='"+cd+"'/><Value Type='text'>" + dr[cd].ToString() + "</Value></Eq></Where></Query></View>";
+                        string caml = "<View><Query><Where><Eq><FieldRef Name='"+str_campoId+"'/><Value Type='text'>" + dr[str_campoId].ToString() + "</Value></Eq></Where></Query></View>";
                         string estado = "";
                         // estado is still empty at this point; it is only filled once the matching
                         // item's columns are copied below.
@@ -65,7 +65,7 @@ namespace Controllers.Clientes.Sincronizacion
                                 // ID identifies the list item and is never written back; every
                                 // other column of the table must exist as a field on the
                                 // SharePoint list.
-                                if (dc.ColumnName != cd) { 
+                                if (dc.ColumnName != str_campoId) { 
                                     item[dc.ColumnName] = dr[dc.ColumnName];
                                 }
                                 // The comparison ignores case, so a column named Estado or ESTADO
@@ -83,15 +83,15 @@ namespace Controllers.Clientes.Sincronizacion
                             if (estado == "FINALIZADO EJECUTADO" || estado == "PENDIENTE POR APROBAR COTIZACION CLARO")
                             {
                                 int id_OTRel;
-                                bool bln_finalizado = f_gestionSamm(dr[cd].ToString(), out id_OTRel);
+                                bool bln_finalizado = f_gestionSamm(dr[str_campoId].ToString(), out id_OTRel);
                                 // Files are sent only when the work order also carries the
                                 // finished motive; the state text alone is not enough.
                                 if (bln_finalizado && estado == "FINALIZADO EJECUTADO")
                                 {
-                                    sp_enviarArchivos(dr[cd].ToString(), dtbTabla.TableName, id_OTRel);
+                                    sp_enviarArchivos(dr[str_campoId].ToString(), dtbTabla.TableName, id_OTRel);
                                 }
                                 if (estado == "PENDIENTE POR APROBAR COTIZACION CLARO") {
-                                    s_enviarCotizacion(dr[cd].ToString(), dtbTabla.TableName);
+                                    s_enviarCotizacion(dr[str_campoId].ToString(), dtbTabla.TableName);
                                 }
                             }
                         }
@@ -99,7 +99,7 @@ namespace Controllers.Clientes.Sincronizacion
                         {
                             // An unmatched ID does not stop the loop, but a later unmatched row
                             // overwrites this message, so only the last one is reported.
-                            m_str_resultadoEnvioDatos = "La lista para el ID " + dr[cd].ToString() + " retorna cero items";
+                            m_str_resultadoEnvioDatos = "La lista para el ID " + dr[str_campoId].ToString() + " retorna cero items";
                         }
                     }                    
                 }
