@@ -63,11 +63,11 @@ namespace Controllers.Maestros
             string t_str_campoCodigo = "sucursal_codigo";
             Controllers.Miscelanea.IMiscelaneaWS t_miscelanea = new Controllers.Miscelanea.MiscelaneaWS(m_int_idUsuario, m_str_eid, m_str_uid);
 
-            JObject t_array = JObject.Parse(p_str_request);
+            JObject t_job_request = JObject.Parse(p_str_request);
             JArray t_jar_respuesta = new JArray();
 
 
-            JArray t_jAray_datos = JArray.Parse(t_array.SelectToken("ter_sucursal").ToString());
+            JArray t_jAray_datos = JArray.Parse(t_job_request.SelectToken("ter_sucursal").ToString());
             ter_sucursal r_ter_sucursal = default;
             foreach (JObject t_job_registro in t_jAray_datos)
             {
@@ -115,11 +115,11 @@ namespace Controllers.Maestros
             string t_str_campoCodigo = "sucursal_codigo";
             Controllers.Miscelanea.IMiscelaneaWS t_miscelanea = new Controllers.Miscelanea.MiscelaneaWS(m_int_idUsuario, m_str_eid, m_str_uid);
 
-            JObject t_array = JObject.Parse(p_str_request);
+            JObject t_job_request = JObject.Parse(p_str_request);
             JArray t_jar_respuesta = new JArray();
 
 
-            JArray t_jAray_datos = JArray.Parse(t_array.SelectToken("ter_sucursal").ToString());
+            JArray t_jAray_datos = JArray.Parse(t_job_request.SelectToken("ter_sucursal").ToString());
             ter_sucursal r_ter_sucursal = default;
             foreach (JObject t_job_registro in t_jAray_datos)
             {

@@ -75,18 +75,18 @@ namespace Controllers.Notificaciones
 
         public string f_str_recordarContrasena(string p_str_data, string p_str_key)
         {
-            string databil = f_str_desencriptarDatos(p_str_data, p_str_key);
-            string str_desncriptado = databil.Split('|')[0];
-            string str_email = databil.Split('|')[1];
+            string str_datos = f_str_desencriptarDatos(p_str_data, p_str_key);
+            string str_usuario = str_datos.Split('|')[0];
+            string str_email = str_datos.Split('|')[1];
             string claveTemporal;
             string str_nombreUsuario, str_plantillaCorreo, str_resultado;
             capadatos.samm_datos.seg_usuario seg_usuario;
             samcore.respuesta respuesta;
-            DataTable dttUsuario = capadatos.samm_datos.seg_usuario.f_dttseg_usuarios("usuario='" + samm_logica.Seguridad.f_str_AsegurarSQL(str_desncriptado) + "' AND email='" + samm_logica.Seguridad.f_str_AsegurarSQL(str_email) + "'", "", "", "");
+            DataTable dttUsuario = capadatos.samm_datos.seg_usuario.f_dttseg_usuarios("usuario='" + samm_logica.Seguridad.f_str_AsegurarSQL(str_usuario) + "' AND email='" + samm_logica.Seguridad.f_str_AsegurarSQL(str_email) + "'", "", "", "");
             if (dttUsuario.Rows.Count > 0)
             {
                 claveTemporal = samm_logica.Seguridad.f_str_GenerarClave(7);
-                str_nombreUsuario = str_desncriptado;
+                str_nombreUsuario = str_usuario;
                 str_plantillaCorreo = samcore.Miscelanea.f_str_rellenarPlantillaCorreo(samcore.Aplicacion.f_str_textoRecurso("res_plantillaMail", "cuerpo_recordarClave"), new string[] { str_nombreUsuario, claveTemporal }, WebConfigurationManager.AppSettings["sitioSammWeb"]);
                 respuesta = a_notificacion.f_enviarCorreo(new CorreoModel
                 {

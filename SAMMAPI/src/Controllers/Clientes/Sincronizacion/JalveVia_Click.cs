@@ -16,12 +16,12 @@ namespace Controllers.Clientes.Sincronizacion
         public override void f_enviarInformacion(System.Data.DataSet p_dts_datos)
         {
             // The whole data set becomes one JSON object, sent with gzip and deflate accepted.
-            string myjsonoject = f_jtk_armarJSON(p_dts_datos).ToString();
-            IDictionary<string, string> ohead = new Dictionary<string, string>
+            string str_json = f_jtk_armarJSON(p_dts_datos).ToString();
+            IDictionary<string, string> dic_encabezados = new Dictionary<string, string>
                     {
                         { "Accept-Encoding", "gzip, deflate" }
                     };
-            f_enviarInformacion(myjsonoject,ohead);           
+            f_enviarInformacion(str_json,dic_encabezados);           
         }
         private JToken f_jtk_armarJSON(DataSet p_dts_datos)
         {

@@ -376,8 +376,8 @@ namespace Controllers.Servicios.Melranor
             IEquipo t_equ_equipo = FabricaEquipo.f_str_CrearEquipo(m_int_idUsuario, m_str_eid);
             DataTable t_dtt_exitoso = t_equ_equipo.f_dtt_InactivarEquipo(int.Parse(p_str_idEquipo));
             Serializar t_ser_serializador = new Serializar();
-            string t_str_atributosOTSerializados = t_ser_serializador.Serialize(t_dtt_exitoso);
-            return t_str_atributosOTSerializados;
+            string t_str_resultadoSerializado = t_ser_serializador.Serialize(t_dtt_exitoso);
+            return t_str_resultadoSerializado;
         }
 
         public string f_str_obtenerDetalleCamposOT()
