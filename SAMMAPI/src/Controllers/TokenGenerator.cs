@@ -24,9 +24,9 @@ namespace Controllers
 
         private static string f_str_emitirToken(ClaimsIdentity claimsIdentity)
         {
-            string strconnect = ConfigurationManager.AppSettings["JWT_SECRET_KEY"];
+            string str_claveSecreta = ConfigurationManager.AppSettings["JWT_SECRET_KEY"];
 
-            var secretKey = new Microsoft.IdentityModel.Tokens.SymmetricSecurityKey(Encoding.Default.GetBytes(strconnect));
+            var secretKey = new Microsoft.IdentityModel.Tokens.SymmetricSecurityKey(Encoding.Default.GetBytes(str_claveSecreta));
 
             var signinCredentials = new Microsoft.IdentityModel.Tokens.SigningCredentials(
                 secretKey, Microsoft.IdentityModel.Tokens.SecurityAlgorithms.HmacSha256Signature);
@@ -121,11 +121,11 @@ namespace Controllers
 
         public static string RenovarTokenJwt(string t_str_tokenActual)
         {
-            string strconnect = ConfigurationManager.AppSettings["JWT_SECRET_KEY"];
+            string str_claveSecreta = ConfigurationManager.AppSettings["JWT_SECRET_KEY"];
             string str_aud = ConfigurationManager.AppSettings["JWT_AUDIENCE_TOKEN"];
             string str_iss = ConfigurationManager.AppSettings["JWT_ISSUER_TOKEN"];
 
-            var secretKey = new Microsoft.IdentityModel.Tokens.SymmetricSecurityKey(Encoding.Default.GetBytes(strconnect));
+            var secretKey = new Microsoft.IdentityModel.Tokens.SymmetricSecurityKey(Encoding.Default.GetBytes(str_claveSecreta));
 
             var tokenHandler = new JwtSecurityTokenHandler();
 

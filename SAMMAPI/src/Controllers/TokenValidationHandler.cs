@@ -82,11 +82,11 @@ namespace Controllers
 
             HttpRequestMessage request, CancellationToken cancellationToken)
         {
-            string strconnect = ConfigurationManager.AppSettings["JWT_SECRET_KEY"];
+            string str_claveSecreta = ConfigurationManager.AppSettings["JWT_SECRET_KEY"];
             string str_aud = ConfigurationManager.AppSettings["JWT_AUDIENCE_TOKEN"];
             string str_iss = ConfigurationManager.AppSettings["JWT_ISSUER_TOKEN"];
 
-            var securityKey = new Microsoft.IdentityModel.Tokens.SymmetricSecurityKey(Encoding.Default.GetBytes(strconnect));
+            var securityKey = new Microsoft.IdentityModel.Tokens.SymmetricSecurityKey(Encoding.Default.GetBytes(str_claveSecreta));
 
             Microsoft.IdentityModel.Tokens.SecurityToken securityToken;
             JwtSecurityTokenHandler handler = new JwtSecurityTokenHandler();
