@@ -406,14 +406,14 @@ namespace Controllers.Clientes.Sincronizacion
         private void s_adjuntarEnSol(string p_str_ar, int p_idSol) {            
             samcore.IArchivo archivo = samcore.FabricaArchivo.f_obj_obtenerArchivo();
             byte[] inputBytes = System.IO.File.ReadAllBytes(p_str_ar);
-            string s = System.Convert.ToBase64String(inputBytes);
+            string str_base64 = System.Convert.ToBase64String(inputBytes);
             string str_nombreArchivo = "";
             string str_rutaFisicaEscritura = "";
             str_nombreArchivo = p_str_ar.Substring(p_str_ar.LastIndexOf(@"\") + 1, p_str_ar.Length - (p_str_ar.LastIndexOf(@"\") + 1));
             // The file is written under the request's own folder by replacing \temp with
             // doc_documento_solicitud\<id>.
             str_rutaFisicaEscritura = p_str_ar.Replace(str_nombreArchivo, "").Replace(@"\temp",@"\doc_documento_solicitud\"+p_idSol.ToString());
-            string response = archivo.f_str_cargarArchivo(p_idSol, "doc_documento_solicitud", DESC_PDF, s, str_nombreArchivo, str_rutaFisicaEscritura, false, m_int_idUsuario, m_str_uid, this.m_str_eid);
+            string response = archivo.f_str_cargarArchivo(p_idSol, "doc_documento_solicitud", DESC_PDF, str_base64, str_nombreArchivo, str_rutaFisicaEscritura, false, m_int_idUsuario, m_str_uid, this.m_str_eid);
             // A non-empty response from the upload means it failed.
             if (response!="")
             {

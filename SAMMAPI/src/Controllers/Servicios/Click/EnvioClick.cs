@@ -55,20 +55,20 @@ namespace Controllers.Servicios.Click
         private string f_str_dato(m_enu_datosConfirma enuDato, string strPeticion)
         {
             string datoReturn = "";
-            var d = JObject.Parse(strPeticion);
+            var job_peticion = JObject.Parse(strPeticion);
             switch (enuDato)
             {
                 case m_enu_datosConfirma.DAT_CALLID:
-                    datoReturn = d.SelectToken("Task").SelectToken("CallID").ToString();
+                    datoReturn = job_peticion.SelectToken("Task").SelectToken("CallID").ToString();
                     break;
                 case m_enu_datosConfirma.DAT_NUMBER:
-                    datoReturn = d.SelectToken("Task").SelectToken("Number").ToString();
+                    datoReturn = job_peticion.SelectToken("Task").SelectToken("Number").ToString();
                     break;
                 case m_enu_datosConfirma.DAT_FILE:
-                    datoReturn = d.SelectToken("Attachment").SelectToken("FileName").ToString();
+                    datoReturn = job_peticion.SelectToken("Attachment").SelectToken("FileName").ToString();
                     break;
                 case m_enu_datosConfirma.DAT_URLSO:
-                    datoReturn = d.SelectToken("Attachment").SelectToken("ExternalKey_SO").ToString();
+                    datoReturn = job_peticion.SelectToken("Attachment").SelectToken("ExternalKey_SO").ToString();
                     break;
             }
 
