@@ -157,7 +157,7 @@ namespace Controllers.Clientes.Sincronizacion
             //Recorre puntosIntegracion
             {
                 //Recorre campo por punto
-                a_dtv_camposIntegrar.RowFilter = "id_puntoIntegracion = " + a_dtt_puntosIntegracion.Rows[v_int_contador]["id"].ToString() + " and tipoDato <> 6";
+                a_dtv_camposIntegrar.RowFilter = "id_puntoIntegracion = " + a_dtt_puntosIntegracion.Rows[v_int_contador]["id"].ToString() + " and tipoDato <> " + (int)enu_tipoDato._esUrl;
                 a_dtv_camposIntegrar.Sort = "orden ASC";
                 v_dtt_camposPI = a_dtv_camposIntegrar.ToTable();
                 v_dtr_puntosSincronizar = a_dtt_puntosIntegracion.Rows[v_int_contador];
@@ -271,7 +271,7 @@ namespace Controllers.Clientes.Sincronizacion
             string v_str_url;
             // Uses m_int_idPuntoIntegracion, so only URL fields configured on the main point are
             // applied.
-            a_dtv_camposIntegrar.RowFilter = string.Format("id_puntoIntegracion = {0} and tipoDato = 6", this.m_int_idPuntoIntegracion);
+            a_dtv_camposIntegrar.RowFilter = string.Format("id_puntoIntegracion = {0} and tipoDato = {1}", this.m_int_idPuntoIntegracion, (int)enu_tipoDato._esUrl);
             DataTable v_dtt_url = a_dtv_camposIntegrar.ToTable();
             // With no URL fields, the configured urlConsumir is returned unchanged.
             if (v_dtt_url.Rows.Count == 0)
