@@ -106,7 +106,6 @@ namespace SAMMAPI.ActionFilters
         private async Task f_registrarResponse(HttpActionExecutedContext context)
         {
             string _str_nombreArchivo = string.Empty;
-            string _str_root = string.Empty;
 
             string v_str_codigoPeticion = string.Empty;
 

@@ -57,8 +57,7 @@ namespace SAMMAPI.Controllers.Servicios.Mantenimiento
         {
             // Returns the logic layer's object directly. Behaviour for an unknown id depends on
             // that layer.
-            var stc_response = a_certificadoConfiguracion.f_obj_consultarCertificadoConfiguracion(id);
-            return stc_response;
+            return a_certificadoConfiguracion.f_obj_consultarCertificadoConfiguracion(id);
         }
 
         /// <summary>

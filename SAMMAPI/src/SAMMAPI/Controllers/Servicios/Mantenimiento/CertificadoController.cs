@@ -61,8 +61,7 @@ namespace SAMMAPI.Controllers.Servicios.Mantenimiento
         {
             // Returns the DTO from the logic layer unchanged. What comes back when the id does not
             // exist is decided there.
-            var stc_response = a_certificado.f_obj_consultarCertificado(id);
-            return stc_response;
+            return a_certificado.f_obj_consultarCertificado(id);
         }
 
         /// <summary>

@@ -58,8 +58,7 @@ namespace SAMMAPI.Controllers.Servicios.Mantenimiento
         public CertificadoValorDTO f_obtenerCertificadoValorXId(int id)
         {
             // The DTO returned here is serialized directly as the response body.
-            var l_obj_certificadoValor = a_certificadoValor.f_obj_consultarCertificadoValor(id);
-            return l_obj_certificadoValor;
+            return a_certificadoValor.f_obj_consultarCertificadoValor(id);
         }
 
         [HttpGet]
@@ -114,8 +113,7 @@ namespace SAMMAPI.Controllers.Servicios.Mantenimiento
         {
             // The paged result object is returned as is and serialized by Web API, unlike the
             // string-returning actions that are parsed into JArray or JObject.
-            var l_str_certificadoValores = a_certificadoValor.f_obj_consultar(p_obj_consulta);
-            return Ok(l_str_certificadoValores);
+            return Ok(a_certificadoValor.f_obj_consultar(p_obj_consulta));
         }
 
         [HttpPost]
@@ -156,11 +154,10 @@ namespace SAMMAPI.Controllers.Servicios.Mantenimiento
             // parses the JSON itself. The bound p_obj_request is the type the Swagger request
             // example refers to.
             var l_str_body = await MiscelaneaWS.f_str_obtenerBodyRequest();
-            var l_str_json = l_str_body;
 
             // The reply must be JSON array text, one entry per submitted certificate, or
             // JArray.Parse below throws.
-            var l_str_response = a_certificadoValor.f_str_agregarCertificadoValor(l_str_json);
+            var l_str_response = a_certificadoValor.f_str_agregarCertificadoValor(l_str_body);
             // A reply that is not a JSON array, such as an object or plain text, throws here
             // instead of reaching the client.
             return JArray.Parse(l_str_response);
@@ -194,8 +191,7 @@ namespace SAMMAPI.Controllers.Servicios.Mantenimiento
             };
             // The DTO built from the form fields and the uploaded file go to the business layer
             // together in one call.
-            var l_str_response = a_certificadoValor.f_str_agregarCertificadoValor(l_obj_certificadoValor, l_str_body);
-            return Ok(l_str_response);
+            return Ok(a_certificadoValor.f_str_agregarCertificadoValor(l_obj_certificadoValor, l_str_body));
         }
 
         [HttpPatch]
@@ -213,8 +209,7 @@ namespace SAMMAPI.Controllers.Servicios.Mantenimiento
             var t_htr_request = HttpContext.Current.Request;
             ArchivoBaseModel l_str_body = await MiscelaneaWS.f_obj_obtenerArchivo(t_htr_request);
 
-            var l_str_response = a_certificadoValor.f_str_actualizarCertificadoValorArchivo(id, l_str_body);
-            return Ok(l_str_response);
+            return Ok(a_certificadoValor.f_str_actualizarCertificadoValorArchivo(id, l_str_body));
         }
 
         [HttpPut]
@@ -232,9 +227,8 @@ namespace SAMMAPI.Controllers.Servicios.Mantenimiento
             // This reads the raw body text just as f_crearCertificadoValorMasivo does, and the
             // update reply must also be JSON array text.
             var l_str_body = await MiscelaneaWS.f_str_obtenerBodyRequest();
-            var l_str_json = l_str_body;
 
-            var l_str_response = a_certificadoValor.f_str_actualizarCertificadoValor(l_str_json);
+            var l_str_response = a_certificadoValor.f_str_actualizarCertificadoValor(l_str_body);
             // JArray.Parse throws if the update reply is not a JSON array.
             return JArray.Parse(l_str_response);
         }
