@@ -38,7 +38,7 @@ namespace SAMMAPI.Actualizaciones
             // afterwards, so failures are logged too.
             string respuesta;
             IUtilizacionServicios iUtilizacionServicios = samcore.FabricaUtilizacionServicios.f_obtenerUtilizacionServicios();
-            string LocalPath = System.Web.HttpContext.Current.Request.Url.AbsoluteUri;
+            string url = System.Web.HttpContext.Current.Request.Url.AbsoluteUri;
 
             IUsuario r_itf_usuario = new Usuario();
             // The request is recorded under a fixed user id, because this endpoint has no
@@ -47,7 +47,7 @@ namespace SAMMAPI.Actualizaciones
             IMiscelaneaWS iMiscelaneaWS = new MiscelaneaWS();
             // The log entry combines the caller's IP with the full request URL, and also stores
             // the version being checked.
-            int pk_int_idPeticion = iUtilizacionServicios.f_int_registrarPeticion(idUsuario, "[" + iMiscelaneaWS.GetUserIP() + "] [" + LocalPath + "]", "act", "f_str_validarVersion", licencia_version);
+            int pk_int_idPeticion = iUtilizacionServicios.f_int_registrarPeticion(idUsuario, "[" + iMiscelaneaWS.GetUserIP() + "] [" + url + "]", "act", "f_str_validarVersion", licencia_version);
             try
             {
                 IActualizacion iActualizacion = new Actualizacion(idUsuario, "01", r_itf_usuario.f_str_obtenerUid());

@@ -176,7 +176,7 @@ namespace SAMMAPI.Controllers.Servicios.Mantenimiento
             // The file arrives as multipart form data, so the fields are read from the raw ASP.NET
             // request instead of through model binding.
             var t_htr_request = HttpContext.Current.Request;
-            ArchivoBaseModel l_str_body = await MiscelaneaWS.f_obj_obtenerArchivo(t_htr_request);
+            ArchivoBaseModel l_obj_archivo = await MiscelaneaWS.f_obj_obtenerArchivo(t_htr_request);
 
             // Missing or unparsable numeric fields become 0 and an unparsable date becomes
             // DateTime.MinValue, so the business layer must treat those values as absent. Missing
@@ -191,7 +191,7 @@ namespace SAMMAPI.Controllers.Servicios.Mantenimiento
             };
             // The DTO built from the form fields and the uploaded file go to the business layer
             // together in one call.
-            return Ok(a_certificadoValor.f_str_agregarCertificadoValor(l_obj_certificadoValor, l_str_body));
+            return Ok(a_certificadoValor.f_str_agregarCertificadoValor(l_obj_certificadoValor, l_obj_archivo));
         }
 
         [HttpPatch]
@@ -207,9 +207,9 @@ namespace SAMMAPI.Controllers.Servicios.Mantenimiento
             // This is the same multipart read as in f_crearCertificadoValor. Only the file part is
             // used, and the id comes from the route.
             var t_htr_request = HttpContext.Current.Request;
-            ArchivoBaseModel l_str_body = await MiscelaneaWS.f_obj_obtenerArchivo(t_htr_request);
+            ArchivoBaseModel l_obj_archivo = await MiscelaneaWS.f_obj_obtenerArchivo(t_htr_request);
 
-            return Ok(a_certificadoValor.f_str_actualizarCertificadoValorArchivo(id, l_str_body));
+            return Ok(a_certificadoValor.f_str_actualizarCertificadoValorArchivo(id, l_obj_archivo));
         }
 
         [HttpPut]
