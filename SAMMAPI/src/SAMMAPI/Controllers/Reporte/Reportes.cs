@@ -118,17 +118,17 @@ namespace SAMMAPI.Controllers.Reporte
         /// Assumes a non-null result; a null Registros list yields an empty Records list while
         /// TotalRecords is still copied.
         /// </summary>
-        private static SearchResultDTO<ResourceDTO> f_obj_mapearCamposReporteValoresResultado(RecursosFiltroResultadoDTO t_obj_resultado)
+        private static SearchResultDTO<ResourceDTO> f_obj_mapearCamposReporteValoresResultado(RecursosFiltroResultadoDTO p_obj_resultado)
         {
             SearchResultDTO<ResourceDTO> t_obj_resultadoRecursos = new SearchResultDTO<ResourceDTO>
             {
                 Records = new List<ResourceDTO>(),
-                TotalRecords = t_obj_resultado.TotalRegistros
+                TotalRecords = p_obj_resultado.TotalRegistros
             };
 
-            if (t_obj_resultado.Registros != null)
+            if (p_obj_resultado.Registros != null)
             {
-                foreach (RecursoValorDTO t_obj_recurso in t_obj_resultado.Registros)
+                foreach (RecursoValorDTO t_obj_recurso in p_obj_resultado.Registros)
                 {
                     t_obj_resultadoRecursos.Records.Add(new ResourceDTO
                     {
