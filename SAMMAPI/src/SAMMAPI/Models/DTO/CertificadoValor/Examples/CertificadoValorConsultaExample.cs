@@ -30,7 +30,7 @@ namespace SAMMAPI.Models.DTO.CertificadoValor.Examples
                 fechaEmisionDesde = System.DateTime.Parse(System.DateTime.Now.AddDays(-30).ToString("yyyy-MM-ddTHH:mm:ss")),
                 fechaEmisionHasta = System.DateTime.Parse(System.DateTime.Now.ToString("yyyy-MM-ddTHH:mm:ss")),
                 certificado = "motor",
-                estadoCertificado = "vigente",
+                estadoCertificado = CertificadoValorEstadoConstantes.Vigente,
                 pagina = 1,
                 tamanoPagina = 20
             };

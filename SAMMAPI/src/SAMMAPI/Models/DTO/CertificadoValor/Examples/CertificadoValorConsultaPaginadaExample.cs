@@ -36,7 +36,7 @@ namespace SAMMAPI.Models.DTO.CertificadoValor.Examples
                         fechaCertificado = System.DateTime.Parse(System.DateTime.Now.AddDays(-30).ToString("yyyy-MM-ddTHH:mm:ss")),
                         fechaVencimiento = System.DateTime.Parse(System.DateTime.Now.ToString("yyyy-MM-ddTHH:mm:ss")),
                         diasFaltantes = 210,
-                        estadoCertificado = "vigente"
+                        estadoCertificado = CertificadoValorEstadoConstantes.Vigente
                     }
                 }
             };

@@ -30,7 +30,7 @@ namespace SAMMAPI.Models.DTO.Reportes.Examples
             return new ReportServiceBaseReponseWithData<SearchResultDTO<ResourceDTO>>
             {
                 Status = HttpStatusCode.OK.ToString(),
-                StatusCode = 200,
+                StatusCode = (int)HttpStatusCode.OK,
                 Message = respuesta.exitoso.ToString(),
                 Data = new SearchResultDTO<ResourceDTO>
                 {

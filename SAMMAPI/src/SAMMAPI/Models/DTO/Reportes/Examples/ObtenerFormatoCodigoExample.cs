@@ -14,7 +14,7 @@ namespace SAMMAPI.Models.DTO.Reportes.Examples
             return new ReportServiceBaseReponseWithData<List<string>>
             {
                 Status = HttpStatusCode.OK.ToString(),
-                StatusCode = 200,
+                StatusCode = (int)HttpStatusCode.OK,
                 Message = respuesta.exitoso.ToString(),
                 Data = new List<string> { "FORMATO_OT", "FORMATO_OT_RESUMIDO" }
             };

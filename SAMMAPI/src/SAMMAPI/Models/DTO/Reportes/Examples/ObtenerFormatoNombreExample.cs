@@ -13,7 +13,7 @@ namespace SAMMAPI.Models.DTO.Reportes.Examples
             return new ReportServiceBaseReponseWithData<string>
             {
                 Status = HttpStatusCode.OK.ToString(),
-                StatusCode = 200,
+                StatusCode = (int)HttpStatusCode.OK,
                 Message = respuesta.exitoso.ToString(),
                 Data = "Orden de trabajo OT-42"
             };

@@ -18,7 +18,7 @@ namespace SAMMAPI.Models.DTO.Reportes.Examples
             return new ReportServiceBaseReponseWithData<CategoriasReporteDTO>
             {
                 Status = HttpStatusCode.OK.ToString(),
-                StatusCode = 200,
+                StatusCode = (int)HttpStatusCode.OK,
                 Message = respuesta.Datos_ok.ToString(),
                 Data = new CategoriasReporteDTO
                 {
