@@ -183,7 +183,7 @@ namespace SAMMAPI.ActionFilters
                     if (MiscelaneaWS.f_bol_esJsonObject(_str_exception))
                         _job_respuesta = JObject.Parse(context.Exception.Message);
                     else
-                        _job_respuesta = MiscelaneaWS.f_job_armarRespuestaError(context.Exception?.Message?.ToString());
+                        _job_respuesta = MiscelaneaWS.f_job_armarRespuestaError(context.Exception?.Message);
                     context.Response = request.CreateResponse(HttpStatusCode.OK, _job_respuesta);
                 }
                 else
@@ -192,7 +192,7 @@ namespace SAMMAPI.ActionFilters
                     if (MiscelaneaWS.f_bol_esJsonArray(_str_exception))
                         _jar_respuesta = JArray.Parse(context.Exception.Message);
                     else
-                        _jar_respuesta = MiscelaneaWS.f_jar_armarRespuestaError(context.Exception?.Message?.ToString());
+                        _jar_respuesta = MiscelaneaWS.f_jar_armarRespuestaError(context.Exception?.Message);
                     context.Response = request.CreateResponse(HttpStatusCode.OK, _jar_respuesta);
                 }
                 // Marks the error as handled, so the JSON reply replaces the exception.
