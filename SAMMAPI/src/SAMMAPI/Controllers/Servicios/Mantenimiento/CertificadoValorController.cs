@@ -30,8 +30,7 @@ namespace SAMMAPI.Controllers.Servicios.Mantenimiento
     {
         readonly ICertificadoValor a_certificadoValor;
         /// <summary>
-        /// This constant is both the module name given to every LogRequest attribute and the form
-        /// field key read in f_crearCertificadoValor, so renaming it changes both.
+        /// The module name given to every LogRequest attribute.
         /// </summary>
         const string c_str_modulo = "certificadoValor";
 
@@ -184,7 +183,7 @@ namespace SAMMAPI.Controllers.Servicios.Mantenimiento
             CertificadoValorDTO l_obj_certificadoValor = new CertificadoValorDTO
             {
                 id = int.TryParse(t_htr_request.Form["id"], out int t_id) ? t_id : 0,
-                certificadoValor = t_htr_request.Form[c_str_modulo],
+                certificadoValor = t_htr_request.Form["certificadoValor"],
                 certificadoValor_codigo = t_htr_request.Form["certificadoValor_codigo"],
                 id_certificadoConfiguracion = int.TryParse(t_htr_request.Form["id_certificadoConfiguracion"], out int t_id_certificadoConfiguracion) ? t_id_certificadoConfiguracion : 0,
                 fecha_fh = DateTime.TryParse(t_htr_request.Form["fecha_fh"], out DateTime t_fecha_fh) ? t_fecha_fh : DateTime.MinValue
