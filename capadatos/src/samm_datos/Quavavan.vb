@@ -169,14 +169,14 @@ Public Module Quavavan
 
     End Function
 
-    Public Function f_bol_liquidarOt(ByVal p_int_integer As Integer) As Integer
+    Public Function f_bol_liquidarOt(ByVal p_int_idOt As Integer) As Integer
         Dim baseDatos As Database = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
 
         Dim bl_retval = False
         Dim ds As New Data.DataSet
         Dim cmd As DbCommand = baseDatos.GetSqlStringCommand("[_liquidarOTS]")
 
-        baseDatos.AddInParameter(cmd, "@p_idot", DbType.String, p_int_integer)
+        baseDatos.AddInParameter(cmd, "@p_idot", DbType.String, p_int_idOt)
 
         cmd.CommandType = CommandType.StoredProcedure
 

@@ -48,10 +48,10 @@ Public Class cat_catalogo_actividad
         Dim l_dts_DatosConsultados As New DataSet
         Dim l_dtt_DatosConsultados As DataTable
         Dim l_dbc_cmd As DbCommand
-        Dim tfl_tfl As New conexion
-        Dim tfl_str_SQLconnString As String = tfl_tfl.f_str_cadenaConexion
+        Dim l_cnx_conexion As New conexion
+        Dim l_str_cadenaConexion As String = l_cnx_conexion.f_str_cadenaConexion
         Dim l_dtb_manejador As Database
-        l_dtb_manejador = tfl_tfl.CrearBaseDatos(tfl_str_SQLconnString)
+        l_dtb_manejador = l_cnx_conexion.CrearBaseDatos(l_str_cadenaConexion)
 
         ' An empty eid selects the procedure without the _m suffix and sends no @p_eid. Any other
         ' value selects the _m procedure and passes it.
@@ -94,10 +94,10 @@ Public Class cat_catalogo_actividad
         Dim l_dts_DatosConsultados As New DataSet
         Dim l_dtt_DatosConsultados As DataTable
         Dim l_dbc_cmd As DbCommand
-        Dim tfl_tfl As New conexion
-        Dim tfl_str_SQLconnString As String = tfl_tfl.f_str_cadenaConexion
+        Dim l_cnx_conexion As New conexion
+        Dim l_str_cadenaConexion As String = l_cnx_conexion.f_str_cadenaConexion
         Dim l_dtb_manejador As Database
-        l_dtb_manejador = tfl_tfl.CrearBaseDatos(tfl_str_SQLconnString)
+        l_dtb_manejador = l_cnx_conexion.CrearBaseDatos(l_str_cadenaConexion)
 
         If p_str_eid = "" Then
             l_dbc_cmd = l_dtb_manejador.GetSqlStringCommand(p_str_procedimiento)

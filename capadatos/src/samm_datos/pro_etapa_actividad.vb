@@ -213,8 +213,8 @@ Namespace capadatos.samm_datos
                 Else
                     intResultado = Me.m_db.ExecuteNonQuery(dbProcedimiento)
                 End If
-            Catch epino As Exception
-                strError = epino.Message
+            Catch eOrigen As Exception
+                strError = eOrigen.Message
             End Try
 
             Return (strError)
@@ -294,8 +294,8 @@ Namespace capadatos.samm_datos
                 Else
                     intResultado = Me.m_db.ExecuteNonQuery(dbProcedimiento)
                 End If
-            Catch epino As Exception
-                strError = Me.GetType().Name + " - f_strActivar : " + epino.Message
+            Catch eOrigen As Exception
+                strError = Me.GetType().Name + " - f_strActivar : " + eOrigen.Message
             End Try
 
             Return (strError)
@@ -328,8 +328,8 @@ Namespace capadatos.samm_datos
                     intResultado = objDatabase.ExecuteNonQuery(dbProcedimiento)
                 End If
 
-            Catch epino As Exception
-                strError = " - f_strActivarXID : " + epino.Message
+            Catch eOrigen As Exception
+                strError = " - f_strActivarXID : " + eOrigen.Message
             End Try
 
             Return (strError)

@@ -147,7 +147,7 @@ Namespace capadatos.samm_datos
         ''' p_trn is given, the command runs on that transaction's connection.
         ''' </summary>
         Public Function f_strActualizar(Optional ByVal p_trn As System.Data.Common.DbTransaction = Nothing) As String
-            Dim _int_int As Int32
+            Dim _int_filasAfectadas As Int32
             Dim _str_res As String = ""
             Dim _sqlCmdComando As System.Data.Common.DbCommand
             _sqlCmdComando = m_db.GetSqlStringCommand("upd_seg_cargo")
@@ -187,9 +187,9 @@ Namespace capadatos.samm_datos
             m_db.AddInParameter(_sqlCmdComando, "@p_id_usuario_Modifico", DbType.Int32, m_int_id_usuario_modifico)
             Try
                 If Not p_trn Is Nothing Then
-                    _int_int = m_db.ExecuteNonQuery(_sqlCmdComando, p_trn)
+                    _int_filasAfectadas = m_db.ExecuteNonQuery(_sqlCmdComando, p_trn)
                 Else
-                    _int_int = m_db.ExecuteNonQuery(_sqlCmdComando)
+                    _int_filasAfectadas = m_db.ExecuteNonQuery(_sqlCmdComando)
                 End If
             Catch ex As Exception
                 _str_res = ex.Message()
@@ -256,7 +256,7 @@ Namespace capadatos.samm_datos
         ''' Returns "" on success or a prefixed error message.
         ''' </summary>
         Public Function f_strActivar(Optional ByVal p_trn As System.Data.Common.DbTransaction = Nothing) As String
-            Dim _int_int As Int32
+            Dim _int_filasAfectadas As Int32
             Dim _str_res As String = ""
             Dim _sqlCmdComando As System.Data.Common.DbCommand
 
@@ -269,9 +269,9 @@ Namespace capadatos.samm_datos
 
             Try
                 If Not p_trn Is Nothing Then
-                    _int_int = m_db.ExecuteNonQuery(_sqlCmdComando, p_trn)
+                    _int_filasAfectadas = m_db.ExecuteNonQuery(_sqlCmdComando, p_trn)
                 Else
-                    _int_int = m_db.ExecuteNonQuery(_sqlCmdComando)
+                    _int_filasAfectadas = m_db.ExecuteNonQuery(_sqlCmdComando)
                 End If
 
 
@@ -285,7 +285,7 @@ Namespace capadatos.samm_datos
         ''' Nothing to run without a transaction.
         ''' </summary>
         Public Shared Function f_strActivarXID(ByVal p_int_id As String, ByVal p_bol_active As String, ByVal p_int_idUsuario As Integer, p_trn As System.Data.Common.DbTransaction) As String
-            Dim _int_int As Int32
+            Dim _int_filasAfectadas As Int32
             Dim _str_res As String = ""
             Dim _db As Database = capadatos.conexion.CrearBaseDatos(New capadatos.conexion().f_str_cadenaConexion())
             Dim _sqlCmdComando As System.Data.Common.DbCommand
@@ -303,9 +303,9 @@ Namespace capadatos.samm_datos
 
             Try
                 If Not p_trn Is Nothing Then
-                    _int_int = _db.ExecuteNonQuery(_sqlCmdComando, p_trn)
+                    _int_filasAfectadas = _db.ExecuteNonQuery(_sqlCmdComando, p_trn)
                 Else
-                    _int_int = _db.ExecuteNonQuery(_sqlCmdComando)
+                    _int_filasAfectadas = _db.ExecuteNonQuery(_sqlCmdComando)
                 End If
 
 
