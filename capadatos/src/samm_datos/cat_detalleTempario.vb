@@ -81,29 +81,29 @@ Namespace capadatos.samm_datos
     Public Shared Function f_str_ejecutarResumenDetalleTempario(ByVal p_int_idTempario As Integer, ByVal p_str_procedimiento As String, ByVal p_str_eid As String, ByVal p_int_idUsuario As Integer) As String
 
         Dim v_ds As New DataSet
-        Dim v_trn As DbCommand
+        Dim v_cmd As DbCommand
         Dim v_db As Database = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
 
         If p_str_eid = "" Then
-            v_trn = v_db.GetSqlStringCommand(p_str_procedimiento)
+            v_cmd = v_db.GetSqlStringCommand(p_str_procedimiento)
         Else
             ' @p_eid is added only when p_str_eid is non-empty. The procedure name is the same in
             ' both branches, unlike the listing methods, which switch to a _m procedure.
-            v_trn = v_db.GetSqlStringCommand(p_str_procedimiento)
-            v_db.AddInParameter(v_trn, "@p_eid", DbType.String, p_str_eid)
+            v_cmd = v_db.GetSqlStringCommand(p_str_procedimiento)
+            v_db.AddInParameter(v_cmd, "@p_eid", DbType.String, p_str_eid)
         End If
 
-        v_trn.CommandType = CommandType.StoredProcedure
+        v_cmd.CommandType = CommandType.StoredProcedure
         ' A value of 0 or less leaves out @p_id_tempario, and the same rule applies to
         ' @p_id_usuario below.
         If p_int_idTempario > 0 Then
-            v_db.AddInParameter(v_trn, "@p_id_tempario", DbType.Int32, p_int_idTempario)
+            v_db.AddInParameter(v_cmd, "@p_id_tempario", DbType.Int32, p_int_idTempario)
         End If
         If p_int_idUsuario > 0 Then
-            v_db.AddInParameter(v_trn, "@p_id_usuario", DbType.Int32, p_int_idUsuario)
+            v_db.AddInParameter(v_cmd, "@p_id_usuario", DbType.Int32, p_int_idUsuario)
         End If
         Try
-            v_ds = v_db.ExecuteDataSet(v_trn)
+            v_ds = v_db.ExecuteDataSet(v_cmd)
 
             ' The last result set is the one read, so any earlier result sets from the procedure
             ' are ignored.
@@ -143,18 +143,18 @@ Namespace capadatos.samm_datos
     Public Shared Function f_str_asignarPruebaChecklist(ByVal p_int_idTempario As Integer, ByVal p_int_idPruebaCheckList As Integer, ByVal p_str_eid As String, ByVal p_int_idUsuario As Integer) As String
 
         Dim v_ds As New DataSet
-        Dim v_trn As DbCommand
+        Dim v_cmd As DbCommand
         Dim v_db As Database = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
 
-        v_trn = v_db.GetSqlStringCommand("_asignarPruebaChecklistADetalleTempario")
-        v_trn.CommandType = CommandType.StoredProcedure
-        v_db.AddInParameter(v_trn, "@p_idTempario", DbType.Int32, p_int_idTempario)
-        v_db.AddInParameter(v_trn, "@p_idPruebaCheckList", DbType.Int32, p_int_idPruebaCheckList)
-        v_db.AddInParameter(v_trn, "@p_id_usuario", DbType.Int32, p_int_idUsuario)
-        v_db.AddInParameter(v_trn, "@p_eid", DbType.String, p_str_eid)
+        v_cmd = v_db.GetSqlStringCommand("_asignarPruebaChecklistADetalleTempario")
+        v_cmd.CommandType = CommandType.StoredProcedure
+        v_db.AddInParameter(v_cmd, "@p_idTempario", DbType.Int32, p_int_idTempario)
+        v_db.AddInParameter(v_cmd, "@p_idPruebaCheckList", DbType.Int32, p_int_idPruebaCheckList)
+        v_db.AddInParameter(v_cmd, "@p_id_usuario", DbType.Int32, p_int_idUsuario)
+        v_db.AddInParameter(v_cmd, "@p_eid", DbType.String, p_str_eid)
 
         Try
-            v_ds = v_db.ExecuteDataSet(v_trn)
+            v_ds = v_db.ExecuteDataSet(v_cmd)
             v_ds.Tables(0).TableName = "cat_detalleTempario"
             Return v_ds.Tables(0).Rows(0).Item(0)
         Catch ex As Exception
@@ -197,13 +197,13 @@ Namespace capadatos.samm_datos
         Dim v_Rs As SqlClient.SqlDataReader = Nothing
         ' If no row matches p_id, nothing is assigned and no error is raised, so a_int_id stays 0.
         ' The _aux text fields are not loaded here; f_str_enlazarAuxiliares fills them.
-        Dim v_trn As DbCommand = m_db.GetSqlStringCommand("reg_cat_detalleTempario")
-        v_trn.CommandType = CommandType.StoredProcedure
+        Dim v_cmd As DbCommand = m_db.GetSqlStringCommand("reg_cat_detalleTempario")
+        v_cmd.CommandType = CommandType.StoredProcedure
         m_int_id_usuario_modifico = p_int_idUsuarioModifico
-        m_db.AddInParameter(v_trn, "@p_id", DbType.Int32, p_id)
+        m_db.AddInParameter(v_cmd, "@p_id", DbType.Int32, p_id)
 
         Try
-            v_Rs = m_db.ExecuteReader(v_trn)
+            v_Rs = m_db.ExecuteReader(v_cmd)
             If v_Rs.Read Then
                 ' A NULL column is detected by the runtime type name, and such a column leaves the
                 ' field at its default.
@@ -345,37 +345,37 @@ Namespace capadatos.samm_datos
             m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
         End If
 
-        Dim v_trn As DbCommand = m_db.GetSqlStringCommand("ins_cat_detalleTempario")
+        Dim v_cmd As DbCommand = m_db.GetSqlStringCommand("ins_cat_detalleTempario")
 
         Dim v_ret As String = ""
         ' uid and eid are stored before the command runs, so they keep these values even if the
         ' insert fails.
         m_str_eid = p_str_eid
         m_str_uid = p_str_uid
-        v_trn.CommandType = CommandType.StoredProcedure
+        v_cmd.CommandType = CommandType.StoredProcedure
 
-        m_db.AddInParameter(v_trn, "@p_uid", DbType.String, m_str_uid)
-        m_db.AddInParameter(v_trn, "@p_eid", DbType.String, m_str_eid)
+        m_db.AddInParameter(v_cmd, "@p_uid", DbType.String, m_str_uid)
+        m_db.AddInParameter(v_cmd, "@p_eid", DbType.String, m_str_eid)
         ' active is not sent on insert. @p_id_usuario_creo and @p_id_usuario_modifico below both
         ' take the same user.
-        m_db.AddInParameter(v_trn, "@p_detalleTempario", DbType.String, a_str_detalleTempario)
-        m_db.AddInParameter(v_trn, "@p_detalleTempario_codigo", DbType.String, a_str_detalleTempario_codigo)
-        m_db.AddInParameter(v_trn, "@p_cantidadEstandar", DbType.Double, a_dbl_cantidadEstandar)
-        m_db.AddInParameter(v_trn, "@p_orden", DbType.Int32, a_int_orden)
-        m_db.AddInParameter(v_trn, "@p_cantidadTropicalizada", DbType.Double, a_dbl_cantidadTropicalizada)
-        m_db.AddInParameter(v_trn, "@p_id_catalogo", DbType.Int32, a_int_id_catalogo)
-        m_db.AddInParameter(v_trn, "@p_id_catalogo_tempario", DbType.Int32, a_int_id_catalogo_tempario)
-        m_db.AddInParameter(v_trn, "@p_id_pruebaCheckList", DbType.Int32, a_int_id_pruebaCheckList)
-        m_db.AddInParameter(v_trn, "@p_id_Sistema", DbType.Int32, a_int_id_Sistema)
-        m_db.AddInParameter(v_trn, "@p_id_detalleTempario_padre", DbType.Int32, a_int_id_detalleTempario_padre)
-        m_db.AddInParameter(v_trn, "@p_id_usuario_creo", DbType.Int32, m_int_id_usuario_modifico)
-        m_db.AddInParameter(v_trn, "@p_id_usuario_modifico", DbType.Int32, m_int_id_usuario_modifico)
+        m_db.AddInParameter(v_cmd, "@p_detalleTempario", DbType.String, a_str_detalleTempario)
+        m_db.AddInParameter(v_cmd, "@p_detalleTempario_codigo", DbType.String, a_str_detalleTempario_codigo)
+        m_db.AddInParameter(v_cmd, "@p_cantidadEstandar", DbType.Double, a_dbl_cantidadEstandar)
+        m_db.AddInParameter(v_cmd, "@p_orden", DbType.Int32, a_int_orden)
+        m_db.AddInParameter(v_cmd, "@p_cantidadTropicalizada", DbType.Double, a_dbl_cantidadTropicalizada)
+        m_db.AddInParameter(v_cmd, "@p_id_catalogo", DbType.Int32, a_int_id_catalogo)
+        m_db.AddInParameter(v_cmd, "@p_id_catalogo_tempario", DbType.Int32, a_int_id_catalogo_tempario)
+        m_db.AddInParameter(v_cmd, "@p_id_pruebaCheckList", DbType.Int32, a_int_id_pruebaCheckList)
+        m_db.AddInParameter(v_cmd, "@p_id_Sistema", DbType.Int32, a_int_id_Sistema)
+        m_db.AddInParameter(v_cmd, "@p_id_detalleTempario_padre", DbType.Int32, a_int_id_detalleTempario_padre)
+        m_db.AddInParameter(v_cmd, "@p_id_usuario_creo", DbType.Int32, m_int_id_usuario_modifico)
+        m_db.AddInParameter(v_cmd, "@p_id_usuario_modifico", DbType.Int32, m_int_id_usuario_modifico)
 
         Try
             If Not p_trn Is Nothing Then
-                v_Rs = m_db.ExecuteReader(v_trn, p_trn)
+                v_Rs = m_db.ExecuteReader(v_cmd, p_trn)
             Else
-                v_Rs = m_db.ExecuteReader(v_trn)
+                v_Rs = m_db.ExecuteReader(v_cmd)
             End If
             ' Only a_int_id receives the new id. m_int_id and the rest of the snapshot keep their
             ' defaults.
@@ -471,30 +471,30 @@ Namespace capadatos.samm_datos
     ''' -----------------------------------------------------------------------------
     Public Shared Function f_dttcat_detalleTemparios(ByVal p_str_filtro As String, ByVal p_str_orden As String, ByVal p_str_campos As String, ByVal p_str_eid As String) As DataTable
         Dim v_ds As New DataSet
-        Dim v_trn As DbCommand
+        Dim v_cmd As DbCommand
         Dim v_db As Database = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
         ' A non-empty eid switches to the _m procedure and passes @p_eid.
         If p_str_eid = "" Then
-            v_trn = v_db.GetSqlStringCommand("sel_cat_detalleTemparios")
+            v_cmd = v_db.GetSqlStringCommand("sel_cat_detalleTemparios")
         Else
-            v_trn = v_db.GetSqlStringCommand("sel_cat_detalleTemparios_m")
-            v_db.AddInParameter(v_trn, "@p_eid", DbType.String, p_str_eid)
+            v_cmd = v_db.GetSqlStringCommand("sel_cat_detalleTemparios_m")
+            v_db.AddInParameter(v_cmd, "@p_eid", DbType.String, p_str_eid)
         End If
 
-        v_trn.CommandType = CommandType.StoredProcedure
+        v_cmd.CommandType = CommandType.StoredProcedure
 
         ' An empty filter, order or field list is left out rather than sent as "".
         If p_str_filtro <> "" Then
-            v_db.AddInParameter(v_trn, "@p_filtro", DbType.String, p_str_filtro)
+            v_db.AddInParameter(v_cmd, "@p_filtro", DbType.String, p_str_filtro)
         End If
         If p_str_orden <> "" Then
-            v_db.AddInParameter(v_trn, "@p_orden", DbType.String, p_str_orden)
+            v_db.AddInParameter(v_cmd, "@p_orden", DbType.String, p_str_orden)
         End If
         If p_str_campos <> "" Then
-            v_db.AddInParameter(v_trn, "@p_campos", DbType.String, p_str_campos)
+            v_db.AddInParameter(v_cmd, "@p_campos", DbType.String, p_str_campos)
         End If
         Try
-            v_ds = v_db.ExecuteDataSet(v_trn)
+            v_ds = v_db.ExecuteDataSet(v_cmd)
             v_ds.Tables(0).TableName = "cat_detalleTempario"
             Return v_ds.Tables(0)
         Catch ex As Exception
@@ -506,20 +506,20 @@ Namespace capadatos.samm_datos
 
     Public Shared Function f_dttListacat_detalleTemparios(ByVal p_str_eid As String) As DataTable
         Dim v_ds As New DataSet
-        Dim v_trn As DbCommand
+        Dim v_cmd As DbCommand
         Dim v_db As Database = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
         ' This uses the same eid rule as f_dttcat_detalleTemparios: empty selects
         ' lis_cat_detalleTemparios, anything else selects the _m variant.
         If p_str_eid = "" Then
-            v_trn = v_db.GetSqlStringCommand("lis_cat_detalleTemparios")
+            v_cmd = v_db.GetSqlStringCommand("lis_cat_detalleTemparios")
         Else
-            v_trn = v_db.GetSqlStringCommand("lis_cat_detalleTemparios_m")
-            v_db.AddInParameter(v_trn, "@p_eid", DbType.String, p_str_eid)
+            v_cmd = v_db.GetSqlStringCommand("lis_cat_detalleTemparios_m")
+            v_db.AddInParameter(v_cmd, "@p_eid", DbType.String, p_str_eid)
         End If
 
-        v_trn.CommandType = CommandType.StoredProcedure
+        v_cmd.CommandType = CommandType.StoredProcedure
         Try
-            v_ds = v_db.ExecuteDataSet(v_trn)
+            v_ds = v_db.ExecuteDataSet(v_cmd)
             v_ds.Tables(0).TableName = "cat_detalleTempario"
             Return v_ds.Tables(0)
         Catch ex As Exception
@@ -534,11 +534,11 @@ Namespace capadatos.samm_datos
     ''' </summary>
     Public Sub f_str_enlazarAuxiliares()
         Dim v_ds As New DataSet
-        Dim v_trn As DbCommand = m_db.GetSqlStringCommand("reg_cat_detalleTempario_aux")
-        v_trn.CommandType = CommandType.StoredProcedure
-        m_db.AddInParameter(v_trn, "@p_id", DbType.Int32, a_int_id)
+        Dim v_cmd As DbCommand = m_db.GetSqlStringCommand("reg_cat_detalleTempario_aux")
+        v_cmd.CommandType = CommandType.StoredProcedure
+        m_db.AddInParameter(v_cmd, "@p_id", DbType.Int32, a_int_id)
         Try
-            v_ds = m_db.ExecuteDataSet(v_trn)
+            v_ds = m_db.ExecuteDataSet(v_cmd)
             If v_ds.Tables.Count = 1 Then
                 If v_ds.Tables(0).Rows.Count = 1 Then
                     a_str_catalogo_aux = v_ds.Tables(0).Rows(0).Item("catalogo")
@@ -564,19 +564,19 @@ Namespace capadatos.samm_datos
     Public Function f_dtt_soporteActividades(ByVal p_str_eid As String) As DataTable
         ' This lists by a_int_id, so the instance must already carry a loaded or inserted id.
         Dim v_ds As New DataSet
-        Dim v_trn As DbCommand
+        Dim v_cmd As DbCommand
         If p_str_eid = "" Then
-            v_trn = m_db.GetSqlStringCommand("sel_cat_soporteActividadesXdetalleTempario")
+            v_cmd = m_db.GetSqlStringCommand("sel_cat_soporteActividadesXdetalleTempario")
         Else
-            v_trn = m_db.GetSqlStringCommand("sel_cat_soporteActividadesXdetalleTempario_m")
-            m_db.AddInParameter(v_trn, "@p_eid", DbType.String, p_str_eid)
+            v_cmd = m_db.GetSqlStringCommand("sel_cat_soporteActividadesXdetalleTempario_m")
+            m_db.AddInParameter(v_cmd, "@p_eid", DbType.String, p_str_eid)
         End If
 
-        v_trn.CommandType = CommandType.StoredProcedure
+        v_cmd.CommandType = CommandType.StoredProcedure
         ' a_int_id is added after the optional @p_eid, and parameters are matched by name.
-        m_db.AddInParameter(v_trn, "@p_id_detalleTempario", DbType.Int32, a_int_id)
+        m_db.AddInParameter(v_cmd, "@p_id_detalleTempario", DbType.Int32, a_int_id)
         Try
-            v_ds = m_db.ExecuteDataSet(v_trn)
+            v_ds = m_db.ExecuteDataSet(v_cmd)
             v_ds.Tables(0).TableName = "cat_detalleTempario"
             Return v_ds.Tables(0)
         Catch ex As Exception
@@ -595,18 +595,18 @@ Namespace capadatos.samm_datos
 
     Public Function f_dtt_versionEquipo_detalleTemparios(ByVal p_str_eid As String) As DataTable
         Dim v_ds As New DataSet
-        Dim v_trn As DbCommand
+        Dim v_cmd As DbCommand
         If p_str_eid = "" Then
-            v_trn = m_db.GetSqlStringCommand("sel_cat_versionEquipo_detalleTempariosXdetalleTempario")
+            v_cmd = m_db.GetSqlStringCommand("sel_cat_versionEquipo_detalleTempariosXdetalleTempario")
         Else
-            v_trn = m_db.GetSqlStringCommand("sel_cat_versionEquipo_detalleTempariosXdetalleTempario_m")
-            m_db.AddInParameter(v_trn, "@p_eid", DbType.String, p_str_eid)
+            v_cmd = m_db.GetSqlStringCommand("sel_cat_versionEquipo_detalleTempariosXdetalleTempario_m")
+            m_db.AddInParameter(v_cmd, "@p_eid", DbType.String, p_str_eid)
         End If
 
-        v_trn.CommandType = CommandType.StoredProcedure
-        m_db.AddInParameter(v_trn, "@p_id_detalleTempario", DbType.Int32, a_int_id)
+        v_cmd.CommandType = CommandType.StoredProcedure
+        m_db.AddInParameter(v_cmd, "@p_id_detalleTempario", DbType.Int32, a_int_id)
         Try
-            v_ds = m_db.ExecuteDataSet(v_trn)
+            v_ds = m_db.ExecuteDataSet(v_cmd)
             v_ds.Tables(0).TableName = "cat_detalleTempario"
             Return v_ds.Tables(0)
         Catch ex As Exception

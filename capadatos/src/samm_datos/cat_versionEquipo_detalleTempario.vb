@@ -381,16 +381,16 @@ Namespace capadatos.samm_datos
 
 
         Public Sub f_str_enlazarAuxiliares()
-            Dim _dtr_cat_versionEquipo_detalleTempario As DbCommand
+            Dim _cmd_cat_versionEquipo_detalleTempario As DbCommand
             Dim _dts_cat_versionEquipo_detalleTempario As New DataSet
 
-            _dtr_cat_versionEquipo_detalleTempario = m_db.GetSqlStringCommand("reg_cat_versionEquipo_detalleTempario_aux")
-            _dtr_cat_versionEquipo_detalleTempario.CommandType = CommandType.StoredProcedure
+            _cmd_cat_versionEquipo_detalleTempario = m_db.GetSqlStringCommand("reg_cat_versionEquipo_detalleTempario_aux")
+            _cmd_cat_versionEquipo_detalleTempario.CommandType = CommandType.StoredProcedure
 
-            m_db.AddInParameter(_dtr_cat_versionEquipo_detalleTempario, "@p_id", DbType.Int32, Me.a_int_id)
+            m_db.AddInParameter(_cmd_cat_versionEquipo_detalleTempario, "@p_id", DbType.Int32, Me.a_int_id)
 
             Try
-                _dts_cat_versionEquipo_detalleTempario = m_db.ExecuteDataSet(_dtr_cat_versionEquipo_detalleTempario)
+                _dts_cat_versionEquipo_detalleTempario = m_db.ExecuteDataSet(_cmd_cat_versionEquipo_detalleTempario)
                 If _dts_cat_versionEquipo_detalleTempario.Tables.Count = 1 AndAlso _dts_cat_versionEquipo_detalleTempario.Tables(0).Rows.Count = 1 Then
                     Me.a_str_detalleTempario_aux = _dts_cat_versionEquipo_detalleTempario.Tables(0).Rows(0).Item("detalleTempario")
                     Me.a_str_versionEquipo_aux = _dts_cat_versionEquipo_detalleTempario.Tables(0).Rows(0).Item("versionEquipo")

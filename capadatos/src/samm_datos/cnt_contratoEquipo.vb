@@ -83,7 +83,7 @@ Namespace capadatos.samm_datos
     ''' </summary>
     ''' <param name="p_id">Identificador de registro</param>
     Public Sub New(p_id As Integer, p_int_idUsuarioModifico As Integer)
-        Dim v_dat_reader As SqlClient.SqlDataReader = Nothing
+        Dim v_drd_reader As SqlClient.SqlDataReader = Nothing
         Dim v_cmd_transaccion As Common.DbCommand
         ' The procedure name is passed as command text. It works only because CommandType is set
         ' to StoredProcedure on the next line.
@@ -92,35 +92,35 @@ Namespace capadatos.samm_datos
         Me.m_int_id_usuario_modifico = p_int_idUsuarioModifico
         Me.m_db.AddInParameter(v_cmd_transaccion, "@p_id", DbType.Int32, p_id)
         Try
-            v_dat_reader = Me.m_db.ExecuteReader(v_cmd_transaccion)
+            v_drd_reader = Me.m_db.ExecuteReader(v_cmd_transaccion)
             ' When no row matches p_id, no exception is raised. The object keeps its defaults and
             ' a_int_id stays 0, so callers must check the id to detect a missing record.
-            If v_dat_reader.Read() Then
+            If v_drd_reader.Read() Then
                 ' A NULL column is skipped, so both the a_ and m_ fields keep their defaults. Both
                 ' fields are set together so the loaded state counts as unchanged.
-                If v_dat_reader.Item("id").GetType.ToString <> "System.DBNull" Then Me.a_int_id = v_dat_reader.Item("id") : Me.m_int_id = Me.a_int_id
-                If v_dat_reader.Item("uid").GetType.ToString <> "System.DBNull" Then Me.m_str_uid = v_dat_reader.Item("uid")
-                If v_dat_reader.Item("eid").GetType.ToString <> "System.DBNull" Then Me.m_str_eid = v_dat_reader.Item("eid")
-                If v_dat_reader.Item("active").GetType.ToString <> "System.DBNull" Then Me.a_bol_active = v_dat_reader.Item("active") : Me.m_bol_active = Me.a_bol_active
-                If v_dat_reader.Item("contratoEquipo").GetType.ToString <> "System.DBNull" Then Me.a_str_contratoEquipo = v_dat_reader.Item("contratoEquipo") : Me.m_str_contratoEquipo = Me.a_str_contratoEquipo
-                If v_dat_reader.Item("contratoEquipo_codigo").GetType.ToString <> "System.DBNull" Then Me.a_str_contratoEquipo_codigo = v_dat_reader.Item("contratoEquipo_codigo") : Me.m_str_contratoEquipo_codigo = Me.a_str_contratoEquipo_codigo
-                If v_dat_reader.Item("precioVisita").GetType.ToString <> "System.DBNull" Then Me.a_dbl_precioVisita = v_dat_reader.Item("precioVisita") : Me.m_dbl_precioVisita = Me.a_dbl_precioVisita
-                If v_dat_reader.Item("precioServicio").GetType.ToString <> "System.DBNull" Then Me.a_dbl_precioServicio = v_dat_reader.Item("precioServicio") : Me.m_dbl_precioServicio = Me.a_dbl_precioServicio
-                If v_dat_reader.Item("fecha_ff").GetType.ToString <> "System.DBNull" Then Me.a_dat_fecha_ff = v_dat_reader.Item("fecha_ff") : Me.m_dat_fecha_ff = Me.a_dat_fecha_ff
-                If v_dat_reader.Item("promedio").GetType.ToString <> "System.DBNull" Then Me.a_dbl_promedio = v_dat_reader.Item("promedio") : Me.m_dbl_promedio = Me.a_dbl_promedio
-                If v_dat_reader.Item("id_equipo").GetType.ToString <> "System.DBNull" Then Me.a_int_id_equipo = v_dat_reader.Item("id_equipo") : Me.m_int_id_equipo = Me.a_int_id_equipo
-                If v_dat_reader.Item("id_contrato").GetType.ToString <> "System.DBNull" Then Me.a_int_id_contrato = v_dat_reader.Item("id_contrato") : Me.m_int_id_contrato = Me.a_int_id_contrato
-                If v_dat_reader.Item("id_contratoDetalleVisita").GetType.ToString <> "System.DBNull" Then Me.a_int_id_contratoDetalleVisita = v_dat_reader.Item("id_contratoDetalleVisita") : Me.m_int_id_contratoDetalleVisita = Me.a_int_id_contratoDetalleVisita
+                If v_drd_reader.Item("id").GetType.ToString <> "System.DBNull" Then Me.a_int_id = v_drd_reader.Item("id") : Me.m_int_id = Me.a_int_id
+                If v_drd_reader.Item("uid").GetType.ToString <> "System.DBNull" Then Me.m_str_uid = v_drd_reader.Item("uid")
+                If v_drd_reader.Item("eid").GetType.ToString <> "System.DBNull" Then Me.m_str_eid = v_drd_reader.Item("eid")
+                If v_drd_reader.Item("active").GetType.ToString <> "System.DBNull" Then Me.a_bol_active = v_drd_reader.Item("active") : Me.m_bol_active = Me.a_bol_active
+                If v_drd_reader.Item("contratoEquipo").GetType.ToString <> "System.DBNull" Then Me.a_str_contratoEquipo = v_drd_reader.Item("contratoEquipo") : Me.m_str_contratoEquipo = Me.a_str_contratoEquipo
+                If v_drd_reader.Item("contratoEquipo_codigo").GetType.ToString <> "System.DBNull" Then Me.a_str_contratoEquipo_codigo = v_drd_reader.Item("contratoEquipo_codigo") : Me.m_str_contratoEquipo_codigo = Me.a_str_contratoEquipo_codigo
+                If v_drd_reader.Item("precioVisita").GetType.ToString <> "System.DBNull" Then Me.a_dbl_precioVisita = v_drd_reader.Item("precioVisita") : Me.m_dbl_precioVisita = Me.a_dbl_precioVisita
+                If v_drd_reader.Item("precioServicio").GetType.ToString <> "System.DBNull" Then Me.a_dbl_precioServicio = v_drd_reader.Item("precioServicio") : Me.m_dbl_precioServicio = Me.a_dbl_precioServicio
+                If v_drd_reader.Item("fecha_ff").GetType.ToString <> "System.DBNull" Then Me.a_dat_fecha_ff = v_drd_reader.Item("fecha_ff") : Me.m_dat_fecha_ff = Me.a_dat_fecha_ff
+                If v_drd_reader.Item("promedio").GetType.ToString <> "System.DBNull" Then Me.a_dbl_promedio = v_drd_reader.Item("promedio") : Me.m_dbl_promedio = Me.a_dbl_promedio
+                If v_drd_reader.Item("id_equipo").GetType.ToString <> "System.DBNull" Then Me.a_int_id_equipo = v_drd_reader.Item("id_equipo") : Me.m_int_id_equipo = Me.a_int_id_equipo
+                If v_drd_reader.Item("id_contrato").GetType.ToString <> "System.DBNull" Then Me.a_int_id_contrato = v_drd_reader.Item("id_contrato") : Me.m_int_id_contrato = Me.a_int_id_contrato
+                If v_drd_reader.Item("id_contratoDetalleVisita").GetType.ToString <> "System.DBNull" Then Me.a_int_id_contratoDetalleVisita = v_drd_reader.Item("id_contratoDetalleVisita") : Me.m_int_id_contratoDetalleVisita = Me.a_int_id_contratoDetalleVisita
             End If
         Catch ex As Exception
             ' The reader is closed here before the rethrow, and again in Finally. The IsClosed
             ' guard keeps the second close from running on a closed reader.
-            If v_dat_reader IsNot Nothing Then If Not v_dat_reader.IsClosed Then v_dat_reader.Close()
+            If v_drd_reader IsNot Nothing Then If Not v_drd_reader.IsClosed Then v_drd_reader.Close()
             ' The original exception is replaced by a new one carrying only its message, prefixed
             ' with the class name.
             Throw New Exception(Me.GetType().Name() & "- New   : " & ex.Message)
         Finally
-            If v_dat_reader IsNot Nothing Then If Not v_dat_reader.IsClosed Then v_dat_reader.Close()
+            If v_drd_reader IsNot Nothing Then If Not v_drd_reader.IsClosed Then v_drd_reader.Close()
         End Try
     End Sub
 
@@ -172,7 +172,7 @@ Namespace capadatos.samm_datos
     ''' </summary>
     ''' <param name="p_str_eid">Codigo de auditoria</param>
     Public Function f_strInsertar(p_str_uid As String, p_str_eid As String, Optional ByVal p_trn As System.Data.Common.DbTransaction = Nothing) As String
-        Dim v_dat_reader As SqlClient.SqlDataReader = Nothing
+        Dim v_drd_reader As SqlClient.SqlDataReader = Nothing
         ' This rebuilds the connection dropped by serialization before the command is created from
         ' it.
         If Me.m_db Is Nothing Then Me.m_db = CrearBaseDatos(New conexion().f_str_cadenaConexion)
@@ -199,14 +199,14 @@ Namespace capadatos.samm_datos
         Me.m_db.AddInParameter(v_cmd_transaccion, "@p_id_usuario_modifico", DbType.Int32, Me.m_int_id_usuario_modifico)
         Try
             If Not p_trn Is Nothing Then
-                v_dat_reader = Me.m_db.ExecuteReader(v_cmd_transaccion, p_trn)
+                v_drd_reader = Me.m_db.ExecuteReader(v_cmd_transaccion, p_trn)
             Else
-                v_dat_reader = Me.m_db.ExecuteReader(v_cmd_transaccion)
+                v_drd_reader = Me.m_db.ExecuteReader(v_cmd_transaccion)
             End If
             ' The procedure is expected to return the new id in column "id" of its first row. No
             ' row is reported as the text "No se insertó el registro", not as an exception.
-            If v_dat_reader.Read() Then
-                Me.a_int_id = v_dat_reader.Item("id")
+            If v_drd_reader.Read() Then
+                Me.a_int_id = v_drd_reader.Item("id")
             Else
                 ' a_int_id keeps its previous value in this case.
                 v_str_resultado = "No se insertó el registro"
@@ -214,7 +214,7 @@ Namespace capadatos.samm_datos
         Catch ex As Exception
             v_str_resultado = ex.Message()
         Finally
-            If v_dat_reader IsNot Nothing Then If Not v_dat_reader.IsClosed Then v_dat_reader.Close()
+            If v_drd_reader IsNot Nothing Then If Not v_drd_reader.IsClosed Then v_drd_reader.Close()
         End Try
         Return v_str_resultado
     End Function

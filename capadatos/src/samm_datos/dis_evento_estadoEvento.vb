@@ -67,30 +67,30 @@ Namespace capadatos.samm_datos
       ' exception.
       Dim l_dts_Datos As New DataSet
       Dim l_dbc_comando As DbCommand
-      Dim l_dts_conexion As Database
+      Dim l_db_baseDatos As Database
       Dim l_cnx_conexion As New conexion
-      l_dts_conexion = conexion.CrearBaseDatos(l_cnx_conexion.f_str_cadenaConexion())
+      l_db_baseDatos = conexion.CrearBaseDatos(l_cnx_conexion.f_str_cadenaConexion())
       ' An empty eid selects the procedure without the _m suffix and sends no @p_eid. Any other
       ' value selects the _m procedure with @p_eid.
       If p_str_eid = "" Then
-        l_dbc_comando = l_dts_conexion.GetSqlStringCommand("a_sel_dis_evento_estadoEventos")
+        l_dbc_comando = l_db_baseDatos.GetSqlStringCommand("a_sel_dis_evento_estadoEventos")
       Else
-        l_dbc_comando = l_dts_conexion.GetSqlStringCommand("a_sel_dis_evento_estadoEventos_m")
-        l_dts_conexion.AddInParameter(l_dbc_comando, "@p_eid", DbType.String, p_str_eid)
+        l_dbc_comando = l_db_baseDatos.GetSqlStringCommand("a_sel_dis_evento_estadoEventos_m")
+        l_db_baseDatos.AddInParameter(l_dbc_comando, "@p_eid", DbType.String, p_str_eid)
       End If
       l_dbc_comando.CommandType = CommandType.StoredProcedure
       ' An empty filter, order or field list is not sent as a parameter at all.
       If p_str_filtro <> "" Then
-        l_dts_conexion.AddInParameter(l_dbc_comando, "@p_filtro", DbType.String, p_str_filtro)
+        l_db_baseDatos.AddInParameter(l_dbc_comando, "@p_filtro", DbType.String, p_str_filtro)
       End If
       If p_str_orden <> "" Then
-        l_dts_conexion.AddInParameter(l_dbc_comando, "@p_orden", DbType.String, p_str_orden)
+        l_db_baseDatos.AddInParameter(l_dbc_comando, "@p_orden", DbType.String, p_str_orden)
       End If
       If p_str_campos <> "" Then
-        l_dts_conexion.AddInParameter(l_dbc_comando, "@p_campos", DbType.String, p_str_campos)
+        l_db_baseDatos.AddInParameter(l_dbc_comando, "@p_campos", DbType.String, p_str_campos)
       End If
       Try
-        l_dts_Datos = l_dts_conexion.ExecuteDataSet(l_dbc_comando)
+        l_dts_Datos = l_db_baseDatos.ExecuteDataSet(l_dbc_comando)
         l_dts_Datos.Tables(0).TableName = "dis_evento_estadoEvento"
         Return l_dts_Datos.Tables(0)
       Catch ex As Exception
@@ -368,27 +368,27 @@ Namespace capadatos.samm_datos
       ' The sync methods use this to read the current links of one event or one state.
       Dim l_dts_Datos As New DataSet
       Dim l_dbc_comando As DbCommand
-      Dim l_dts_conexion As Database
+      Dim l_db_baseDatos As Database
       Dim l_cnx_conexion As New conexion
-      l_dts_conexion = conexion.CrearBaseDatos(l_cnx_conexion.f_str_cadenaConexion())
+      l_db_baseDatos = conexion.CrearBaseDatos(l_cnx_conexion.f_str_cadenaConexion())
       If p_str_eid = "" Then
-        l_dbc_comando = l_dts_conexion.GetSqlStringCommand("sel_dis_evento_estadoEventos")
+        l_dbc_comando = l_db_baseDatos.GetSqlStringCommand("sel_dis_evento_estadoEventos")
       Else
-        l_dbc_comando = l_dts_conexion.GetSqlStringCommand("sel_dis_evento_estadoEventos_m")
-        l_dts_conexion.AddInParameter(l_dbc_comando, "@p_eid", DbType.String, p_str_eid)
+        l_dbc_comando = l_db_baseDatos.GetSqlStringCommand("sel_dis_evento_estadoEventos_m")
+        l_db_baseDatos.AddInParameter(l_dbc_comando, "@p_eid", DbType.String, p_str_eid)
       End If
       l_dbc_comando.CommandType = CommandType.StoredProcedure
       If p_str_filtro <> "" Then
-        l_dts_conexion.AddInParameter(l_dbc_comando, "@p_filtro", DbType.String, p_str_filtro)
+        l_db_baseDatos.AddInParameter(l_dbc_comando, "@p_filtro", DbType.String, p_str_filtro)
       End If
       If p_str_orden <> "" Then
-        l_dts_conexion.AddInParameter(l_dbc_comando, "@p_orden", DbType.String, p_str_orden)
+        l_db_baseDatos.AddInParameter(l_dbc_comando, "@p_orden", DbType.String, p_str_orden)
       End If
       If p_str_campos <> "" Then
-        l_dts_conexion.AddInParameter(l_dbc_comando, "@p_campos", DbType.String, p_str_campos)
+        l_db_baseDatos.AddInParameter(l_dbc_comando, "@p_campos", DbType.String, p_str_campos)
       End If
       Try
-        l_dts_Datos = l_dts_conexion.ExecuteDataSet(l_dbc_comando)
+        l_dts_Datos = l_db_baseDatos.ExecuteDataSet(l_dbc_comando)
         l_dts_Datos.Tables(0).TableName = "dis_evento_estadoEvento"
         Return l_dts_Datos.Tables(0)
       Catch ex As Exception
@@ -404,18 +404,18 @@ Namespace capadatos.samm_datos
       ' Takes no filter, order or field list; only eid chooses the procedure.
       Dim l_dts_Datos As New DataSet
       Dim l_dbc_comando As DbCommand
-      Dim l_dts_conexion As Database
+      Dim l_db_baseDatos As Database
       Dim l_cnx_conexion As New conexion
-      l_dts_conexion = conexion.CrearBaseDatos(l_cnx_conexion.f_str_cadenaConexion())
+      l_db_baseDatos = conexion.CrearBaseDatos(l_cnx_conexion.f_str_cadenaConexion())
       If p_str_eid = "" Then
-        l_dbc_comando = l_dts_conexion.GetSqlStringCommand("lis_dis_evento_estadoEventos")
+        l_dbc_comando = l_db_baseDatos.GetSqlStringCommand("lis_dis_evento_estadoEventos")
       Else
-        l_dbc_comando = l_dts_conexion.GetSqlStringCommand("lis_dis_evento_estadoEventos_m")
-        l_dts_conexion.AddInParameter(l_dbc_comando, "@p_eid", DbType.String, p_str_eid)
+        l_dbc_comando = l_db_baseDatos.GetSqlStringCommand("lis_dis_evento_estadoEventos_m")
+        l_db_baseDatos.AddInParameter(l_dbc_comando, "@p_eid", DbType.String, p_str_eid)
       End If
       l_dbc_comando.CommandType = CommandType.StoredProcedure
       Try
-        l_dts_Datos = l_dts_conexion.ExecuteDataSet(l_dbc_comando)
+        l_dts_Datos = l_db_baseDatos.ExecuteDataSet(l_dbc_comando)
         l_dts_Datos.Tables(0).TableName = "dis_evento_estadoEvento"
         Return l_dts_Datos.Tables(0)
       Catch ex As Exception

@@ -82,11 +82,11 @@ Public Shared Function  f_dtt_valoresAIU(p_int_documento as Integer) As DataTabl
 
     Dim ldtt_resultados As DataTable 
 
-    Dim l_str_conexion As New conexion 
+    Dim l_cnx_conexion As New conexion 
 
     Dim L_cmd_comando As DbCommand
 
-    Dim l_db_mantenimineto As Database=conexion.CrearBaseDatos(l_str_conexion.f_str_cadenaConexion())
+    Dim l_db_mantenimineto As Database=conexion.CrearBaseDatos(l_cnx_conexion.f_str_cadenaConexion())
 
     ' The command text is the procedure name. Setting CommandType to StoredProcedure makes ADO.NET
     ' call it as a procedure rather than run it as SQL text.
@@ -573,9 +573,9 @@ Public shared Function  f_strActivarXID(p_int_id As String, p_bol_active As Stri
 
     Dim L_cmd_comando As DbCommand
 
-    dim l_str_conexion as new conexion
+    dim l_cnx_conexion as new conexion
 
-    Dim l_db_database As Database=conexion.CrearBaseDatos(l_str_conexion.f_str_cadenaConexion())
+    Dim l_db_database As Database=conexion.CrearBaseDatos(l_cnx_conexion.f_str_cadenaConexion())
 
     L_cmd_comando=l_db_database.GetSqlStringCommand("act_doc_documento_cotizacion")
 
@@ -612,11 +612,11 @@ Public shared Function  f_dttdoc_documento_cotizaciones(p_str_filtro As String, 
 
     Dim l_dts_doc_documento_cotizaciones As New DataSet
 
-    Dim l_str_conexion As New conexion 
+    Dim l_cnx_conexion As New conexion 
 
     Dim L_cmd_comando As DbCommand
 
-    Dim l_db_mantenimineto As Database=conexion.CrearBaseDatos(l_str_conexion.f_str_cadenaConexion())
+    Dim l_db_mantenimineto As Database=conexion.CrearBaseDatos(l_cnx_conexion.f_str_cadenaConexion())
 
     If p_str_eid = "" Then
         L_cmd_comando=l_db_mantenimineto.GetSqlStringCommand("sel_doc_documento_cotizaciones")
@@ -659,11 +659,11 @@ Public shared Function  f_dttListadoc_documento_cotizaciones(p_str_eid As String
 
     Dim l_dts_doc_documento_cotizaciones As New DataSet
 
-    Dim l_str_conexion As New conexion 
+    Dim l_cnx_conexion As New conexion 
 
     Dim L_cmd_comando As DbCommand
 
-    Dim l_db_mantenimineto As Database=conexion.CrearBaseDatos(l_str_conexion.f_str_cadenaConexion())
+    Dim l_db_mantenimineto As Database=conexion.CrearBaseDatos(l_cnx_conexion.f_str_cadenaConexion())
 
     If p_str_eid = "" Then
         L_cmd_comando=l_db_mantenimineto.GetSqlStringCommand("lis_doc_documento_cotizaciones")

@@ -59,8 +59,8 @@ Public Class doc_documento_estadoTipoDocumento
     Public Sub New(ByVal p_int_idUsuarioModifico As Integer)
         ' Loads no record. The fields keep their defaults until the caller sets them, and the id
         ' stays 0 until f_strInsertar fills it.
-        Dim str_cn As New conexion
-        m_db = conexion.CrearBaseDatos(str_cn.f_str_cadenaConexion())
+        Dim l_cnx_conexion As New conexion
+        m_db = conexion.CrearBaseDatos(l_cnx_conexion.f_str_cadenaConexion())
         m_int_id_usuario_modifico = p_int_idUsuarioModifico
     End Sub
 
@@ -69,8 +69,8 @@ Public Class doc_documento_estadoTipoDocumento
     ''' their defaults, so a missing record gives a_int_id = 0 rather than an error.
     ''' </summary>
     Public Sub New(ByVal p_id As Integer, ByVal p_int_idUsuarioModifico As Integer)
-        Dim str_cn As New conexion
-        m_db = conexion.CrearBaseDatos(str_cn.f_str_cadenaConexion())
+        Dim l_cnx_conexion As New conexion
+        m_db = conexion.CrearBaseDatos(l_cnx_conexion.f_str_cadenaConexion())
         Dim command As System.Data.Common.DbCommand
 
         Dim dr As SqlClient.SqlDataReader = Nothing
@@ -190,8 +190,8 @@ Public Class doc_documento_estadoTipoDocumento
 
         ' Restores the database object that serialization does not carry.
         If m_db Is Nothing Then
-            Dim str_cn As New conexion
-            m_db = conexion.CrearBaseDatos(str_cn.f_str_cadenaConexion())
+            Dim l_cnx_conexion As New conexion
+            m_db = conexion.CrearBaseDatos(l_cnx_conexion.f_str_cadenaConexion())
         End If
         'Declaración de variables 
         Dim command As System.Data.Common.DbCommand
@@ -280,8 +280,8 @@ Public Class doc_documento_estadoTipoDocumento
         Dim obj_resultado As Integer
         Dim str_resultado As String = ""
 
-        Dim str_cn As New conexion
-        Dim m_db As Database = conexion.CrearBaseDatos(str_cn.f_str_cadenaConexion())
+        Dim l_cnx_conexion As New conexion
+        Dim m_db As Database = conexion.CrearBaseDatos(l_cnx_conexion.f_str_cadenaConexion())
         command = m_db.GetSqlStringCommand("act_doc_documento_estadoTipoDocumento")
         command.CommandType = System.Data.CommandType.StoredProcedure
         ' CInt runs before the Try, so a non-numeric p_int_id throws instead of coming back as a
@@ -306,8 +306,8 @@ Public Class doc_documento_estadoTipoDocumento
         Dim ds As New DataSet
         Dim command As System.Data.Common.DbCommand
 
-        Dim str_cn As New conexion()
-        Dim m_db As Database = conexion.CrearBaseDatos(str_cn.f_str_cadenaConexion())
+        Dim l_cnx_conexion As New conexion()
+        Dim m_db As Database = conexion.CrearBaseDatos(l_cnx_conexion.f_str_cadenaConexion())
         If p_str_eid = "" Then
             command = m_db.GetSqlStringCommand("sel_doc_documento_estadoTipoDocumentos")
         Else
@@ -336,8 +336,8 @@ Public Class doc_documento_estadoTipoDocumento
         Dim ds As New DataSet
         Dim command As System.Data.Common.DbCommand
 
-        Dim str_cn As New conexion()
-        Dim m_db As Database = conexion.CrearBaseDatos(str_cn.f_str_cadenaConexion())
+        Dim l_cnx_conexion As New conexion()
+        Dim m_db As Database = conexion.CrearBaseDatos(l_cnx_conexion.f_str_cadenaConexion())
         ' Same eid rule as the filtered listing: an empty p_str_eid picks the procedure without
         ' @p_eid.
         If p_str_eid = "" Then

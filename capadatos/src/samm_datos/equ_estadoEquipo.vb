@@ -281,29 +281,29 @@ Namespace capadatos.samm_datos
         Dim dts As New DataSet
         'se crea la conexion
 		Dim m_db As Database = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion) 'toma los datos del web config
-		Dim sql_dtt As DbCommand
+		Dim sql_cmd As DbCommand
         ' In Visual Basic, Nothing compares equal to "", so a Nothing eid also selects the
         ' procedure without the company parameter.
         If p_str_eid = "" Then
-            sql_dtt = m_db.GetSqlStringCommand("sel_equ_estadoEquipos")
+            sql_cmd = m_db.GetSqlStringCommand("sel_equ_estadoEquipos")
         Else
-            sql_dtt = m_db.GetSqlStringCommand("sel_equ_estadoEquipos_m")
-            m_db.AddInParameter(sql_dtt, "@p_eid", DbType.String, p_str_eid)
+            sql_cmd = m_db.GetSqlStringCommand("sel_equ_estadoEquipos_m")
+            m_db.AddInParameter(sql_cmd, "@p_eid", DbType.String, p_str_eid)
         End If
-		sql_dtt.CommandType = CommandType.StoredProcedure
+		sql_cmd.CommandType = CommandType.StoredProcedure
         ' Empty filter, order or field lists are left out so the procedure uses its own defaults
         ' for them.
         If p_str_filtro <> "" Then
-            m_db.AddInParameter(sql_dtt, "@p_filtro", DbType.String, p_str_filtro)
+            m_db.AddInParameter(sql_cmd, "@p_filtro", DbType.String, p_str_filtro)
         End If
         If p_str_orden <> "" Then
-            m_db.AddInParameter(sql_dtt, "@p_orden", DbType.String, p_str_orden)
+            m_db.AddInParameter(sql_cmd, "@p_orden", DbType.String, p_str_orden)
         End If
         If p_str_campos <> "" Then
-            m_db.AddInParameter(sql_dtt, "@p_campos", DbType.String, p_str_campos)
+            m_db.AddInParameter(sql_cmd, "@p_campos", DbType.String, p_str_campos)
         End If
         Try
-            dts = m_db.ExecuteDataSet(sql_dtt)
+            dts = m_db.ExecuteDataSet(sql_cmd)
 			' The table is renamed so callers always get the same table name, whichever procedure
 			' produced it.
 			dts.Tables(0).TableName = "equ_estadoEquipo"
@@ -316,17 +316,17 @@ Namespace capadatos.samm_datos
         Dim dts As New DataSet
         'se crea la conexion
 		Dim m_db As Database = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion) 'toma los datos del web config
-		Dim sql_dtt As DbCommand
+		Dim sql_cmd As DbCommand
         If p_str_eid = "" Then
             ' The "_m" procedure variants receive @p_eid and restrict the results to that company.
-            sql_dtt = m_db.GetSqlStringCommand("lis_equ_estadoEquipos")
+            sql_cmd = m_db.GetSqlStringCommand("lis_equ_estadoEquipos")
         Else
-            sql_dtt = m_db.GetSqlStringCommand("lis_equ_estadoEquipos_m")
-            m_db.AddInParameter(sql_dtt, "@p_eid", DbType.String, p_str_eid)
+            sql_cmd = m_db.GetSqlStringCommand("lis_equ_estadoEquipos_m")
+            m_db.AddInParameter(sql_cmd, "@p_eid", DbType.String, p_str_eid)
         End If
-		sql_dtt.CommandType = CommandType.StoredProcedure
+		sql_cmd.CommandType = CommandType.StoredProcedure
         Try
-            dts = m_db.ExecuteDataSet(sql_dtt)
+            dts = m_db.ExecuteDataSet(sql_cmd)
 			dts.Tables(0).TableName = "equ_estadoEquipo"
 			Return (dts.Tables(0))
         Catch ex As Exception
@@ -354,20 +354,20 @@ Namespace capadatos.samm_datos
     ''' </summary>
     Public Function f_dtt_equipos(p_str_eid As String) As DataTable
         Dim dts As New DataSet
-		Dim sql_dtt As DbCommand
+		Dim sql_cmd As DbCommand
         If p_str_eid = "" Then
-            sql_dtt = m_db.GetSqlStringCommand("sel_equ_equiposXestadoEquipo")
+            sql_cmd = m_db.GetSqlStringCommand("sel_equ_equiposXestadoEquipo")
         Else
-            sql_dtt = m_db.GetSqlStringCommand("sel_equ_equiposXestadoEquipo_m")
-            m_db.AddInParameter(sql_dtt, "@p_eid", DbType.String, p_str_eid)
+            sql_cmd = m_db.GetSqlStringCommand("sel_equ_equiposXestadoEquipo_m")
+            m_db.AddInParameter(sql_cmd, "@p_eid", DbType.String, p_str_eid)
         End If
 		
-		sql_dtt.CommandType = CommandType.StoredProcedure
+		sql_cmd.CommandType = CommandType.StoredProcedure
 
-		m_db.AddInParameter(sql_dtt, "@p_id_estadoEquipo", DbType.Int32, a_int_id)
+		m_db.AddInParameter(sql_cmd, "@p_id_estadoEquipo", DbType.Int32, a_int_id)
 
 		Try
-            dts = m_db.ExecuteDataSet(sql_dtt)
+            dts = m_db.ExecuteDataSet(sql_cmd)
             dts.Tables(0).TableName = "equ_estadoEquipo"
             Return dts.Tables(0)
         Catch ex As Exception

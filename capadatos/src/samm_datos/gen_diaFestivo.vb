@@ -67,12 +67,12 @@ Namespace capadatos.samm_datos
         m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
 
         Dim r_DTReader As SqlDataReader = Nothing
-        Dim Str_Comando As DbCommand = m_db.GetSqlStringCommand("reg_gen_diaFestivo")
-        Str_Comando.CommandType = CommandType.StoredProcedure
+        Dim Cmd_Comando As DbCommand = m_db.GetSqlStringCommand("reg_gen_diaFestivo")
+        Cmd_Comando.CommandType = CommandType.StoredProcedure
         m_int_id_usuario_modifico = p_int_idUsuarioModifico
-        m_db.AddInParameter(Str_Comando, "@p_id", DbType.Int32, p_id)
+        m_db.AddInParameter(Cmd_Comando, "@p_id", DbType.Int32, p_id)
         Try
-            r_DTReader = m_db.ExecuteReader(Str_Comando)
+            r_DTReader = m_db.ExecuteReader(Cmd_Comando)
             ' Only the first row is read; any further rows are ignored.
             If r_DTReader.Read Then
                 ' Each column is compared by type name to skip DBNull. Both a_ and m_ get the same
@@ -107,25 +107,25 @@ Namespace capadatos.samm_datos
     Public Function f_strActualizar(Optional ByVal p_trn As DbTransaction = Nothing) As String
         Dim lint_rows As Integer                               'Filas afectadas en la actualizacion 
         Dim Str_Mensaje As String = ""
-        Dim Str_Comando As DbCommand = m_db.GetSqlStringCommand("upd_gen_diaFestivo")
-        Str_Comando.CommandType = CommandType.StoredProcedure
+        Dim Cmd_Comando As DbCommand = m_db.GetSqlStringCommand("upd_gen_diaFestivo")
+        Cmd_Comando.CommandType = CommandType.StoredProcedure
 
-        m_db.AddInParameter(Str_Comando, "@p_id", DbType.Int32, Me.a_int_id)
+        m_db.AddInParameter(Cmd_Comando, "@p_id", DbType.Int32, Me.a_int_id)
         'No se si se trata de una llave externa (foranea)
         'No es el campo Uid
         'No es el campo eid
-        If a_bol_active <> m_bol_active Then m_db.AddInParameter(Str_Comando, "@p_active", DbType.Boolean, Me.a_bol_active)
-        If a_str_diaFestivo <> m_str_diaFestivo Then m_db.AddInParameter(Str_Comando, "@p_diaFestivo", DbType.String, Me.a_str_diaFestivo)
-        If a_str_diaFestivo_codigo <> m_str_diaFestivo_codigo Then m_db.AddInParameter(Str_Comando, "@p_diaFestivo_codigo", DbType.String, Me.a_str_diaFestivo_codigo)
-        If a_dat_fecha_ff <> m_dat_fecha_ff Then m_db.AddInParameter(Str_Comando, "@p_fecha_ff", DbType.DateTime, Me.a_dat_fecha_ff)
-        m_db.AddInParameter(Str_Comando, "@p_id_usuario_Modifico", DbType.Int32, m_int_id_usuario_modifico)
+        If a_bol_active <> m_bol_active Then m_db.AddInParameter(Cmd_Comando, "@p_active", DbType.Boolean, Me.a_bol_active)
+        If a_str_diaFestivo <> m_str_diaFestivo Then m_db.AddInParameter(Cmd_Comando, "@p_diaFestivo", DbType.String, Me.a_str_diaFestivo)
+        If a_str_diaFestivo_codigo <> m_str_diaFestivo_codigo Then m_db.AddInParameter(Cmd_Comando, "@p_diaFestivo_codigo", DbType.String, Me.a_str_diaFestivo_codigo)
+        If a_dat_fecha_ff <> m_dat_fecha_ff Then m_db.AddInParameter(Cmd_Comando, "@p_fecha_ff", DbType.DateTime, Me.a_dat_fecha_ff)
+        m_db.AddInParameter(Cmd_Comando, "@p_id_usuario_Modifico", DbType.Int32, m_int_id_usuario_modifico)
 
         Try
             ' With a transaction the command joins it; without one it runs on its own.
             If p_trn Is Nothing Then
-                lint_rows = m_db.ExecuteNonQuery(Str_Comando)
+                lint_rows = m_db.ExecuteNonQuery(Cmd_Comando)
             Else
-                lint_rows = m_db.ExecuteNonQuery(Str_Comando, p_trn)
+                lint_rows = m_db.ExecuteNonQuery(Cmd_Comando, p_trn)
             End If
         Catch ex As Exception
             Str_Mensaje = ex.Message
@@ -143,27 +143,27 @@ Namespace capadatos.samm_datos
         If m_db Is Nothing Then m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
 
         Dim r_DTReader As SqlDataReader = Nothing
-        Dim Str_Comando As DbCommand = m_db.GetSqlStringCommand("ins_gen_diaFestivo")
+        Dim Cmd_Comando As DbCommand = m_db.GetSqlStringCommand("ins_gen_diaFestivo")
         Dim Str_Mensaje As String = ""
         m_str_eid = p_str_eid
         m_str_uid = p_str_uid
-        Str_Comando.CommandType = CommandType.StoredProcedure
+        Cmd_Comando.CommandType = CommandType.StoredProcedure
 
 
-        m_db.AddInParameter(Str_Comando, "@p_uid", DbType.String, Me.m_str_uid)
-        m_db.AddInParameter(Str_Comando, "@p_eid", DbType.String, Me.m_str_eid)
-        m_db.AddInParameter(Str_Comando, "@p_diaFestivo", DbType.String, Me.a_str_diaFestivo)
-        m_db.AddInParameter(Str_Comando, "@p_diaFestivo_codigo", DbType.String, Me.a_str_diaFestivo_codigo)
-        m_db.AddInParameter(Str_Comando, "@p_fecha_ff", DbType.DateTime, Me.a_dat_fecha_ff)
+        m_db.AddInParameter(Cmd_Comando, "@p_uid", DbType.String, Me.m_str_uid)
+        m_db.AddInParameter(Cmd_Comando, "@p_eid", DbType.String, Me.m_str_eid)
+        m_db.AddInParameter(Cmd_Comando, "@p_diaFestivo", DbType.String, Me.a_str_diaFestivo)
+        m_db.AddInParameter(Cmd_Comando, "@p_diaFestivo_codigo", DbType.String, Me.a_str_diaFestivo_codigo)
+        m_db.AddInParameter(Cmd_Comando, "@p_fecha_ff", DbType.DateTime, Me.a_dat_fecha_ff)
         ' The same user id is recorded as both creator and last modifier.
-        m_db.AddInParameter(Str_Comando, "@p_id_usuario_creo", DbType.Int32, m_int_id_usuario_modifico)
-        m_db.AddInParameter(Str_Comando, "@p_id_usuario_modifico", DbType.Int32, m_int_id_usuario_modifico)
+        m_db.AddInParameter(Cmd_Comando, "@p_id_usuario_creo", DbType.Int32, m_int_id_usuario_modifico)
+        m_db.AddInParameter(Cmd_Comando, "@p_id_usuario_modifico", DbType.Int32, m_int_id_usuario_modifico)
 
         Try
             If p_trn Is Nothing Then
-                r_DTReader = m_db.ExecuteReader(Str_Comando)
+                r_DTReader = m_db.ExecuteReader(Cmd_Comando)
             Else
-                r_DTReader = m_db.ExecuteReader(Str_Comando, p_trn)
+                r_DTReader = m_db.ExecuteReader(Cmd_Comando, p_trn)
             End If
 
             ' The procedure must return the new key in column "id" of its first row. An empty
@@ -192,19 +192,19 @@ Namespace capadatos.samm_datos
     Public Function f_strActivar(Optional ByVal p_trn As DbTransaction = Nothing) As String
         Dim lint_rows As Integer                               'Filas afectadas en la actualizacion 
         Dim Str_Mensaje As String = ""
-        Dim Str_Comando As DbCommand = m_db.GetSqlStringCommand("act_gen_diaFestivo")
-        Str_Comando.CommandType = CommandType.StoredProcedure
+        Dim Cmd_Comando As DbCommand = m_db.GetSqlStringCommand("act_gen_diaFestivo")
+        Cmd_Comando.CommandType = CommandType.StoredProcedure
 
-        m_db.AddInParameter(Str_Comando, "@p_id", DbType.Int32, Me.a_int_id)
-        m_db.AddInParameter(Str_Comando, "@p_active", DbType.Boolean, Me.a_bol_active)
-        m_db.AddInParameter(Str_Comando, "@p_id_usuario_modifico", DbType.Int32, m_int_id_usuario_modifico)
+        m_db.AddInParameter(Cmd_Comando, "@p_id", DbType.Int32, Me.a_int_id)
+        m_db.AddInParameter(Cmd_Comando, "@p_active", DbType.Boolean, Me.a_bol_active)
+        m_db.AddInParameter(Cmd_Comando, "@p_id_usuario_modifico", DbType.Int32, m_int_id_usuario_modifico)
 
 
         Try
             If p_trn Is Nothing Then
-                lint_rows = m_db.ExecuteNonQuery(Str_Comando)
+                lint_rows = m_db.ExecuteNonQuery(Cmd_Comando)
             Else
-                lint_rows = m_db.ExecuteNonQuery(Str_Comando, p_trn)
+                lint_rows = m_db.ExecuteNonQuery(Cmd_Comando, p_trn)
             End If
         Catch ex As Exception
             Str_Mensaje = Me.GetType.Name + " - f_strActivar : " + ex.Message
@@ -218,21 +218,21 @@ Namespace capadatos.samm_datos
         Dim lint_rows As Integer                               'Filas afectadas en la actualizacion 
         Dim Str_Mensaje As String = ""
         Dim m_db As Microsoft.Practices.EnterpriseLibrary.Data.Database = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
-        Dim Str_Comando As DbCommand = m_db.GetSqlStringCommand("act_gen_diaFestivo")
-        Str_Comando.CommandType = CommandType.StoredProcedure
+        Dim Cmd_Comando As DbCommand = m_db.GetSqlStringCommand("act_gen_diaFestivo")
+        Cmd_Comando.CommandType = CommandType.StoredProcedure
 
         ' CType runs before the Try. For example, "12" becomes 12, but a non-numeric id throws
         ' here instead of coming back as a returned message.
-        m_db.AddInParameter(Str_Comando, "@p_id", DbType.Int32, CType(p_int_id, Integer))
+        m_db.AddInParameter(Cmd_Comando, "@p_id", DbType.Int32, CType(p_int_id, Integer))
         ' Only "0" means inactive; any other text, including "" or "false", activates the record.
-        m_db.AddInParameter(Str_Comando, "@p_active", DbType.Boolean, IIf(p_bol_active = "0", False, True))
-        m_db.AddInParameter(Str_Comando, "@p_id_usuario_modifico", DbType.Int32, p_int_idUsuario)
+        m_db.AddInParameter(Cmd_Comando, "@p_active", DbType.Boolean, IIf(p_bol_active = "0", False, True))
+        m_db.AddInParameter(Cmd_Comando, "@p_id_usuario_modifico", DbType.Int32, p_int_idUsuario)
 
         Try
             If p_trn Is Nothing Then
-                lint_rows = m_db.ExecuteNonQuery(Str_Comando)
+                lint_rows = m_db.ExecuteNonQuery(Cmd_Comando)
             Else
-                lint_rows = m_db.ExecuteNonQuery(Str_Comando, p_trn)
+                lint_rows = m_db.ExecuteNonQuery(Cmd_Comando, p_trn)
             End If
         Catch ex As Exception
             Str_Mensaje = " - f_strActivarXID : " + ex.Message
@@ -246,20 +246,20 @@ Namespace capadatos.samm_datos
     Public Shared Function f_dttgen_diaFestivos(ByVal p_str_filtro As String, ByVal p_str_orden As String, ByVal p_str_campos As String, ByVal p_str_eid As String) As DataTable
         Dim mdst_dataset As New DataSet         'Declaracion de variables de datos
         Dim m_db As Microsoft.Practices.EnterpriseLibrary.Data.Database = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
-        Dim Str_Comando As DbCommand
+        Dim Cmd_Comando As DbCommand
         If p_str_eid = "" Then 'Indica que la información se requiere ya sea global o sin rastros de contexto
-            Str_Comando = m_db.GetSqlStringCommand("sel_gen_diaFestivos")
+            Cmd_Comando = m_db.GetSqlStringCommand("sel_gen_diaFestivos")
         Else 'indica que la informacion es de carácter multiempresa
-            Str_Comando = m_db.GetSqlStringCommand("sel_gen_diaFestivos_m")
-            m_db.AddInParameter(Str_Comando, "@p_eid", DbType.String, p_str_eid)
+            Cmd_Comando = m_db.GetSqlStringCommand("sel_gen_diaFestivos_m")
+            m_db.AddInParameter(Cmd_Comando, "@p_eid", DbType.String, p_str_eid)
         End If
-        Str_Comando.CommandType = CommandType.StoredProcedure
-        If p_str_filtro <> "" Then m_db.AddInParameter(Str_Comando, "@p_filtro", DbType.String, p_str_filtro)
-        If p_str_orden <> "" Then m_db.AddInParameter(Str_Comando, "@p_orden", DbType.String, p_str_orden)
-        If p_str_campos <> "" Then m_db.AddInParameter(Str_Comando, "@p_campos", DbType.String, p_str_campos)
+        Cmd_Comando.CommandType = CommandType.StoredProcedure
+        If p_str_filtro <> "" Then m_db.AddInParameter(Cmd_Comando, "@p_filtro", DbType.String, p_str_filtro)
+        If p_str_orden <> "" Then m_db.AddInParameter(Cmd_Comando, "@p_orden", DbType.String, p_str_orden)
+        If p_str_campos <> "" Then m_db.AddInParameter(Cmd_Comando, "@p_campos", DbType.String, p_str_campos)
 
         Try
-            mdst_dataset = m_db.ExecuteDataSet(Str_Comando)
+            mdst_dataset = m_db.ExecuteDataSet(Cmd_Comando)
             ' Callers can find the result by the table name "gen_diaFestivo".
             mdst_dataset.Tables(0).TableName = "gen_diaFestivo"
             Return mdst_dataset.Tables(0)
@@ -275,17 +275,17 @@ Namespace capadatos.samm_datos
     Public Shared Function f_dttListagen_diaFestivos(ByVal p_str_eid As String) As DataTable
         Dim mdst_dataset As New DataSet         'Declaracion de variables de datos
         Dim m_db As Microsoft.Practices.EnterpriseLibrary.Data.Database = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
-        Dim Str_Comando As DbCommand
+        Dim Cmd_Comando As DbCommand
         If p_str_eid = "" Then 'Indica que la información se requiere ya sea global o sin rastros de contexto
-            Str_Comando = m_db.GetSqlStringCommand("lis_gen_diaFestivos")
+            Cmd_Comando = m_db.GetSqlStringCommand("lis_gen_diaFestivos")
         Else 'indica que la informacion es de carácter multiempresa
-            Str_Comando = m_db.GetSqlStringCommand("lis_gen_diaFestivos_m")
-            m_db.AddInParameter(Str_Comando, "@p_eid", DbType.String, p_str_eid)
+            Cmd_Comando = m_db.GetSqlStringCommand("lis_gen_diaFestivos_m")
+            m_db.AddInParameter(Cmd_Comando, "@p_eid", DbType.String, p_str_eid)
         End If
-        Str_Comando.CommandType = CommandType.StoredProcedure
+        Cmd_Comando.CommandType = CommandType.StoredProcedure
 
         Try
-            mdst_dataset = m_db.ExecuteDataSet(Str_Comando)
+            mdst_dataset = m_db.ExecuteDataSet(Cmd_Comando)
             mdst_dataset.Tables(0).TableName = "gen_diaFestivo"
             Return mdst_dataset.Tables(0)
         Catch ex As Exception
@@ -294,11 +294,11 @@ Namespace capadatos.samm_datos
     End Function
     Public Sub f_str_enlazarAuxiliares()
         Dim mdst_dataset As New DataSet         'Declaracion de variables de datos
-        Dim Str_Comando As DbCommand = m_db.GetSqlStringCommand("reg_gen_diaFestivo_aux")
-        Str_Comando.CommandType = CommandType.StoredProcedure
-        m_db.AddInParameter(Str_Comando, "@p_id", DbType.Int32, Me.a_int_id)
+        Dim Cmd_Comando As DbCommand = m_db.GetSqlStringCommand("reg_gen_diaFestivo_aux")
+        Cmd_Comando.CommandType = CommandType.StoredProcedure
+        m_db.AddInParameter(Cmd_Comando, "@p_id", DbType.Int32, Me.a_int_id)
         Try
-            mdst_dataset = m_db.ExecuteDataSet(Str_Comando)
+            mdst_dataset = m_db.ExecuteDataSet(Cmd_Comando)
             If mdst_dataset.Tables.Count = 1 Then
                 If mdst_dataset.Tables(0).Rows.Count = 1 Then
                     'existe
@@ -317,13 +317,13 @@ Namespace capadatos.samm_datos
     Public Function f_strActualizar_gen_diaFestivo_aux(ByVal p_str_uid As String, ByVal p_str_diaFestivo As String, ByVal p_str_diaFestivo_codigo As String) As String
         Dim mdst_dataset As New DataSet     'Declaracion de variables de datos
         Dim Str_mensaje As String = ""
-        Dim Str_Comando As DbCommand = m_db.GetSqlStringCommand("ins_gen_diaFestivo_aux") 'Recibe el comando del SP
-        Str_Comando.CommandType = CommandType.StoredProcedure
-        m_db.AddInParameter(Str_Comando, "@p_uid", DbType.String, p_str_uid)
-        m_db.AddInParameter(Str_Comando, "@p_diaFestivo", DbType.String, p_str_diaFestivo)
-        m_db.AddInParameter(Str_Comando, "@p_diaFestivo_codigo", DbType.String, p_str_diaFestivo_codigo)
+        Dim Cmd_Comando As DbCommand = m_db.GetSqlStringCommand("ins_gen_diaFestivo_aux") 'Recibe el comando del SP
+        Cmd_Comando.CommandType = CommandType.StoredProcedure
+        m_db.AddInParameter(Cmd_Comando, "@p_uid", DbType.String, p_str_uid)
+        m_db.AddInParameter(Cmd_Comando, "@p_diaFestivo", DbType.String, p_str_diaFestivo)
+        m_db.AddInParameter(Cmd_Comando, "@p_diaFestivo_codigo", DbType.String, p_str_diaFestivo_codigo)
         Try
-            mdst_dataset = m_db.ExecuteDataSet(Str_Comando) 'Ejecutar el comando
+            mdst_dataset = m_db.ExecuteDataSet(Cmd_Comando) 'Ejecutar el comando
             Str_mensaje = mdst_dataset.Tables(mdst_dataset.Tables.Count - 1).Rows(0).Item("v_count") 'Tablas filas conteo
             mdst_dataset.Dispose()
         Catch ex As Exception
@@ -338,13 +338,13 @@ Namespace capadatos.samm_datos
     Public Function f_strInsertar_gen_diaFestivo_aux(ByVal p_str_uid As String, ByVal p_str_diaFestivo As String, ByVal p_str_diaFestivo_codigo As String) As String
         Dim mdst_dataset As New DataSet     'Declaracion de variables de datos
         Dim Str_mensaje As String = ""
-        Dim Str_Comando As DbCommand = m_db.GetSqlStringCommand("ins_gen_diaFestivo_aux") 'Recibe el comando del SP
-        Str_Comando.CommandType = CommandType.StoredProcedure
-        m_db.AddInParameter(Str_Comando, "@p_uid", DbType.String, p_str_uid)
-        m_db.AddInParameter(Str_Comando, "@p_diaFestivo", DbType.String, p_str_diaFestivo)
-        m_db.AddInParameter(Str_Comando, "@p_diaFestivo_codigo", DbType.String, p_str_diaFestivo_codigo)
+        Dim Cmd_Comando As DbCommand = m_db.GetSqlStringCommand("ins_gen_diaFestivo_aux") 'Recibe el comando del SP
+        Cmd_Comando.CommandType = CommandType.StoredProcedure
+        m_db.AddInParameter(Cmd_Comando, "@p_uid", DbType.String, p_str_uid)
+        m_db.AddInParameter(Cmd_Comando, "@p_diaFestivo", DbType.String, p_str_diaFestivo)
+        m_db.AddInParameter(Cmd_Comando, "@p_diaFestivo_codigo", DbType.String, p_str_diaFestivo_codigo)
         Try
-            mdst_dataset = m_db.ExecuteDataSet(Str_Comando) 'Ejecutar el comando
+            mdst_dataset = m_db.ExecuteDataSet(Cmd_Comando) 'Ejecutar el comando
             Str_mensaje = mdst_dataset.Tables(mdst_dataset.Tables.Count - 1).Rows(0).Item("v_count") 'Tablas filas conteo
             mdst_dataset.Dispose()
         Catch ex As Exception

@@ -222,27 +222,27 @@ Public Class ort_tipoProgramacion_motivoCancelacion
     Public Function f_strInsertar(ByVal p_str_uid As String, ByVal p_str_eid As String, Optional p_trn As DbTransaction = Nothing) As String
         If m_db Is Nothing Then m_db = conexion.CrearBaseDatos((New conexion).f_str_cadenaConexion)
         Dim dr As SqlClient.SqlDataReader = Nothing
-        Dim db As DbCommand = m_db.GetSqlStringCommand("ins_ort_tipoProgramacion_motivoCancelacion")
+        Dim dbCmd As DbCommand = m_db.GetSqlStringCommand("ins_ort_tipoProgramacion_motivoCancelacion")
         Dim l_str_salida As String = ""
         m_str_eid = p_str_eid
         m_str_uid = p_str_uid
 
-        db.CommandType = CommandType.StoredProcedure
+        dbCmd.CommandType = CommandType.StoredProcedure
 
-        m_db.AddInParameter(db, "@p_uid", DbType.String, m_str_uid)
-        m_db.AddInParameter(db, "@p_eid", DbType.String, m_str_eid)
-        m_db.AddInParameter(db, "@p_tipoProgramacion_motivoCancelacion", DbType.String, a_str_tipoProgramacion_motivoCancelacion)
-        m_db.AddInParameter(db, "@p_id_tipoProgramacion", DbType.Int32, a_int_id_tipoProgramacion)
-        m_db.AddInParameter(db, "@p_id_motivoCancelacion", DbType.Int32, a_int_id_motivoCancelacion)
+        m_db.AddInParameter(dbCmd, "@p_uid", DbType.String, m_str_uid)
+        m_db.AddInParameter(dbCmd, "@p_eid", DbType.String, m_str_eid)
+        m_db.AddInParameter(dbCmd, "@p_tipoProgramacion_motivoCancelacion", DbType.String, a_str_tipoProgramacion_motivoCancelacion)
+        m_db.AddInParameter(dbCmd, "@p_id_tipoProgramacion", DbType.Int32, a_int_id_tipoProgramacion)
+        m_db.AddInParameter(dbCmd, "@p_id_motivoCancelacion", DbType.Int32, a_int_id_motivoCancelacion)
         ' The user from the constructor is sent as both creator and modifier.
-        m_db.AddInParameter(db, "@p_id_usuario_creo", DbType.Int32, m_int_id_usuario_modifico)
-        m_db.AddInParameter(db, "@p_id_usuario_modifico", DbType.Int32, m_int_id_usuario_modifico)
+        m_db.AddInParameter(dbCmd, "@p_id_usuario_creo", DbType.Int32, m_int_id_usuario_modifico)
+        m_db.AddInParameter(dbCmd, "@p_id_usuario_modifico", DbType.Int32, m_int_id_usuario_modifico)
 
         Try
             If Not p_trn Is Nothing Then
-                dr = m_db.ExecuteReader(db, p_trn)
+                dr = m_db.ExecuteReader(dbCmd, p_trn)
             Else
-                dr = m_db.ExecuteReader(db)
+                dr = m_db.ExecuteReader(dbCmd)
             End If
             ' The procedure is expected to return the new row's id. If no row comes back, a
             ' message is returned instead and a_int_id keeps its previous value.

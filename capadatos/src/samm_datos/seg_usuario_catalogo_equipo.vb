@@ -625,20 +625,20 @@ Namespace capadatos.samm_datos
         ''' and disposed whether the transaction commits or not.
         ''' </summary>
         Public Function f_str_actualizarXusuario(ByVal catalogo_equipo As Integer(), ByVal p_int_idusuario As Integer, ByVal p_str_eid As String, ByVal p_str_uid As String) As String
-            Dim db As Common.DbConnection
+            Dim cnx As Common.DbConnection
             Dim trn As Common.DbTransaction
             Dim str_resultado As String = ""
 
 
             'Abre la conexión con la base de datos
-            db = m_db.CreateConnection
-            Using db
+            cnx = m_db.CreateConnection
+            Using cnx
                 'Abre la conexión con la base de datos
-                db.Open()
+                cnx.Open()
                 'Cargar catalogo_equipoes existentes
                 Dim dt As DataTable
                 'Crear transacción
-                trn = db.BeginTransaction
+                trn = cnx.BeginTransaction
                 Try
                     ' The current links are read through a separate Database object with no
                     ' transaction, so this read is not part of trn. The field list must keep id
@@ -699,7 +699,7 @@ Namespace capadatos.samm_datos
                     End Try
                 Finally
                     'Cierre de conexión
-                    db.Close()
+                    cnx.Close()
                 End Try
             End Using
 
@@ -715,20 +715,20 @@ Namespace capadatos.samm_datos
         ''' already holds.
         ''' </summary>
         Public Function f_str_actualizarXcatalogo_equipo(ByVal usuario As Integer(), ByVal p_int_idcatalogo_equipo As Integer, ByVal p_str_eid As String, ByVal p_str_uid As String) As String
-            Dim db As Common.DbConnection
+            Dim cnx As Common.DbConnection
             Dim trn As Common.DbTransaction
             Dim str_resultado As String = ""
 
 
             'Abre la conexión con la base de datos
-            db = m_db.CreateConnection
-            Using db
+            cnx = m_db.CreateConnection
+            Using cnx
                 'Abre la conexión con la base de datos
-                db.Open()
+                cnx.Open()
                 'Cargar usuarioes existentes
                 Dim dt As DataTable
                 'Crear transacción
-                trn = db.BeginTransaction
+                trn = cnx.BeginTransaction
                 Try
                     ' The field list must keep id and [id_usuario], the columns the loops read;
                     ' this read also runs outside trn.
@@ -776,7 +776,7 @@ Namespace capadatos.samm_datos
                     End Try
                 Finally
                     'Cierre de conexión
-                    db.Close()
+                    cnx.Close()
                 End Try
             End Using
 
