@@ -406,7 +406,7 @@ Public Class equ_familia_falla
     ByVal p_str_familia_falla_falla_falla_codigo As String _
     ) As String
         Dim v_dts_Datos As New DataSet
-        Dim v_int_Resultado As String = ""
+        Dim v_str_resultado As String = ""
 
         Dim l_dbcComando As Common.DbCommand
         l_dbcComando = m_db.GetSqlStringCommand("ins_equ_familia_falla_aux")
@@ -422,12 +422,12 @@ Public Class equ_familia_falla
             v_dts_Datos = m_db.ExecuteDataSet(l_dbcComando)
             ' Returns "v_count" from the first row of the last result set, as text. Errors also
             ' come back as text, including when that table has no rows.
-            v_int_Resultado = v_dts_Datos.Tables(v_dts_Datos.Tables.Count - 1).Rows(0)("v_count")
+            v_str_resultado = v_dts_Datos.Tables(v_dts_Datos.Tables.Count - 1).Rows(0)("v_count")
             v_dts_Datos.Dispose()
         Catch ex As Exception
-            v_int_Resultado = ex.Message
+            v_str_resultado = ex.Message
         End Try
-        Return v_int_Resultado
+        Return v_str_resultado
     End Function
     Public Function f_strInsertar_equ_familia_falla_aux( _
     ByVal p_str_uid As String, _
@@ -437,7 +437,7 @@ Public Class equ_familia_falla
     ByVal p_str_familia_falla_falla_falla_codigo As String _
     ) As String
         Dim v_dts_Datos As New DataSet
-        Dim v_int_Resultado As String = ""
+        Dim v_str_resultado As String = ""
 
         Dim l_dbcComando As Common.DbCommand
         l_dbcComando = m_db.GetSqlStringCommand("ins_equ_familia_falla_aux")
@@ -451,12 +451,12 @@ Public Class equ_familia_falla
 
         Try
             v_dts_Datos = m_db.ExecuteDataSet(l_dbcComando)
-            v_int_Resultado = v_dts_Datos.Tables(v_dts_Datos.Tables.Count - 1).Rows(0)("v_count")
+            v_str_resultado = v_dts_Datos.Tables(v_dts_Datos.Tables.Count - 1).Rows(0)("v_count")
             v_dts_Datos.Dispose()
         Catch ex As Exception
-            v_int_Resultado = ex.Message
+            v_str_resultado = ex.Message
         End Try
-        Return v_int_Resultado
+        Return v_str_resultado
     End Function
 
     ''' <summary>

@@ -387,7 +387,7 @@ Namespace capadatos.samm_datos
         ''' </summary>
         Public Function f_strActualizar_lic_licencia_parametro_aux(ByVal p_str_uid As String, ByVal p_str_licencia_parametro_licencia_licencia As String, ByVal p_str_licencia_parametro_licencia_licencia_codigo As String, ByVal p_str_licencia_parametro_parametro_parametro As String, ByVal p_str_licencia_parametro_parametro_parametro_codigo As String) As String
             Dim v_dts_datos As New DataSet
-            Dim v_int_resultado As String = ""
+            Dim v_str_resultado As String = ""
 
             Dim cmd As System.Data.Common.DbCommand = m_db.GetSqlStringCommand("ins_lic_licencia_parametro_aux")
             cmd.CommandType = CommandType.StoredProcedure
@@ -401,17 +401,17 @@ Namespace capadatos.samm_datos
                 v_dts_datos = m_db.ExecuteDataSet(cmd)
                 ' If the last table has no rows, Rows(0) throws and the exception message is
                 ' returned.
-                v_int_resultado = CStr(v_dts_datos.Tables(v_dts_datos.Tables.Count - 1).Rows(0).Item("v_count"))
+                v_str_resultado = CStr(v_dts_datos.Tables(v_dts_datos.Tables.Count - 1).Rows(0).Item("v_count"))
                 v_dts_datos.Dispose()
             Catch ex As Exception
-                v_int_resultado = ex.Message
+                v_str_resultado = ex.Message
             End Try
-            Return v_int_resultado
+            Return v_str_resultado
         End Function
 
         Public Function f_strInsertar_lic_licencia_parametro_aux(ByVal p_str_uid As String, ByVal p_str_licencia_parametro_licencia_licencia As String, ByVal p_str_licencia_parametro_licencia_licencia_codigo As String, ByVal p_str_licencia_parametro_parametro_parametro As String, ByVal p_str_licencia_parametro_parametro_parametro_codigo As String) As String
             Dim v_dts_datos As New DataSet
-            Dim v_int_resultado As String = ""
+            Dim v_str_resultado As String = ""
 
             Dim cmd As System.Data.Common.DbCommand = m_db.GetSqlStringCommand("ins_lic_licencia_parametro_aux")
             cmd.CommandType = CommandType.StoredProcedure
@@ -424,12 +424,12 @@ Namespace capadatos.samm_datos
 
             Try
                 v_dts_datos = m_db.ExecuteDataSet(cmd)
-                v_int_resultado = CStr(v_dts_datos.Tables(v_dts_datos.Tables.Count - 1).Rows(0).Item("v_count"))
+                v_str_resultado = CStr(v_dts_datos.Tables(v_dts_datos.Tables.Count - 1).Rows(0).Item("v_count"))
                 v_dts_datos.Dispose()
             Catch ex As Exception
-                v_int_resultado = ex.Message
+                v_str_resultado = ex.Message
             End Try
-            Return v_int_resultado
+            Return v_str_resultado
         End Function
 
         ''' <summary>

@@ -57,7 +57,7 @@ Public Module tablas
 
     Public Function f_str_insertar(ByVal p_str_tabla As String, ByVal p_str_campos As String, ByVal p_str_valores As String) As String
         Dim dr As SqlDataReader = Nothing
-        Dim int_id_registro As String = ""
+        Dim str_id_registro As String = ""
         Dim baseDatos As Database = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
         Dim cmd As DbCommand = baseDatos.GetSqlStringCommand("a_ins_insercionPrograma")
 
@@ -72,18 +72,18 @@ Public Module tablas
 
             If dr.Read Then
                 If dr("id").GetType().ToString() <> "System.DBNull" Then
-                    int_id_registro = dr("id")
+                    str_id_registro = dr("id")
                 End If
             End If
         Catch ex As Exception
-            int_id_registro = ex.Message
+            str_id_registro = ex.Message
         Finally
             If Not dr Is Nothing Then
                 If Not dr.IsClosed Then dr.Close()
             End If
         End Try
 
-        Return int_id_registro
+        Return str_id_registro
     End Function
 
     Public Function f_dtt_tablasXForanea(ByVal p_str_foranea As String) As DataTable
@@ -109,7 +109,7 @@ Public Module tablas
     End Function
 
     Public Function f_str_actualizarXForanea(ByVal p_str_tabla As String, ByVal p_str_columna As String,
-                                              ByVal p_str_valorOrigen As Integer, ByVal p_str_valorDestino As Integer) As String
+                                              ByVal p_int_valorOrigen As Integer, ByVal p_int_valorDestino As Integer) As String
         Dim str_error As String = ""
         Dim baseDatos As Database = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
 
@@ -120,8 +120,8 @@ Public Module tablas
 
         baseDatos.AddInParameter(cmd, "@p_tabla", DbType.String, p_str_tabla)
         baseDatos.AddInParameter(cmd, "@p_columna", DbType.String, p_str_columna)
-        baseDatos.AddInParameter(cmd, "@p_valorOrigen", DbType.String, p_str_valorOrigen.ToString)
-        baseDatos.AddInParameter(cmd, "@p_valorDestino", DbType.String, p_str_valorDestino.ToString)
+        baseDatos.AddInParameter(cmd, "@p_valorOrigen", DbType.String, p_int_valorOrigen.ToString)
+        baseDatos.AddInParameter(cmd, "@p_valorDestino", DbType.String, p_int_valorDestino.ToString)
 
         Try
             baseDatos.ExecuteNonQuery(cmd)
