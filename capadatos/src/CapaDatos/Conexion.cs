@@ -13,7 +13,7 @@ namespace CapaDatos
         /// <summary>
         /// Read once on first use; a missing "CADCON" entry makes the type initializer throw.
         /// </summary>
-        public static String cn = ConfigurationManager.ConnectionStrings["CADCON"].ConnectionString.ToString();
+        public static String cn = ConfigurationManager.ConnectionStrings["CADCON"].ConnectionString;
 
 
       
