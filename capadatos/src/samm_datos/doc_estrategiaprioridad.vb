@@ -321,7 +321,7 @@ Public Class doc_estrategiaPrioridad
 
         Try
             If Not p_trn Is Nothing Then
-                intFilasAfectadas = m_db.ExecuteNonQuery(cmd, CType(p_trn, DbTransaction))
+                intFilasAfectadas = m_db.ExecuteNonQuery(cmd, p_trn)
             Else
                 intFilasAfectadas = m_db.ExecuteNonQuery(cmd)
             End If
@@ -383,7 +383,7 @@ Public Class doc_estrategiaPrioridad
 
         Try
             If Not p_trn Is Nothing Then
-                dr = CType(m_db.ExecuteReader(cmd, CType(p_trn, DbTransaction)), SqlDataReader)
+                dr = CType(m_db.ExecuteReader(cmd, p_trn), SqlDataReader)
             Else
                 dr = CType(m_db.ExecuteReader(cmd), SqlDataReader)
             End If
@@ -426,7 +426,7 @@ Public Class doc_estrategiaPrioridad
 
         Try
             If Not p_trn Is Nothing Then
-                intFilasAfectadas = m_db.ExecuteNonQuery(cmd, CType(p_trn, DbTransaction))
+                intFilasAfectadas = m_db.ExecuteNonQuery(cmd, p_trn)
             Else
                 intFilasAfectadas = m_db.ExecuteNonQuery(cmd)
             End If
@@ -461,7 +461,7 @@ Public Class doc_estrategiaPrioridad
 
         Try
             If Not p_trn Is Nothing Then
-                intFilasAfectadas = local_db.ExecuteNonQuery(cmd, CType(p_trn, DbTransaction))
+                intFilasAfectadas = local_db.ExecuteNonQuery(cmd, p_trn)
             Else
                 'ejecutar la actualizacion
                 intFilasAfectadas = local_db.ExecuteNonQuery(cmd)

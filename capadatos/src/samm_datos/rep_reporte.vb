@@ -67,7 +67,7 @@ Namespace capadatos.samm_datos
         ''' </summary>
         Public Sub New(ByVal p_int_idUsuarioModifico As Integer)
             m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
-            Me.m_int_id_usuario_modifico = CInt(p_int_idUsuarioModifico)
+            Me.m_int_id_usuario_modifico = p_int_idUsuarioModifico
         End Sub
 
 #End Region
@@ -86,7 +86,7 @@ Namespace capadatos.samm_datos
                 dbCommand = db.GetSqlStringCommand(p_str_reporte)
             Else
                 dbCommand = db.GetSqlStringCommand(p_str_reporte)
-                db.AddInParameter(dbCommand, "@p_eid", DbType.String, CStr(p_str_eid))
+                db.AddInParameter(dbCommand, "@p_eid", DbType.String, p_str_eid)
             End If
             dbCommand.CommandType = CommandType.StoredProcedure
             For Each campo As rep_campoReporte In p_parametros
@@ -142,7 +142,7 @@ Namespace capadatos.samm_datos
                 dbCommand = db.GetSqlStringCommand(p_str_reporte)
             Else
                 dbCommand = db.GetSqlStringCommand(p_str_reporte)
-                db.AddInParameter(dbCommand, "@p_eid", DbType.String, CStr(p_str_eid))
+                db.AddInParameter(dbCommand, "@p_eid", DbType.String, p_str_eid)
                 ' And does not short-circuit, so the metadata query in f_bol_enviarUsuario runs
                 ' even when p_int_id_usuario is 0 or negative. The parameter is added only for a
                 ' non-empty eid, a positive user id and a procedure that declares it.
@@ -230,7 +230,7 @@ Namespace capadatos.samm_datos
             db.AddInParameter(dbCommand, "@p_codigo", DbType.String, p_str_codigo)
             db.AddInParameter(dbCommand, "@p_id_objeto", DbType.Int32, p_int_idObjeto)
             db.AddInParameter(dbCommand, "@p_id_usuario", DbType.Int32, p_int_idUsuario)
-            db.AddInParameter(dbCommand, "@p_eid", DbType.String, CStr(p_str_eid))
+            db.AddInParameter(dbCommand, "@p_eid", DbType.String, p_str_eid)
             dbCommand.CommandType = CommandType.StoredProcedure
             Try
                 ds = db.ExecuteDataSet(dbCommand)
@@ -271,7 +271,7 @@ Namespace capadatos.samm_datos
             sqlParam.SqlDbType = SqlDbType.Structured
             sqlParam.TypeName = "dbo.typ_text"
 
-            db.AddInParameter(dbCommand, "@p_eid", DbType.String, CStr(p_str_eid))
+            db.AddInParameter(dbCommand, "@p_eid", DbType.String, p_str_eid)
             dbCommand.CommandType = CommandType.StoredProcedure
             Try
                 ds = db.ExecuteDataSet(dbCommand)
@@ -296,7 +296,7 @@ Namespace capadatos.samm_datos
             db.AddInParameter(dbCommand, "@Code", DbType.String, p_str_codigo)
             db.AddInParameter(dbCommand, "@Id", DbType.Int32, p_int_idObjeto)
             db.AddInParameter(dbCommand, "@IdUser", DbType.Int32, p_int_idUsuario)
-            db.AddInParameter(dbCommand, "@Eid", DbType.String, CStr(p_str_eid))
+            db.AddInParameter(dbCommand, "@Eid", DbType.String, p_str_eid)
 
             dbCommand.CommandType = CommandType.StoredProcedure
 
@@ -336,7 +336,7 @@ Namespace capadatos.samm_datos
             Dim cmd As System.Data.Common.DbCommand
             cmd = m_db.GetSqlStringCommand("reg_rep_reporte")
             cmd.CommandType = CommandType.StoredProcedure
-            Me.m_int_id_usuario_modifico = CInt(p_int_idUsuarioModifico)
+            Me.m_int_id_usuario_modifico = p_int_idUsuarioModifico
             m_db.AddInParameter(cmd, "@p_id", DbType.Int32, p_id)
             Try
                 ' The cast to SqlDataReader holds only while the Database comes from the SQL
@@ -513,17 +513,17 @@ Namespace capadatos.samm_datos
                 dbCommand = db.GetSqlStringCommand("sel_rep_reportes")
             Else
                 dbCommand = db.GetSqlStringCommand("sel_rep_reportes_m")
-                db.AddInParameter(dbCommand, "@p_eid", DbType.String, CStr(p_str_eid))
+                db.AddInParameter(dbCommand, "@p_eid", DbType.String, p_str_eid)
             End If
             dbCommand.CommandType = CommandType.StoredProcedure
             If Not p_str_filtro = "" Then
-                db.AddInParameter(dbCommand, "@p_filtro", DbType.String, CStr(p_str_filtro))
+                db.AddInParameter(dbCommand, "@p_filtro", DbType.String, p_str_filtro)
             End If
             If Not p_str_orden = "" Then
-                db.AddInParameter(dbCommand, "@p_orden", DbType.String, CStr(p_str_orden))
+                db.AddInParameter(dbCommand, "@p_orden", DbType.String, p_str_orden)
             End If
             If Not p_str_campos = "" Then
-                db.AddInParameter(dbCommand, "@p_campos", DbType.String, CStr(p_str_campos))
+                db.AddInParameter(dbCommand, "@p_campos", DbType.String, p_str_campos)
             End If
             Try
                 ds = db.ExecuteDataSet(dbCommand)
@@ -542,7 +542,7 @@ Namespace capadatos.samm_datos
                 dbCommand = db.GetSqlStringCommand("lis_rep_reportes")
             Else
                 dbCommand = db.GetSqlStringCommand("lis_rep_reportes_m")
-                db.AddInParameter(dbCommand, "@p_eid", DbType.String, CStr(p_str_eid))
+                db.AddInParameter(dbCommand, "@p_eid", DbType.String, p_str_eid)
             End If
             dbCommand.CommandType = CommandType.StoredProcedure
             Try
@@ -587,7 +587,7 @@ Namespace capadatos.samm_datos
                 dbCommand = m_db.GetSqlStringCommand("sel_rep_opcionReportesXreporte")
             Else
                 dbCommand = m_db.GetSqlStringCommand("sel_rep_opcionReportesXreporte_m")
-                m_db.AddInParameter(dbCommand, "@p_eid", DbType.String, CStr(p_str_eid))
+                m_db.AddInParameter(dbCommand, "@p_eid", DbType.String, p_str_eid)
             End If
             dbCommand.CommandType = CommandType.StoredProcedure
             m_db.AddInParameter(dbCommand, "@p_id_reporte", DbType.Int32, Me.a_int_id)
@@ -607,7 +607,7 @@ Namespace capadatos.samm_datos
                 dbCommand = m_db.GetSqlStringCommand("sel_rep_campoReportesXreporte")
             Else
                 dbCommand = m_db.GetSqlStringCommand("sel_rep_campoReportesXreporte_m")
-                m_db.AddInParameter(dbCommand, "@p_eid", DbType.String, CStr(p_str_eid))
+                m_db.AddInParameter(dbCommand, "@p_eid", DbType.String, p_str_eid)
             End If
             dbCommand.CommandType = CommandType.StoredProcedure
             m_db.AddInParameter(dbCommand, "@p_id_reporte", DbType.Int32, Me.a_int_id)
@@ -627,7 +627,7 @@ Namespace capadatos.samm_datos
                 dbCommand = m_db.GetSqlStringCommand("sel_rep_indicadoresXreporte")
             Else
                 dbCommand = m_db.GetSqlStringCommand("sel_rep_indicadoresXreporte_m")
-                m_db.AddInParameter(dbCommand, "@p_eid", DbType.String, CStr(p_str_eid))
+                m_db.AddInParameter(dbCommand, "@p_eid", DbType.String, p_str_eid)
             End If
             dbCommand.CommandType = CommandType.StoredProcedure
             m_db.AddInParameter(dbCommand, "@p_id_reporte", DbType.Int32, Me.a_int_id)
@@ -647,7 +647,7 @@ Namespace capadatos.samm_datos
                 dbCommand = m_db.GetSqlStringCommand("sel_rep_origenDatosXreporte")
             Else
                 dbCommand = m_db.GetSqlStringCommand("sel_rep_origenDatosXreporte_m")
-                m_db.AddInParameter(dbCommand, "@p_eid", DbType.String, CStr(p_str_eid))
+                m_db.AddInParameter(dbCommand, "@p_eid", DbType.String, p_str_eid)
             End If
             dbCommand.CommandType = CommandType.StoredProcedure
             m_db.AddInParameter(dbCommand, "@p_id_reporte", DbType.Int32, Me.a_int_id)
@@ -667,7 +667,7 @@ Namespace capadatos.samm_datos
                 dbCommand = m_db.GetSqlStringCommand("sel_esXreporte")
             Else
                 dbCommand = m_db.GetSqlStringCommand("sel_esXreporte_m")
-                m_db.AddInParameter(dbCommand, "@p_eid", DbType.String, CStr(p_str_eid))
+                m_db.AddInParameter(dbCommand, "@p_eid", DbType.String, p_str_eid)
             End If
             dbCommand.CommandType = CommandType.StoredProcedure
             m_db.AddInParameter(dbCommand, "@p_id_reporte", DbType.Int32, Me.a_int_id)
@@ -687,7 +687,7 @@ Namespace capadatos.samm_datos
                 dbCommand = m_db.GetSqlStringCommand("sel_gen_envioCorreosXreporte")
             Else
                 dbCommand = m_db.GetSqlStringCommand("sel_gen_envioCorreosXreporte_m")
-                m_db.AddInParameter(dbCommand, "@p_eid", DbType.String, CStr(p_str_eid))
+                m_db.AddInParameter(dbCommand, "@p_eid", DbType.String, p_str_eid)
             End If
             dbCommand.CommandType = CommandType.StoredProcedure
             m_db.AddInParameter(dbCommand, "@p_id_reporte", DbType.Int32, Me.a_int_id)
@@ -707,7 +707,7 @@ Namespace capadatos.samm_datos
                 dbCommand = m_db.GetSqlStringCommand("sel_rep_reporte_categoriasXreporte")
             Else
                 dbCommand = m_db.GetSqlStringCommand("sel_rep_reporte_categoriasXreporte_m")
-                m_db.AddInParameter(dbCommand, "@p_eid", DbType.String, CStr(p_str_eid))
+                m_db.AddInParameter(dbCommand, "@p_eid", DbType.String, p_str_eid)
             End If
             dbCommand.CommandType = CommandType.StoredProcedure
             m_db.AddInParameter(dbCommand, "@p_id_reporte", DbType.Int32, Me.a_int_id)
