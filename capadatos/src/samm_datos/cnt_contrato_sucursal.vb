@@ -442,10 +442,9 @@ Public Class cnt_contrato_sucursal
     ''' </summary>
     Public Function f_str_actualizarXcontrato(ByVal sucursal() As Integer, ByVal p_int_idcontrato As Integer, ByVal p_str_eid As String, ByVal p_str_uid As String) As String
         Dim a_str_error As String = ""
-        Dim cox As Common.DbConnection = m_db.CreateConnection()
 
 
-        Using conn As Common.DbConnection = cox
+        Using conn As Common.DbConnection = m_db.CreateConnection()
             Dim trn As Common.DbTransaction
             'Open connection and begin transaction.
             conn.Open()
@@ -522,10 +521,9 @@ Public Class cnt_contrato_sucursal
     ''' </summary>
     Public Function f_str_actualizarXsucursal(ByVal contrato() As Integer, ByVal p_int_idsucursal As Integer, ByVal p_str_eid As String, ByVal p_str_uid As String) As String
         Dim a_str_error As String = ""
-        Dim cox As Common.DbConnection = m_db.CreateConnection()
 
 
-        Using conn As Common.DbConnection = cox
+        Using conn As Common.DbConnection = m_db.CreateConnection()
             Dim trn As Common.DbTransaction
             'Open connection and begin transaction.
             conn.Open()

@@ -420,13 +420,11 @@ Namespace capadatos.samm_datos
     ''' for 7 is inserted.
     ''' </summary>
     Public Function f_str_actualizarXobra(equipo() As Integer, p_int_idobra As Integer, p_str_eid As String, p_str_uid As String) As String
-        Dim dbConn As DbConnection
         Dim dtbDatos As DataTable
         Dim dtrRow As DataRow
         Dim p_str_resultado As String = ""
 
-        dbConn = m_db.CreateConnection()
-        Using cnx As System.Data.Common.DbConnection = dbConn
+        Using cnx As System.Data.Common.DbConnection = m_db.CreateConnection()
             cnx.Open()
             Dim trn As System.Data.Common.DbTransaction = cnx.BeginTransaction()
             Try
@@ -488,13 +486,11 @@ Salir:              If Not Me.a_bol_active Then
     ''' of machine p_int_idequipo, with the same order of steps and the same rules.
     ''' </summary>
     Public Function f_str_actualizarXequipo(obra() As Integer, p_int_idequipo As Integer, p_str_eid As String, p_str_uid As String) As String
-        Dim dbConn As DbConnection
         Dim dtbDatos As DataTable
         Dim dtrRow As DataRow
 
         Dim p_str_resultado As String = ""
-        dbConn = m_db.CreateConnection()
-        Using cnx As System.Data.Common.DbConnection = dbConn
+        Using cnx As System.Data.Common.DbConnection = m_db.CreateConnection()
             cnx.Open()
             Dim trn As System.Data.Common.DbTransaction = cnx.BeginTransaction()
             Try

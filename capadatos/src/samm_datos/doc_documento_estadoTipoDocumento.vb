@@ -449,10 +449,8 @@ Public Class doc_documento_estadoTipoDocumento
     ''' </summary>
     Public Function f_str_actualizarXdocumento(ByVal estadoTipoDocumento() As Integer, ByVal p_int_iddocumento As Integer, ByVal p_str_eid As String, ByVal p_str_uid As String) As String
         Dim str_resultado As String = ""
-        Dim cnTrans As Common.DbConnection
 
-        cnTrans = Me.m_db.CreateConnection()
-        Using connection As System.Data.Common.DbConnection = cnTrans
+        Using connection As System.Data.Common.DbConnection = Me.m_db.CreateConnection()
             connection.Open()
             Dim transaction As System.Data.Common.DbTransaction = connection.BeginTransaction()
             Try
@@ -520,10 +518,8 @@ Public Class doc_documento_estadoTipoDocumento
     ''' </summary>
     Public Function f_str_actualizarXestadoTipoDocumento(ByVal documento() As Integer, ByVal p_int_idestadoTipoDocumento As Integer, ByVal p_str_eid As String, ByVal p_str_uid As String) As String
         Dim str_resultado As String = ""
-        Dim cnTrans As Common.DbConnection
 
-        cnTrans = Me.m_db.CreateConnection()
-        Using connection As System.Data.Common.DbConnection = cnTrans
+        Using connection As System.Data.Common.DbConnection = Me.m_db.CreateConnection()
             connection.Open()
             Dim transaction As System.Data.Common.DbTransaction = connection.BeginTransaction()
             Try
