@@ -34,7 +34,7 @@ namespace SAMMAPI.Tests
         }
 
         [Fact]
-        public void J33_guardar_contrato_y_proyectar_sus_visitas()
+        public void Guardar_contrato_y_proyectar_sus_visitas()
         {
             JArray t_jar = (JArray)Llamar("api/cnt/contrato", "{\"cnt_contrato\":[{\"numero\":\"N" + s_sufijo + "\",\"contrato\":\"Compresores\",\"id_subtipoDocumento\":" + s_int_subOt + "},{\"contrato\":\"sin numero\"}]}");
             int t_int_contrato = (int)t_jar[0]["id"];
@@ -55,7 +55,7 @@ namespace SAMMAPI.Tests
         }
 
         [Fact]
-        public void J33_OT_unificada_de_visitas_su_detalle_su_solicitud_y_su_estado()
+        public void OT_unificada_de_visitas_su_detalle_su_solicitud_y_su_estado()
         {
             int t_int_equipo = ContratoEquipo(s_int_subOt);
             int t_int_v1 = Visita(t_int_equipo, "2032-02-01"), t_int_v2 = Visita(t_int_equipo, "2032-02-15");
@@ -82,7 +82,7 @@ namespace SAMMAPI.Tests
         }
 
         [Fact]
-        public void J34_OTs_mensuales_una_por_contrato_y_equipo_con_las_visitas_del_mes()
+        public void OTs_mensuales_una_por_contrato_y_equipo_con_las_visitas_del_mes()
         {
             int t_int_equipo = ContratoEquipo(s_int_subOt);
             DateTime t_dat_mes = new DateTime(DateTime.Now.Year, DateTime.Now.Month, 1);
@@ -102,7 +102,7 @@ namespace SAMMAPI.Tests
         }
 
         [Fact]
-        public void J34_OTs_mensuales_de_un_subtipo_sin_movimiento_a_su_estado_inicial_dos_veces_la_visita_tiene_su_OT_y_no_se_crea_otra()
+        public void OTs_mensuales_de_un_subtipo_sin_movimiento_a_su_estado_inicial_dos_veces_la_visita_tiene_su_OT_y_no_se_crea_otra()
         {
             int t_int_sub = Sql("INSERT INTO doc_subtipoDocumento (eid, subtipoDocumento, subtipoDocumento_codigo, prefijo, id_tipoDocumento) SELECT '01', 'OT', @p0, @p0, id_tipoDocumento FROM doc_subtipoDocumento WHERE id = @p1; SELECT LAST_INSERT_ID()", "M" + s_sufijo, s_int_subOt);
             int t_int_visita = Visita(ContratoEquipo(t_int_sub), DateTime.Now.ToString("yyyy-MM-01"));
@@ -115,7 +115,7 @@ namespace SAMMAPI.Tests
         }
 
         [Fact]
-        public void J34_OTs_mensuales_con_un_contrato_no_valido_antes_de_uno_bueno_crea_la_OT_del_bueno_y_responde_el_fallo()
+        public void OTs_mensuales_con_un_contrato_no_valido_antes_de_uno_bueno_crea_la_OT_del_bueno_y_responde_el_fallo()
         {
             int t_int_mala = Visita(ContratoEquipo(0), DateTime.Now.ToString("yyyy-MM-01"));
             int t_int_buena = Visita(ContratoEquipo(s_int_subOt), DateTime.Now.ToString("yyyy-MM-01"));
