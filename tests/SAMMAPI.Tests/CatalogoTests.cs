@@ -24,7 +24,7 @@ namespace SAMMAPI.Tests
             Sql("INSERT INTO seg_usuario (eid, usuario, nombre) VALUES ('01', @p0, @p1); SELECT LAST_INSERT_ID()", s_admin, s_admin);
         }
 
-        // J17 ---------------------------------------------------------------------------------
+        // items of every subtype --------------------------------------------------------------
 
         [Fact]
         public void Crear_un_item_de_cada_subtipo_hace_el_catalogo_y_la_fila_del_subtipo_con_el_mismo_id()
@@ -107,7 +107,7 @@ namespace SAMMAPI.Tests
             Assert.Equal(0, Sql("SELECT COUNT(*) FROM cat_catalogo WHERE codigoInventario = @p0", "X-" + s_sufijo));
         }
 
-        // J18 ---------------------------------------------------------------------------------
+        // stock per warehouse and equipment models --------------------------------------------
 
         [Fact]
         public void Existencias_por_bodega_se_agregan_se_actualizan_y_se_leen_por_codigo()
@@ -144,7 +144,7 @@ namespace SAMMAPI.Tests
             Assert.Contains(Llamar(HttpMethod.Get, "api/cat/equipo", s_admin), x => (string)x["codigoInventario"] == t_str_codigo);
         }
 
-        // J19 ---------------------------------------------------------------------------------
+        // the technicians' catalogues and the expense catalogue -------------------------------
 
         [Fact]
         public void Los_catalogos_del_reporte_tecnico_listan_lo_activo()

@@ -8,9 +8,10 @@ using static SAMMAPI.Tests.Ayudas;
 namespace SAMMAPI.Tests
 {
     /// <summary>
-    /// Contracts and preventive visits through the API's pipeline (api/cnt, J33) and the monthly
-    /// work orders (api/cli/fenrofen, J34). Each run makes its own user, document types, subtypes,
-    /// states and contracts with SQL; the visits of J33 fall in later years than the month J34 works on.
+    /// Contracts and preventive visits through the API's pipeline (api/cnt) and the monthly
+    /// work orders (api/cli/fenrofen). Each run makes its own user, document types, subtypes,
+    /// states and contracts with SQL; the visits made through api/cnt fall in later years than the
+    /// month the monthly orders work on.
     /// </summary>
     public class ContratosTests
     {

@@ -8,8 +8,8 @@ using static SAMMAPI.Tests.Ayudas;
 namespace SAMMAPI.Tests
 {
     /// <summary>
-    /// Documents through the API's pipeline (api/docs): creation (J20), export and confirmation
-    /// (J21), metadata (J22) and the technician's tray (J23); and the report catalogue (api/rep, J35). Each run makes its own document types,
+    /// Documents through the API's pipeline (api/docs): creation, export and confirmation,
+    /// metadata and the technician's tray; and the report catalogue (api/rep). Each run makes its own document types,
     /// subtypes (codes with a fresh suffix) and states with SQL.
     /// </summary>
     public class DocumentosTests
@@ -32,7 +32,7 @@ namespace SAMMAPI.Tests
         }
 
         // ---------------------------------------------------------------------------------------
-        // J20 creation
+        // creation
         // ---------------------------------------------------------------------------------------
 
         [Fact]
@@ -90,7 +90,7 @@ namespace SAMMAPI.Tests
         }
 
         // ---------------------------------------------------------------------------------------
-        // J21 export and confirmation
+        // export and confirmation
         // ---------------------------------------------------------------------------------------
 
         [Fact]
@@ -164,7 +164,7 @@ namespace SAMMAPI.Tests
         }
 
         // ---------------------------------------------------------------------------------------
-        // J22 metadata
+        // metadata
         // ---------------------------------------------------------------------------------------
 
         [Fact]
@@ -227,7 +227,7 @@ namespace SAMMAPI.Tests
         }
 
         // ---------------------------------------------------------------------------------------
-        // J23 tray
+        // tray
         // ---------------------------------------------------------------------------------------
 
         [Fact]
@@ -260,7 +260,7 @@ namespace SAMMAPI.Tests
         }
 
         // ---------------------------------------------------------------------------------------
-        // J35 indicators and report catalogue
+        // indicators and report catalogue
         // ---------------------------------------------------------------------------------------
 
         [Fact]

@@ -14,8 +14,8 @@ using static SAMMAPI.Tests.Ayudas;
 namespace SAMMAPI.Tests
 {
     /// <summary>
-    /// Equipment (api/equ): records by serial (J30), attribute values, events, checklist and the
-    /// fields of a model (J31), and certificates (J32). Models and attributes are made with SQL;
+    /// Equipment (api/equ): records by serial, attribute values, events, checklist and the
+    /// fields of a model, and certificates. Models and attributes are made with SQL;
     /// every serial and code carries a fresh suffix.
     /// </summary>
     public class EquiposTests
@@ -35,7 +35,7 @@ namespace SAMMAPI.Tests
         }
 
         // ---------------------------------------------------------------------------------------
-        // J30 equipment
+        // equipment
         // ---------------------------------------------------------------------------------------
 
         [Fact]
@@ -76,7 +76,7 @@ namespace SAMMAPI.Tests
         }
 
         // ---------------------------------------------------------------------------------------
-        // J31 fields, attribute values, checklist, events
+        // fields, attribute values, checklist, events
         // ---------------------------------------------------------------------------------------
 
         [Fact]
@@ -123,7 +123,7 @@ namespace SAMMAPI.Tests
         }
 
         // ---------------------------------------------------------------------------------------
-        // J32 certificates
+        // certificates
         // ---------------------------------------------------------------------------------------
 
         [Fact]

@@ -7,9 +7,9 @@ using Xunit;
 namespace SAMMAPI.Tests
 {
     /// <summary>
-    /// Field service through the API's pipeline (api/servicio): the start checklist (J27), the
-    /// service files and autosave (J25), the technical report (J24) and the customer's view and
-    /// signatures (J26). Each run makes its own user, order type, subtype, states, order and
+    /// Field service through the API's pipeline (api/servicio): the start checklist, the
+    /// service files and autosave, the technical report and the customer's view and
+    /// signatures. Each run makes its own user, order type, subtype, states, order and
     /// checklists with SQL.
     /// </summary>
     public class ServicioTests
@@ -45,7 +45,7 @@ namespace SAMMAPI.Tests
         }
 
         // ---------------------------------------------------------------------------------------
-        // J27 start checklist
+        // start checklist
         // ---------------------------------------------------------------------------------------
 
         [Fact]
@@ -78,7 +78,7 @@ namespace SAMMAPI.Tests
         }
 
         // ---------------------------------------------------------------------------------------
-        // J25 service files and autosave
+        // service files and autosave
         // ---------------------------------------------------------------------------------------
 
         /// <summary>
@@ -132,7 +132,7 @@ namespace SAMMAPI.Tests
         }
 
         // ---------------------------------------------------------------------------------------
-        // J24 technical report
+        // technical report
         // ---------------------------------------------------------------------------------------
 
         [Fact]
@@ -238,7 +238,7 @@ namespace SAMMAPI.Tests
         }
 
         // ---------------------------------------------------------------------------------------
-        // J26 customer view and signatures
+        // customer view and signatures
         // ---------------------------------------------------------------------------------------
 
         [Fact]
