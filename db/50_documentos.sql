@@ -1,4 +1,4 @@
--- Documents (J20-J23): document types, subtypes and states, the common table doc_documento with one
+-- Documents: document types, subtypes and states, the common table doc_documento with one
 -- table per subtype (same id), document attributes, state history, flows, evaluations, the
 -- technician's tray, the export to another system and the suggested spare parts.
 -- Procedures keep the names and parameter names the data layer (capadatos) sends.
@@ -1064,7 +1064,7 @@ END $$
 DELIMITER ;
 
 -- ---------------------------------------------------------------------------------------------
--- Reports (J35): indicators, report categories, formats of a screen code, report names and the
+-- Reports: indicators, report categories, formats of a screen code, report names and the
 -- rows a report field offers. rep_reporte is in 40_utilidades.sql.
 -- ---------------------------------------------------------------------------------------------
 

@@ -1,4 +1,4 @@
--- Catalogue and stock (J17-J19): the catalogue (cat_catalogo) with one table per subtype that shares
+-- Catalogue and stock: the catalogue (cat_catalogo) with one table per subtype that shares
 -- its id (repuesto, equipo, actividad, tempario, producto, otro), the stock of each item per
 -- warehouse (cat_catalogo_bodega, gen_bodega), the catalogues the technicians' app reads (cost
 -- centres, document types, default texts, spare parts, the activities of a work order) and the

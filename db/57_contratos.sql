@@ -1,4 +1,4 @@
--- Contracts and preventive visits (J33-J34): contracts, the equipment each covers, the fixed
+-- Contracts and preventive visits: contracts, the equipment each covers, the fixed
 -- (preventive) visits planned for it with their catalogue items, the work orders and requests made
 -- from those visits, and the planning, detail and totals of those orders.
 -- (capadatos.samm_datos: cnt_contrato, cnt_contratoEquipo, cnt_visitaFija, cnt_visitaFija_catalogo.)
