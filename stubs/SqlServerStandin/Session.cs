@@ -111,7 +111,7 @@ public sealed partial class Session
     /// <summary>Runs a request; an error becomes an ERROR token and a DONE with the error bit.</summary>
     void Guard(Action a, byte doneToken, bool more)
     {
-        ushort moreBit = more ? Tok.DoneMore : (ushort)0;
+        ushort moreBit = more ? Tok.DoneMore : Tok.DoneFinal;
         long mark = _out.Length;
         try
         {
@@ -281,7 +281,7 @@ public sealed partial class Session
         });
         int size = (int)Math.Clamp(packetSize == 0 ? 4096 : packetSize, 512, 32767);
         EnvString(4, size.ToString(), "4096");
-        Done(Tok.Done, 0, 0, 0);
+        Done(Tok.Done, Tok.DoneFinal, 0, 0);
         _out.Flush();
         _out.PacketSize = size;
     }
