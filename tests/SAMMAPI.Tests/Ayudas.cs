@@ -147,9 +147,9 @@ namespace SAMMAPI.Tests
         {
             var t_fldV_campos = new[] { "configSystem", "configFactory" }
                 .Select(n => typeof(ConfigurationManager).GetField(n, BindingFlags.NonPublic | BindingFlags.Static)).ToArray();
-            var _ = ConfigurationManager.ConnectionStrings;
+            _ = ConfigurationManager.ConnectionStrings;
             object[] t_objV_propios = t_fldV_campos.Select(c => c.GetValue(null)).ToArray();
-            var __ = System.Web.Configuration.WebConfigurationManager.AppSettings;
+            _ = System.Web.Configuration.WebConfigurationManager.AppSettings;
             new HttpContext(new HttpRequest("", "http://localhost/", ""), new HttpResponse(TextWriter.Null));
             for (int i = 0; i < t_fldV_campos.Length; i++)
                 t_fldV_campos[i].SetValue(null, t_objV_propios[i]);
