@@ -243,20 +243,6 @@ namespace Controllers.Servicios.Click
         }
 
         /// <summary>
-        /// Handles gzip only. Deflate or uncompressed data throws InvalidDataException.
-        /// </summary>
-        public static byte[] DecompressData(byte[] data)
-        {
-            using (MemoryStream ms = new MemoryStream(data))
-            using (System.IO.Compression.GZipStream gzip = new System.IO.Compression.GZipStream(ms, System.IO.Compression.CompressionMode.Decompress))
-            using (MemoryStream decompressedFileStream = new MemoryStream())
-            {
-                gzip.CopyTo(decompressedFileStream);
-                return decompressedFileStream.ToArray();
-            }
-        }
-
-        /// <summary>
         /// Returns "" on success, with the token body in p_str_credencialesClick. Each exception
         /// retries recursively while the counter stays at most 3, so a start of 0 allows four
         /// attempts before the error text is returned.
