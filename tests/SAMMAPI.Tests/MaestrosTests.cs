@@ -58,15 +58,21 @@ namespace SAMMAPI.Tests
             Assert.Equal("No existe el maestro noexiste", (string)t_jar[0]["descripcion"]);
         }
 
+        /// <summary>A user who is a contact of the tercero, so the API treats it as that client.</summary>
+        private static string UsuarioCliente(string p_str_usuario, int p_int_tercero)
+        {
+            int t_int_usuario = Sql("INSERT INTO seg_usuario (eid, usuario, nombre) VALUES ('01', @p0, @p1); SELECT LAST_INSERT_ID()", p_str_usuario, p_str_usuario);
+            Sql("INSERT INTO ter_contacto (eid, contacto, id_tercero, id_usuario) VALUES ('01', @p0, @p1, @p2); SELECT LAST_INSERT_ID()", p_str_usuario, p_int_tercero, t_int_usuario);
+            return p_str_usuario;
+        }
+
         [Fact]
         public void Un_usuario_cliente_solo_ve_las_sucursales_de_su_tercero()
         {
             int t_int_suyo = Tercero("C1"), t_int_otro = Tercero("C2");
             Sucursal("C1", t_int_suyo, 0);
             Sucursal("C2", t_int_otro, 0);
-            string t_str_cliente = "cliente_" + s_sufijo;
-            int t_int_usuario = Sql("INSERT INTO seg_usuario (eid, usuario, nombre) VALUES ('01', @p0, @p1); SELECT LAST_INSERT_ID()", t_str_cliente, t_str_cliente);
-            Sql("INSERT INTO ter_contacto (eid, contacto, id_tercero, id_usuario) VALUES ('01', @p0, @p1, @p2); SELECT LAST_INSERT_ID()", t_str_cliente, t_int_suyo, t_int_usuario);
+            string t_str_cliente = UsuarioCliente("cliente_" + s_sufijo, t_int_suyo);
             string t_str_filtro = Uri.EscapeDataString("id_tercero in (" + t_int_suyo + "," + t_int_otro + ")");
 
             Assert.Equal(new[] { "Sucursal C1", "Sucursal C2" }, Llamar(HttpMethod.Get, "api/buscar/sucursal/" + t_str_filtro, s_admin).Select(x => (string)x["sucursal"]));
@@ -79,9 +85,7 @@ namespace SAMMAPI.Tests
             int t_int_suyo = Tercero("O1"), t_int_otro = Tercero("O2");
             Sucursal("O1", t_int_suyo, 0);
             Sucursal("O2", t_int_otro, 0);
-            string t_str_cliente = "clienteo_" + s_sufijo;
-            int t_int_usuario = Sql("INSERT INTO seg_usuario (eid, usuario, nombre) VALUES ('01', @p0, @p1); SELECT LAST_INSERT_ID()", t_str_cliente, t_str_cliente);
-            Sql("INSERT INTO ter_contacto (eid, contacto, id_tercero, id_usuario) VALUES ('01', @p0, @p1, @p2); SELECT LAST_INSERT_ID()", t_str_cliente, t_int_suyo, t_int_usuario);
+            string t_str_cliente = UsuarioCliente("clienteo_" + s_sufijo, t_int_suyo);
             string t_str_filtro = Uri.EscapeDataString("sucursal_codigo = 'O1" + s_sufijo + "' or sucursal_codigo = 'O2" + s_sufijo + "'");
 
             Assert.Equal(new[] { "Sucursal O1" }, Llamar(HttpMethod.Get, "api/buscar/sucursal/" + t_str_filtro, t_str_cliente).Select(x => (string)x["sucursal"]));
