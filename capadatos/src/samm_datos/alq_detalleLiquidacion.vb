@@ -100,6 +100,7 @@ Namespace capadatos.samm_datos
             Try
                 dts_lecVarVarios = db_db.ExecuteDataSet(dbc_comando)
             Catch ex As Exception
+                Throw New Exception("f_dtt_obtenerUltimaFechaFactura : " + ex.Message)
             End Try
             Return dts_lecVarVarios.Tables(0)
 
@@ -230,6 +231,7 @@ Namespace capadatos.samm_datos
             Dim int_resultado As Integer
             Dim str_retorno As String = ""
 
+            If m_db Is Nothing Then m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
             Dim dbc_comando As DbCommand = m_db.GetSqlStringCommand("upd_alq_detalleLiquidacion")
             dbc_comando.CommandType = CommandType.StoredProcedure
 
@@ -345,6 +347,7 @@ Namespace capadatos.samm_datos
             Dim int_resultado As Integer
             Dim str_retorno As String = ""
 
+            If m_db Is Nothing Then m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
             Dim dbc_comando As DbCommand = m_db.GetSqlStringCommand("act_alq_detalleLiquidacion")
             dbc_comando.CommandType = CommandType.StoredProcedure
             m_db.AddInParameter(dbc_comando, "@p_id", DbType.Int32, a_int_id)
@@ -453,6 +456,7 @@ Namespace capadatos.samm_datos
 
         Public Sub f_str_enlazarAuxiliares()
             Dim dts_data As New DataSet
+            If m_db Is Nothing Then m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
             Dim dbc_comando As DbCommand = m_db.GetSqlStringCommand("reg_alq_detalleLiquidacion_aux")
             dbc_comando.CommandType = CommandType.StoredProcedure
             m_db.AddInParameter(dbc_comando, "@p_id", DbType.Int32, a_int_id)
