@@ -27,7 +27,7 @@ Namespace capadatos.samm_datos
         Public a_str_documento_aux As String = ""
 
         ''' <summary>
-        ''' On a new object this and m_dat_fechaEstado each take Now when initialized. The loading
+        ''' On a new object this takes Now when initialized and m_dat_fechaEstado copies it. The loading
         ''' constructor overwrites both from fechaEstado when that column is not null.
         ''' </summary>
         Public a_dat_fechaEstado As Date = Now
@@ -45,14 +45,14 @@ Namespace capadatos.samm_datos
         Private m_int_id_documento As Integer = 0
         Private m_str_documento_aux As String = ""
 
-        Private m_dat_fechaEstado As Date = Now
+        Private m_dat_fechaEstado As Date = a_dat_fechaEstado
 
         Private m_str_uid As String = ""
         Private m_str_eid As String = ""
         Private m_int_id_usuario_modifico As Integer = 0
         ''' <summary>
-        ''' m_db is not serialized, so it is Nothing after deserialization. Only f_strInsertar
-        ''' rebuilds it when Nothing.
+        ''' m_db is not serialized, so it is Nothing after deserialization. Only f_strInsertar and
+        ''' f_strActualizar rebuild it when Nothing.
         ''' </summary>
         <NonSerialized()>
         Private m_db As Database
@@ -218,6 +218,7 @@ Namespace capadatos.samm_datos
         Public Function f_strActualizar(Optional ByVal p_trn As DbTransaction = Nothing) As String
             Dim li_num_registros As Integer
             Dim ls_str_mensaje As String = ""
+            If IsNothing(m_db) Then m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
             Dim l_cmd_comando As DbCommand = m_db.GetSqlStringCommand("upd_alq_historicoAlquiler")
             l_cmd_comando.CommandType = CommandType.StoredProcedure
             ' @p_id and the modifying user are always sent. Every other parameter is sent only
