@@ -10,7 +10,7 @@ Public Class alq_tipoTarifa
 
     ''' <summary>
     ''' Public working values that callers edit. The matching private m_ fields keep the values as
-    ''' loaded, and updates compare the two.
+    ''' last loaded or saved, and updates compare the two.
     ''' </summary>
     Public a_int_id As Integer = 0
     Public a_bol_active As Boolean = True
@@ -41,8 +41,8 @@ Public Class alq_tipoTarifa
     End Function
 
     ''' <summary>
-    ''' The connection is not serialized, so after deserialization m_db is Nothing. Only
-    ''' f_strInsertar rebuilds it.
+    ''' The connection is not serialized, so after deserialization m_db is Nothing. f_strInsertar,
+    ''' f_strActualizar, f_strActivar and f_dtt_tarifas rebuild it when needed.
     ''' </summary>
     <NonSerialized()> _
     Private m_db As Microsoft.Practices.EnterpriseLibrary.Data.Database
@@ -125,10 +125,11 @@ Public Class alq_tipoTarifa
     Public Function f_strActualizar(Optional p_trn As System.Data.Common.DbTransaction = Nothing) As String
         Dim w_int_return As Integer
         Dim w_str_msg As String = ""
+        If m_db Is Nothing Then m_db = conexion.CrearBaseDatos((New conexion).f_str_cadenaConexion)
         Dim w_cmd As DbCommand = m_db.GetSqlStringCommand("upd_alq_tipoTarifa")
         w_cmd.CommandType = CommandType.StoredProcedure
         m_db.AddInParameter(w_cmd, "@p_id", DbType.Int32, a_int_id)
-        ' Only fields whose working value differs from the snapshot taken at load are sent, so the
+        ' Only fields whose working value differs from the snapshot taken at load or last save are sent, so the
         ' procedure can leave the others untouched. With the constructor that takes only the user,
         ' the snapshot holds the defaults, so only fields changed from those defaults are sent.
         If Not a_bol_active = m_bol_active Then m_db.AddInParameter(w_cmd, "@p_active", DbType.Boolean, a_bol_active)
@@ -143,6 +144,10 @@ Public Class alq_tipoTarifa
             Else
                 w_int_return = m_db.ExecuteNonQuery(w_cmd)
             End If
+            m_bol_active = a_bol_active
+            m_str_tipoTarifa = a_str_tipoTarifa
+            m_str_tipoTarifa_codigo = a_str_tipoTarifa_codigo
+            m_str_valor = a_str_valor
         Catch ex As Exception
             w_str_msg = ex.Message
         End Try
@@ -186,6 +191,10 @@ Public Class alq_tipoTarifa
             ' as a message rather than an exception.
             If w_dtrDatos.Read Then
                 a_int_id = w_dtrDatos("id")
+                m_int_id = a_int_id
+                m_str_tipoTarifa = a_str_tipoTarifa
+                m_str_tipoTarifa_codigo = a_str_tipoTarifa_codigo
+                m_str_valor = a_str_valor
             Else
                 w_msg = "No se insertó el registro"
             End If
@@ -206,6 +215,7 @@ Public Class alq_tipoTarifa
 
         Dim w_int_return As Integer
         Dim w_str_msg As String = ""
+        If m_db Is Nothing Then m_db = conexion.CrearBaseDatos((New conexion).f_str_cadenaConexion)
         Dim w_cmd As DbCommand = m_db.GetSqlStringCommand("act_alq_tipoTarifa")
         w_cmd.CommandType = CommandType.StoredProcedure
         m_db.AddInParameter(w_cmd, "@p_id", DbType.Int32, a_int_id)
@@ -327,6 +337,7 @@ Public Class alq_tipoTarifa
     ''' first. An empty eid uses the unfiltered procedure.
     ''' </summary>
     Public Function f_dtt_tarifas(ByVal p_str_eid As String) As DataTable
+        If m_db Is Nothing Then m_db = conexion.CrearBaseDatos((New conexion).f_str_cadenaConexion)
         Dim w_dts_datos As New DataSet
         Dim w_cmd As DbCommand
         If p_str_eid = "" Then
