@@ -5,7 +5,7 @@ Namespace capadatos.samm_datos
 Public Class cat_catalogo_bodega
     ''' <summary>
     ''' The public a_ fields are the editable values; the private m_ fields keep the values last
-    ''' loaded, so f_strActualizar can tell which ones changed.
+    ''' loaded or saved, so f_strActualizar can tell which ones changed.
     ''' </summary>
     Public a_int_id As Integer = 0
     Public a_bol_active As Boolean = True
@@ -41,8 +41,8 @@ Public Class cat_catalogo_bodega
     Private m_str_eid As String = ""
     Private m_int_id_usuario_modifico As Integer = 0
     ''' <summary>
-    ''' The database object is not serialized, so after deserialization it is Nothing; only
-    ''' f_strInsertar recreates it.
+    ''' The database object is not serialized, so after deserialization it is Nothing; the insert,
+    ''' update, activate and sync methods recreate it.
     ''' </summary>
     <NonSerialized()>
     Private m_db As Database = Nothing
@@ -58,6 +58,28 @@ Public Class cat_catalogo_bodega
     Public Function f_int_getIdUsuarioModifico() As Integer
         Return Me.m_int_id_usuario_modifico
     End Function
+
+    Private Sub s_asegurarDb()
+        If Me.m_db Is Nothing Then
+            Me.m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
+        End If
+    End Sub
+
+    Private Sub s_fijarValoresGuardados(ByVal p_bol_incluirActive As Boolean)
+        Me.m_int_id = Me.a_int_id
+        If p_bol_incluirActive Then Me.m_bol_active = Me.a_bol_active
+        Me.m_str_catalogo_bodega = Me.a_str_catalogo_bodega
+        Me.m_dbl_disponible = Me.a_dbl_disponible
+        Me.m_dbl_existencia = Me.a_dbl_existencia
+        Me.m_dbl_reservado = Me.a_dbl_reservado
+        Me.m_dbl_existenciaMinima = Me.a_dbl_existenciaMinima
+        Me.m_dbl_enOrdenes = Me.a_dbl_enOrdenes
+        Me.m_str_localizacion = Me.a_str_localizacion
+        Me.m_dbl_costo = Me.a_dbl_costo
+        Me.m_dbl_existenciaMaxima = Me.a_dbl_existenciaMaxima
+        Me.m_int_id_catalogo = Me.a_int_id_catalogo
+        Me.m_int_id_bodega = Me.a_int_id_bodega
+    End Sub
 
     ''' <summary>
     ''' Creates an empty record for inserting; the m_ baseline stays at its defaults.
@@ -114,14 +136,15 @@ Public Class cat_catalogo_bodega
     End Sub
 
     ''' <summary>
-    ''' Sends only the fields whose a_ value differs from the m_ value loaded by the id constructor,
-    ''' so the procedure receives just those columns; a field set back to its loaded value is not
+    ''' Sends only the fields whose a_ value differs from the m_ value last loaded or saved,
+    ''' so the procedure receives just those columns; a field set back to its saved value is not
     ''' sent. The id and the modifying user are always sent.
     ''' </summary>
     Public Function f_strActualizar(Optional ByVal p_trn As Common.DbTransaction = Nothing) As String
         Dim intRegistrosAfectados As Integer
         f_strActualizar = ""
 
+        s_asegurarDb()
         Dim comando As Common.DbCommand = Me.m_db.GetSqlStringCommand("upd_cat_catalogo_bodega")
         comando.CommandType = CommandType.StoredProcedure
 
@@ -150,6 +173,7 @@ Public Class cat_catalogo_bodega
             Else
                 intRegistrosAfectados = Me.m_db.ExecuteNonQuery(comando)
             End If
+            s_fijarValoresGuardados(True)
         Catch ex As Exception
             f_strActualizar = ex.Message
         End Try
@@ -199,6 +223,7 @@ Public Class cat_catalogo_bodega
 
             If registro.Read Then
                 Me.a_int_id = registro("id")
+                s_fijarValoresGuardados(False)
             Else
                 strError = "No se insertó el registro"
             End If
@@ -222,6 +247,7 @@ Public Class cat_catalogo_bodega
         Dim intRegistrosAfectados As Integer
         f_strActivar = ""
 
+        s_asegurarDb()
         Dim comando As Common.DbCommand = Me.m_db.GetSqlStringCommand("act_cat_catalogo_bodega")
         comando.CommandType = CommandType.StoredProcedure
         Me.m_db.AddInParameter(comando, "@p_id", DbType.Int32, Me.a_int_id)
@@ -399,6 +425,7 @@ Public Class cat_catalogo_bodega
     Public Function f_str_actualizarXcatalogo(ByVal bodega() As Integer, ByVal p_int_idcatalogo As Integer, ByVal p_str_eid As String, ByVal p_str_uid As String) As String
         Dim strRespuesta As String = ""
         Dim trans As Common.DbTransaction
+        s_asegurarDb()
         Dim Conn As Common.DbConnection = Me.m_db.CreateConnection
         Using Conn
             Conn.Open()
@@ -464,6 +491,7 @@ Public Class cat_catalogo_bodega
     Public Function f_str_actualizarXbodega(ByVal catalogo() As Integer, ByVal p_int_idbodega As Integer, ByVal p_str_eid As String, ByVal p_str_uid As String) As String
         Dim strRespuesta As String = ""
         Dim trans As Common.DbTransaction
+        s_asegurarDb()
         Dim Conn As Common.DbConnection = Me.m_db.CreateConnection
         Using Conn
             Conn.Open()
