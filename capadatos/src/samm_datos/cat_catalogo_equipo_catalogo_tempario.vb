@@ -463,9 +463,13 @@ ByVal p_str_catalogo_equipo_catalogo_tempario_catalogo_equipo_catalogo_equipo As
                         End If
                     Next
                     ' f_strActivar and f_strInsertar return errors as text instead of throwing, so
-                    ' the transaction commits even when msgerror is not empty. Only an exception
-                    ' reaches the rollback.
-                    trn.Commit()
+                    ' the transaction commits only when msgerror is empty and is rolled back
+                    ' otherwise.
+                    If msgerror = "" Then
+                        trn.Commit()
+                    Else
+                        trn.Rollback()
+                    End If
                 Catch exin As Exception
                     Try
                         ' The original error is appended only if the rollback succeeds. A failing
@@ -522,7 +526,11 @@ ByVal p_str_catalogo_equipo_catalogo_tempario_catalogo_equipo_catalogo_equipo As
                             msgerror &= Me.f_strInsertar(p_str_uid, p_str_eid, trn)
                         End If
                     Next
-                    trn.Commit()
+                    If msgerror = "" Then
+                        trn.Commit()
+                    Else
+                        trn.Rollback()
+                    End If
                 Catch exin As Exception
                     Try
                         trn.Rollback()
