@@ -6,7 +6,7 @@ Namespace capadatos.samm_datos
     ''' <summary>
     ''' Each persisted field has a public a_ value that callers edit and a private m_ copy of the
     ''' value last loaded. The update compares the two. m_db is not serialized and is Nothing after
-    ''' deserialization; f_strInsertar rebuilds it in that case.
+    ''' deserialization; f_strInsertar, f_strActualizar and f_strActivar rebuild it in that case.
     ''' </summary>
     <Serializable()> Public Class cat_catalogo_otro
         Inherits cat_catalogo
@@ -154,6 +154,7 @@ Namespace capadatos.samm_datos
             Dim _int_numeroFilasActualizadas As Integer                                             'VARIABLE PARA CAPTURAR NUMERO DE FILAS ACTUALIZADAS  
             Dim _str_MensajeError As String = ""
             Dim _cmd_comando As Common.DbCommand                                                    'COMANDO PARA EJECUTAR INSTRUCCIONES DE SQL                
+            If m_db Is Nothing Then m_db = capadatos.conexion.CrearBaseDatos(New capadatos.conexion().f_str_cadenaConexion())
             _cmd_comando = m_db.GetSqlStringCommand("upd_cat_catalogo_otro")                       'COMMANDO LLAMA AL PROCEDIMIENTO ALMACENADO
             _cmd_comando.CommandType = CommandType.StoredProcedure
             m_db.AddInParameter(_cmd_comando, "@p_id", DbType.Int32, Me.a_int_id)                   'ASIGNA VALORES A COMMANDO    
@@ -253,6 +254,7 @@ Namespace capadatos.samm_datos
             Dim _int_numeroFilasActualizadas As Integer                                             'VARIABLE PARA CAPTURAR NUMERO DE FILAS ACTUALIZADAS  
             Dim _str_MensajeError As String = ""
             Dim _cmd_comando As Common.DbCommand                                                    'COMANDO PARA EJECUTAR INSTRUCCIONES DE SQL                
+            If m_db Is Nothing Then m_db = capadatos.conexion.CrearBaseDatos(New capadatos.conexion().f_str_cadenaConexion())
             _cmd_comando = m_db.GetSqlStringCommand("act_cat_catalogo_otro")                        'COMMANDO LLAMA AL PROCEDIMIENTO ALMACENADO
             _cmd_comando.CommandType = CommandType.StoredProcedure
             m_db.AddInParameter(_cmd_comando, "@p_id", DbType.Int32, Me.a_int_id)                   'ASIGNA VALORES A COMMANDO    
