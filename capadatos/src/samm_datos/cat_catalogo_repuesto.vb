@@ -289,6 +289,9 @@ Public Class cat_catalogo_repuesto
         Dim p_ret As String = ""
         Dim v_int_filas_afectadas As Integer
         Dim v_cmd As Common.DbCommand
+        If m_db Is Nothing Then
+            m_db = (New conexion).CrearBaseDatos((New conexion).f_str_cadenaConexion)
+        End If
         v_cmd = m_db.GetSqlStringCommand("upd_cat_catalogo_repuesto")
         v_cmd.CommandType = CommandType.StoredProcedure
         m_db.AddInParameter(v_cmd, "@p_id", DbType.Int32, a_int_id)
