@@ -51,8 +51,8 @@ Namespace capadatos.samm_datos
 #Region " Metodos Publicos"
 
         ''' <summary>
-        ''' No transaction is used here, and the results of the activate and insert calls are not
-        ''' collected. The function returns an empty string in every case.
+        ''' No transaction is used here. The error texts of the activate and insert calls are
+        ''' collected and returned; an empty string means every call succeeded.
         ''' </summary>
         Public Function f_str_actualizarXcatalogo_equipoXSistema(ByVal version_sistema(,) As Integer, ByVal p_int_cat_equipo As Integer, ByVal p_str_eid As String, ByVal p_str_uid As String) As String
             Dim info As DataTable
@@ -63,11 +63,12 @@ Namespace capadatos.samm_datos
             ' Every existing link for the item is set inactive first, and the matching pairs are
             ' set active again below. Reversing that order would leave all links inactive. An
             ' empty array leaves every link inactive.
+            Dim mensaje As String = ""
             a_bol_active = False
             For Each Row As DataRow In info.Rows
 
                 Me.a_int_id = Row("id")
-                Me.f_strActivar()
+                mensaje &= Me.f_strActivar()
 
             Next
 
@@ -85,7 +86,7 @@ Namespace capadatos.samm_datos
                     If version_sistema(0, contador) = Row("id_sistema") And version_sistema(1, contador) = Row("id_versionequipo") Then
                         a_bol_active = True
                         Me.a_int_id = Row("id")
-                        Me.f_strActivar()
+                        mensaje &= Me.f_strActivar()
                         Exit For
                     End If
                 Next
@@ -95,11 +96,11 @@ Namespace capadatos.samm_datos
                     a_int_id_catalogo_equipo = p_int_cat_equipo
                     a_int_id_sistema = version_sistema(0, contador)
                     a_int_id_versionEquipo = version_sistema(1, contador)
-                    Me.f_strInsertar(p_str_uid, p_str_eid)
+                    mensaje &= Me.f_strInsertar(p_str_uid, p_str_eid)
                 End If
                 contador = contador + 1
             End While
-            Return ""
+            Return mensaje
         End Function
 
 
@@ -199,6 +200,9 @@ Namespace capadatos.samm_datos
         Public Function f_strActualizar(Optional ByVal p_trn As DbTransaction = Nothing) As String
             Dim dblResultado As Integer
             Dim strError As String = ""
+            If m_db Is Nothing Then
+                m_db = conexion.CrearBaseDatos((New conexion).f_str_cadenaConexion)
+            End If
             Dim cmdActualizar As DbCommand = m_db.GetSqlStringCommand("upd_cat_sistema_catalogo_equipo")
             cmdActualizar.CommandType = CommandType.StoredProcedure
             m_db.AddInParameter(cmdActualizar, "@p_id", DbType.Int32, Me.a_int_id)
@@ -241,8 +245,9 @@ Namespace capadatos.samm_datos
         ''' <returns></returns>
         ''' <remarks></remarks>
         Public Function f_strInsertar(ByVal p_str_uid As String, ByVal p_str_eid As String, Optional ByVal p_trn As DbTransaction = Nothing) As String
-            ' m_db is not serialized, so after deserialization it is Nothing. Only this method
-            ' rebuilds it; the other instance methods use it as it is.
+            ' m_db is not serialized, so after deserialization it is Nothing. This method,
+            ' f_strActualizar, f_strActivar and f_str_enlazarAuxiliares rebuild it; the other
+            ' instance methods use it as it is.
             If m_db Is Nothing Then
                 m_db = conexion.CrearBaseDatos((New conexion).f_str_cadenaConexion)
             End If
@@ -302,6 +307,9 @@ Namespace capadatos.samm_datos
             ' Errors come back as text prefixed with the class name.
             Dim intResultado As Integer
             Dim strError As String = ""
+            If m_db Is Nothing Then
+                m_db = conexion.CrearBaseDatos((New conexion).f_str_cadenaConexion)
+            End If
             Dim cmdActualizar As DbCommand = m_db.GetSqlStringCommand("act_cat_sistema_catalogo_equipo")
             cmdActualizar.CommandType = CommandType.StoredProcedure
             m_db.AddInParameter(cmdActualizar, "@p_id", DbType.Int32, Me.a_int_id)
@@ -430,6 +438,9 @@ Namespace capadatos.samm_datos
         ''' <remarks></remarks>
         Public Sub f_str_enlazarAuxiliares()
             Dim dtsResultado As New DataSet
+            If m_db Is Nothing Then
+                m_db = conexion.CrearBaseDatos((New conexion).f_str_cadenaConexion)
+            End If
             Dim cmdConsulta As DbCommand = m_db.GetSqlStringCommand("reg_cat_sistema_catalogo_equipo_aux")
             cmdConsulta.CommandType = CommandType.StoredProcedure
             m_db.AddInParameter(cmdConsulta, "@p_id", DbType.Int32, Me.a_int_id)
@@ -522,8 +533,8 @@ Namespace capadatos.samm_datos
 
         ''' <summary>
         ''' Failures inside f_strActivar and f_strInsertar come back as text, not as exceptions.
-        ''' They are appended to the result and the transaction still commits; only thrown
-        ''' exceptions roll back. An empty result means every step succeeded.
+        ''' They are appended to the result and the transaction rolls back, as it does for thrown
+        ''' exceptions. An empty result means every step succeeded.
         ''' </summary>
         Public Function f_str_actualizarXsistema(ByVal catalogo_equipo() As Integer, ByVal p_int_idsistema As Integer, ByVal p_str_eid As String, ByVal p_str_uid As String) As String
             Dim mensaje As String = ""
@@ -566,7 +577,11 @@ Namespace capadatos.samm_datos
 
                     Next
 
-                    trn.Commit()
+                    If mensaje = "" Then
+                        trn.Commit()
+                    Else
+                        trn.Rollback()
+                    End If
                 Catch ex As Exception
                     Try
                         ' If Rollback itself throws, only the rollback exception is reported and
@@ -625,7 +640,11 @@ Namespace capadatos.samm_datos
 
                     Next
 
-                    trn.Commit()
+                    If mensaje = "" Then
+                        trn.Commit()
+                    Else
+                        trn.Rollback()
+                    End If
                 Catch ex As Exception
                     Try
                         trn.Rollback()
