@@ -27,7 +27,7 @@ Namespace capadatos.samm_datos
 
     ''' <summary>
     ''' Field initializers do not run during deserialization, so this field is Nothing on a
-    ''' deserialized copy. f_strInsertar rebuilds it before use.
+    ''' deserialized copy. The instance methods rebuild it before use.
     ''' </summary>
     <NonSerialized()>
     Private m_db As Database = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
@@ -97,6 +97,7 @@ Namespace capadatos.samm_datos
         End Try
     End Sub
     Public Function f_strActualizar(Optional p_trn As DbTransaction = Nothing) As String
+        If m_db Is Nothing Then m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
         Dim intFilasAfectadas As Integer
         Dim strError As String = ""
         Dim cmdActualizar As DbCommand = m_db.GetSqlStringCommand("upd_cat_subtipoCatalogo")
@@ -169,6 +170,7 @@ Namespace capadatos.samm_datos
         Return strError
     End Function
     Public Function f_strActivar(Optional p_trn As DbTransaction = Nothing) As String
+        If m_db Is Nothing Then m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
         Dim intFilasAfectadas As Integer
         Dim strError As String = ""
         Dim cmdActualizar As DbCommand = m_db.GetSqlStringCommand("act_cat_subtipoCatalogo")
@@ -265,6 +267,7 @@ Namespace capadatos.samm_datos
     End Function
 
     Public Sub f_str_enlazarAuxiliares()
+        If m_db Is Nothing Then m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
         Dim dtsDatos As New DataSet
         Dim cmdConsultaDatos As DbCommand = m_db.GetSqlStringCommand("reg_cat_subtipoCatalogo_aux")
         cmdConsultaDatos.CommandType = CommandType.StoredProcedure
@@ -282,6 +285,7 @@ Namespace capadatos.samm_datos
         End Try
     End Sub
     Public Function f_dtt_catalogos(ByVal p_str_eid As String) As DataTable
+        If m_db Is Nothing Then m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
         Dim ds As New DataSet
         Dim cmdDatos As DbCommand
 
@@ -307,6 +311,7 @@ Namespace capadatos.samm_datos
         End Try
     End Function
     Public Function f_dtt_comisiones(ByVal p_str_eid As String) As DataTable
+        If m_db Is Nothing Then m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
         Dim ds As New DataSet
         Dim cmdDatos As DbCommand
 
@@ -333,6 +338,7 @@ Namespace capadatos.samm_datos
 
 
     Public Function f_strActualizar_cat_subtipoCatalogo_aux(ByVal p_str_uid As String, ByVal p_str_subtipoCatalogo As String, ByVal p_str_subtipoCatalogo_codigo As String, ByVal p_str_subtipoCatalogo_tipoCatalogo_tipoCatalogo As String, ByVal p_str_subtipoCatalogo_tipoCatalogo_tipoCatalogo_codigo As String) As String
+        If m_db Is Nothing Then m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
         Dim ds As New DataSet
         Dim strMen As String = ""
         Dim cmdPrdconsu As DbCommand = m_db.GetSqlStringCommand("ins_cat_subtipoCatalogo_aux")
@@ -362,6 +368,7 @@ Namespace capadatos.samm_datos
     ''' return the same result for the same input.
     ''' </summary>
     Public Function f_strInsertar_cat_subtipoCatalogo_aux(ByVal p_str_uid As String, ByVal p_str_subtipoCatalogo As String, ByVal p_str_subtipoCatalogo_codigo As String, ByVal p_str_subtipoCatalogo_tipoCatalogo_tipoCatalogo As String, ByVal p_str_subtipoCatalogo_tipoCatalogo_tipoCatalogo_codigo As String) As String
+        If m_db Is Nothing Then m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
         Dim ds As New DataSet
         Dim strMen As String = ""
         Dim cmdPrdconsu As DbCommand = m_db.GetSqlStringCommand("ins_cat_subtipoCatalogo_aux")
