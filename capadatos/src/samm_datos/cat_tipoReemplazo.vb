@@ -6,7 +6,7 @@ Imports System.Data.Common
 Namespace capadatos.samm_datos
 ''' <summary>
 ''' Data access for one replacement type. The public a_ fields hold editable values and the private
-''' m_ fields hold the values as loaded, so updates can send only what changed.
+''' m_ fields hold the values as loaded or last updated, so updates can send only what changed.
 ''' </summary>
 <Serializable()> _
 Public Class cat_tipoReemplazo
@@ -22,8 +22,8 @@ Public Class cat_tipoReemplazo
     Private m_str_eid As String = ""
     Private m_int_id_usuario_modifico As Integer = 0
     ''' <summary>
-    ''' Not serialized, so after deserialization this is Nothing. Only f_strInsertar recreates it;
-    ''' the other instance methods need it set.
+    ''' Not serialized, so after deserialization this is Nothing. f_strInsertar, f_strActualizar and
+    ''' f_strActivar recreate it; the other instance methods need it set.
     ''' </summary>
     <NonSerialized()> _
     Private m_db As Database
@@ -80,19 +80,23 @@ Public Class cat_tipoReemplazo
     ''' Returns "" on success or the error message. A zero row count also returns "".
     ''' </summary>
     Public Function f_strActualizar(Optional ByVal p_trn As DbTransaction = Nothing) As String
+        If m_db Is Nothing Then m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
         Dim n As Integer
         Dim str As String = ""
         Dim cmd As DbCommand = m_db.GetSqlStringCommand("upd_cat_tipoReemplazo")
         cmd.CommandType = CommandType.StoredProcedure
         m_db.AddInParameter(cmd, "@p_id", DbType.Int32, a_int_id)
-        ' Each field is sent only when a_ differs from m_. The m_ copies are not refreshed
-        ' afterwards, so a second call sends the same parameters again.
+        ' Each field is sent only when a_ differs from m_. The m_ copies are refreshed after a
+        ' successful call, so a second call sends only what changed since then.
         If (Not a_bol_active = m_bol_active) Then m_db.AddInParameter(cmd, "@p_active", DbType.Boolean, a_bol_active)
         If (Not a_str_tipoReemplazo = m_str_tipoReemplazo) Then m_db.AddInParameter(cmd, "@p_tipoReemplazo", DbType.String, a_str_tipoReemplazo)
         If (Not a_str_tipoReemplazo_codigo = m_str_tipoReemplazo_codigo) Then m_db.AddInParameter(cmd, "@p_tipoReemplazo_codigo", DbType.String, a_str_tipoReemplazo_codigo)
         m_db.AddInParameter(cmd, "@p_id_usuario_Modifico", DbType.Int32, m_int_id_usuario_modifico)
         Try
             If Not p_trn Is Nothing Then n = m_db.ExecuteNonQuery(cmd, p_trn) Else n = m_db.ExecuteNonQuery(cmd)
+            m_bol_active = a_bol_active
+            m_str_tipoReemplazo = a_str_tipoReemplazo
+            m_str_tipoReemplazo_codigo = a_str_tipoReemplazo_codigo
         Catch ex As Exception
             str = ex.Message
         End Try
@@ -132,6 +136,7 @@ Public Class cat_tipoReemplazo
     End Function
 
     Public Function f_strActivar(Optional ByVal p_trn As DbTransaction = Nothing) As String
+        If m_db Is Nothing Then m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
         Dim n As Integer
         Dim str As String = ""
         Dim cmd As DbCommand = m_db.GetSqlStringCommand("act_cat_tipoReemplazo")
