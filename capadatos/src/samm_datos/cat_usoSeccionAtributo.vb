@@ -124,6 +124,9 @@ Namespace capadatos.samm_datos
             Dim dbcm_comando As Common.DbCommand
 
             'Define el SP a ejecutar con la conexion a la BD
+            If m_db Is Nothing Then
+                m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
+            End If
             dbcm_comando = m_db.GetSqlStringCommand("upd_cat_usoSeccionAtributo")
             dbcm_comando.CommandType = CommandType.StoredProcedure
 
@@ -220,6 +223,9 @@ Namespace capadatos.samm_datos
             Dim str_resultado As String = ""
             Dim dbcm_comando As Common.DbCommand
 
+            If m_db Is Nothing Then
+                m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
+            End If
             'Define el SP a ejecutar con la conexion a la BD
             dbcm_comando = m_db.GetSqlStringCommand("act_cat_usoSeccionAtributo")
             dbcm_comando.CommandType = CommandType.StoredProcedure
@@ -355,6 +361,9 @@ Namespace capadatos.samm_datos
             Dim dbcm_comando As Common.DbCommand
 
             'Define el SP a ejecutar con la conexion a la BD
+            If m_db Is Nothing Then
+                m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
+            End If
             dbcm_comando = m_db.GetSqlStringCommand("reg_cat_usoSeccionAtributo_aux")
             dbcm_comando.CommandType = CommandType.StoredProcedure
 
@@ -383,6 +392,9 @@ Namespace capadatos.samm_datos
             Dim dbcm_comando As Common.DbCommand
 
             'Define el SP a ejecutar con la conexion a la BD
+            If m_db Is Nothing Then
+                m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
+            End If
             If p_str_eid = "" Then
                 dbcm_comando = m_db.GetSqlStringCommand("sel_cat_seccionAtributosXusoSeccionAtributo")
             Else
@@ -417,6 +429,9 @@ Namespace capadatos.samm_datos
             Dim dbcm_comando As Common.DbCommand
 
             'Define el SP a ejecutar con la conexion a la BD
+            If m_db Is Nothing Then
+                m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
+            End If
             dbcm_comando = m_db.GetSqlStringCommand("ins_cat_usoSeccionAtributo_aux")
             dbcm_comando.CommandType = CommandType.StoredProcedure
 
@@ -446,6 +461,9 @@ Namespace capadatos.samm_datos
             Dim dbcm_comando As Common.DbCommand
 
             'Define el SP a ejecutar con la conexion a la BD
+            If m_db Is Nothing Then
+                m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
+            End If
             dbcm_comando = m_db.GetSqlStringCommand("ins_cat_usoSeccionAtributo_aux")
             dbcm_comando.CommandType = CommandType.StoredProcedure
 
