@@ -11,7 +11,7 @@ Namespace capadatos.samm_datos
         Public a_int_id As Integer = 0
         ''' <summary>
         ''' Public a_ fields hold the values the caller edits. The matching private m_ fields
-        ''' further down keep the values as loaded, and f_strActualizar compares the two.
+        ''' further down keep the values as loaded or last saved, and f_strActualizar compares the two.
         ''' </summary>
         Public a_bol_active As Boolean = True
         Public a_str_contratoDetalleVisita As String = ""
@@ -57,8 +57,8 @@ Namespace capadatos.samm_datos
 
         ''' <summary>
         ''' Database is not serialized with the object, and field initializers do not run on
-        ''' deserialization, so a deserialized copy holds Nothing here until f_strInsertar recreates
-        ''' it.
+        ''' deserialization, so a deserialized copy holds Nothing here until the insert, update,
+        ''' activate or lookup methods recreate it.
         ''' </summary>
         <NonSerialized()> Dim m_db As Database = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
 
@@ -81,6 +81,22 @@ Namespace capadatos.samm_datos
         Function f_int_getIdUsuarioModifico() As Integer
             Return m_int_id_usuario_modifico
         End Function
+
+        Private Sub p_fijarCopia()
+            m_int_id = a_int_id
+            m_str_contratoDetalleVisita = a_str_contratoDetalleVisita
+            m_str_contratoDetalleVisita_codigo = a_str_contratoDetalleVisita_codigo
+            m_int_frecuencia = a_int_frecuencia
+            m_dbl_cadaN = a_dbl_cadaN
+            m_int_dia = a_int_dia
+            m_int_estrategia = a_int_estrategia
+            m_bol_porTrabajo = a_bol_porTrabajo
+            m_bol_incluirMenores = a_bol_incluirMenores
+            m_int_aproximarA = a_int_aproximarA
+            m_dat_fecha_ff = a_dat_fecha_ff
+            m_int_id_contrato = a_int_id_contrato
+            m_int_diaHabil = a_int_diaHabil
+        End Sub
 
         ''' <summary>
         ''' Loads one row by id. If the procedure returns no row, no exception is raised and every
@@ -181,20 +197,21 @@ Namespace capadatos.samm_datos
         ''' <summary>
         ''' Returns "" when the call does not throw, otherwise the exception message. The affected
         ''' row count is never checked, so an update that matches no row also returns "". The m_
-        ''' values are not refreshed afterwards, so a later call sends the same differences again.
+        ''' values are refreshed after a call that does not throw.
         ''' </summary>
         Public Function f_strActualizar(Optional ByVal p_trn As System.Data.Common.DbTransaction = Nothing) As String
             Dim intRegistrosAfectados As Integer
             Dim strRes As String = ""
+            If m_db Is Nothing Then m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
             Dim dbCmd As DbCommand = m_db.GetSqlStringCommand("upd_cnt_contratoDetalleVisita")
             dbCmd.CommandType = CommandType.StoredProcedure
 
             m_db.AddInParameter(dbCmd, "@p_id", DbType.Int32, a_int_id)
 
             ' Only fields whose a_ value differs from the m_ snapshot are sent, so the stored
-            ' procedure must accept each of these parameters as optional. Only the constructor
-            ' that loads by id fills the snapshot. After an insert the snapshot still holds the
-            ' defaults, so every field that differs from its default is sent.
+            ' procedure must accept each of these parameters as optional. The constructor that
+            ' loads by id fills the snapshot, and a successful insert or update refreshes it. The
+            ' insert does not send active, so its snapshot keeps the default until an update.
             If a_bol_active <> m_bol_active Then
                 m_db.AddInParameter(dbCmd, "@p_active", DbType.Boolean, a_bol_active)
             End If
@@ -246,6 +263,10 @@ Namespace capadatos.samm_datos
             Catch ex As Exception
                 strRes = ex.Message
             End Try
+            If strRes = "" Then
+                m_bol_active = a_bol_active
+                p_fijarCopia()
+            End If
 
             Return strRes
         End Function
@@ -290,6 +311,7 @@ Namespace capadatos.samm_datos
                 ' text message is returned and a_int_id keeps its previous value.
                 If dtr.Read() Then
                     a_int_id = dtr("id")
+                    p_fijarCopia()
                 Else
                     strRes = "No se insertó el registro"
                 End If
@@ -312,6 +334,7 @@ Namespace capadatos.samm_datos
             Dim intRegistrosAfectados As Integer
             Dim strRes As String = ""
 
+            If m_db Is Nothing Then m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
             Dim dbCmd As DbCommand = m_db.GetSqlStringCommand("act_cnt_contratoDetalleVisita")
             dbCmd.CommandType = CommandType.StoredProcedure
             m_db.AddInParameter(dbCmd, "@p_id", DbType.Int32, a_int_id)
@@ -426,6 +449,7 @@ Namespace capadatos.samm_datos
         ''' </summary>
         Sub f_str_enlazarAuxiliares()
             Dim dts As New DataSet
+            If m_db Is Nothing Then m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
             Dim dbCmd As DbCommand = m_db.GetSqlStringCommand("reg_cnt_contratoDetalleVisita_aux")
             dbCmd.CommandType = CommandType.StoredProcedure
 
@@ -451,6 +475,7 @@ Namespace capadatos.samm_datos
         Public Function f_dtt_contratoEquipos(ByVal p_str_eid As String) As DataTable
             Dim dts As New DataSet
             Dim dbCmd As DbCommand
+            If m_db Is Nothing Then m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
             If p_str_eid = "" Then
                 dbCmd = m_db.GetSqlStringCommand("sel_cnt_contratoEquiposXcontratoDetalleVisita")
             Else
@@ -476,6 +501,7 @@ Namespace capadatos.samm_datos
         Public Function f_dtt_visitaFijas(ByVal p_str_eid As String) As DataTable
             Dim dts As New DataSet
             Dim dbCmd As DbCommand
+            If m_db Is Nothing Then m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
             If p_str_eid = "" Then
                 dbCmd = m_db.GetSqlStringCommand("sel_cnt_visitaFijasXcontratoDetalleVisita")
             Else
