@@ -2,8 +2,8 @@ Imports System.Web
 Namespace capadatos.samm_datos
 ''' <summary>
 ''' Data-access object for one contract-to-branch link. The public a_ fields hold the values to
-''' write, and the private m_ fields keep the values as loaded so that f_strActualizar can send only
-''' what changed.
+''' write, and the private m_ fields keep the values as loaded or last updated so that
+''' f_strActualizar can send only what changed.
 ''' </summary>
 <Serializable()> _
 Public Class cnt_contrato_sucursal
@@ -18,8 +18,8 @@ Public Class cnt_contrato_sucursal
     Public a_str_sucursal_aux As String = ""
     Public a_dbl_presupuesto As Double = 0
     ''' <summary>
-    ''' Snapshot of the row as read by the loading constructor. Nothing here updates it after an
-    ''' update, so calling f_strActualizar twice sends the same changed fields twice.
+    ''' Snapshot of the row as read by the loading constructor. A successful f_strActualizar
+    ''' refreshes it, so a later call sends only the fields changed since then.
     ''' </summary>
     Private m_int_id As Integer = 0
     Private m_bol_active As Boolean = True
@@ -48,10 +48,16 @@ Public Class cnt_contrato_sucursal
         Return m_int_id_usuario_modifico
     End Function
     ''' <summary>
-    ''' Not serialized, so it is Nothing after deserialization. Only f_strInsertar rebuilds it; the
-    ''' other instance members use it as is.
+    ''' Not serialized, so it is Nothing after deserialization. The instance members rebuild it
+    ''' before use.
     ''' </summary>
     <NonSerialized()> Dim m_db As Microsoft.Practices.EnterpriseLibrary.Data.Database
+    Private Sub p_asegurarBaseDatos()
+        If (m_db Is Nothing) Then
+            Dim a_cnx_conexion As New capadatos.conexion
+            m_db = capadatos.conexion.CrearBaseDatos(a_cnx_conexion.f_str_cadenaConexion())
+        End If
+    End Sub
     Public Sub New(ByVal p_int_idUsuarioModifico As Integer)
         Dim a_cnx_conexion As New capadatos.conexion
         m_db = capadatos.conexion.CrearBaseDatos(a_cnx_conexion.f_str_cadenaConexion())
@@ -142,6 +148,7 @@ Public Class cnt_contrato_sucursal
     Public Function f_strActualizar(Optional ByVal p_trn As Common.DbTransaction = Nothing) As String
         Dim a_int_registrosActualizados As Integer
         Dim a_str_Error As String = ""
+        p_asegurarBaseDatos()
         Dim a_dbc_Comando As Common.DbCommand = m_db.GetSqlStringCommand("upd_cnt_contrato_sucursal")
         a_dbc_Comando.CommandType = CommandType.StoredProcedure
 
@@ -186,6 +193,14 @@ Public Class cnt_contrato_sucursal
             Else
                 a_int_registrosActualizados = m_db.ExecuteNonQuery(a_dbc_Comando)
             End If
+            m_int_id = a_int_id
+            m_bol_active = a_bol_active
+            m_str_contrato_sucursal = a_str_contrato_sucursal
+            m_dbl_precioVisita = a_dbl_precioVisita
+            m_dbl_precioServicio = a_dbl_precioServicio
+            m_int_id_contrato = a_int_id_contrato
+            m_int_id_sucursal = a_int_id_sucursal
+            m_dbl_presupuesto = a_dbl_presupuesto
         Catch ex As Exception
             a_str_Error = ex.Message
         End Try
@@ -254,6 +269,7 @@ Public Class cnt_contrato_sucursal
     Public Function f_strActivar(Optional ByVal p_trn As Common.DbTransaction = Nothing) As String
         Dim a_int_registrosActualizados As Integer
         Dim a_str_Error As String = ""
+        p_asegurarBaseDatos()
         Dim a_dbc_Comando As Common.DbCommand = m_db.GetSqlStringCommand("act_cnt_contrato_sucursal")
         a_dbc_Comando.CommandType = CommandType.StoredProcedure
         m_db.AddInParameter(a_dbc_Comando, "@p_id", DbType.Int32, a_int_id)
@@ -368,6 +384,7 @@ Public Class cnt_contrato_sucursal
 
     Public Sub f_str_enlazarAuxiliares()
         Dim a_dts_datosResultantes As New DataSet
+        p_asegurarBaseDatos()
         Dim a_dbc_Comando As Common.DbCommand = m_db.GetSqlStringCommand("reg_cnt_contrato_sucursal_aux")
         a_dbc_Comando.CommandType = CommandType.StoredProcedure
         m_db.AddInParameter(a_dbc_Comando, "@p_id", DbType.Int32, a_int_id)
@@ -386,6 +403,7 @@ Public Class cnt_contrato_sucursal
         End Try
     End Sub
     Public Function f_strActualizar_cnt_contrato_sucursal_aux(ByVal p_str_uid As String, ByVal p_str_contrato_sucursal_contrato_contrato As String, ByVal p_str_contrato_sucursal_contrato_contrato_codigo As String, ByVal p_str_contrato_sucursal_sucursal_sucursal As String, ByVal p_str_contrato_sucursal_sucursal_sucursal_codigo As String) As String
+        p_asegurarBaseDatos()
         Dim a_dts_datos As New DataSet
         Dim a_str_Error As String = ""
         Dim a_dbc_Comando As Common.DbCommand = m_db.GetSqlStringCommand("ins_cnt_contrato_sucursal_aux")
@@ -414,6 +432,7 @@ Public Class cnt_contrato_sucursal
     ''' f_strActualizar_cnt_contrato_sucursal_aux.
     ''' </summary>
     Public Function f_strInsertar_cnt_contrato_sucursal_aux(ByVal p_str_uid As String, ByVal p_str_contrato_sucursal_contrato_contrato As String, ByVal p_str_contrato_sucursal_contrato_contrato_codigo As String, ByVal p_str_contrato_sucursal_sucursal_sucursal As String, ByVal p_str_contrato_sucursal_sucursal_sucursal_codigo As String) As String
+        p_asegurarBaseDatos()
         Dim a_dts_datos As New DataSet
         Dim a_str_Error As String = ""
         Dim a_dbc_Comando As Common.DbCommand = m_db.GetSqlStringCommand("ins_cnt_contrato_sucursal_aux")
@@ -441,6 +460,7 @@ Public Class cnt_contrato_sucursal
     ''' reactivate 5 and insert 7. An empty array deactivates every link of the contract.
     ''' </summary>
     Public Function f_str_actualizarXcontrato(ByVal sucursal() As Integer, ByVal p_int_idcontrato As Integer, ByVal p_str_eid As String, ByVal p_str_uid As String) As String
+        p_asegurarBaseDatos()
         Dim a_str_error As String = ""
 
 
@@ -461,9 +481,8 @@ Public Class cnt_contrato_sucursal
                 Me.a_bol_active = 0
                 For Each fila As DataRow In a_dtt_contactos.Rows
                     Me.a_int_id = fila("id")
-                    ' Step errors come back as strings and are appended here. Only a thrown
-                    ' exception reaches the rollback, so the transaction commits even when a step
-                    ' returned a message.
+                    ' Step errors come back as strings and are appended here. Any returned
+                    ' message rolls the transaction back instead of committing it.
                     a_str_error &= Me.f_strActivar(trn)
                 Next
                 For Each sucursal_actual In sucursal
@@ -489,7 +508,11 @@ Public Class cnt_contrato_sucursal
                 Next
 
                 'commit the transaction
-                trn.Commit()
+                If a_str_error = "" Then
+                    trn.Commit()
+                Else
+                    trn.Rollback()
+                End If
 
 
             Catch ex As Exception
@@ -520,6 +543,7 @@ Public Class cnt_contrato_sucursal
     ''' branch match the given contract ids.
     ''' </summary>
     Public Function f_str_actualizarXsucursal(ByVal contrato() As Integer, ByVal p_int_idsucursal As Integer, ByVal p_str_eid As String, ByVal p_str_uid As String) As String
+        p_asegurarBaseDatos()
         Dim a_str_error As String = ""
 
 
@@ -540,7 +564,7 @@ Public Class cnt_contrato_sucursal
                 Me.a_bol_active = 0
                 For Each fila As DataRow In a_dtt_contactos.Rows
                     Me.a_int_id = fila("id")
-                    ' Step errors are returned as strings, so they do not trigger the rollback.
+                    ' Step errors are returned as strings, and any of them rolls the transaction back.
                     a_str_error &= Me.f_strActivar(trn)
                 Next
                 For Each contrato_actual In contrato
@@ -563,7 +587,11 @@ Public Class cnt_contrato_sucursal
                 Next
 
                 'commit the transaction
-                trn.Commit()
+                If a_str_error = "" Then
+                    trn.Commit()
+                Else
+                    trn.Rollback()
+                End If
 
 
             Catch ex As Exception
