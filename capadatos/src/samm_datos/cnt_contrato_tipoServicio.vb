@@ -123,6 +123,9 @@ Public Class cnt_contrato_tipoServicio
         Dim int_registros_afectados As Integer
         Dim str_resultado As String = ""
         Dim cmd_comando As DbCommand
+        If m_db Is Nothing Then
+            m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
+        End If
         cmd_comando = m_db.GetSqlStringCommand("upd_cnt_contrato_tipoServicio")
         cmd_comando.CommandType = CommandType.StoredProcedure
 
@@ -210,6 +213,9 @@ Public Class cnt_contrato_tipoServicio
         Dim int_registros_afectados As Integer
         Dim str_resultado As String = ""
         Dim cmd_comando As DbCommand
+        If m_db Is Nothing Then
+            m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
+        End If
         cmd_comando = m_db.GetSqlStringCommand("act_cnt_contrato_tipoServicio")
         cmd_comando.CommandType = CommandType.StoredProcedure
 
@@ -316,6 +322,9 @@ Public Class cnt_contrato_tipoServicio
     Public Sub f_str_enlazarAuxiliares()
         Dim ds_data As New DataSet
         Dim cmd_comando As DbCommand
+        If m_db Is Nothing Then
+            m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
+        End If
 
         cmd_comando = m_db.GetSqlStringCommand("reg_cnt_contrato_tipoServicio_aux")
         cmd_comando.CommandType = CommandType.StoredProcedure
@@ -346,6 +355,9 @@ Public Class cnt_contrato_tipoServicio
         Dim ds_data As New DataSet
         Dim str_resultado As String = ""
         Dim cmd_comando As DbCommand
+        If m_db Is Nothing Then
+            m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
+        End If
 
         cmd_comando = m_db.GetSqlStringCommand("ins_cnt_contrato_tipoServicio_aux")
         cmd_comando.CommandType = CommandType.StoredProcedure
@@ -376,6 +388,9 @@ Public Class cnt_contrato_tipoServicio
         Dim ds_data As New DataSet
         Dim str_resultado As String = ""
         Dim cmd_comando As DbCommand
+        If m_db Is Nothing Then
+            m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
+        End If
         cmd_comando = m_db.GetSqlStringCommand("ins_cnt_contrato_tipoServicio_aux")
         cmd_comando.CommandType = CommandType.StoredProcedure
         m_db.AddInParameter(cmd_comando, "@p_uid", DbType.String, p_str_uid)
@@ -400,6 +415,9 @@ Public Class cnt_contrato_tipoServicio
                                               ByVal p_str_eid As String, _
                                               ByVal p_str_uid As String) As String
         Dim str_resultado As String = ""
+        If m_db Is Nothing Then
+            m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
+        End If
         Using dbConn = m_db.CreateConnection()
 
             Dim dbTrans As DbTransaction
@@ -437,7 +455,11 @@ Public Class cnt_contrato_tipoServicio
                 Next
 
 
-                dbTrans.Commit()
+                If str_resultado <> "" Then
+                    dbTrans.Rollback()
+                Else
+                    dbTrans.Commit()
+                End If
 
             Catch ex As Exception
                 Try
@@ -464,6 +486,9 @@ Public Class cnt_contrato_tipoServicio
                                               ByVal p_str_eid As String, _
                                               ByVal p_str_uid As String) As String
         Dim str_resultado As String = ""
+        If m_db Is Nothing Then
+            m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
+        End If
         Using dbConn = m_db.CreateConnection()
 
             Dim dbTrans As DbTransaction
@@ -500,7 +525,11 @@ Public Class cnt_contrato_tipoServicio
 
                 Next
 
-                dbTrans.Commit()
+                If str_resultado <> "" Then
+                    dbTrans.Rollback()
+                Else
+                    dbTrans.Commit()
+                End If
 
             Catch ex As Exception
                 Try
