@@ -23,8 +23,8 @@ Namespace capadatos.samm_datos
     Private m_int_id_usuario_modifico As Integer = 0
 
     ''' <summary>
-    ''' This is not serialized, so it is Nothing after deserialization. Only f_strInsertar recreates
-    ''' it before use.
+    ''' This is not serialized, so it is Nothing after deserialization. Only f_strInsertar and
+    ''' f_strActualizar recreate it before use.
     ''' </summary>
     <NonSerialized> Private m_db As Database
     Public Function f_str_getUid() As String
@@ -113,6 +113,9 @@ Namespace capadatos.samm_datos
     ''' from the execution.
     ''' </summary>
     Public Function f_strActualizar(Optional ByVal p_trn As DbTransaction = Nothing) As String
+        If m_db Is Nothing Then
+            m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
+        End If
         Dim v_int_resultado As Integer
         Dim v_str_resultado As String = ""
         Dim v_cmd_comando As DbCommand
