@@ -3,8 +3,8 @@ Imports Microsoft.Practices.EnterpriseLibrary.Data
 
 Namespace capadatos.samm_datos
     ''' <summary>
-    ''' Public a_ fields hold the values callers edit; private m_ fields keep the values as loaded.
-    ''' f_strActualizar compares the two and sends only the fields that differ.
+    ''' Public a_ fields hold the values callers edit; private m_ fields keep the values as loaded
+    ''' or last saved. f_strActualizar compares the two and sends only the fields that differ.
     ''' </summary>
     <Serializable()> _
     Public Class cnt_tipoContrato
@@ -25,8 +25,8 @@ Namespace capadatos.samm_datos
         Private m_int_id_usuario_modifico As Integer = 0
 
         ''' <summary>
-        ''' Not serialized, so after deserialization m_db is Nothing. Only f_strInsertar recreates
-        ''' it; every other instance method uses it as is.
+        ''' Not serialized, so after deserialization m_db is Nothing. Every instance method
+        ''' recreates it before use.
         ''' </summary>
         <NonSerialized()> Private m_db As Database
 
@@ -125,13 +125,16 @@ Namespace capadatos.samm_datos
             Dim ls_mensaje As String = ""
 
             Dim db_comand As Common.DbCommand
+            If (m_db Is Nothing) Then
+                m_db = conexion.CrearBaseDatos((New capadatos.conexion).f_str_cadenaConexion())
+            End If
             db_comand = m_db.GetSqlStringCommand("upd_cnt_tipoContrato")
             db_comand.CommandType = CommandType.StoredProcedure
 
             m_db.AddInParameter(db_comand, "@p_id", DbType.Int32, a_int_id)
             ' Parameters for unchanged fields are left out so the procedure keeps the stored
-            ' values. The m_ snapshot is not refreshed after the call, so calling again resends
-            ' the same fields.
+            ' values. The m_ snapshot is refreshed after a successful call, so calling again
+            ' sends only the fields changed since then.
             If (Not a_bol_active = m_bol_active) Then
                 m_db.AddInParameter(db_comand, "@p_active", DbType.Boolean, a_bol_active)
             End If
@@ -151,6 +154,9 @@ Namespace capadatos.samm_datos
                 Else
                     li_resultado = m_db.ExecuteNonQuery(db_comand)
                 End If
+                m_bol_active = a_bol_active
+                m_str_tipoContrato = a_str_tipoContrato
+                m_str_tipoContrato_codigo = a_str_tipoContrato_codigo
             Catch Excep As Exception
                 ls_mensaje = Excep.Message
             End Try
@@ -194,9 +200,12 @@ Namespace capadatos.samm_datos
                 End If
 
                 If (dtr_results.Read()) Then
-                    ' Only a_int_id receives the new id. The m_ snapshot stays as it was, so a
-                    ' later f_strActualizar sends every a_ field that differs from it.
+                    ' a_int_id receives the new id and the m_ snapshot takes the inserted values,
+                    ' so a later f_strActualizar sends every a_ field that differs from them.
                     a_int_id = CType(dtr_results("id"), Integer)
+                    m_int_id = a_int_id
+                    m_str_tipoContrato = a_str_tipoContrato
+                    m_str_tipoContrato_codigo = a_str_tipoContrato_codigo
                 Else
                     ' An empty result is reported as a failure even when the procedure raised no
                     ' error.
@@ -219,6 +228,9 @@ Namespace capadatos.samm_datos
             Dim ls_mensaje As String = ""
 
             Dim db_comand As Common.DbCommand
+            If (m_db Is Nothing) Then
+                m_db = conexion.CrearBaseDatos((New capadatos.conexion).f_str_cadenaConexion())
+            End If
             db_comand = m_db.GetSqlStringCommand("act_cnt_tipoContrato")
             db_comand.CommandType = CommandType.StoredProcedure
 
@@ -342,6 +354,9 @@ Namespace capadatos.samm_datos
             Dim dts_datos As DataSet = New DataSet()
 
             Dim db_comand As Common.DbCommand
+            If (m_db Is Nothing) Then
+                m_db = conexion.CrearBaseDatos((New capadatos.conexion).f_str_cadenaConexion())
+            End If
             db_comand = m_db.GetSqlStringCommand("reg_cnt_tipoContrato_aux")
             db_comand.CommandType = CommandType.StoredProcedure
             m_db.AddInParameter(db_comand, "@p_id", DbType.Int32, a_int_id)
@@ -362,6 +377,9 @@ Namespace capadatos.samm_datos
         Public Function f_dtt_contratos(ByVal p_str_eid As String) As System.Data.DataTable
             Dim dts_datos As DataSet = New DataSet()
             Dim db_comand As Common.DbCommand
+            If (m_db Is Nothing) Then
+                m_db = conexion.CrearBaseDatos((New capadatos.conexion).f_str_cadenaConexion())
+            End If
             If (p_str_eid = "") Then
                 db_comand = m_db.GetSqlStringCommand("sel_cnt_contratosXtipoContrato")
             Else
@@ -393,6 +411,9 @@ Namespace capadatos.samm_datos
             ' The return is either v_count as text or an exception message.
             Dim ls_mensaje As String = ""
             Dim db_comand As Common.DbCommand
+            If (m_db Is Nothing) Then
+                m_db = conexion.CrearBaseDatos((New capadatos.conexion).f_str_cadenaConexion())
+            End If
             db_comand = m_db.GetSqlStringCommand("ins_cnt_tipoContrato_aux")
             db_comand.CommandType = CommandType.StoredProcedure
 
@@ -422,6 +443,9 @@ Namespace capadatos.samm_datos
             Dim dts_datos As DataSet = New DataSet()
             Dim ls_mensaje As String = ""
             Dim db_comand As Common.DbCommand
+            If (m_db Is Nothing) Then
+                m_db = conexion.CrearBaseDatos((New capadatos.conexion).f_str_cadenaConexion())
+            End If
             db_comand = m_db.GetSqlStringCommand("ins_cnt_tipoContrato_aux")
             db_comand.CommandType = CommandType.StoredProcedure
 
