@@ -26,8 +26,8 @@ Namespace capadatos.samm_datos
 
 		Private m_int_id_usuario_modifico As Integer = 0
 		''' <summary>
-		''' Not serialized, so it is Nothing after deserialization. Only f_strInsertar recreates it;
-		''' the other instance methods use it as is.
+		''' Not serialized, so it is Nothing after deserialization. Only f_strInsertar and
+		''' f_strActualizar recreate it; the other instance methods use it as is.
 		''' </summary>
 		<NonSerialized()> Private m_db As Database
 
@@ -139,6 +139,7 @@ Namespace capadatos.samm_datos
 			Dim lint_filasAfectadas As Integer
 			f_strActualizar = ""
 			Dim dbcComando As Common.DbCommand
+			If Me.m_db Is Nothing Then Me.m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
 			dbcComando = Me.m_db.GetSqlStringCommand("upd_dis_estadoEvento")
 			dbcComando.CommandType = CommandType.StoredProcedure
 			m_db.AddInParameter(dbcComando, "@p_id", DbType.Int32, a_int_id)
