@@ -128,6 +128,9 @@ Public Class dis_evento_catalogo
         Dim li_cant_row As Integer
         Dim ls_error As String = ""
 
+        If m_db Is Nothing Then
+            m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
+        End If
         cmd = m_db.GetSqlStringCommand("upd_dis_evento_catalogo")
         cmd.CommandType = CommandType.StoredProcedure
         m_db.AddInParameter(cmd, "@p_id", DbType.Int32, a_int_id)
@@ -488,7 +491,11 @@ Public Class dis_evento_catalogo
                         End If
                     Next
 
-                    trans.Commit()
+                    If ls_output = "" Then
+                        trans.Commit()
+                    Else
+                        trans.Rollback()
+                    End If
                 Catch ex As Exception
                     Try
                         trans.Rollback()
@@ -547,7 +554,11 @@ Public Class dis_evento_catalogo
                             ls_output += f_strInsertar(p_str_uid, p_str_eid, trans)
                         End If
                     Next
-                    trans.Commit()
+                    If ls_output = "" Then
+                        trans.Commit()
+                    Else
+                        trans.Rollback()
+                    End If
                 Catch ex As Exception
                     Try
                         trans.Rollback()
