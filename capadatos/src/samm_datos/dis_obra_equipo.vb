@@ -462,9 +462,13 @@ Salir:              If Not Me.a_bol_active Then
                     End If
                 Next
                 ' f_strActivar and f_strInsertar report failures as text rather than throwing, so
-                ' the commit still runs. Only an exception rolls back. A non-empty result can
-                ' follow a commit.
-                trn.Commit()
+                ' the commit runs only when no text came back. Otherwise, or on an exception, the
+                ' transaction is rolled back.
+                If p_str_resultado = "" Then
+                    trn.Commit()
+                Else
+                    trn.Rollback()
+                End If
             Catch ex As Exception
                 ' A failure while rolling back is appended to the result, not thrown.
                 Try
@@ -518,7 +522,11 @@ Salir:              If Not Me.a_bol_active Then
                         p_str_resultado &= Me.f_strInsertar(p_str_uid, p_str_eid, trn)
                     End If
                 Next
-                trn.Commit()
+                If p_str_resultado = "" Then
+                    trn.Commit()
+                Else
+                    trn.Rollback()
+                End If
             Catch ex As Exception
                 Try
                     trn.Rollback()
