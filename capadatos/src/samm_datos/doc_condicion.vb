@@ -11,16 +11,16 @@ Namespace capadatos.samm_datos
 Public Class doc_condicion
 #Region " CONEXIÓN "
     ''' <summary>
-    ''' Not serialized, so a deserialized instance has no database until one is created again; only
-    ''' f_strInsertar recreates it.
+    ''' Not serialized, so a deserialized instance has no database until one is created again;
+    ''' f_strInsertar and f_strActualizar recreate it.
     ''' </summary>
     <NonSerialized()> _
     Private m_db As Database
 #End Region
 #Region " VARIABLES PRIVADAS DE LA PROPIEDAD "
     ''' <summary>
-    ''' Snapshot of the values as loaded. Only the loading constructor fills them, so with the
-    ''' one-argument constructor they keep these defaults.
+    ''' Snapshot of the values as loaded. The loading constructor fills them and a successful
+    ''' f_strActualizar refreshes them; otherwise, with the one-argument constructor, they keep these defaults.
     ''' </summary>
     Private m_int_id As Int32 = 0
     Private m_bol_active As Boolean = True
@@ -101,6 +101,7 @@ Public Class doc_condicion
 #End Region
 #Region " CRUD Y METODOS COMPARTIDOS "
     Public Function f_strActualizar(Optional ByVal p_trn As System.Data.Common.DbTransaction = Nothing) As String
+        If m_db Is Nothing Then m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
         Dim l_int_filasAfectadas As Integer
         Dim l_str_retorno As String = ""
         Dim l_dbc As DbCommand = m_db.GetSqlStringCommand("upd_doc_condicion")
@@ -129,6 +130,10 @@ Public Class doc_condicion
             Else
                 l_int_filasAfectadas = m_db.ExecuteNonQuery(l_dbc, p_trn)
             End If
+            m_bol_active = a_bol_active
+            m_str_condicion = a_str_condicion
+            m_str_condicion_codigo = a_str_condicion_codigo
+            m_bol_textoLibre = a_bol_textoLibre
         Catch ex As Exception
             ' Returns an empty string on success and the error text on failure. The affected row
             ' count is not checked, so an id matching no row still returns "".
@@ -346,10 +351,10 @@ Public Class doc_condicion
         Dim l_dbc As DbCommand
         If p_str_eid = "" Then
 
-            ' The procedure name contains a dot and is passed exactly as written.
-            l_dbc = m_db.GetSqlStringCommand("sel_doc_documento.cotizacion_condicionesXcondicion")
+            ' The procedure name contains a dot, so it is bracket-quoted to be read as one name.
+            l_dbc = m_db.GetSqlStringCommand("[sel_doc_documento.cotizacion_condicionesXcondicion]")
         Else
-            l_dbc = m_db.GetSqlStringCommand("sel_doc_documento.cotizacion_condicionesXcondicion_m")
+            l_dbc = m_db.GetSqlStringCommand("[sel_doc_documento.cotizacion_condicionesXcondicion_m]")
             m_db.AddInParameter(l_dbc, "@p_eid", DbType.String, p_str_eid)
 
         End If
