@@ -184,6 +184,8 @@ Namespace capadatos.samm_datos
             Dim l_res As String
             Dim l_rdr As SqlClient.SqlDataReader = Nothing
             Try
+                ' The new document's eid is the one its insert command sends.
+                If p_dbcmd.Parameters.Contains("@p_eid") Then m_str_eid = Convert.ToString(p_dbcmd.Parameters("@p_eid").Value)
                 ' The start procedure is chosen from a_int_id_subtipoDocumento and
                 ' a_int_id_estadoTipoDocumento, so both must be set on this object before the
                 ' call. It runs on its own connection and is not enlisted in p_trn, so rolling
@@ -249,15 +251,15 @@ Namespace capadatos.samm_datos
             'obtener procedimiento de ejecución inicial que se llama en el insert sí o sí
             Dim l_dttDestino As DataTable = doc_estadoTipoDocumento_subtipoDocumento.f_dttdoc_estadoTipoDocumento_subtipoDocumentos(
                 "id_subtipodocumento=" & a_int_id_subtipoDocumento & " and " & f_str_obtenerCondicionEstadoTipoDocumento() & " and id_estadotipodocumento=0 and active=1",
-                "", "estadotipodocumento_subtipodocumento", "01")
+                "", "estadotipodocumento_subtipodocumento", If(m_str_eid = "", "01", m_str_eid))
 
             ' The filter keeps only active configuration rows for this subtype with
             ' id_estadotipodocumento 0, plus the destination-state condition from
             ' f_str_obtenerCondicionEstadoTipoDocumento. Example: subtype 8 with state 0 yields
             ' "id_subtipodocumento=8 and
             ' doc_estadotipodocumento_destino_estadotipodocumento_codigo='NUE'  and
-            ' id_estadotipodocumento=0 and active=1". The eid "01" is fixed here. When several
-            ' rows match, only the first one returned is used.
+            ' id_estadotipodocumento=0 and active=1". The eid is the document's ("01" when it has
+            ' none). When several rows match, only the first one returned is used.
             If l_dttDestino.Rows.Count > 0 Then
                 ' The column value is converted to String before the check. A blank or
                 ' whitespace-only name means there is nothing to run, and the result is an empty
@@ -320,8 +322,8 @@ Namespace capadatos.samm_datos
         ''' Looks up the end procedure configured for this subtype and state, using the same filter
         ''' as the start procedure but the column sp_ejecucionFinal. It hands that procedure to
         ''' doc_estadoTipoDocumento_subtipoDocumento.f_str_ejecutarSPFinal with the new id, the eid
-        ''' "01" and the modifying user. Returns an empty string when no row matches or the name is
-        ''' blank.
+        ''' of this object ("01" when it has none) and the modifying user. Returns an empty string
+        ''' when no row matches or the name is blank.
         ''' </summary>
         Protected Friend Function f_str_procesoFinalCrearDocumento(p_int_id As Integer) As String
 
@@ -330,10 +332,9 @@ Namespace capadatos.samm_datos
 
             Dim l_procedimiento As String = ""
 
-            ' This overwrites the eid of the object itself, not a local copy. After a document is
-            ' created through f_str_crearDocumento, f_str_getEid returns "01" whatever was loaded
-            ' or passed to f_strInsertar.
-            m_str_eid = "01"
+            ' The eid of the object itself is used. Only an object with no eid yet gets "01", and
+            ' that value stays on the object, so f_str_getEid returns it afterwards.
+            If m_str_eid = "" Then m_str_eid = "01"
             'obtener procedimiento de ejecución final que se llama en el insert sí o sí
             Dim l_dttDestino As DataTable = doc_estadoTipoDocumento_subtipoDocumento.f_dttdoc_estadoTipoDocumento_subtipoDocumentos(
                 "id_subtipodocumento=" & a_int_id_subtipoDocumento & " and " & f_str_obtenerCondicionEstadoTipoDocumento() & " and id_estadotipodocumento=0 and active=1",
@@ -591,8 +592,9 @@ Namespace capadatos.samm_datos
 
 
         ''' <summary>
-        ''' uid and eid are set by the load constructor or by f_strInsertar;
-        ''' f_str_procesoFinalCrearDocumento overwrites the eid with "01".
+        ''' uid and eid are set by the load constructor or by f_strInsertar, and the eid also by
+        ''' f_str_crearDocumento from its insert command; f_str_procesoFinalCrearDocumento sets an
+        ''' empty eid to "01".
         ''' </summary>
         Private m_str_uid As String = ""
         Private m_str_eid As String = ""
@@ -1530,9 +1532,9 @@ Namespace capadatos.samm_datos
             Dim l_dts As New DataSet
             Dim l_dbcmd As DbCommand
             If p_str_eid = "" Then
-                l_dbcmd = m_db.GetSqlStringCommand("sel_doc_documento_catalogo.tempariosXdocumento")
+                l_dbcmd = m_db.GetSqlStringCommand("[sel_doc_documento_catalogo.tempariosXdocumento]")
             Else
-                l_dbcmd = m_db.GetSqlStringCommand("sel_doc_documento_catalogo.tempariosXdocumento_m")
+                l_dbcmd = m_db.GetSqlStringCommand("[sel_doc_documento_catalogo.tempariosXdocumento_m]")
                 m_db.AddInParameter(l_dbcmd, "@p_eid", DbType.String, p_str_eid)
             End If
             l_dbcmd.CommandType = CommandType.StoredProcedure
