@@ -7,7 +7,7 @@ Public Class doc_documentoAtributo
 #Region "Datos"
     ''' <summary>
     ''' The public a_ fields hold the caller's edits. The private m_ fields below hold the values
-    ''' last read from the database, and f_strActualizar compares the two.
+    ''' last read from or saved to the database, and f_strActualizar compares the two.
     ''' </summary>
     Public a_int_id As Integer = 0
     Public a_bol_active As Boolean = True
@@ -134,8 +134,8 @@ Public Class doc_documentoAtributo
         dbc_comando.CommandType = CommandType.StoredProcedure
         m_db.AddInParameter(dbc_comando, "@p_id", DbType.Int32, a_int_id)
         ' Only fields whose edited (a_) value differs from the loaded (m_) snapshot are sent. The
-        ' id and the modifying user are always sent. The snapshot is not refreshed after a
-        ' successful call, so calling again resends the same fields.
+        ' id and the modifying user are always sent. The snapshot is refreshed after a
+        ' successful call, so calling again sends only fields changed since then.
         If Not (a_bol_active = m_bol_active) Then
             m_db.AddInParameter(dbc_comando, "@p_active", DbType.Boolean, a_bol_active)
         End If
@@ -163,6 +163,12 @@ Public Class doc_documentoAtributo
             Else
                 v_count = m_db.ExecuteNonQuery(dbc_comando)
             End If
+            m_bol_active = a_bol_active
+            m_str_documentoAtributo = a_str_documentoAtributo
+            m_str_documentoAtributo_codigo = a_str_documentoAtributo_codigo
+            m_int_id_documento = a_int_id_documento
+            m_int_id_atributo = a_int_id_atributo
+            m_int_id_opcionAtributo = a_int_id_opcionAtributo
         Catch ex As Exception
             v_resultado = ex.Message
         End Try
