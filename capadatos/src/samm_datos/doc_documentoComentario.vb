@@ -200,6 +200,7 @@ Namespace capadatos.samm_datos
                             ' come from the original. The new object's a_int_id stays 0 until
                             ' f_strInsertar sets it.
                             .a_int_id_documento = p_int_documentoNuevo
+                            .a_str_documentoComentario = v_doc_recordatorioViejo.a_str_documentoComentario
                             .a_int_id_tarea = v_doc_recordatorioViejo.a_int_id_tarea
                             .a_str_comentario = v_doc_recordatorioViejo.a_str_comentario
                             .a_int_id_usuario = v_doc_recordatorioViejo.a_int_id_usuario
@@ -547,6 +548,9 @@ Namespace capadatos.samm_datos
             Dim v_str_resultado As String = ""
             Dim v_int_registrosActualizados As Integer
 
+            If m_db Is Nothing Then
+                m_db = conexion.CrearBaseDatos((New conexion).f_str_cadenaConexion)
+            End If
             Dim v_cmd As DbCommand = m_db.GetSqlStringCommand("upd_doc_documentoComentario")
             v_cmd.CommandType = CommandType.StoredProcedure
             m_db.AddInParameter(v_cmd, "@p_id", DbType.Int32, a_int_id)
@@ -693,6 +697,9 @@ Namespace capadatos.samm_datos
             Dim v_str_resultado As String = ""
             Dim v_int_registrosActualizados As Integer
 
+            If m_db Is Nothing Then
+                m_db = conexion.CrearBaseDatos((New conexion).f_str_cadenaConexion)
+            End If
             Dim v_cmd As DbCommand = m_db.GetSqlStringCommand("act_doc_documentoComentario")
             v_cmd.CommandType = CommandType.StoredProcedure
             m_db.AddInParameter(v_cmd, "@p_id", DbType.Int32, a_int_id)
@@ -906,7 +913,7 @@ Namespace capadatos.samm_datos
         ''' <summary>
         ''' Field initializers run before any constructor body, so m_db is ready inside New(p_id,
         ''' ...). Because it is NonSerialized, it is Nothing on a deserialized copy, and
-        ''' f_strInsertar recreates it in that case.
+        ''' f_strInsertar, f_strActualizar and f_strActivar recreate it in that case.
         ''' </summary>
         <NonSerialized()> Private m_db As Database = conexion.CrearBaseDatos((New conexion).f_str_cadenaConexion)
     End Class
