@@ -44,7 +44,8 @@ Namespace capadatos.samm_datos
         Private m_int_id_usuario_modifico As Integer = 0
         ''' <summary>
         ''' The Database object is not serialized. After deserialization it is Nothing, which is why
-        ''' f_strInsertar recreates it. Other instance methods use it without that check.
+        ''' f_strInsertar, f_strActualizar and f_strActivar recreate it. Other instance methods use
+        ''' it without that check.
         ''' </summary>
         <NonSerialized()> Private m_db As Database
         #End Region
@@ -151,6 +152,10 @@ Namespace capadatos.samm_datos
         Public Function f_strActualizar(Optional p_trn As DbTransaction = Nothing) As String
             Dim existe As Integer
             Dim rta As String = ""
+            If m_db Is Nothing Then
+                Dim myConexion As New conexion
+                m_db = conexion.CrearBaseDatos(myConexion.f_str_cadenaConexion)
+            End If
             Dim cmdActualizar As DbCommand = m_db.GetSqlStringCommand("upd_doc_documento_contacto")
             cmdActualizar.CommandType = CommandType.StoredProcedure
             m_db.AddInParameter(cmdActualizar, "@p_id", DbType.Int32, a_int_id)
@@ -241,6 +246,10 @@ Namespace capadatos.samm_datos
         Public Function f_strActivar(Optional p_trn As DbTransaction = Nothing) As String
             Dim existe As Integer
             Dim rta As String = ""
+            If m_db Is Nothing Then
+                Dim myConexion As New conexion
+                m_db = conexion.CrearBaseDatos(myConexion.f_str_cadenaConexion)
+            End If
             Dim cmdActualizar As DbCommand = m_db.GetSqlStringCommand("act_doc_documento_contacto")
             cmdActualizar.CommandType = CommandType.StoredProcedure
             m_db.AddInParameter(cmdActualizar, "@p_id", DbType.Int32, a_int_id)
@@ -469,7 +478,11 @@ Namespace capadatos.samm_datos
                         End If
                     Next
 
-                    trans.Commit()
+                    If rta = "" Then
+                        trans.Commit()
+                    Else
+                        trans.Rollback()
+                    End If
                 Catch ex As Exception
                     ' The rollback can itself fail, for example on a broken connection. Its
                     ' message is appended rather than thrown, so the caller still gets the
@@ -523,7 +536,11 @@ Namespace capadatos.samm_datos
                         End If
                     Next
 
-                    trans.Commit()
+                    If rta = "" Then
+                        trans.Commit()
+                    Else
+                        trans.Rollback()
+                    End If
                 Catch ex As Exception
                     Try
                         trans.Rollback()
