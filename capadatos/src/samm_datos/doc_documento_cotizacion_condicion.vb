@@ -36,8 +36,8 @@ Public Class doc_documento_cotizacion_condicion
     Private m_int_id_usuario_modifico As Integer = 0
 
     ''' <summary>
-    ''' Not serialized, so a deserialized instance has m_db = Nothing. f_strInsertar recreates it
-    ''' when it finds it empty.
+    ''' Not serialized, so a deserialized instance has m_db = Nothing. f_strInsertar and the update,
+    ''' activate, aux-link and sync methods recreate it when they find it empty.
     ''' </summary>
     <NonSerialized()> _
     Private m_db As Database = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
@@ -112,6 +112,7 @@ Public Class doc_documento_cotizacion_condicion
     ''' connection.
     ''' </summary>
     Public Function f_strActualizar(Optional ByVal p_trn As DbTransaction = Nothing) As String
+        If m_db Is Nothing Then m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
         Dim lint_resultado_intcommand As Integer
         Dim lstr_resultado_strcommand As String = ""
 
@@ -205,6 +206,7 @@ Public Class doc_documento_cotizacion_condicion
 
     End Function
     Public Function f_strActivar(Optional ByVal p_trn As DbTransaction = Nothing) As String
+        If m_db Is Nothing Then m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
         Dim lint_resultado_intcommand As Integer
         Dim lstr_resultado_strcommand As String = ""
 
@@ -320,6 +322,7 @@ Public Class doc_documento_cotizacion_condicion
     End Function
 
     Public Sub f_str_enlazarAuxiliares()
+        If m_db Is Nothing Then m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
         Dim lds_dataset As New DataSet
         Dim lcmd_comando As DbCommand = m_db.GetSqlStringCommand("reg_doc_documento_cotizacion_condicion_aux")
         lcmd_comando.CommandType = CommandType.StoredProcedure
@@ -347,6 +350,7 @@ Public Class doc_documento_cotizacion_condicion
                                                  ByVal p_str_documento_cotizacion_condicion_documento_cotizacion_documento_cotizacion As String, _
                                                  ByVal p_str_documento_cotizacion_condicion_condicion_condicion As String, _
                                                  ByVal p_str_documento_cotizacion_condicion_condicion_condicion_codigo As String) As String
+        If m_db Is Nothing Then m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
 
         Dim lds_dataset As New DataSet
         Dim lstr_id As String = ""
@@ -416,6 +420,7 @@ Public Class doc_documento_cotizacion_condicion
     ''' collected messages.
     ''' </summary>
     Public Function f_str_actualizarXdocumento_cotizacion(ByVal condicion() As Integer, ByVal p_int_iddocumento_cotizacion As Integer, ByVal p_str_eid As String, ByVal p_str_uid As String) As String
+        If m_db Is Nothing Then m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
         Dim lcnx_conexion As DbConnection
         Dim ltrn_transaccion As DbTransaction
         Dim lstr_resultado As String = ""
@@ -442,9 +447,9 @@ Public Class doc_documento_cotizacion_condicion
                 For Each ldrw_documento_cotizacion_condicion As DataRow In ldt_documento_cotizacion_condicions.Rows
                     Me.a_int_id = ldrw_documento_cotizacion_condicion.Item("id")
                     ' f_strActivar and f_strInsertar report failures as text instead of throwing,
-                    ' so their messages are appended to the result and never reach the Catch, and
-                    ' the transaction is still committed. The result is "" only when every step
-                    ' succeeded.
+                    ' so their messages are appended to the result and never reach the Catch; the
+                    ' transaction is committed only when every step succeeded, and rolled back
+                    ' otherwise. The result is "" only when every step succeeded.
                     lstr_resultado += Me.f_strActivar(ltrn_transaccion)
                 Next
 
@@ -484,9 +489,13 @@ Public Class doc_documento_cotizacion_condicion
                 Next
 
                 'aceptamos los cambios en la base de datos
-                ltrn_transaccion.Commit()
+                If lstr_resultado = "" Then
+                    ltrn_transaccion.Commit()
+                Else
+                    ltrn_transaccion.Rollback()
+                End If
             Catch lex_exception As System.Exception
-                ' Rollback runs only for exceptions raised in this method, such as from the
+                ' Rollback here runs for exceptions raised in this method, such as from the
                 ' listing query or Commit. If Rollback itself throws, only the rollback error is
                 ' appended, not the original message.
                 Try
@@ -512,6 +521,7 @@ Public Class doc_documento_cotizacion_condicion
     ''' snapshot and error rules apply.
     ''' </summary>
     Public Function f_str_actualizarXcondicion(ByVal documento_cotizacion() As Integer, ByVal p_int_idcondicion As Integer, ByVal p_str_eid As String, ByVal p_str_uid As String) As String
+        If m_db Is Nothing Then m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
         Dim lcnx_conexion As DbConnection
         Dim ltrn_transaccion As DbTransaction
         Dim lstr_resultado As String = ""
@@ -558,7 +568,11 @@ Public Class doc_documento_cotizacion_condicion
                 Next
 
                 'aceptamos los cambios en la base de datos
-                ltrn_transaccion.Commit()
+                If lstr_resultado = "" Then
+                    ltrn_transaccion.Commit()
+                Else
+                    ltrn_transaccion.Rollback()
+                End If
             Catch lex_exception As System.Exception
                 Try
                     ltrn_transaccion.Rollback()
