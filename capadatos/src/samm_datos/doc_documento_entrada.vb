@@ -7,7 +7,7 @@ Namespace capadatos.samm_datos
 
     ''' <summary>
     ''' Incoming goods document that extends doc_documento. The public a_ fields hold values the
-    ''' caller may edit. The private m_ fields hold the values as last loaded, and updates are built
+    ''' caller may edit. The private m_ fields hold the values as last loaded or updated, and updates are built
     ''' by comparing the two sets. Every data call goes through a stored procedure.
     ''' </summary>
     <Serializable()> Public Class doc_documento_entrada
@@ -34,7 +34,7 @@ Namespace capadatos.samm_datos
         ''' <summary>
         ''' Snapshot of the values as loaded by the constructor that takes an id. f_strActualizar
         ''' compares each a_ field with its m_ partner to decide which own fields to send, so these
-        ''' must only change when data is read from the database.
+        ''' change only when data is read from the database or after a successful update.
         ''' </summary>
         Dim m_str_documento_entrada As String = ""
         Dim m_str_telefonoEntrega As String = ""
@@ -63,8 +63,8 @@ Namespace capadatos.samm_datos
         Dim m_int_id_usuario_modifico As Integer = 0
 
         ''' <summary>
-        ''' Not serialized, so after deserialization this is Nothing. f_strInsertar is the only
-        ''' method that rebuilds it before use.
+        ''' Not serialized, so after deserialization this is Nothing. f_strInsertar, f_strActualizar,
+        ''' f_strActivar and f_str_enlazarAuxiliares rebuild it before use.
         ''' </summary>
         <NonSerialized()> Dim m_db As Microsoft.Practices.EnterpriseLibrary.Data.Database
 
@@ -155,6 +155,7 @@ Namespace capadatos.samm_datos
         Function f_strActualizar(Optional ByVal p_trn As Common.DbTransaction = Nothing) As String
             Dim int_registrosAfectados As Integer
             Dim str_mensaje As String = ""
+            If m_db Is Nothing Then m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
             Dim cmd_comando As Common.DbCommand = m_db.GetSqlStringCommand("upd_doc_documento_entrada")
             cmd_comando.CommandType = CommandType.StoredProcedure
 
@@ -242,6 +243,17 @@ Namespace capadatos.samm_datos
                 Else
                     int_registrosAfectados = m_db.ExecuteNonQuery(cmd_comando)
                 End If
+                m_bol_active = a_bol_active
+                m_str_documento_entrada = a_str_documento_entrada
+                m_str_telefonoEntrega = a_str_telefonoEntrega
+                m_str_direccionEntrega = a_str_direccionEntrega
+                m_str_asunto = a_str_asunto
+                m_str_observaciones = a_str_observaciones
+                m_str_solicitante = a_str_solicitante
+                m_int_id_usuario_recibe = a_int_id_usuario_recibe
+                m_int_id_tercero_transportador = a_int_id_tercero_transportador
+                m_int_id_sucursal = a_int_id_sucursal
+                m_bol_esPorAjuste = a_bol_esPorAjuste
             Catch ex As Exception
                 str_mensaje = ex.Message
             End Try
@@ -326,6 +338,7 @@ Namespace capadatos.samm_datos
         Function f_strActivar(Optional ByVal p_trn As Common.DbTransaction = Nothing) As String
             Dim int_registrosAfectados As Integer
             Dim str_mensaje As String = ""
+            If m_db Is Nothing Then m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
             Dim cmd_comando As Common.DbCommand = m_db.GetSqlStringCommand("act_doc_documento_entrada")
 
             cmd_comando.CommandType = CommandType.StoredProcedure
@@ -434,6 +447,7 @@ Namespace capadatos.samm_datos
         ''' </summary>
         Sub f_str_enlazarAuxiliares()
             Dim dts_documento As New DataSet
+            If m_db Is Nothing Then m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
             Dim cmd_documento As Common.DbCommand = m_db.GetSqlStringCommand("reg_doc_documento_entrada_aux")
             cmd_documento.CommandType = CommandType.StoredProcedure
             ' Uses a_int_id, so the object must already carry the id of an existing document.
