@@ -2,7 +2,7 @@ Imports Microsoft.Practices.EnterpriseLibrary.Data
 
 Namespace capadatos.samm_datos
 ''' <summary>
-''' Public a_ fields hold the values callers edit. Private m_ fields keep the values as read from
+''' Public a_ fields hold the values callers edit. Private m_ fields keep the values as read from or last saved to
 ''' the database, so f_strActualizar can tell which fields changed. The write methods report errors
 ''' as returned text, with "" meaning success.
 ''' </summary>
@@ -35,8 +35,9 @@ Public Class doc_documento_estadoTipoDocumento
 
 
     ''' <summary>
-    ''' Not serialized, so an instance rebuilt from serialization has no database object. Only
-    ''' f_strInsertar recreates it before use.
+    ''' Not serialized, so an instance rebuilt from serialization has no database object.
+    ''' f_strInsertar, f_strActualizar, f_strActivar and the two f_str_actualizarX methods
+    ''' recreate it before use.
     ''' </summary>
     <NonSerialized()> Private m_db As Database
 
@@ -154,14 +155,18 @@ Public Class doc_documento_estadoTipoDocumento
         Dim command As System.Data.Common.DbCommand
 
 
+        If m_db Is Nothing Then
+            Dim str_cn As New conexion
+            m_db = conexion.CrearBaseDatos(str_cn.f_str_cadenaConexion())
+        End If
         command = m_db.GetSqlStringCommand("upd_doc_documento_estadoTipoDocumento")
         command.CommandType = System.Data.CommandType.StoredProcedure
         m_db.AddInParameter(command, "@p_id", DbType.Int32, a_int_id)
 
         ' Only fields whose editable value differs from the value held since load are sent. The
         ' procedure then receives @p_id, the changed values and the user. The loaded copies are
-        ' not refreshed after the call, so a later call compares against the load-time values
-        ' again.
+        ' refreshed after a successful call, so a later call compares against the values last
+        ' saved.
         If Not a_bol_active = m_bol_active Then m_db.AddInParameter(command, "@p_active", DbType.Boolean, a_bol_active)
         If Not a_str_documento_estadoTipoDocumento = m_str_documento_estadoTipoDocumento Then m_db.AddInParameter(command, "@p_documento_estadoTipoDocumento", DbType.String, a_str_documento_estadoTipoDocumento)
         If Not a_str_notas = m_str_notas Then m_db.AddInParameter(command, "@p_notas", DbType.String, a_str_notas)
@@ -177,6 +182,12 @@ Public Class doc_documento_estadoTipoDocumento
             Else
                 obj_resultado = m_db.ExecuteNonQuery(command)
             End If
+            m_bol_active = a_bol_active
+            m_str_documento_estadoTipoDocumento = a_str_documento_estadoTipoDocumento
+            m_str_notas = a_str_notas
+            m_int_id_documento = a_int_id_documento
+            m_int_id_estadoTipoDocumento = a_int_id_estadoTipoDocumento
+            m_int_id_motivoestado = a_int_id_motivoestado
         Catch ex As Exception
             str_resultado = ex.Message
         End Try
@@ -248,6 +259,10 @@ Public Class doc_documento_estadoTipoDocumento
         Dim command As System.Data.Common.DbCommand
         Dim obj_resultado As Integer
         Dim str_resultado As String = ""
+        If m_db Is Nothing Then
+            Dim l_cnx_conexion As New conexion
+            m_db = conexion.CrearBaseDatos(l_cnx_conexion.f_str_cadenaConexion())
+        End If
         ' Writes a_bol_active as it stands, so the same call both activates and deactivates; set
         ' the flag before calling.
         command = m_db.GetSqlStringCommand("act_doc_documento_estadoTipoDocumento")
@@ -450,6 +465,10 @@ Public Class doc_documento_estadoTipoDocumento
     Public Function f_str_actualizarXdocumento(ByVal estadoTipoDocumento() As Integer, ByVal p_int_iddocumento As Integer, ByVal p_str_eid As String, ByVal p_str_uid As String) As String
         Dim str_resultado As String = ""
 
+        If m_db Is Nothing Then
+            Dim l_cnx_conexion As New conexion
+            m_db = conexion.CrearBaseDatos(l_cnx_conexion.f_str_cadenaConexion())
+        End If
         Using connection As System.Data.Common.DbConnection = Me.m_db.CreateConnection()
             connection.Open()
             Dim transaction As System.Data.Common.DbTransaction = connection.BeginTransaction()
@@ -492,9 +511,13 @@ Public Class doc_documento_estadoTipoDocumento
                 Next
 
                 ' f_strActivar and f_strInsertar report failures as returned text instead of
-                ' throwing. Their messages are appended to the result and the commit still runs.
-                ' Only an exception raised in this method itself reaches the rollback.
-                transaction.Commit()
+                ' throwing. Their messages are appended to the result, and any message causes a
+                ' rollback instead of the commit.
+                If str_resultado = "" Then
+                    transaction.Commit()
+                Else
+                    transaction.Rollback()
+                End If
             Catch ex As Exception
                 Try
                     transaction.Rollback()
@@ -519,6 +542,10 @@ Public Class doc_documento_estadoTipoDocumento
     Public Function f_str_actualizarXestadoTipoDocumento(ByVal documento() As Integer, ByVal p_int_idestadoTipoDocumento As Integer, ByVal p_str_eid As String, ByVal p_str_uid As String) As String
         Dim str_resultado As String = ""
 
+        If m_db Is Nothing Then
+            Dim l_cnx_conexion As New conexion
+            m_db = conexion.CrearBaseDatos(l_cnx_conexion.f_str_cadenaConexion())
+        End If
         Using connection As System.Data.Common.DbConnection = Me.m_db.CreateConnection()
             connection.Open()
             Dim transaction As System.Data.Common.DbTransaction = connection.BeginTransaction()
@@ -550,9 +577,13 @@ Public Class doc_documento_estadoTipoDocumento
                     End If
                 Next
 
-                ' Inner failures come back as text and are appended, so the commit still runs
-                ' after them.
-                transaction.Commit()
+                ' Inner failures come back as text and are appended; any of them causes a
+                ' rollback instead of the commit.
+                If str_resultado = "" Then
+                    transaction.Commit()
+                Else
+                    transaction.Rollback()
+                End If
             Catch ex As Exception
                 Try
                     transaction.Rollback()
