@@ -87,6 +87,7 @@ Public Class doc_documento_ot_pruebaCheckList
         Dim i_Retorno As Integer
         Dim v_str_resultado As String = ""
         Dim cmd As System.Data.Common.DbCommand
+        If m_db Is Nothing Then m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
         cmd = m_db.GetSqlStringCommand("upd_doc_documento_ot_pruebaCheckList")
         cmd.CommandType = CommandType.StoredProcedure
         m_db.AddInParameter(cmd, "@p_id", DbType.Int32, a_int_id)
@@ -331,8 +332,8 @@ Public Class doc_documento_ot_pruebaCheckList
                 For Each l_dtr As DataRow In t_dtt_temp.Rows
                     a_int_id = l_dtr("id")
                     ' f_strActivar and f_strInsertar catch their own errors and return text, so
-                    ' their failures are appended here and do not stop the commit. Only exceptions
-                    ' raised directly in this block cause a rollback.
+                    ' their failures are appended here and do not stop the loop. Any appended
+                    ' failure rolls the transaction back instead of committing it.
                     v_str_resultado &= f_strActivar(v_trn)
                 Next
                 For Each l_id As Integer In pruebaCheckList
@@ -357,7 +358,11 @@ Public Class doc_documento_ot_pruebaCheckList
                         v_str_resultado &= f_strInsertar(p_str_uid, p_str_eid, v_trn)
                     End If
                 Next
-                v_trn.Commit()
+                If v_str_resultado = "" Then
+                    v_trn.Commit()
+                Else
+                    v_trn.Rollback()
+                End If
                 '- Corresponde a la transaccion 
             Catch ex As Exception
                 ' A failing rollback is reported by type and message instead of masking the
@@ -412,7 +417,11 @@ Public Class doc_documento_ot_pruebaCheckList
                         v_str_resultado &= f_strInsertar(p_str_uid, p_str_eid, v_trn)
                     End If
                 Next
-                v_trn.Commit()
+                If v_str_resultado = "" Then
+                    v_trn.Commit()
+                Else
+                    v_trn.Rollback()
+                End If
                 '- Corresponde a la transaccion 
             Catch ex As Exception
                 Try
