@@ -30,8 +30,8 @@ Public Class doc_documento_proyecto_calidad
     private m_str_eid As String = ""
     private m_int_id_usuario_modifico As Int32 = 0
     ''' <summary>
-    ''' The database handle is not serialized. After deserialization it is Nothing, and only
-    ''' f_strInsertar recreates it.
+    ''' The database handle is not serialized. After deserialization it is Nothing, and the insert,
+    ''' update, activation and synchronization methods recreate it.
     ''' </summary>
     <NonSerialized>
     private m_db As Microsoft.Practices.EnterpriseLibrary.Data.Database
@@ -119,6 +119,7 @@ End Function
     ''' m_ snapshot is not refreshed here, so a later call sends the same differences again.
     ''' </summary>
     Public Function f_strActualizar(Optional ByVal p_trn As Common.DbTransaction = Nothing) As String
+        If m_db Is Nothing Then m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
         Dim v_cmdTmp As Common.DbCommand
         Dim v_int_filas_efectadas As Integer
         Dim v_str_retorno As [String] = ""
@@ -195,6 +196,7 @@ End Function
     ''' updated afterwards.
     ''' </summary>
     Public Function f_strActivar(Optional ByVal p_trn As Common.DbTransaction = Nothing) As String
+        If m_db Is Nothing Then m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
         Dim v_cmdTmp As Common.DbCommand
         Dim v_int_filas_efectadas As Integer
         Dim v_str_retorno As [String] = ""
@@ -355,6 +357,7 @@ Public Function f_strInsertar_doc_documento_proyecto_calidad_aux(ByVal p_str_uid
 ''' links inactive.
 ''' </summary>
 Public Function f_str_actualizarXdocumento_proyecto(ByVal calidad As Int32(), ByVal p_int_iddocumento_proyecto As Int32, ByVal p_str_eid As String, ByVal p_str_uid As String) As String
+        If m_db Is Nothing Then m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
         Dim v_tra As Common.DbTransaction
         Dim v_dtt As DataTable
         Dim v_row As DataRow
@@ -367,7 +370,7 @@ Public Function f_str_actualizarXdocumento_proyecto(ByVal calidad As Int32(), By
                 v_dtt = f_dttdoc_documento_proyecto_calidades("[id_documento.proyecto]=" & p_int_iddocumento_proyecto, "", "id,[id_calidad],active", p_str_eid)
                 a_bol_active = 0
                 ' f_strActivar and f_strInsertar return errors as text instead of throwing. Their
-                ' messages are appended to the result, and the transaction is still committed.
+                ' messages are appended to the result, and the transaction is then rolled back.
                 For Each v_row In v_dtt.Rows
                     a_int_id = v_row("id")
                     v_str_retorno = v_str_retorno + f_strActivar(v_tra)
@@ -395,7 +398,7 @@ Public Function f_str_actualizarXdocumento_proyecto(ByVal calidad As Int32(), By
                         v_str_retorno = v_str_retorno + f_strInsertar(p_str_uid, p_str_eid, v_tra)
                     End If
                 Next
-                v_tra.Commit()
+                If v_str_retorno = "" Then v_tra.Commit() Else v_tra.Rollback()
             Catch ex As Exception
                 ' A failed rollback appends its exception type and message instead of the original
                 ' error.
@@ -417,6 +420,7 @@ Public Function f_str_actualizarXdocumento_proyecto(ByVal calidad As Int32(), By
     ''' then each id in documento_proyecto is reactivated or inserted, all in one transaction.
     ''' </summary>
     Public Function f_str_actualizarXcalidad(ByVal documento_proyecto As Int32(), ByVal p_int_idcalidad As Int32, ByVal p_str_eid As String, ByVal p_str_uid As String) As String
+        If m_db Is Nothing Then m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
         Dim v_tra As Common.DbTransaction
         Dim v_dtt As DataTable
         Dim v_row As DataRow
@@ -429,7 +433,7 @@ Public Function f_str_actualizarXdocumento_proyecto(ByVal calidad As Int32(), By
                 v_dtt = f_dttdoc_documento_proyecto_calidades("[id_calidad]=" & p_int_idcalidad, "", "id,[id_documento.proyecto],active", p_str_eid)
                 a_bol_active = 0
                 ' Errors from f_strActivar and f_strInsertar come back as text, so they are
-                ' appended and the transaction still commits.
+                ' appended and the transaction is rolled back.
                 For Each v_row In v_dtt.Rows
                     a_int_id = v_row("id")
                     v_str_retorno = v_str_retorno + f_strActivar(v_tra)
@@ -453,7 +457,7 @@ Public Function f_str_actualizarXdocumento_proyecto(ByVal calidad As Int32(), By
                         v_str_retorno = v_str_retorno + f_strInsertar(p_str_uid, p_str_eid, v_tra)
                     End If
                 Next
-                v_tra.Commit()
+                If v_str_retorno = "" Then v_tra.Commit() Else v_tra.Rollback()
             Catch ex As Exception
                 Try
                     v_tra.Rollback()
