@@ -336,9 +336,9 @@ Namespace capadatos.samm_datos
             ' These calls overwrite the instance fields, so afterwards the object holds the last
             ' link processed, not the one it was loaded with.
             a_int_id = drwDatos("id")
-            ' Only exceptions reach the rollback. f_strActivar and f_strInsertar return their
-            ' failures as text, so trn still commits and the caller must check the returned
-            ' string, which is "" only when every step succeeded.
+            ' f_strActivar and f_strInsertar return their failures as text, so trn commits only
+            ' when the collected text is still "" and is rolled back otherwise; the returned
+            ' string is "" only when every step succeeded.
             strResultado += f_strActivar(trn)
           Next
           For Each p_int_idejecutores As Integer In ejecutores
@@ -359,7 +359,11 @@ Namespace capadatos.samm_datos
               strResultado += f_strInsertar(p_str_uid, p_str_eid, trn)
             End If
           Next
-          trn.Commit()
+          If strResultado = "" Then
+            trn.Commit()
+          Else
+            trn.Rollback()
+          End If
         Catch ex As Exception
           ' A failed rollback is reported in the returned text instead of being thrown, so this
           ' method never throws after the connection opens.
@@ -407,7 +411,11 @@ Namespace capadatos.samm_datos
               strResultado += f_strInsertar(p_str_uid, p_str_eid, trn)
             End If
           Next
-          trn.Commit()
+          If strResultado = "" Then
+            trn.Commit()
+          Else
+            trn.Rollback()
+          End If
         Catch ex As Exception
           Try
             trn.Rollback()
