@@ -483,9 +483,13 @@ Public Class doc_documento_proyecto_entregable
                         p_str_resp = p_str_resp & Me.f_strInsertar(p_str_uid, p_str_eid, p_trn)
                     End If
                 Next
-                ' f_strActivar and f_strInsertar return errors as text instead of throwing, so
-                ' Commit runs even when a step failed. A nonempty result is the only sign of that.
-                p_trn.Commit()
+                ' f_strActivar and f_strInsertar return errors as text instead of throwing, so a
+                ' nonempty result is the only sign that a step failed; then the transaction is rolled back.
+                If p_str_resp = "" Then
+                    p_trn.Commit()
+                Else
+                    p_trn.Rollback()
+                End If
 
             Catch ex As Exception
                 Try
@@ -541,7 +545,11 @@ Public Class doc_documento_proyecto_entregable
                         p_str_resp = p_str_resp & Me.f_strInsertar(p_str_uid, p_str_eid, p_trn)
                     End If
                 Next
-                p_trn.Commit()
+                If p_str_resp = "" Then
+                    p_trn.Commit()
+                Else
+                    p_trn.Rollback()
+                End If
 
             Catch ex As Exception
                 Try
