@@ -395,7 +395,11 @@ Public Class doc_documento_proyecto_etapa
                         v_str_resultado += f_strInsertar(p_str_uid, p_str_eid, v_dbt_transacion)
                     End If
                 Next
-                v_dbt_transacion.Commit()
+                If v_str_resultado = "" Then
+                    v_dbt_transacion.Commit()
+                Else
+                    v_dbt_transacion.Rollback()
+                End If
             Catch ex As Exception
                 Try
                     ' If Rollback itself throws, only the rollback error is appended and
@@ -453,7 +457,11 @@ Public Class doc_documento_proyecto_etapa
                         v_str_resultado += f_strInsertar(p_str_uid, p_str_eid, v_dbt_transacion)
                     End If
                 Next
-                v_dbt_transacion.Commit()
+                If v_str_resultado = "" Then
+                    v_dbt_transacion.Commit()
+                Else
+                    v_dbt_transacion.Rollback()
+                End If
             Catch ex As Exception
                 Try
                     v_dbt_transacion.Rollback()
