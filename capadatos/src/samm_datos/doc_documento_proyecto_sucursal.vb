@@ -119,8 +119,8 @@ Public Class doc_documento_proyecto_sucursal
         l_dbc_comando = m_db.GetSqlStringCommand("upd_doc_documento_proyecto_sucursal")
         l_dbc_comando.CommandType = CommandType.StoredProcedure
         m_db.AddInParameter(l_dbc_comando, "@p_id", DbType.Int32, a_int_id)
-        ' Only fields that differ from the loaded values are sent. The m_ copies are not refreshed
-        ' afterwards, so a second call resends the same changes.
+        ' Only fields that differ from the loaded values are sent. The m_ copies are refreshed
+        ' after a successful call, so a second call sends only newer changes.
         If a_bol_active <> m_bol_active Then
             m_db.AddInParameter(l_dbc_comando, "@p_active", DbType.Boolean, a_bol_active)
         End If
@@ -140,6 +140,10 @@ Public Class doc_documento_proyecto_sucursal
             Else
                 l_int_resultado = m_db.ExecuteNonQuery(l_dbc_comando)
             End If
+            m_bol_active = a_bol_active
+            m_str_documento_proyecto_sucursal = a_str_documento_proyecto_sucursal
+            m_int_id_documento_proyecto = a_int_id_documento_proyecto
+            m_int_id_sucursal = a_int_id_sucursal
         Catch ex As Exception
             l_str_resultado = ex.Message
         End Try
@@ -435,9 +439,13 @@ Public Class doc_documento_proyecto_sucursal
                 Next
 
                 ' f_strActivar and f_strInsertar report failures as returned text, not exceptions.
-                ' The commit still runs when they fail, and only an exception reaches the
-                ' rollback.
-                l_dbt_trn.Commit()
+                ' When any text was returned, the transaction is rolled back instead of
+                ' committed.
+                If l_str_resultado <> "" Then
+                    l_dbt_trn.Rollback()
+                Else
+                    l_dbt_trn.Commit()
+                End If
             Catch ex As Exception
                 Try
                     l_dbt_trn.Rollback()
@@ -493,7 +501,11 @@ Public Class doc_documento_proyecto_sucursal
                         l_str_resultado &= f_strInsertar(p_str_uid, p_str_eid, l_dbt_trn)
                     End If
                 Next
-                l_dbt_trn.Commit()
+                If l_str_resultado <> "" Then
+                    l_dbt_trn.Rollback()
+                Else
+                    l_dbt_trn.Commit()
+                End If
             Catch ex As Exception
                 Try
                     l_dbt_trn.Rollback()
