@@ -57,8 +57,8 @@ Namespace capadatos.samm_datos
         Private m_str_eid As String
         Private m_int_id_usuario_modifico As Integer
         ''' <summary>
-        ''' Marked NonSerialized, so a deserialized instance has Nothing here. f_strInsertar
-        ''' recreates it when it is Nothing, while the other instance methods use m_db as it stands.
+        ''' Marked NonSerialized, so a deserialized instance has Nothing here. f_strInsertar,
+        ''' f_strActualizar, f_strActivar and f_str_enlazarAuxiliares recreate it when it is Nothing.
         ''' </summary>
         <System.NonSerialized()> Private m_db As Database
 #End Region
@@ -365,6 +365,9 @@ Namespace capadatos.samm_datos
             Dim cmdActualizar As DbCommand
 
 
+            If m_db Is Nothing Then
+                m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
+            End If
             cmdActualizar = m_db.GetSqlStringCommand("upd_doc_documento_solicitud")
             cmdActualizar.CommandType = CommandType.StoredProcedure
             m_db.AddInParameter(cmdActualizar, "@p_id", DbType.Int32, Me.a_int_id)
@@ -559,6 +562,9 @@ Namespace capadatos.samm_datos
             Dim mensaje As String = ""
             Dim varResultado As Integer
             Dim cmdActivar As DbCommand
+            If m_db Is Nothing Then
+                m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
+            End If
             cmdActivar = m_db.GetSqlStringCommand("act_doc_documento_solicitud")
             cmdActivar.CommandType = CommandType.StoredProcedure
             m_db.AddInParameter(cmdActivar, "@p_id", DbType.Int32, Me.a_int_id)
@@ -710,6 +716,9 @@ Namespace capadatos.samm_datos
         Public Sub f_str_enlazarAuxiliares()
             Dim dst As New DataSet
             Dim cmd As DbCommand
+            If m_db Is Nothing Then
+                m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
+            End If
             cmd = m_db.GetSqlStringCommand("reg_doc_documento_solicitud_aux")
             cmd.CommandType = CommandType.StoredProcedure
 
