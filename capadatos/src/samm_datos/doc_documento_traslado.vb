@@ -27,8 +27,8 @@ Namespace capadatos.samm_datos
     Private m_int_id_usuario_modifico As Integer = 0
 
     ''' <summary>
-    ''' The connection is not serialized, so after deserialization it is Nothing. Only f_strInsertar
-    ''' recreates it when missing.
+    ''' The connection is not serialized, so after deserialization it is Nothing. Each instance method
+    ''' that uses it recreates it when missing.
     ''' </summary>
     <NonSerialized()> Private m_db As Database
 
@@ -142,6 +142,7 @@ Namespace capadatos.samm_datos
     Public Function f_strActualizar(Optional ByVal p_trn As DbTransaction = Nothing) As String
         Dim lC_int_reg As Integer
         Dim lC_str_Error As String = ""
+        If m_db Is Nothing Then m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
         Dim dbCommand As Common.DbCommand = m_db.GetSqlStringCommand("upd_doc_documento_traslado")
         dbCommand.CommandType = CommandType.StoredProcedure
 
@@ -287,6 +288,7 @@ Namespace capadatos.samm_datos
         Dim lC_int_reg As Integer
         Dim lC_str_Error As String = ""
 
+        If m_db Is Nothing Then m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
         Dim dbCommand As Common.DbCommand = m_db.GetSqlStringCommand("act_doc_documento_traslado")
         dbCommand.CommandType = CommandType.StoredProcedure
 
@@ -456,6 +458,7 @@ Namespace capadatos.samm_datos
         Dim lC_ds_datos As DataSet = New DataSet()
 
         ' instrucciones a base de datos
+        If m_db Is Nothing Then m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
         Dim dbCommand As Common.DbCommand = m_db.GetSqlStringCommand("reg_doc_documento_traslado_aux")
         dbCommand.CommandType = CommandType.StoredProcedure
 
@@ -497,6 +500,7 @@ Namespace capadatos.samm_datos
         Dim lC_resultado As String = ""
 
         ' instrucciones a base de datos
+        If m_db Is Nothing Then m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
         Dim dbCommand As Common.DbCommand = m_db.GetSqlStringCommand("ins_doc_documento_traslado_aux")
         dbCommand.CommandType = CommandType.StoredProcedure
 
@@ -545,6 +549,7 @@ Namespace capadatos.samm_datos
         Dim lC_resultado As String = ""
 
         ' instrucciones a base de datos
+        If m_db Is Nothing Then m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
         Dim dbCommand As Common.DbCommand = m_db.GetSqlStringCommand("ins_doc_documento_traslado_aux")
         dbCommand.CommandType = CommandType.StoredProcedure
 
