@@ -534,9 +534,10 @@ Public Class doc_estadoTipoDocumento_perfil
                     End If
                 Next
 
-                ' f_strActivar and f_strInsertar return errors as text instead of throwing. Their
-                ' failures do not reach the Catch and do not prevent the Commit; they only add to
-                ' the returned text.
+                ' f_strActivar and f_strInsertar return errors as text instead of throwing. Any
+                ' such text is raised here, so the Catch rolls back instead of committing; the
+                ' text stays in the returned result.
+                If lc_str_resultado <> "" Then Throw New Exception("")
                 lc_trnPrincipal.Commit()
 
             Catch ex As Exception
@@ -595,7 +596,8 @@ Public Class doc_estadoTipoDocumento_perfil
                     End If
                 Next
 
-                ' Text errors returned by the helper calls do not stop this Commit.
+                ' Text errors returned by the helper calls are raised here and stop this Commit.
+                If lc_str_resultado <> "" Then Throw New Exception("")
                 lc_trnPrincipal.Commit()
 
             Catch ex As Exception
