@@ -710,7 +710,11 @@ Namespace capadatos.samm_datos
                             v_str_resultado = v_str_resultado & f_strInsertar(p_str_uid, p_str_eid, v_trn)
                         End If
                     Next
-                    v_trn.Commit()
+                    If v_str_resultado <> "" Then
+                        v_trn.Rollback()
+                    Else
+                        v_trn.Commit()
+                    End If
                 Catch ex As Exception
                     Try
                         v_trn.Rollback()
@@ -763,7 +767,11 @@ Namespace capadatos.samm_datos
                             v_str_resultado = v_str_resultado & f_strInsertar(p_str_uid, p_str_eid, v_trn)
                         End If
                     Next
-                    v_trn.Commit()
+                    If v_str_resultado <> "" Then
+                        v_trn.Rollback()
+                    Else
+                        v_trn.Commit()
+                    End If
                 Catch ex As Exception
                     Try
                         v_trn.Rollback()
