@@ -136,7 +136,7 @@ Namespace capadatos.samm_datos
 	private m_int_id_usuario_modifico As Int32 = 0
 
 	''' <summary>
-	''' Not serialized; f_strInsertar is the only method that rebuilds it.
+	''' Not serialized; f_strInsertar, f_strActualizar, f_strActivar and the instance readers rebuild it when missing.
 	''' </summary>
 	<NonSerialized()> private m_db As Database
 
@@ -692,6 +692,9 @@ Namespace capadatos.samm_datos
 		Dim v_str_resultado As String = ""
 
 		Dim v_dbcm As System.Data.Common.DbCommand
+		If m_db Is Nothing Then
+			m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
+		End If
 		v_dbcm = m_db.GetSqlStringCommand("upd_doc_itemDocumento")
 		v_dbcm.CommandType = CommandType.StoredProcedure
 		m_db.AddInParameter(v_dbcm, "@p_id", DbType.Int32, a_int_id)
@@ -873,7 +876,7 @@ Namespace capadatos.samm_datos
 		) As String
 
 		' m_db is NonSerialized, so a serialized and restored instance arrives without a Database.
-		' This method rebuilds it; the other instance methods use m_db as it is.
+		' This method rebuilds it if it is still missing.
 		If m_db Is Nothing Then
 			m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
 		End If
@@ -982,6 +985,9 @@ Namespace capadatos.samm_datos
 		Dim v_str_resultado As String = ""
 
 		Dim v_dbcm As System.Data.Common.DbCommand
+		If m_db Is Nothing Then
+			m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
+		End If
 		v_dbcm = m_db.GetSqlStringCommand("act_doc_itemDocumento")
 		v_dbcm.CommandType = CommandType.StoredProcedure
 		m_db.AddInParameter(v_dbcm, "@p_id", DbType.Int32, a_int_id)
@@ -1101,6 +1107,9 @@ Namespace capadatos.samm_datos
 	Public Sub f_str_enlazarAuxiliares()
 		Dim v_ds As New DataSet
 		Dim v_dbcm As System.Data.Common.DbCommand
+		If m_db Is Nothing Then
+			m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
+		End If
 		v_dbcm = m_db.GetSqlStringCommand("reg_doc_itemDocumento_aux")
 		v_dbcm.CommandType = CommandType.StoredProcedure
 
@@ -1126,6 +1135,9 @@ Namespace capadatos.samm_datos
 		Dim v_ds As New DataSet
 		Dim v_dbcm As System.Data.Common.DbCommand
 
+		If m_db Is Nothing Then
+			m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
+		End If
 		If p_str_eid = "" Then
 			v_dbcm = m_db.GetSqlStringCommand("sel_esXitemDocumento")
 		Else
@@ -1148,6 +1160,9 @@ Namespace capadatos.samm_datos
 		Dim v_ds As New DataSet
 		Dim v_dbcm As System.Data.Common.DbCommand
 
+		If m_db Is Nothing Then
+			m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
+		End If
 		If p_str_eid = "" Then
 			v_dbcm = m_db.GetSqlStringCommand("sel_doc_pendienteDocumento_doc_itemDocumentosXitemDocumento")
 		Else
@@ -1170,6 +1185,9 @@ Namespace capadatos.samm_datos
 		Dim v_ds As New DataSet
 		Dim v_dbcm As System.Data.Common.DbCommand
 
+		If m_db Is Nothing Then
+			m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
+		End If
 		If p_str_eid = "" Then
 			v_dbcm = m_db.GetSqlStringCommand("sel_alq_detalleLiquidacionesXitemDocumento")
 		Else
@@ -1192,6 +1210,9 @@ Namespace capadatos.samm_datos
 		Dim v_ds As New DataSet
 		Dim v_dbcm As System.Data.Common.DbCommand
 
+		If m_db Is Nothing Then
+			m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
+		End If
 		If p_str_eid = "" Then
 			v_dbcm = m_db.GetSqlStringCommand("sel_doc_soporteItemDocumentosXitemDocumento")
 		Else
@@ -1214,6 +1235,9 @@ Namespace capadatos.samm_datos
 		Dim v_ds As New DataSet
 		Dim v_dbcm As System.Data.Common.DbCommand
 
+		If m_db Is Nothing Then
+			m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
+		End If
 		If p_str_eid = "" Then
 			v_dbcm = m_db.GetSqlStringCommand("sel_gen_localizacion_itemDocumentosXitemDocumento")
 		Else
@@ -1236,6 +1260,9 @@ Namespace capadatos.samm_datos
 		Dim v_ds As New DataSet
 		Dim v_dbcm As System.Data.Common.DbCommand
 
+		If m_db Is Nothing Then
+			m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
+		End If
 		If p_str_eid = "" Then
 			v_dbcm = m_db.GetSqlStringCommand("sel_gas_documento.ot_detalleGastosXitemDocumento")
 		Else
@@ -1258,6 +1285,9 @@ Namespace capadatos.samm_datos
 		Dim v_ds As New DataSet
 		Dim v_dbcm As System.Data.Common.DbCommand
 
+		If m_db Is Nothing Then
+			m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
+		End If
 		If p_str_eid = "" Then
 			v_dbcm = m_db.GetSqlStringCommand("sel_equ_detallePagoAlquileresXitemDocumento")
 		Else
@@ -1280,6 +1310,9 @@ Namespace capadatos.samm_datos
 		Dim v_ds As New DataSet
 		Dim v_dbcm As System.Data.Common.DbCommand
 
+		If m_db Is Nothing Then
+			m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
+		End If
 		If p_str_eid = "" Then
 			v_dbcm = m_db.GetSqlStringCommand("sel_equ_equipo_itemDocumentosXitemDocumento")
 		Else
@@ -1302,6 +1335,9 @@ Namespace capadatos.samm_datos
 		Dim v_ds As New DataSet
 		Dim v_dbcm As System.Data.Common.DbCommand
 
+		If m_db Is Nothing Then
+			m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
+		End If
 		If p_str_eid = "" Then
 			v_dbcm = m_db.GetSqlStringCommand("sel_doc_documento_catalogo.tempariosXitemDocumento")
 		Else
@@ -1324,6 +1360,9 @@ Namespace capadatos.samm_datos
 		Dim v_ds As New DataSet
 		Dim v_dbcm As System.Data.Common.DbCommand
 
+		If m_db Is Nothing Then
+			m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
+		End If
 		If p_str_eid = "" Then
 			v_dbcm = m_db.GetSqlStringCommand("sel_doc_itemDocumentosXitemDocumento")
 		Else
@@ -1346,6 +1385,9 @@ Namespace capadatos.samm_datos
 		Dim v_ds As New DataSet
 		Dim v_dbcm As System.Data.Common.DbCommand
 
+		If m_db Is Nothing Then
+			m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
+		End If
 		If p_str_eid = "" Then
 			v_dbcm = m_db.GetSqlStringCommand("sel_alq_detallealquiler_itemdocumentosXitemDocumento")
 		Else
