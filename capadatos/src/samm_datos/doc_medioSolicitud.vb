@@ -29,7 +29,7 @@ Namespace capadatos.samm_datos
         Private m_int_id_usuario_modifico As Integer = 0
 
         ''' <summary>
-        ''' After deserialization this is Nothing. f_strInsertar is the only method that recreates
+        ''' After deserialization this is Nothing. f_strInsertar and f_strActualizar recreate
         ''' it before use.
         ''' </summary>
         <NonSerialized()> Private m_db As Database
@@ -126,12 +126,15 @@ Namespace capadatos.samm_datos
 
             ' Errors are not thrown. The result is "" on success or the exception message on
             ' failure, so callers must check it for an empty string.
+            If (m_db Is Nothing) Then
+                m_db = conexion.CrearBaseDatos((New conexion).f_str_cadenaConexion)
+            End If
             cmd_comando = m_db.GetSqlStringCommand("upd_doc_medioSolicitud")
             cmd_comando.CommandType = CommandType.StoredProcedure
             m_db.AddInParameter(cmd_comando, "@p_id", DbType.Int32, a_int_id)
             ' Only fields whose public value differs from the loaded copy are sent. The m_ copies
-            ' are not refreshed after the call, so later calls on the same object compare against
-            ' the values first loaded.
+            ' are refreshed after a successful call, so later calls on the same object compare
+            ' against the values last saved.
             If (a_bol_active <> m_bol_active) Then m_db.AddInParameter(cmd_comando, "@p_active", DbType.Boolean, a_bol_active)
             If (Not a_str_medioSolicitud = m_str_medioSolicitud) Then m_db.AddInParameter(cmd_comando, "@p_medioSolicitud", DbType.String, a_str_medioSolicitud)
             If (Not a_str_medioSolicitud_codigo = m_str_medioSolicitud_codigo) Then m_db.AddInParameter(cmd_comando, "@p_medioSolicitud_codigo", DbType.String, a_str_medioSolicitud_codigo)
@@ -144,6 +147,9 @@ Namespace capadatos.samm_datos
                 Else
                     v_int_cant_rows_afected = m_db.ExecuteNonQuery(cmd_comando)
                 End If
+                m_bol_active = a_bol_active
+                m_str_medioSolicitud = a_str_medioSolicitud
+                m_str_medioSolicitud_codigo = a_str_medioSolicitud_codigo
             Catch ex As Exception
                 v_str_resultado = ex.Message
             End Try
