@@ -14,7 +14,7 @@ Public Class doc_motivoestado
     Public a_int_id_estadoTipoDocumento As Integer = 0
     Public a_str_estadoTipoDocumento_aux As String = ""
     ''' <summary>
-    ''' The m_ fields keep the values as last loaded. f_strActualizar compares the public a_ fields
+    ''' The m_ fields keep the values as last loaded or updated. f_strActualizar compares the public a_ fields
     ''' against them to decide which columns to send.
     ''' </summary>
     Private m_int_id As Integer = 0
@@ -109,6 +109,7 @@ Public Class doc_motivoestado
     Public Function f_strActualizar(Optional ByVal p_trn As System.Data.Common.DbTransaction = Nothing) As String
         Dim rsl_int_numeroRegistrosActualizados As Integer
         Dim rsl_str_actualizar As String = ""
+        If m_db Is Nothing Then m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
         Dim dbcComando As System.Data.Common.DbCommand = m_db.GetSqlStringCommand("upd_doc_motivoestado")
         dbcComando.CommandType = CommandType.StoredProcedure
         m_db.AddInParameter(dbcComando, "@p_id", DbType.Int32, a_int_id)
@@ -129,6 +130,10 @@ Public Class doc_motivoestado
             Else
                 rsl_int_numeroRegistrosActualizados = m_db.ExecuteNonQuery(dbcComando)
             End If
+            m_bol_active = a_bol_active
+            m_str_motivoestado = a_str_motivoestado
+            m_str_motivoestado_codigo = a_str_motivoestado_codigo
+            m_int_id_estadoTipoDocumento = a_int_id_estadoTipoDocumento
         Catch ex As Exception
             rsl_str_actualizar = ex.Message
         End Try
@@ -182,6 +187,7 @@ Public Class doc_motivoestado
     Public Function f_strActivar(Optional ByVal p_trn As System.Data.Common.DbTransaction = Nothing) As String
         Dim rsl_int_numeroRegistrosActivados As Integer
         Dim rsl_str_activar As String = ""
+        If m_db Is Nothing Then m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
         Dim dbcComando As System.Data.Common.DbCommand = m_db.GetSqlStringCommand("act_doc_motivoestado")
         dbcComando.CommandType = CommandType.StoredProcedure
         m_db.AddInParameter(dbcComando, "@p_id", DbType.Int32, a_int_id)
