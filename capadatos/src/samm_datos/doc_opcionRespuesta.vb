@@ -11,7 +11,7 @@ Imports System.Data.Common
 Namespace capadatos.samm_datos
     ''' <summary>
     ''' Data-access object for one answer option. Public a_ fields are the editable values, and the
-    ''' private m_ fields snapshot what was loaded.
+    ''' private m_ fields snapshot what was last loaded or saved.
     ''' </summary>
     <System.SerializableAttribute()> Public Class doc_opcionRespuesta
 
@@ -37,7 +37,7 @@ Namespace capadatos.samm_datos
         Public a_str_pregunta_aux As String = ""
 
         ''' <summary>
-        ''' The m_ fields hold the values as loaded from the database. f_strActualizar compares each
+        ''' The m_ fields hold the values as last loaded from or saved to the database. f_strActualizar compares each
         ''' a_ field against its m_ twin to decide which parameters to send.
         ''' </summary>
         Private m_int_id As Integer = 0
@@ -81,8 +81,8 @@ Namespace capadatos.samm_datos
         End Function
 
         ''' <summary>
-        ''' The database object is not serialized, so after deserialization m_db is Nothing. Only
-        ''' f_strInsertar recreates it; every other instance method assumes it is set.
+        ''' The database object is not serialized, so after deserialization m_db is Nothing. The
+        ''' instance methods recreate it when it is Nothing.
         ''' </summary>
         <NonSerialized()>
         Private m_db As Microsoft.Practices.EnterpriseLibrary.Data.Database
@@ -182,12 +182,15 @@ Namespace capadatos.samm_datos
             Dim v_int_resultado As Integer
             Dim v_str_resultado As String = ""
 
+            If (m_db Is Nothing) Then
+                m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
+            End If
             Dim cmd_doc_opcionRespuesta As Common.DbCommand = m_db.GetSqlStringCommand("upd_doc_opcionRespuesta")
             cmd_doc_opcionRespuesta.CommandType = CommandType.StoredProcedure
             m_db.AddInParameter(cmd_doc_opcionRespuesta, "@p_id", DbType.Int32, a_int_id)
 
-            ' Only fields whose public value differs from the snapshot taken at load are sent, so
-            ' after loading, a caller edits only the a_ fields. Unsent parameters are left to the
+            ' Only fields whose public value differs from the snapshot taken at load or last save are
+            ' sent, so after loading, a caller edits only the a_ fields. Unsent parameters are left to the
             ' stored procedure.
             If (Me.a_bol_active <> m_bol_active) Then
                 m_db.AddInParameter(cmd_doc_opcionRespuesta, "@p_active", DbType.Boolean, Me.a_bol_active)
@@ -219,6 +222,13 @@ Namespace capadatos.samm_datos
                 Else
                     v_int_resultado = m_db.ExecuteNonQuery(cmd_doc_opcionRespuesta)
                 End If
+                m_bol_active = Me.a_bol_active
+                m_str_opcionRespuesta = Me.a_str_opcionRespuesta
+                m_str_opcionRespuesta_codigo = Me.a_str_opcionRespuesta_codigo
+                m_int_orden = Me.a_int_orden
+                m_bol_activa = Me.a_bol_activa
+                m_int_valor = Me.a_int_valor
+                m_int_id_pregunta = Me.a_int_id_pregunta
             Catch ex As Exception
                 v_str_resultado = ex.Message
             End Try
@@ -265,6 +275,13 @@ Namespace capadatos.samm_datos
                 End If
                 If v_dtr_resultado.Read() Then
                     Me.a_int_id = v_dtr_resultado("id")
+                    m_int_id = Me.a_int_id
+                    m_str_opcionRespuesta = Me.a_str_opcionRespuesta
+                    m_str_opcionRespuesta_codigo = Me.a_str_opcionRespuesta_codigo
+                    m_int_orden = Me.a_int_orden
+                    m_bol_activa = Me.a_bol_activa
+                    m_int_valor = Me.a_int_valor
+                    m_int_id_pregunta = Me.a_int_id_pregunta
                 Else
                     v_str_resultado = "No se insertó el registro"
                 End If
@@ -287,6 +304,9 @@ Namespace capadatos.samm_datos
             Dim v_int_resultado As Integer
             Dim v_str_resultado As String = ""
 
+            If (m_db Is Nothing) Then
+                m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
+            End If
             Dim cmd_doc_opcionRespuesta As Common.DbCommand = m_db.GetSqlStringCommand("act_doc_opcionRespuesta")
             cmd_doc_opcionRespuesta.CommandType = CommandType.StoredProcedure
             m_db.AddInParameter(cmd_doc_opcionRespuesta, "@p_id", DbType.Int32, a_int_id)
@@ -399,6 +419,9 @@ Namespace capadatos.samm_datos
         Public Sub f_str_enlazarAuxiliares()
             Dim l_dts_doc_opcionRespuesta As New DataSet
 
+            If (m_db Is Nothing) Then
+                m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
+            End If
             Dim cmd_doc_opcionRespuesta As Common.DbCommand = m_db.GetSqlStringCommand("reg_doc_opcionRespuesta_aux")
             cmd_doc_opcionRespuesta.CommandType = CommandType.StoredProcedure
 
@@ -424,6 +447,9 @@ Namespace capadatos.samm_datos
         Public Function f_dtt_documento_opcionRespuestas(ByVal p_str_eid As String) As DataTable
             Dim l_dts_documento_opcionRespuestasXopcionRespuesta As New DataSet
 
+            If (m_db Is Nothing) Then
+                m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
+            End If
             Dim cmd_documento_opcionRespuestasXopcionRespuesta As DbCommand
             If (p_str_eid = "") Then
                 cmd_documento_opcionRespuestasXopcionRespuesta = m_db.GetSqlStringCommand("sel_doc_documento_opcionRespuestasXopcionRespuesta")
@@ -451,6 +477,9 @@ Namespace capadatos.samm_datos
         ''' parameters.
         ''' </summary>
         Public Function f_strActualizar_doc_opcionRespuesta_aux(ByVal p_str_uid As String, ByVal p_str_opcionRespuesta As String, ByVal p_str_opcionRespuesta_codigo As String, ByVal p_str_opcionRespuesta_pregunta_pregunta As String, ByVal p_str_opcionRespuesta_pregunta_pregunta_codigo As String) As String
+            If (m_db Is Nothing) Then
+                m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
+            End If
             Dim dts_doc_opcionRespuesta As New DataSet
             Dim l_str_result As String = ""
 
@@ -477,6 +506,9 @@ Namespace capadatos.samm_datos
         End Function
 
         Public Function f_strInsertar_doc_opcionRespuesta_aux(ByVal p_str_uid As String, ByVal p_str_opcionRespuesta As String, ByVal p_str_opcionRespuesta_codigo As String, ByVal p_str_opcionRespuesta_pregunta_pregunta As String, ByVal p_str_opcionRespuesta_pregunta_pregunta_codigo As String) As String
+            If (m_db Is Nothing) Then
+                m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
+            End If
             Dim dts_doc_opcionRespuesta As New DataSet
             Dim l_str_result As String = ""
 
