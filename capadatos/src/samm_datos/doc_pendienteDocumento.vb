@@ -13,7 +13,7 @@ Public Class doc_pendienteDocumento
 #Region "Atributos"
     ''' <summary>
     ''' The a_ fields hold the current values that callers read and edit. The matching m_ fields
-    ''' keep the values as loaded, and f_strActualizar compares the two sets. The _aux strings are
+    ''' keep the values as last loaded or saved, and f_strActualizar compares the two sets. The _aux strings are
     ''' display texts filled only by f_str_enlazarAuxiliares.
     ''' </summary>
     Public a_int_id As Integer = 0
@@ -57,8 +57,8 @@ Public Class doc_pendienteDocumento
     Private m_str_eid As String = ""
     Private m_int_id_usuario_modifico As Integer = 0
     ''' <summary>
-    ''' NonSerialized, so a deserialized instance has m_db = Nothing. f_strInsertar is the only
-    ''' method here that recreates it before use.
+    ''' NonSerialized, so a deserialized instance has m_db = Nothing. The instance methods
+    ''' recreate it before use.
     ''' </summary>
     <NonSerialized()> Private m_db As Database    'objeto MSDAAB
 #End Region
@@ -75,6 +75,18 @@ Public Class doc_pendienteDocumento
     Public Function f_int_getIdUsuarioModifico() As Integer
         Return Me.m_int_id_usuario_modifico
     End Function
+
+    Private Sub s_copiarControl()
+        m_str_pendienteDocumento = a_str_pendienteDocumento
+        m_str_pendienteDocumento_codigo = a_str_pendienteDocumento_codigo
+        m_dbl_cantidad = a_dbl_cantidad
+        m_int_id_documento = a_int_id_documento
+        m_int_id_catalogo = a_int_id_catalogo
+        m_int_id_tipoDocumento = a_int_id_tipoDocumento
+        m_bol_olvidar = a_bol_olvidar
+        m_int_id_reporteTecnico = a_int_id_reporteTecnico
+        m_int_id_tipoPendiente = a_int_id_tipoPendiente
+    End Sub
 
     ''' <summary>
     ''' Creates an empty instance for inserting. Nothing is read from the database, and every
@@ -185,6 +197,9 @@ Public Class doc_pendienteDocumento
     ''' uid and eid are never sent.
     ''' </summary>
     Public Function f_strActualizar(Optional ByVal p_trn As Common.DbTransaction = Nothing) As String
+        If m_db Is Nothing Then
+            m_db = CrearBaseDatos(New conexion().f_str_cadenaConexion)
+        End If
         'Función que actualiza en la tabla doc_pendienteDocumento
         Dim v_strResultado As String = ""
         Dim v_cmd_comando As Common.DbCommand
@@ -194,8 +209,8 @@ Public Class doc_pendienteDocumento
         ' asigna parametros
         m_db.AddInParameter(v_cmd_comando, "@p_id", DbType.Int32, a_int_id)
         ' Only fields whose a_ value differs from its m_ copy are sent. The m_ copies are filled
-        ' only by the loading constructor and are not refreshed here or by f_strInsertar. With the
-        ' one-argument constructor they keep their defaults, so a_str_pendienteDocumento = "x" is
+        ' by the loading constructor and refreshed after a successful update or insert. Before any
+        ' save with the one-argument constructor they keep their defaults, so a_str_pendienteDocumento = "x" is
         ' sent because it differs from "", while a_dbl_cantidad = 0 is not sent because it equals
         ' 0.
         If a_bol_active <> m_bol_active Then
@@ -240,6 +255,8 @@ Public Class doc_pendienteDocumento
             Else
                 v_int_retorno = m_db.ExecuteNonQuery(v_cmd_comando)
             End If
+            m_bol_active = a_bol_active
+            s_copiarControl()
         Catch ex As Exception
             v_strResultado = ex.Message
         End Try
@@ -290,6 +307,8 @@ Public Class doc_pendienteDocumento
             If (v_drr_datosConsulta.Read) Then
                 'Si logra leer el insert, quiere decir que si trajo el serial que inserto
                 Me.a_int_id = v_drr_datosConsulta.Item("id")
+                m_int_id = a_int_id
+                s_copiarControl()
             Else
                 ' A call that returns no row is reported as a failure string even though no
                 ' exception occurred.
@@ -313,6 +332,9 @@ Public Class doc_pendienteDocumento
     ''' and method name.
     ''' </summary>
     Public Function f_strActivar(Optional ByVal p_trn As Common.DbTransaction = Nothing) As String
+        If m_db Is Nothing Then
+            m_db = CrearBaseDatos(New conexion().f_str_cadenaConexion)
+        End If
         'Función que activa o desactiva en la tabla doc_pendienteDocumento
         Dim v_strResultado As String = ""
         Dim v_cmd_comando As Common.DbCommand
@@ -423,6 +445,9 @@ Public Class doc_pendienteDocumento
         End Try
     End Function
     Public Sub f_str_enlazarAuxiliares()
+        If m_db Is Nothing Then
+            m_db = CrearBaseDatos(New conexion().f_str_cadenaConexion)
+        End If
         'Funcion que enlaza la tabla doc_pendienteDocumento con sus auxiliares
         Dim v_dts_datos As New DataSet
         Dim v_cmd_comando As Common.DbCommand
@@ -457,6 +482,9 @@ Public Class doc_pendienteDocumento
     ''' f_dttdoc_pendienteDocumentos, and the returned table is named doc_pendienteDocumento.
     ''' </summary>
     Public Function f_dtt_pendienteDocumento_doc_itemDocumentos(ByVal p_str_eid As String) As DataTable
+        If m_db Is Nothing Then
+            m_db = CrearBaseDatos(New conexion().f_str_cadenaConexion)
+        End If
         ' Función que devuelve un datatable de la tabla doc_pendienteDocumento relacionado con doc_itemDocumento
         Dim v_dts_datos As New DataSet
         Dim v_cmd_comando As Common.DbCommand
@@ -480,6 +508,9 @@ Public Class doc_pendienteDocumento
 
     'SP para la actualizacion de auxiliares
     Public Function f_strActualizar_doc_pendienteDocumento_aux(ByVal p_str_uid As String, ByVal p_str_pendienteDocumento As String, ByVal p_str_pendienteDocumento_codigo As String, ByVal p_str_pendienteDocumento_documento_documento As String, ByVal p_str_pendienteDocumento_documento_documento_codigo As String, ByVal p_int_pendienteDocumento_documento_documento_numero As Integer, ByVal p_str_pendienteDocumento_catalogo_catalogo As String, ByVal p_str_pendienteDocumento_catalogo_catalogo_codigo As String, ByVal p_str_pendienteDocumento_tipoDocumento_tipoDocumento As String, ByVal p_str_pendienteDocumento_tipoDocumento_tipoDocumento_codigo As String) As String
+        If m_db Is Nothing Then
+            m_db = CrearBaseDatos(New conexion().f_str_cadenaConexion)
+        End If
         Dim v_dts_datos As New DataSet
         Dim v_str_resultado As String = ""
         Dim v_cmd_comando As Common.DbCommand
@@ -517,6 +548,9 @@ Public Class doc_pendienteDocumento
     ''' follows the same v_count rule as the update variant.
     ''' </summary>
     Public Function f_strInsertar_doc_pendienteDocumento_aux(ByVal p_str_uid As String, ByVal p_str_pendienteDocumento As String, ByVal p_str_pendienteDocumento_codigo As String, ByVal p_str_pendienteDocumento_documento_documento As String, ByVal p_str_pendienteDocumento_documento_documento_codigo As String, ByVal p_int_pendienteDocumento_documento_documento_numero As Integer, ByVal p_str_pendienteDocumento_catalogo_catalogo As String, ByVal p_str_pendienteDocumento_catalogo_catalogo_codigo As String, ByVal p_str_pendienteDocumento_tipoDocumento_tipoDocumento As String, ByVal p_str_pendienteDocumento_tipoDocumento_tipoDocumento_codigo As String) As String
+        If m_db Is Nothing Then
+            m_db = CrearBaseDatos(New conexion().f_str_cadenaConexion)
+        End If
         Dim v_dts_datos As New DataSet
         Dim v_str_resultado As String = ""
         Dim v_cmd_comando As Common.DbCommand
@@ -546,6 +580,9 @@ Public Class doc_pendienteDocumento
     End Function
     'SP para la actualizacion de relaciones
     Public Function f_strActualizar_doc_pendienteDocumento_doc_itemDocumento(ByVal p_int_id As Integer, ByVal p_str_uid As String, ByVal p_str_eid As String, ByVal p_int_id_usuario_modifico As Integer, ByVal p_int_id_usuario_creo As Integer, ByVal p_str_fechaCreacion As String, ByVal p_str_pendienteDocumento_doc_itemDocumento As String, ByVal p_int_id_pendienteDocumento As Integer, ByVal p_int_id_itemDocumento As Integer) As String
+        If m_db Is Nothing Then
+            m_db = CrearBaseDatos(New conexion().f_str_cadenaConexion)
+        End If
         Dim v_dts_datos As New DataSet
         Dim v_str_resultado As String = ""
         Dim v_cmd_comando As Common.DbCommand
@@ -572,6 +609,9 @@ Public Class doc_pendienteDocumento
         Return v_str_resultado
     End Function
     Public Function f_strInsertar_doc_pendienteDocumento_doc_itemDocumento(ByVal p_int_id As Integer, ByVal p_str_uid As String, ByVal p_str_eid As String, ByVal p_int_id_usuario_modifico As Integer, ByVal p_int_id_usuario_creo As Integer, ByVal p_str_fechaCreacion As String, ByVal p_str_pendienteDocumento_doc_itemDocumento As String, ByVal p_int_id_pendienteDocumento As Integer, ByVal p_int_id_itemDocumento As Integer) As String
+        If m_db Is Nothing Then
+            m_db = CrearBaseDatos(New conexion().f_str_cadenaConexion)
+        End If
         Dim v_dts_datos As New DataSet
         Dim v_str_resultado As String = ""
         Dim v_cmd_comando As Common.DbCommand
