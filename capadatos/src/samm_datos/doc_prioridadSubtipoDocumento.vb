@@ -139,13 +139,16 @@ Namespace capadatos.samm_datos
             Dim r_int_resultado As Integer
             Dim r_str_resultado As String = ""
             Dim vcmd_DbCommand As DbCommand '
+            If m_db Is Nothing Then
+                m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
+            End If
             vcmd_DbCommand = m_db.GetSqlStringCommand("upd_doc_prioridadSubtipoDocumento")
             vcmd_DbCommand.CommandType = 4
 
             m_db.AddInParameter(vcmd_DbCommand, "@p_id", DbType.Int32, a_int_id)
             ' Only fields whose public value differs from the snapshot taken at load time are
-            ' sent, so the procedure receives just the changed columns. The snapshot is never
-            ' refreshed after a successful update, so a second call resends the same changes. On
+            ' sent, so the procedure receives just the changed columns. The snapshot is
+            ' refreshed after a successful update, so a second call sends only newer changes. On
             ' an instance built with only the user id, the snapshot holds the defaults, and any
             ' value that differs from them is sent.
             If a_bol_active <> m_bol_active Then
@@ -171,6 +174,11 @@ Namespace capadatos.samm_datos
                 Else
                     r_int_resultado = m_db.ExecuteNonQuery(vcmd_DbCommand)
                 End If
+                m_bol_active = a_bol_active
+                m_str_prioridadSubtipoDocumento = a_str_prioridadSubtipoDocumento
+                m_str_prioridadSubtipoDocumento_codigo = a_str_prioridadSubtipoDocumento_codigo
+                m_int_id_subtipoDocumento = a_int_id_subtipoDocumento
+                m_int_id_prioridadDocumento = a_int_id_prioridadDocumento
             Catch ex As Exception
                 r_str_resultado = ex.Message
             End Try
@@ -235,6 +243,9 @@ Namespace capadatos.samm_datos
             Dim r_int_resultado As Integer
             Dim r_str_resultado As String = ""
             Dim vcmd_DbCommand As DbCommand '
+            If m_db Is Nothing Then
+                m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
+            End If
             vcmd_DbCommand = m_db.GetSqlStringCommand("act_doc_prioridadSubtipoDocumento")
             vcmd_DbCommand.CommandType = 4
 
