@@ -3,8 +3,8 @@ Imports Microsoft.Practices.EnterpriseLibrary.Data
 
 Namespace capadatos.samm_datos
 ''' <summary>
-''' Serializable so instances can be stored or transferred. The Database handle is excluded and must
-''' be rebuilt afterwards.
+''' Serializable so instances can be stored or transferred. The Database handle is excluded and is
+''' rebuilt by the instance methods that need it when it is missing.
 ''' </summary>
 <Serializable()>
 Public Class doc_soporteItemDocumento
@@ -199,6 +199,9 @@ Public Class doc_soporteItemDocumento
     Public Function f_strActualizar(Optional ByVal p_trn As DbTransaction = Nothing) As String
         Dim lv_int_regsAfec As Int32
         Dim lv_str_resultado As String = ""
+        If m_db Is Nothing Then
+            m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
+        End If
         Dim lv_cmd As DbCommand = m_db.GetSqlStringCommand("upd_doc_soporteItemDocumento")
         lv_cmd.CommandType = CommandType.StoredProcedure
         m_db.AddInParameter(lv_cmd, "@p_id", DbType.Int32, a_int_id)
@@ -261,7 +264,7 @@ Public Class doc_soporteItemDocumento
     Public Function f_strInsertar(ByVal p_str_uid As String, ByVal p_str_eid As String, Optional ByVal p_trn As DbTransaction = Nothing) As String
 
         ' m_db is marked NonSerialized, so it is Nothing after deserialization. It is rebuilt here
-        ' before use. The other instance methods use m_db without this check.
+        ' before use, as in f_strActualizar, f_strActivar and f_dtt_programaciones.
         If m_db Is Nothing Then
             m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
         End If
@@ -327,6 +330,9 @@ Public Class doc_soporteItemDocumento
     Public Function f_strActivar(Optional ByVal p_trn As DbTransaction = Nothing) As String
         Dim lv_int_regsAfec As Int32
         Dim lv_str_resultado As String = ""
+        If m_db Is Nothing Then
+            m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
+        End If
         Dim lv_cmd As DbCommand = m_db.GetSqlStringCommand("act_doc_soporteItemDocumento")
         lv_cmd.CommandType = CommandType.StoredProcedure
         m_db.AddInParameter(lv_cmd, "@p_id", DbType.Int32, a_int_id)
@@ -474,6 +480,9 @@ Public Class doc_soporteItemDocumento
         Dim lv_dts_resultado As New DataSet
         Dim lv_cmd As DbCommand
 
+        If m_db Is Nothing Then
+            m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
+        End If
         If p_str_eid = "" Then
             lv_cmd = m_db.GetSqlStringCommand("sel_ort_programacionesXsoporteItemDocumento")
         Else
