@@ -36,6 +36,8 @@ Public Class doc_subtipoDocumento_atributo
         If resultado <> "" Then
             ' For items "5,1" and "7,2" the text "5,1,7,2," becomes "5,1,7,2".
             resultado = CType(resultado.Remove(resultado.LastIndexOf(","), 1), String)
+        Else
+            resultado = "NULL"
         End If
 
         dtt = f_dttdoc_subtipoDocumento_atributos("[id_subtipodocumento] in(" & resultado & " ) and id_atributo=" & p_int_idAtributo, "", "id,[id_subtipodocumento],active", p_str_eid)
@@ -582,10 +584,13 @@ Public Class doc_subtipoDocumento_atributo
                         msg &= f_strInsertar(p_str_uid, p_str_eid, Trn)
                     End If
                 Next
-                ' f_strActivar and f_strInsertar return error text instead of throwing, so Commit
-                ' runs even when msg is not empty. Only an exception thrown inside this block
-                ' leads to the rollback.
-                Trn.Commit()
+                ' f_strActivar and f_strInsertar return error text instead of throwing, so the
+                ' transaction is committed only when msg is still empty and rolled back otherwise.
+                If msg = "" Then
+                    Trn.Commit()
+                Else
+                    Trn.Rollback()
+                End If
             Catch ex As Exception
                 Try
                     Trn.Rollback()
@@ -640,7 +645,11 @@ Public Class doc_subtipoDocumento_atributo
                         msg &= f_strInsertar(p_str_uid, p_str_eid, Trn)
                     End If
                 Next
-                Trn.Commit()
+                If msg = "" Then
+                    Trn.Commit()
+                Else
+                    Trn.Rollback()
+                End If
             Catch ex As Exception
                 Try
                     Trn.Rollback()
