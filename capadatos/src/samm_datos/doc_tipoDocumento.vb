@@ -41,7 +41,7 @@ Public Class doc_tipoDocumento
     Private m_int_id_usuario_modifico As Integer = 0
     ''' <summary>
     ''' This field is not serialized, so a deserialized instance has no database until one is
-    ''' created. Only f_strInsertar recreates it; every other instance method uses it as it is.
+    ''' created. Only f_strInsertar and f_strActualizar recreate it; every other instance method uses it as it is.
     ''' </summary>
     <NonSerialized>
     Dim m_db As Database
@@ -158,6 +158,9 @@ Public Class doc_tipoDocumento
         Dim int_retorno As Integer
         Dim str_error As String = ""
 
+        If m_db Is Nothing Then
+            m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
+        End If
         dbc_comando = m_db.GetSqlStringCommand("upd_doc_tipoDocumento")
         dbc_comando.CommandType = CommandType.StoredProcedure
         m_db.AddInParameter(dbc_comando, "@p_id", DbType.Int32, a_int_id)
