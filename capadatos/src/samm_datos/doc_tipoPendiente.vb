@@ -24,8 +24,8 @@ Public Class doc_tipoPendiente
 	private m_str_eid As String = ""	
 	private m_int_id_usuario_modifico As Integer = 0
     ''' <summary>
-    ''' This field is not serialized, so after deserialization it is Nothing. Only f_strInsertar
-    ''' rebuilds it; every other instance method uses it as is.
+    ''' This field is not serialized, so after deserialization it is Nothing. f_strInsertar,
+    ''' f_strActualizar and f_strActivar rebuild it; every other instance method uses it as is.
     ''' </summary>
     <NonSerialized()> _ 
     Private m_db As Database
@@ -116,6 +116,9 @@ Public Class doc_tipoPendiente
     Public Function f_strActualizar(Optional ByVal p_trn As DbTransaction = Nothing) As String
         Dim f_int_cantRegAfec As Integer
         Dim f_str_mensajeError As String = ""
+        If Me.m_db Is Nothing Then
+            Me.m_db = conexion.CrearBaseDatos((New conexion()).f_str_cadenaConexion())
+        End If
         Dim f_cmd As DbCommand = Me.m_db.GetSqlStringCommand("upd_doc_tipoPendiente")
         f_cmd.CommandType = CommandType.StoredProcedure
         Me.m_db.AddInParameter(f_cmd, "@p_id", DbType.Int32, Me.a_int_id)
@@ -214,6 +217,9 @@ Public Class doc_tipoPendiente
     Public Function f_strActivar(Optional ByVal p_trn As DbTransaction = Nothing) As String
         Dim f_int_cantRegAfec As Integer
         Dim f_str_mensajeError As String = ""
+        If Me.m_db Is Nothing Then
+            Me.m_db = conexion.CrearBaseDatos((New conexion()).f_str_cadenaConexion())
+        End If
         Dim f_cmd As DbCommand = Me.m_db.GetSqlStringCommand("act_doc_tipoPendiente")
         f_cmd.CommandType = CommandType.StoredProcedure
         Me.m_db.AddInParameter(f_cmd, "@p_id", DbType.Int32, Me.a_int_id)
