@@ -34,8 +34,8 @@ Public Class equ_certificadoConfiguracion
     Private m_str_eid As String = ""
     Private m_int_id_usuario_modifico As Integer = Nothing
     ''' <summary>
-    ''' Not serialized, so a deserialized instance has no database until f_strInsertar recreates it.
-    ''' The other instance methods use it directly.
+    ''' Not serialized, so a deserialized instance has no database until an instance method
+    ''' recreates it.
     ''' </summary>
     <NonSerialized()> Private m_db As Database
     Public Function f_str_getUid() As String
@@ -118,6 +118,7 @@ Public Class equ_certificadoConfiguracion
     Public Function f_strActualizar(Optional ByVal p_trn As DbTransaction = Nothing) As String
         Dim resultado As Integer
         Dim mensaje As String = ""
+        If m_db Is Nothing Then m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
         Dim dbCommand As System.Data.Common.DbCommand = m_db.GetSqlStringCommand("upd_equ_certificadoConfiguracion")
         dbCommand.CommandType = CommandType.StoredProcedure
         ' id and the modifying user are always sent, even when no field changed.
@@ -187,6 +188,7 @@ Public Class equ_certificadoConfiguracion
         Return mensaje
     End Function
     Public Function f_strActivar(Optional ByVal p_trn As DbTransaction = Nothing) As String
+        If m_db Is Nothing Then m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
         Dim resultado As Integer
         Dim mensaje As String = ""
         Dim dbCommand As System.Data.Common.DbCommand = m_db.GetSqlStringCommand("act_equ_certificadoConfiguracion")
@@ -281,6 +283,7 @@ Public Class equ_certificadoConfiguracion
     End Function
     Public Sub f_str_enlazarAuxiliares()
         Dim resDB As New DataSet
+        If m_db Is Nothing Then m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
         Dim dbCommand As System.Data.Common.DbCommand = m_db.GetSqlStringCommand("reg_equ_certificadoConfiguracion_aux")
         dbCommand.CommandType = CommandType.StoredProcedure
         m_db.AddInParameter(dbCommand, "@p_id", DbType.Int32, a_int_id)
