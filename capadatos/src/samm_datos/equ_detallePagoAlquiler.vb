@@ -41,7 +41,8 @@ Public Class equ_detallePagoAlquiler
       Public a_str_itemDocumento_aux As String = ""
                   
       ''' <summary>
-      ''' Values as last read by the loading constructor. Insert does not touch them, so on a new
+      ''' Values as last read by the loading constructor or sent by a successful f_strActualizar.
+      ''' Insert does not touch them, so on a new
       ''' object they keep their defaults.
       ''' </summary>
       Private m_int_id As Int32 = 0
@@ -76,8 +77,8 @@ Public Class equ_detallePagoAlquiler
       ''' </summary>
       Private m_int_id_usuario_modifico As Int32 = 0      
       ''' <summary>
-      ''' The connection is not serialized, so it is Nothing after deserialization. Only
-      ''' f_strInsertar recreates it; the other instance methods use it as they find it.
+      ''' The connection is not serialized, so it is Nothing after deserialization. The instance
+      ''' methods recreate it when it is missing.
       ''' </summary>
       <NonSerialized()>
       Private m_db As Database 
@@ -212,6 +213,9 @@ Public Class equ_detallePagoAlquiler
          Dim intResultado As Integer
          Dim strMsg As String = "" 
          
+         If m_db Is Nothing
+            m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
+         End If
          Dim comando As System.Data.Common.DbCommand = m_db.GetSqlStringCommand("upd_equ_detallePagoAlquiler")
          comando.CommandType = CommandType.StoredProcedure         
          m_db.AddInParameter(comando,"@p_id", DbType.Int32, a_int_id)
@@ -269,6 +273,19 @@ Public Class equ_detallePagoAlquiler
             Else
                intResultado = m_db.ExecuteNonQuery(comando)
             End If            
+            m_bol_active = a_bol_active
+            m_str_detallePagoAlquiler = a_str_detallePagoAlquiler
+            m_str_detallePagoAlquiler_codigo = a_str_detallePagoAlquiler_codigo
+            m_dbl_valor = a_dbl_valor
+            m_dbl_horometro = a_dbl_horometro
+            m_int_id_pagoAlquiler = a_int_id_pagoAlquiler
+            m_int_id_equipo = a_int_id_equipo
+            m_dbl_valorMulta = a_dbl_valorMulta
+            m_bol_facturado = a_bol_facturado
+            m_dat_fechaInicial_ff = a_dat_fechaInicial_ff
+            m_dat_fechaFin_ff = a_dat_fechaFin_ff
+            m_int_id_documento = a_int_id_documento
+            m_int_id_itemDocumento = a_int_id_itemDocumento
          Catch ex As Exception
                strMsg = ex.Message
          End Try         
@@ -278,8 +295,7 @@ Public Class equ_detallePagoAlquiler
       ''' Returns "" on success, otherwise a message. On success, the new id is stored in a_int_id.
       ''' </summary>
       Public Function f_strInsertar(ByVal p_str_uid As String, ByVal p_str_eid As String,Optional ByVal p_trn As System.Data.Common.DbTransaction = Nothing) As String         
-         ' This is the only instance method that rebuilds the connection when it is missing, for
-         ' example after deserialization.
+         ' Rebuilds the connection when it is missing, for example after deserialization.
          If m_db Is Nothing
             m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
          End If
@@ -344,6 +360,9 @@ Public Class equ_detallePagoAlquiler
          Dim intResultado As Integer
          Dim strMsg As String = "" 
          
+         If m_db Is Nothing
+            m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
+         End If
          Dim comando As System.Data.Common.DbCommand = m_db.GetSqlStringCommand("act_equ_detallePagoAlquiler")
          comando.CommandType = CommandType.StoredProcedure         
          m_db.AddInParameter(comando,"@p_id", DbType.Int32, a_int_id)
@@ -460,6 +479,9 @@ Public Class equ_detallePagoAlquiler
    Public Sub f_str_enlazarAuxiliares()
       Dim objDt As New DataSet()
             
+      If m_db Is Nothing
+         m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
+      End If
       Dim comando As System.Data.Common.DbCommand = m_db.GetSqlStringCommand("reg_equ_detallePagoAlquiler_aux")
       comando.CommandType = CommandType.StoredProcedure
       m_db.AddInParameter(comando,"@p_id", DbType.Int32, a_int_id)
@@ -484,6 +506,9 @@ Public Class equ_detallePagoAlquiler
    ''' parameters.
    ''' </summary>
    Public Function f_strActualizar_equ_detallePagoAlquiler_aux(ByVal p_str_uid As String,ByVal p_str_detallePagoAlquiler As String, ByVal p_str_detallePagoAlquiler_codigo As String, ByVal p_str_detallePagoAlquiler_pagoAlquiler_pagoAlquiler As String, ByVal p_str_detallePagoAlquiler_pagoAlquiler_pagoAlquiler_codigo As String, ByVal p_str_detallePagoAlquiler_equipo_equipo As String, ByVal p_str_detallePagoAlquiler_equipo_equipo_codigo As String, ByVal p_str_detallePagoAlquiler_equipo_equipo_serial As String) As String
+      If m_db Is Nothing
+         m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
+      End If
       Dim objDt As New DataSet()
       Dim strError As String = ""
             
@@ -514,6 +539,9 @@ Public Class equ_detallePagoAlquiler
    ''' content.
    ''' </summary>
    Public Function f_strInsertar_equ_detallePagoAlquiler_aux(ByVal p_str_uid As String,ByVal p_str_detallePagoAlquiler As String, ByVal p_str_detallePagoAlquiler_codigo As String, ByVal p_str_detallePagoAlquiler_pagoAlquiler_pagoAlquiler As String, ByVal p_str_detallePagoAlquiler_pagoAlquiler_pagoAlquiler_codigo As String, ByVal p_str_detallePagoAlquiler_equipo_equipo As String, ByVal p_str_detallePagoAlquiler_equipo_equipo_codigo As String, ByVal p_str_detallePagoAlquiler_equipo_equipo_serial As String) As String
+      If m_db Is Nothing
+         m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
+      End If
       Dim objDt As New DataSet()
       Dim strError As String = ""
             
