@@ -32,7 +32,7 @@ Private m_str_uid As String = ""
 Private m_str_eid As String = ""
 Private m_int_id_usuario_modifico As Integer = 0
 ''' <summary>
-''' Not serialized, so a deserialized instance has m_db = Nothing until f_strInsertar recreates it.
+''' Not serialized, so a deserialized instance has m_db = Nothing until a method that uses it recreates it.
 ''' </summary>
 <NonSerialized()> Private m_db As Database
 Public Function f_str_getUid() As String
@@ -110,6 +110,9 @@ End Sub
 ''' </summary>
 Public Function f_strActualizar(Optional ByVal p_trn As DbTransaction = Nothing) As String
     f_strActualizar = ""
+    If m_db Is Nothing Then
+       m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
+    End If
     Dim Cmd_Comando As DbCommand
     Cmd_Comando = m_db.GetSqlStringCommand("upd_equ_prestamo_equipo")
     Dim i_int_filasAfectadas As Integer
@@ -195,6 +198,9 @@ End Function
 ''' </summary>
 Public Function f_strActivar(Optional ByVal p_trn As DbTransaction = Nothing) As String
     f_strActivar = ""
+    If m_db Is Nothing Then
+       m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
+    End If
     Dim Cmd_Comando As DbCommand
     Cmd_Comando = m_db.GetSqlStringCommand("act_equ_prestamo_equipo")
     Dim i_int_filasAfectadas As Integer
@@ -363,6 +369,9 @@ End Function
     ''' </summary>
     Public  Function f_str_actualizarXprestamo(ByVal equipo() As Integer, ByVal p_int_idprestamo As Integer, ByVal p_str_eid As String,ByVal p_str_uid As String) As String
      Dim i_str_accion As String = ""
+     If m_db Is Nothing Then
+        m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
+     End If
      Dim cn As System.Data.Common.DbConnection = m_db.CreateConnection
      Using cn
       cn.Open()
@@ -423,6 +432,9 @@ End Function
  ''' </summary>
  Public Function f_str_actualizarXequipo(ByVal prestamo() As Integer, ByVal p_int_idequipo As Integer, ByVal p_str_eid As String,ByVal p_str_uid As String) As String
      Dim i_str_accion As String = ""
+     If m_db Is Nothing Then
+        m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
+     End If
      Dim cn As System.Data.Common.DbConnection = m_db.CreateConnection
      Using cn
       cn.Open()
