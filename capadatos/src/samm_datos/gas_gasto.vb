@@ -83,12 +83,11 @@ Namespace capadatos.samm_datos
             Dim dtr_lector As SqlDataReader = Nothing
             Dim cmd_consulta As DbCommand = m_db.GetSqlStringCommand("DeslegalizacionDeGastos")
             Dim str_respuesta As String = ""
-            ' The argument is kept in m_str_eid, replacing any eid loaded earlier. f_str_getEid
-            ' returns it afterwards.
-            m_str_eid = p_int_id
+            ' The argument is sent as the record id. m_str_eid keeps the eid loaded earlier, and
+            ' f_str_getEid still returns it.
             cmd_consulta.CommandType = CommandType.StoredProcedure
             ' The value is passed as text, exactly as received, and is not converted to Integer.
-            m_db.AddInParameter(cmd_consulta, "@id", DbType.String, m_str_eid)
+            m_db.AddInParameter(cmd_consulta, "@id", DbType.String, p_int_id)
             Try
                 If Not p_trn Is Nothing Then
                     dtr_lector = m_db.ExecuteReader(cmd_consulta, p_trn)
@@ -246,8 +245,12 @@ Namespace capadatos.samm_datos
         Public Function f_strActualizar(Optional ByVal p_trn As DbTransaction = Nothing) As String
             Dim int_numRegs As Integer
             Dim str_respuesta As String = ""
-            ' m_db is not recreated here, unlike in f_str_deslegalizar and f_strInsertar. On a
-            ' deserialized instance it is Nothing and this line throws outside the Try.
+            ' m_db is recreated here when missing, as in f_str_deslegalizar and f_strInsertar, so
+            ' this works on a deserialized instance.
+            If m_db Is Nothing Then
+                Dim con As New capadatos.conexion
+                m_db = capadatos.conexion.CrearBaseDatos(con.f_str_cadenaConexion())
+            End If
             Dim cmd_actualizar As DbCommand = m_db.GetSqlStringCommand("upd_gas_gasto")
             cmd_actualizar.CommandType = CommandType.StoredProcedure
             m_db.AddInParameter(cmd_actualizar, "@p_id", DbType.Int32, a_int_id)
