@@ -126,6 +126,7 @@ Namespace capadatos.samm_datos
             Dim l_int_filasAfectadas As Integer
             Dim l_str_salida = ""
             Dim l_cmd_comando As DbCommand
+            If m_db Is Nothing Then m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
             l_cmd_comando = m_db.GetSqlStringCommand("upd_gen_bodega")
             l_cmd_comando.CommandType = CommandType.StoredProcedure
             m_db.AddInParameter(l_cmd_comando, "@p_id", DbType.Int32, a_int_id)
