@@ -26,9 +26,9 @@ Public Class gen_configuracionServicio
     Public a_str_catalogo_aux As String = ""
 
     ''' <summary>
-    ''' Snapshot of the values as loaded. Only the loading constructor sets these. After
-    ''' f_strInsertar or f_strActualizar they keep their earlier values, so a later update still
-    ''' compares against the load-time state.
+    ''' Snapshot of the values as loaded. The loading constructor sets these, and a successful
+    ''' f_strActualizar copies the sent values into them. After f_strInsertar they keep their
+    ''' earlier values.
     ''' </summary>
     Private m_int_id As Integer = 0
     Private m_bol_active As Boolean = True
@@ -46,8 +46,8 @@ Public Class gen_configuracionServicio
     Private m_int_id_usuario_modifico As Integer = 0
 
     ''' <summary>
-    ''' Not carried through serialization, so after deserialization this is Nothing. Only
-    ''' f_strInsertar recreates it; the other instance methods use it as is.
+    ''' Not carried through serialization, so after deserialization this is Nothing. The
+    ''' instance methods recreate it when it is Nothing.
     ''' </summary>
     <NonSerialized()> _
     Private m_db As Database
@@ -154,6 +154,9 @@ Public Class gen_configuracionServicio
 
         Dim l_str_Msg As String = ""
 
+        If Me.m_db Is Nothing Then
+            Me.m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
+        End If
         Dim l_dbc_dbCommand As Data.Common.DbCommand = m_db.GetSqlStringCommand("upd_gen_configuracionServicio")
         l_dbc_dbCommand.CommandType = CommandType.StoredProcedure
         m_db.AddInParameter(l_dbc_dbCommand, "@p_id", DbType.Int32, Me.a_int_id)
@@ -189,6 +192,12 @@ Public Class gen_configuracionServicio
             Else
                 l_intResultado = m_db.ExecuteNonQuery(l_dbc_dbCommand)
             End If
+            Me.m_bol_active = Me.a_bol_active
+            Me.m_str_configuracionServicio = Me.a_str_configuracionServicio
+            Me.m_str_configuracionServicio_codigo = Me.a_str_configuracionServicio_codigo
+            Me.m_int_id_tercero = Me.a_int_id_tercero
+            Me.m_int_id_tipoServicio = Me.a_int_id_tipoServicio
+            Me.m_int_id_catalogo = Me.a_int_id_catalogo
         Catch ex As Exception
             l_str_Msg = ex.Message
         End Try
@@ -256,6 +265,9 @@ Public Class gen_configuracionServicio
     ''' </summary>
     Public Function f_strActivar(Optional ByVal p_trn As Data.Common.DbTransaction = Nothing) As String
         Dim l_str_Msg As String = ""
+        If Me.m_db Is Nothing Then
+            Me.m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
+        End If
         Dim l_dbc_dbCommand As Data.Common.DbCommand = m_db.GetSqlStringCommand("act_gen_configuracionServicio")
 
         l_dbc_dbCommand.CommandType = CommandType.StoredProcedure
@@ -390,6 +402,9 @@ Public Class gen_configuracionServicio
     ''' </summary>
     Public Sub f_str_enlazarAuxiliares()
         Dim l_dts_tablasAuxiliares As New DataSet
+        If Me.m_db Is Nothing Then
+            Me.m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
+        End If
         Dim l_dbc_dbCommand As Data.Common.DbCommand = Me.m_db.GetSqlStringCommand("reg_gen_configuracionServicio_aux")
 
         l_dbc_dbCommand.CommandType = CommandType.StoredProcedure
