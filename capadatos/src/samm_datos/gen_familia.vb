@@ -7,7 +7,7 @@ Namespace capadatos.samm_datos
 ''' <summary>
 ''' Data-access record for one family row. Each public a_ field has a private m_ twin that holds the
 ''' value last read from the database. Updates compare the two so that only edited fields are sent.
-''' The m_ copies are not refreshed after an update or insert.
+''' The m_ copies are refreshed after a successful update but not after an insert.
 ''' </summary>
 <Serializable()>
 Public Class gen_familia
@@ -117,11 +117,12 @@ Public Class gen_familia
         ' text, never thrown.
         Dim l_str_error As String, l_int_retorno As Int32
         l_str_error = ""
+        If m_db Is Nothing Then m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
         Dim l_cmd_comando = m_db.GetSqlStringCommand("upd_gen_familia")
         l_cmd_comando.CommandType = CommandType.StoredProcedure
         m_db.AddInParameter(l_cmd_comando, "@p_id", DbType.Int32, a_int_id)
-        ' Only fields whose a_ value differs from the m_ value loaded by the constructor are
-        ' passed. Procedure parameters left out keep whatever default the procedure gives them. On
+        ' Only fields whose a_ value differs from the m_ value loaded by the constructor or sent
+        ' by the last successful update are passed. Procedure parameters left out keep whatever default the procedure gives them. On
         ' an instance made with the user-only constructor, both sides start at the same defaults,
         ' so nothing but the id and user is sent.
         If a_bol_active <> m_bol_active Then m_db.AddInParameter(l_cmd_comando, "@p_active", DbType.Boolean, a_bol_active)
@@ -138,6 +139,7 @@ Public Class gen_familia
             Else
                 l_int_retorno = m_db.ExecuteNonQuery(l_cmd_comando, p_trn)
             End If
+            m_bol_active = a_bol_active : m_str_familia = a_str_familia : m_str_familia_codigo = a_str_familia_codigo : m_int_id_familia = a_int_id_familia
         Catch mc_excepcion As Exception
             l_str_error = mc_excepcion.Message
         End Try
@@ -209,6 +211,7 @@ Public Class gen_familia
     Public Function f_strActivar(Optional ByVal p_trn As System.Data.Common.DbTransaction = Nothing) As String
         Dim l_str_error As String, l_int_retorno As Int32
         l_str_error = ""
+        If m_db Is Nothing Then m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
         Dim l_cmd_comando = m_db.GetSqlStringCommand("act_gen_familia")
         l_cmd_comando.CommandType = CommandType.StoredProcedure
         m_db.AddInParameter(l_cmd_comando, "@p_id", DbType.Int32, a_int_id)
@@ -338,6 +341,7 @@ Public Class gen_familia
     Public Function f_dtt_catalogos(ByVal p_str_eid As String) As DataTable
         Dim l_dst_data As New DataSet
         Dim l_cmd_comando As DbCommand
+        If m_db Is Nothing Then m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
         If p_str_eid = "" Then
             l_cmd_comando = m_db.GetSqlStringCommand("sel_cat_catalogosXfamilia")
         Else
@@ -368,6 +372,7 @@ Public Class gen_familia
     Public Function f_dtt_tarifas(ByVal p_str_eid As String) As DataTable
         Dim l_dst_data As New DataSet
         Dim l_cmd_comando As DbCommand
+        If m_db Is Nothing Then m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
         If p_str_eid = "" Then
             l_cmd_comando = m_db.GetSqlStringCommand("sel_cat_tarifasXfamilia")
         Else
@@ -393,6 +398,7 @@ Public Class gen_familia
     Public Function f_dtt_familias(ByVal p_str_eid As String) As DataTable
         Dim l_dst_data As New DataSet
         Dim l_cmd_comando As DbCommand
+        If m_db Is Nothing Then m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
         If p_str_eid = "" Then
             l_cmd_comando = m_db.GetSqlStringCommand("sel_gen_familiasXfamilia")
         Else
@@ -419,6 +425,7 @@ Public Class gen_familia
     Public Function f_dtt_familia_fallas(ByVal p_str_eid As String) As DataTable
         Dim l_dst_data As New DataSet
         Dim l_cmd_comando As DbCommand
+        If m_db Is Nothing Then m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
         If p_str_eid = "" Then
             l_cmd_comando = m_db.GetSqlStringCommand("sel_equ_familia_fallasXfamilia")
         Else
