@@ -19,8 +19,8 @@ Namespace capadatos.samm_datos
         Public a_dbl_valor As Double = 0
 
         ''' <summary>
-        ''' Snapshot fields are set only by the loading constructor. Nothing in this class refreshes
-        ''' them after an update or an insert.
+        ''' Snapshot fields are set by the loading constructor and refreshed after a successful
+        ''' update. Nothing in this class refreshes them after an insert.
         ''' </summary>
         Private m_int_id As Integer = 0
         Private m_bol_active As Boolean = True
@@ -33,7 +33,7 @@ Namespace capadatos.samm_datos
         Dim m_int_id_usuario_modifico As Integer = 0
         ''' <summary>
         ''' This is not serialized, so it is Nothing after deserialization. Of the instance methods,
-        ''' only f_strInsertar recreates it.
+        ''' f_strInsertar, f_strActualizar and f_strActivar recreate it.
         ''' </summary>
         <NonSerialized()> Dim m_db As Database
 
@@ -127,6 +127,7 @@ Namespace capadatos.samm_datos
         ''' checked, so an id that matches no row also returns "".
         ''' </summary>
         Function f_strActualizar(Optional ByVal p_trn As DbTransaction = Nothing) As String
+            If m_db Is Nothing Then m_db = conexion.CrearBaseDatos((New conexion).f_str_cadenaConexion)
             Dim l_int_rowaffected As Integer
             Dim l_str_result As String = ""
             Dim l_dbc_comando As DbCommand = m_db.GetSqlStringCommand("upd_gen_impuesto")
@@ -160,6 +161,10 @@ Namespace capadatos.samm_datos
                 Else
                     l_int_rowaffected = m_db.ExecuteNonQuery(l_dbc_comando) 'lo envia para actualizar
                 End If
+                m_bol_active = a_bol_active
+                m_str_impuesto = a_str_impuesto
+                m_str_impuesto_codigo = a_str_impuesto_codigo
+                m_dbl_valor = a_dbl_valor
             Catch ex As Exception
                 l_str_result = ex.Message
             End Try
@@ -225,6 +230,7 @@ Namespace capadatos.samm_datos
         ''' prefixed error message.
         ''' </summary>
         Function f_strActivar(Optional ByVal p_trn As DbTransaction = Nothing) As String
+            If m_db Is Nothing Then m_db = conexion.CrearBaseDatos((New conexion).f_str_cadenaConexion)
 
 
             Dim l_int_rowaffected As Integer
