@@ -338,7 +338,7 @@ Public Class gen_localizacion_itemDocumento
                     ' 1. Inactiva todas las relaciones registradas en la base de datos
                     a_int_id = p_ldr.Item("id")
                     ' f_strActivar returns failures as text instead of throwing. Those messages
-                    ' pile up here and do not reach the Catch, so they do not cause a rollback.
+                    ' pile up here and are checked before the commit below.
                     l_str_error = l_str_error + f_strActivar(trn)
                 Next
 
@@ -367,9 +367,13 @@ Public Class gen_localizacion_itemDocumento
                         l_str_error = l_str_error + f_strInsertar(p_str_uid, p_str_eid, trn)
                     End If
                 Next
-                ' This commit runs even when l_str_error already holds messages from the calls
-                ' above. Only a thrown exception leads to the rollback below.
-                trn.Commit()
+                ' The commit runs only when the calls above returned no messages. Otherwise the
+                ' changes are rolled back.
+                If l_str_error = "" Then
+                    trn.Commit()
+                Else
+                    trn.Rollback()
+                End If
             Catch ex As Exception
                 Try
                     ' A rollback failure is appended to the result instead of being rethrown, so
@@ -429,7 +433,11 @@ Public Class gen_localizacion_itemDocumento
                         l_str_error = l_str_error + f_strInsertar(p_str_uid, p_str_eid, trn)
                     End If
                 Next
-                trn.Commit()
+                If l_str_error = "" Then
+                    trn.Commit()
+                Else
+                    trn.Rollback()
+                End If
             Catch ex As Exception
                 Try
                     trn.Rollback()
