@@ -147,6 +147,9 @@ Namespace capadatos.samm_datos
         Dim int_filasAfectadas As Integer
         Dim str_error As String = ""
 
+        If m_db Is Nothing Then
+            m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
+        End If
         dbc_comando = m_db.GetSqlStringCommand("upd_gen_moneda")
         dbc_comando.CommandType = CommandType.StoredProcedure
 
@@ -192,9 +195,9 @@ Namespace capadatos.samm_datos
     ''' procedure. On success the new id is taken from the "id" column of the first returned row.
     ''' </summary>
     Public Function f_strInsertar(ByVal p_str_uid As String, ByVal p_str_eid As String, Optional ByVal p_trn As DbTransaction = Nothing) As String
-        ' m_db is NonSerialized, so it is Nothing after deserialization. Only this method
-        ' recreates it. The other instance methods need an object that still has its handle from a
-        ' constructor.
+        ' m_db is NonSerialized, so it is Nothing after deserialization. Only this method and
+        ' f_strActualizar recreate it. The other instance methods need an object that still has its
+        ' handle from a constructor.
         If m_db Is Nothing Then
             m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
         End If
