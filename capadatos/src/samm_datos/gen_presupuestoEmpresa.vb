@@ -26,8 +26,7 @@ Public Class gen_presupuestoEmpresa
 
     ''' <summary>
     ''' These private copies are the snapshot that f_strActualizar compares against. They are set
-    ''' only when loading by key and are not refreshed after an update, so a later update on the
-    ''' same object sends the same changed fields again.
+    ''' when loading by key and refreshed after a successful update or insert.
     ''' </summary>
     Private m_int_id As integer = 0
     Private m_bol_active As Boolean = True
@@ -46,8 +45,8 @@ Public Class gen_presupuestoEmpresa
     Private m_int_id_usuario_modifico As integer = 0
 
     ''' <summary>
-    ''' The connection is not serialized, so after deserialization m_db is Nothing. Only
-    ''' f_strInsertar recreates it; the other instance methods use it directly.
+    ''' The connection is not serialized, so after deserialization m_db is Nothing. Insert,
+    ''' update, activate and auxiliary load recreate it; the aux insert methods use it directly.
     ''' </summary>
     <NonSerialized()> Private m_db As Database
 
@@ -68,6 +67,16 @@ Public Class gen_presupuestoEmpresa
         Return m_int_id_usuario_modifico
 
     End Function
+
+    Private Sub p_refrescarCopia()
+        m_int_id = a_int_id
+        m_str_presupuestoEmpresa = a_str_presupuestoEmpresa
+        m_str_presupuestoEmpresa_codigo = a_str_presupuestoEmpresa_codigo
+        m_dat_fechaInicio_ff = a_dat_fechaInicio_ff
+        m_dat_fechaFin_ff = a_dat_fechaFin_ff
+        m_dbl_Valor = a_dbl_Valor
+        m_int_id_empresa = a_int_id_empresa
+    End Sub
 
 #End Region
 
@@ -165,6 +174,9 @@ Public Class gen_presupuestoEmpresa
     Public Function f_strActualizar(Optional ByVal p_trn As Common.DbTransaction = Nothing) As String
 
         Dim str_mensaje As String = ""
+        If m_db Is Nothing Then
+            m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
+        End If
         Dim cmd_comando As Common.DbCommand = m_db.GetSqlStringCommand("upd_gen_presupuestoEmpresa")
         cmd_comando.CommandType = CommandType.StoredProcedure
 
@@ -215,6 +227,8 @@ Public Class gen_presupuestoEmpresa
             Else
                 int_registros_afectados = m_db.ExecuteNonQuery(cmd_comando)
             End If
+            p_refrescarCopia()
+            m_bol_active = a_bol_active
 
         Catch ex As Exception
             str_mensaje = ex.Message
@@ -273,9 +287,10 @@ Public Class gen_presupuestoEmpresa
 
 
             ' The procedure must return the new key in an "id" column of its first row. Only
-            ' a_int_id is set; the snapshot id is left as it was.
+            ' a_int_id is set; the snapshot is then refreshed from the sent values.
             If drd_datos.Read Then
                 a_int_id = drd_datos("id")
+                p_refrescarCopia()
             Else
                 str_mensaje = "No se insertó el registro"
             End If
@@ -299,6 +314,9 @@ Public Class gen_presupuestoEmpresa
 
         Dim str_mensaje As String = ""
         Dim int_registros_afectados As Integer
+        If m_db Is Nothing Then
+            m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
+        End If
         Dim comando As Common.DbCommand = m_db.GetSqlStringCommand("act_gen_presupuestoEmpresa")
         comando.CommandType = CommandType.StoredProcedure
 
@@ -445,6 +463,9 @@ Public Class gen_presupuestoEmpresa
     Public Sub f_str_enlazarAuxiliares()
 
         Dim dst_datos As DataSet = New DataSet
+        If m_db Is Nothing Then
+            m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
+        End If
         Dim cmd_comando As Common.DbCommand = m_db.GetSqlStringCommand("reg_gen_presupuestoEmpresa_aux")
         cmd_comando.CommandType = CommandType.StoredProcedure
 
