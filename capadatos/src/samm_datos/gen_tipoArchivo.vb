@@ -28,7 +28,7 @@ Namespace capadatos.samm_datos
         Private m_int_id_usuario_modifico As Int32 = 0
         ''' <summary>
         ''' This field is not serialized, so it is Nothing after deserialization. Only f_strInsertar
-        ''' rebuilds it; the other instance methods use it as they find it.
+        ''' and f_strActualizar rebuild it; the other instance methods use it as they find it.
         ''' </summary>
         <NonSerialized()>
         Private m_db As Microsoft.Practices.EnterpriseLibrary.Data.Database
@@ -118,6 +118,7 @@ Namespace capadatos.samm_datos
         ''' and never thrown.
         ''' </summary>
         Public Function f_strActualizar(Optional ByVal p_trn As System.Data.Common.DbTransaction = Nothing) As String
+            If m_db Is Nothing Then m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
             Dim f_int_res As Int32
             Dim f_str_res As String = ""
             Dim db_cmd As Common.DbCommand
