@@ -3,7 +3,7 @@ Imports Microsoft.Practices.EnterpriseLibrary.Data
 
 Namespace capadatos.samm_datos
 ''' <summary>
-''' Public a_ fields are the editable values; private m_ fields keep the values as loaded, which
+''' Public a_ fields are the editable values; private m_ fields keep the values as loaded or last updated, which
 ''' f_strActualizar compares against.
 ''' </summary>
 <Serializable()>
@@ -23,8 +23,8 @@ Public Class gui_aplicacion
 	Private m_int_id_usuario_modifico As Integer = 0
 
 	''' <summary>
-	''' Not serialized, so a deserialized instance holds Nothing here until f_strInsertar creates a
-	''' new one.
+	''' Not serialized, so a deserialized instance holds Nothing here until f_strInsertar,
+	''' f_strActualizar, f_strActivar or f_dtt_funcionalidades creates a new one.
 	''' </summary>
 	<NonSerialized()>
 	Dim m_db As Database
@@ -106,10 +106,13 @@ Public Class gui_aplicacion
 		f_strActualizar = ""
 		Dim intFilasAfectadas As Integer
 		Dim dbcComando As DbCommand
+		If m_db Is Nothing Then
+			m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
+		End If
 		dbcComando = m_db.GetSqlStringCommand("upd_gui_aplicacion")
 		dbcComando.CommandType = CommandType.StoredProcedure
 		m_db.AddInParameter(dbcComando, "@p_id", DbType.Int32, a_int_id)
-		' Only fields whose public value differs from the copy loaded by the constructor are sent;
+		' Only fields whose public value differs from the copy loaded by the constructor or last update are sent;
 		' unchanged ones send no parameter at all.
 		If a_bol_active <> m_bol_active Then
 			m_db.AddInParameter(dbcComando, "@p_active", DbType.Boolean, a_bol_active)
@@ -130,6 +133,9 @@ Public Class gui_aplicacion
 			Else
 				intFilasAfectadas = m_db.ExecuteNonQuery(dbcComando)
 			End If
+			m_bol_active = a_bol_active
+			m_str_aplicacion = a_str_aplicacion
+			m_str_aplicacion_codigo = a_str_aplicacion_codigo
 		Catch ex As Exception
 			f_strActualizar = ex.Message
 		End Try
@@ -182,6 +188,9 @@ Public Class gui_aplicacion
 		f_strActivar = ""
 		Dim intFilasAfectadas As Integer
 		Dim dbcComando As DbCommand
+		If m_db Is Nothing Then
+			m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
+		End If
 		dbcComando = m_db.GetSqlStringCommand("act_gui_aplicacion")
 		dbcComando.CommandType = CommandType.StoredProcedure
 		m_db.AddInParameter(dbcComando, "@p_id", DbType.Int32, a_int_id)
@@ -296,6 +305,9 @@ Public Class gui_aplicacion
 		Dim dbcComando As DbCommand
 		' Lists features of the application whose key is in a_int_id; an empty eid selects the
 		' unscoped procedure.
+		If m_db Is Nothing Then
+			m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
+		End If
 		If p_str_eid = "" Then
 			dbcComando = m_db.GetSqlStringCommand("sel_gui_funcionalidadesXaplicacion")
 		Else
