@@ -44,7 +44,7 @@ Namespace capadatos.samm_datos
         Public Sub New(ByVal p_int_idUsuarioModifico As Integer)
 
             ' The m_db field is NonSerialized, so a deserialized copy has no database until
-            ' f_strInsertar creates one again.
+            ' f_strInsertar, f_strActualizar, f_strActivar or f_str_enlazarAuxiliares creates one again.
             m_db = conexion.CrearBaseDatos((New conexion).f_str_cadenaConexion)
             m_int_id_usuario_modifico = p_int_idUsuarioModifico
         End Sub
@@ -119,6 +119,7 @@ Namespace capadatos.samm_datos
             Dim strMensaje As String = ""
             Dim cmdComando As DbCommand
 
+            If m_db Is Nothing Then m_db = conexion.CrearBaseDatos((New conexion).f_str_cadenaConexion)
             cmdComando = m_db.GetSqlStringCommand("upd_gui_ayuda")
             cmdComando.CommandType = CommandType.StoredProcedure
             m_db.AddInParameter(cmdComando, "@p_id", DbType.Int32, a_int_id)
@@ -207,6 +208,7 @@ Namespace capadatos.samm_datos
             Dim strMensaje As String = ""
             Dim cmdComando As DbCommand
 
+            If m_db Is Nothing Then m_db = conexion.CrearBaseDatos((New conexion).f_str_cadenaConexion)
             cmdComando = m_db.GetSqlStringCommand("act_gui_ayuda")
             cmdComando.CommandType = CommandType.StoredProcedure
             m_db.AddInParameter(cmdComando, "@p_id", DbType.Int32, a_int_id)
@@ -331,6 +333,7 @@ Namespace capadatos.samm_datos
             ' Enlaza los objetos con sus ayudas y auxiliares
             Dim dtsDatos As New DataSet
             Dim cmdComando As DbCommand
+            If m_db Is Nothing Then m_db = conexion.CrearBaseDatos((New conexion).f_str_cadenaConexion)
             cmdComando = m_db.GetSqlStringCommand("reg_gui_ayuda_aux")
             cmdComando.CommandType = CommandType.StoredProcedure
             m_db.AddInParameter(cmdComando, "@p_id", DbType.Int32, a_int_id)
