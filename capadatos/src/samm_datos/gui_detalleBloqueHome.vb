@@ -181,6 +181,7 @@ Namespace capadatos.samm_datos
             Dim intResultado As Integer
             Dim cmdActualizar As DbCommand
             Dim strResultado As String = ""
+            If m_db Is Nothing Then m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
             cmdActualizar = m_db.GetSqlStringCommand("upd_gui_detalleBloqueHome")
             cmdActualizar.CommandType = CommandType.StoredProcedure
             ' The id and the modifying user are always sent. Every other column is sent only when
