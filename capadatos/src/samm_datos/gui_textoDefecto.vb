@@ -36,8 +36,8 @@ Namespace capadatos.samm_datos
         Private m_str_eid As String = ""
         Private m_int_id_usuario_modifico As Integer = 0
         ''' <summary>
-        ''' The database handle is not serialized, so after deserialization m_db is Nothing. Only
-        ''' f_strInsertar re-creates it; the other instance methods use it as it stands.
+        ''' The database handle is not serialized, so after deserialization m_db is Nothing. The
+        ''' instance methods re-create it when it is Nothing.
         ''' </summary>
         <NonSerialized()>
         Private m_db As Database
@@ -127,6 +127,9 @@ Namespace capadatos.samm_datos
             Dim int_id As Integer
             Dim str_Resultado As String = ""
             Dim Dbc_Comando As DbCommand
+            If m_db Is Nothing Then
+                m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
+            End If
             Dbc_Comando = m_db.GetSqlStringCommand("upd_gui_textoDefecto")
             Dbc_Comando.CommandType = CommandType.StoredProcedure
             m_db.AddInParameter(Dbc_Comando, "@p_id", DbType.Int32, a_int_id)
@@ -213,6 +216,9 @@ Namespace capadatos.samm_datos
             Dim int_id As Integer
             Dim str_Resultado As String = ""
             Dim Dbc_Comando As DbCommand
+            If m_db Is Nothing Then
+                m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
+            End If
             Dbc_Comando = m_db.GetSqlStringCommand("act_gui_textoDefecto")
             Dbc_Comando.CommandType = CommandType.StoredProcedure
             m_db.AddInParameter(Dbc_Comando, "@p_id", DbType.Int32, a_int_id)
@@ -317,6 +323,9 @@ Namespace capadatos.samm_datos
         ''' exactly one table with exactly one row comes back, otherwise it is left unchanged.
         ''' </summary>
         Public Sub f_str_enlazarAuxiliares()
+            If m_db Is Nothing Then
+                m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
+            End If
             Dim dts_datos As New DataSet
             Dim dbc_Comando As DbCommand = m_db.GetSqlStringCommand("reg_gui_textoDefecto_aux")
             dbc_Comando.CommandType = CommandType.StoredProcedure
@@ -335,6 +344,9 @@ Namespace capadatos.samm_datos
         ''' f_strInsertar_gui_textoDefecto_aux.
         ''' </summary>
         Public Function f_strActualizar_gui_textoDefecto_aux(p_str_uid As String, p_str_textoDefecto As String, p_str_textoDefecto_codigo As String, p_str_textoDefecto_campoTexto_campoTexto As String, p_str_textoDefecto_campoTexto_campoTexto_codigo As String) As String
+            If m_db Is Nothing Then
+                m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
+            End If
             Dim dts_Datos As New DataSet
             Dim v_count As String = ""
             Dim dbc_Comando As DbCommand = m_db.GetSqlStringCommand("ins_gui_textoDefecto_aux")
@@ -358,6 +370,9 @@ Namespace capadatos.samm_datos
             Return v_count
         End Function
         Public Function f_strInsertar_gui_textoDefecto_aux(p_str_uid As String, p_str_textoDefecto As String, p_str_textoDefecto_codigo As String, p_str_textoDefecto_campoTexto_campoTexto As String, p_str_textoDefecto_campoTexto_campoTexto_codigo As String) As String
+            If m_db Is Nothing Then
+                m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
+            End If
             Dim dts_Datos As New DataSet
             Dim v_count As String = ""
             Dim dbc_Comando As DbCommand = m_db.GetSqlStringCommand("ins_gui_textoDefecto_aux")
