@@ -22,8 +22,8 @@ Public Class gui_tipoFuncionalidad
 
     Private m_int_id_usuario_modifico As Integer = Nothing
     ''' <summary>
-    ''' Marked NonSerialized, so after deserialization m_db is Nothing. Only f_strInsertar rebuilds
-    ''' it; the other instance methods use it directly.
+    ''' Marked NonSerialized, so after deserialization m_db is Nothing. f_strInsertar, f_strActualizar
+    ''' and f_strActivar rebuild it; the other instance methods use it directly.
     ''' </summary>
     <NonSerialized()> Dim m_db As Database
 
@@ -113,6 +113,12 @@ Public Class gui_tipoFuncionalidad
     ''' exception message; errors are not thrown.
     ''' </summary>
     Public Function f_strActualizar(Optional ByVal p_trn As Common.DbTransaction = Nothing) As String
+        If m_db Is Nothing Then
+            Dim p_ass_conexion As New conexion
+            Dim p_str_conexionLocal As String
+            p_str_conexionLocal = p_ass_conexion.f_str_cadenaConexion
+            m_db = conexion.CrearBaseDatos(p_str_conexionLocal)
+        End If
         Dim p_int_filasInsertadas As Integer
         Dim p_str_mensaje As String = ""
         Dim p_dbc_comando As Common.DbCommand
@@ -214,6 +220,12 @@ Public Class gui_tipoFuncionalidad
     ''' changed since loading.
     ''' </summary>
     Public Function f_strActivar(Optional ByVal p_trn As Common.DbTransaction = Nothing) As String
+        If m_db Is Nothing Then
+            Dim p_ass_conexion As New conexion
+            Dim p_str_conexionLocal As String
+            p_str_conexionLocal = p_ass_conexion.f_str_cadenaConexion
+            m_db = conexion.CrearBaseDatos(p_str_conexionLocal)
+        End If
         Dim p_int_filasActivadas As Integer
         Dim p_str_mensaje As String = ""
         Dim p_dbc_comando As Common.DbCommand
