@@ -34,8 +34,8 @@ Public Class ort_tipoProgramacion_motivoCancelacion
     
     Private m_int_id_usuario_modifico As Integer = 0
     ''' <summary>
-    ''' This field is not serialized, so a deserialized instance has m_db as Nothing. Only
-    ''' f_strInsertar recreates it before use.
+    ''' This field is not serialized, so a deserialized instance has m_db as Nothing.
+    ''' f_strInsertar, f_strActualizar, f_strActivar and f_str_enlazarAuxiliares recreate it before use.
     ''' </summary>
     <NonSerialized()>
     Private m_db As Database = conexion.CrearBaseDatos((New conexion).f_str_cadenaConexion)
@@ -178,6 +178,7 @@ Public Class ort_tipoProgramacion_motivoCancelacion
         Dim l_str_retorno As String = ""
         Dim dbCmd As DbCommand
 
+        If m_db Is Nothing Then m_db = conexion.CrearBaseDatos((New conexion).f_str_cadenaConexion)
         dbCmd = m_db.GetSqlStringCommand("upd_ort_tipoProgramacion_motivoCancelacion")
         dbCmd.CommandType = CommandType.StoredProcedure
 
@@ -266,6 +267,7 @@ Public Class ort_tipoProgramacion_motivoCancelacion
         Dim l_str_retorno As String = ""
         Dim dbCmd As DbCommand
 
+        If m_db Is Nothing Then m_db = conexion.CrearBaseDatos((New conexion).f_str_cadenaConexion)
         dbCmd = m_db.GetSqlStringCommand("act_ort_tipoProgramacion_motivoCancelacion")
         dbCmd.CommandType = CommandType.StoredProcedure
         m_db.AddInParameter(dbCmd, "@p_id", DbType.Int32, a_int_id)
@@ -375,6 +377,7 @@ Public Class ort_tipoProgramacion_motivoCancelacion
         Dim dtsDatos As New DataSet
         Dim dbCmd As DbCommand
 
+        If m_db Is Nothing Then m_db = conexion.CrearBaseDatos((New conexion).f_str_cadenaConexion)
         dbCmd = m_db.GetSqlStringCommand("reg_ort_tipoProgramacion_motivoCancelacion_aux")
 
         dbCmd.CommandType = CommandType.StoredProcedure
@@ -441,9 +444,13 @@ Public Class ort_tipoProgramacion_motivoCancelacion
                     End If
                 Next
                 ' f_strActivar and f_strInsertar report errors as text rather than throwing, so
-                ' their failures do not trigger the rollback. Their messages are joined into the
-                ' returned string.
-                trn.Commit()
+                ' any returned message rolls the work back instead of committing. Their messages
+                ' are joined into the returned string.
+                If l_str_retorno = "" Then
+                    trn.Commit()
+                Else
+                    trn.Rollback()
+                End If
             Catch ex As Exception
                 Try
                     ' On an exception the work is rolled back and the message is returned, not
@@ -496,7 +503,11 @@ Public Class ort_tipoProgramacion_motivoCancelacion
                         l_str_retorno &= Me.f_strInsertar(p_str_uid, p_str_eid, trn)
                     End If
                 Next
-                trn.Commit()
+                If l_str_retorno = "" Then
+                    trn.Commit()
+                Else
+                    trn.Rollback()
+                End If
             Catch ex As Exception
                 Try
                     trn.Rollback()
