@@ -37,7 +37,8 @@ Namespace capadatos.samm_datos
     'variables privadas relacionados con el acceso de datos
     Private m_int_id As Integer = 0
     ''' <summary>
-    ''' These copies are assigned only in the loading constructor. f_strActualizar writes a field
+    ''' These copies are assigned in the loading constructor and refreshed after each successful
+    ''' f_strActualizar. f_strActualizar writes a field
     ''' only when it differs from its copy here.
     ''' </summary>
     Private m_bol_active As Boolean = True
@@ -60,9 +61,9 @@ Namespace capadatos.samm_datos
     Private m_str_eid As String = ""
     Private m_int_id_usuario_modifico As Integer = 0
     ''' <summary>
-    ''' Serialization skips this field, so a deserialized object has m_db = Nothing. Only
-    ''' f_strInsertar re-creates it; every other instance method uses m_db as is and expects it to
-    ''' be set.
+    ''' Serialization skips this field, so a deserialized object has m_db = Nothing. f_strInsertar,
+    ''' f_strActualizar, f_strActivar, f_str_enlazarAuxiliares and the report methods re-create it;
+    ''' every other instance method uses m_db as is and expects it to be set.
     ''' </summary>
     <NonSerialized()> _
     Private m_db As Database = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
@@ -194,15 +195,18 @@ Namespace capadatos.samm_datos
         Dim r_int_filasAfectadas As Integer
         Dim r_str_error As String = ""
 
+        If m_db Is Nothing Then
+            m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
+        End If
         Dim m_cmm As DbCommand = m_db.GetSqlStringCommand("upd_pro_actividad")
         m_cmm.CommandType = CommandType.StoredProcedure
         'si la propiedad y la propiedad copia son diferentes
         '   se escribe el dato en la base
         'siempre se pasa el id del registro que se va a actualizar
         m_db.AddInParameter(m_cmm, "@p_id", DbType.Int32, a_int_id)
-        ' The m_ copies are set only by the loading constructor, and nothing here refreshes them
-        ' after a successful write. A second call on the same object therefore sends the same
-        ' changed fields again. Example: an activity is loaded with actividad "A", actividad is
+        ' The m_ copies are set by the loading constructor and refreshed after a successful
+        ' write, so a later call sends only fields changed since then. Example: an activity is
+        ' loaded with actividad "A", actividad is
         ' set to "B" and the code is left alone; the command then carries only @p_id, @p_actividad
         ' and @p_id_usuario_Modifico.
         If a_bol_active <> m_bol_active Then
@@ -253,6 +257,17 @@ Namespace capadatos.samm_datos
             Else
                 r_int_filasAfectadas = m_db.ExecuteNonQuery(m_cmm)
             End If
+            m_bol_active = a_bol_active
+            m_str_actividad = a_str_actividad
+            m_str_actividad_codigo = a_str_actividad_codigo
+            m_str_descripcionDetallada = a_str_descripcionDetallada
+            m_dat_fechainicioPlaneada = a_dat_fechainicioPlaneada
+            m_dat_fechainicioProyectada = a_dat_fechainicioProyectada
+            m_dat_fechaInicioReal = a_dat_fechaInicioReal
+            m_dbl_duracion = a_dbl_duracion
+            m_dat_fechaTerminacionPlaneada = a_dat_fechaTerminacionPlaneada
+            m_dat_fechaTerminacionProyectada = a_dat_fechaTerminacionProyectada
+            m_dat_fechaTerminacionReal = a_dat_fechaTerminacionReal
         Catch ex As Exception
             r_str_error = ex.Message
         End Try
@@ -336,6 +351,9 @@ Namespace capadatos.samm_datos
         Dim r_int_filasAfectadas As Integer
         Dim r_str_error As String = ""
 
+        If m_db Is Nothing Then
+            m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
+        End If
         Dim m_cmm As DbCommand = m_db.GetSqlStringCommand("act_pro_actividad")
         m_cmm.CommandType = CommandType.StoredProcedure
         ' The activity is identified by a_int_id, and a_bol_active is sent as the new state, so
@@ -477,6 +495,9 @@ Namespace capadatos.samm_datos
         ' This runs reg_pro_actividad_aux for a_int_id. Errors are rethrown with the class and
         ' method name.
         Dim r_dst As New DataSet
+        If m_db Is Nothing Then
+            m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
+        End If
         Dim m_cmm As DbCommand = m_db.GetSqlStringCommand("reg_pro_actividad_aux")
         m_cmm.CommandType = CommandType.StoredProcedure
         m_db.AddInParameter(m_cmm, "@p_id", DbType.Int32, a_int_id)
@@ -505,6 +526,9 @@ Namespace capadatos.samm_datos
         Dim m_cmm As DbCommand
 
 
+        If m_db Is Nothing Then
+            m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
+        End If
         If p_str_eid = "" Then
             m_cmm = m_db.GetSqlStringCommand("sel_pro_reporteActividadesXactividad")
         Else
@@ -535,6 +559,9 @@ Namespace capadatos.samm_datos
         Dim m_cmm As DbCommand
 
 
+        If m_db Is Nothing Then
+            m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
+        End If
         If p_str_eid = "" Then
             m_cmm = m_db.GetSqlStringCommand("sel_pro_actividad_recursoFisicosXactividad")
         Else
@@ -565,6 +592,9 @@ Namespace capadatos.samm_datos
         Dim m_cmm As DbCommand
 
 
+        If m_db Is Nothing Then
+            m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
+        End If
         If p_str_eid = "" Then
             m_cmm = m_db.GetSqlStringCommand("sel_pro_actividad_ejecutoresXactividad")
         Else
@@ -595,6 +625,9 @@ Namespace capadatos.samm_datos
         Dim m_cmm As DbCommand
 
 
+        If m_db Is Nothing Then
+            m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
+        End If
         If p_str_eid = "" Then
             m_cmm = m_db.GetSqlStringCommand("sel_pro_actividad_etapasXactividad")
         Else
@@ -625,6 +658,9 @@ Namespace capadatos.samm_datos
         Dim m_cmm As DbCommand
 
 
+        If m_db Is Nothing Then
+            m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
+        End If
         If p_str_eid = "" Then
             m_cmm = m_db.GetSqlStringCommand("sel_pro_actividad_hitosXactividad")
         Else
@@ -655,6 +691,9 @@ Namespace capadatos.samm_datos
         Dim m_cmm As DbCommand
 
 
+        If m_db Is Nothing Then
+            m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
+        End If
         If p_str_eid = "" Then
             m_cmm = m_db.GetSqlStringCommand("sel_pro_SesionActividadesXactividad")
         Else
