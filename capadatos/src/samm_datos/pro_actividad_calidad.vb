@@ -130,6 +130,9 @@ Namespace capadatos.samm_datos
             Dim strMensaje As String = ""
 
             Dim dbc As Data.Common.DbCommand
+            If Me.m_db Is Nothing Then
+                Me.m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
+            End If
             dbc = Me.m_db.GetSqlStringCommand("upd_pro_actividad_calidad")
             dbc.CommandType = CommandType.StoredProcedure
             Me.m_db.AddInParameter(dbc, "@p_id", DbType.Int32, Me.a_int_id)
@@ -213,6 +216,9 @@ Namespace capadatos.samm_datos
             Dim strMensaje As String = ""
 
             Dim dbc As Data.Common.DbCommand
+            If Me.m_db Is Nothing Then
+                Me.m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
+            End If
             dbc = Me.m_db.GetSqlStringCommand("act_pro_actividad_calidad")
             dbc.CommandType = CommandType.StoredProcedure
             Me.m_db.AddInParameter(dbc, "@p_id", DbType.Int32, Me.a_int_id)
@@ -326,6 +332,9 @@ Namespace capadatos.samm_datos
             Dim ds As New DataSet
             Dim dbc As DbCommand
 
+            If Me.m_db Is Nothing Then
+                Me.m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
+            End If
             dbc = Me.m_db.GetSqlStringCommand("reg_pro_actividad_calidad_aux")
             dbc.CommandType = CommandType.StoredProcedure
             Me.m_db.AddInParameter(dbc, "@p_id", DbType.Int32, Me.a_int_id)
@@ -348,7 +357,8 @@ Namespace capadatos.samm_datos
         ''' <summary>
         ''' The field initializer runs before the constructor bodies, so m_db is ready when the
         ''' loading constructor uses it. It is not serialized. After deserialization it is Nothing,
-        ''' and only f_strInsertar recreates it.
+        ''' and f_strInsertar, f_strActualizar, f_strActivar, f_str_enlazarAuxiliares and the two
+        ''' resync methods recreate it.
         ''' </summary>
         <NonSerialized()> Private m_db As Database = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
 
@@ -356,12 +366,14 @@ Namespace capadatos.samm_datos
         ''' Re-synchronizes the links of one activity so that exactly the criteria in calidad end up
         ''' active, all inside one transaction. An empty array deactivates every existing link and
         ''' inserts nothing. Errors from f_strActivar and f_strInsertar come back as strings, not
-        ''' exceptions, so the transaction still commits when they report failures. Only a thrown
-        ''' exception rolls back.
+        ''' exceptions; when any is reported, the transaction is rolled back instead of committed.
         ''' </summary>
         Public Function f_str_actualizarXactividad(ByVal calidad() As Integer, ByVal p_int_idactividad As Integer, ByVal p_str_eid As String, ByVal p_str_uid As String) As String
             Dim mensajeError As String = ""
 
+            If Me.m_db Is Nothing Then
+                Me.m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
+            End If
             Dim conn As DbConnection = Me.m_db.CreateConnection()
 
             Using conn
@@ -409,7 +421,11 @@ Namespace capadatos.samm_datos
                             mensajeError &= Me.f_strInsertar(p_str_uid, p_str_eid, trn)
                         End If
                     Next
-                    trn.Commit()
+                    If mensajeError = "" Then
+                        trn.Commit()
+                    Else
+                        trn.Rollback()
+                    End If
                 Catch ex As Exception
                     Try
                         ' If Rollback itself throws, only the rollback error is reported and
@@ -435,6 +451,9 @@ Namespace capadatos.samm_datos
         Public Function f_str_actualizarXcalidad(ByVal actividad() As Integer, ByVal p_int_idcalidad As Integer, ByVal p_str_eid As String, ByVal p_str_uid As String) As String
             Dim mensajeError As String = ""
 
+            If Me.m_db Is Nothing Then
+                Me.m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
+            End If
             Dim conn As DbConnection = Me.m_db.CreateConnection()
 
             Using conn
@@ -472,7 +491,11 @@ Namespace capadatos.samm_datos
                             mensajeError &= Me.f_strInsertar(p_str_uid, p_str_eid, trn)
                         End If
                     Next
-                    trn.Commit()
+                    If mensajeError = "" Then
+                        trn.Commit()
+                    Else
+                        trn.Rollback()
+                    End If
                 Catch ex As Exception
                     Try
                         trn.Rollback()
