@@ -38,8 +38,8 @@ Namespace capadatos.samm_datos
     Private m_str_eid As String = ""
     Private m_int_id_usuario_modifico As Integer = 0
     ''' <summary>
-    ''' Not serialized, so a deserialized copy has no database object. f_strInsertar recreates it
-    ''' when it is Nothing.
+    ''' Not serialized, so a deserialized copy has no database object. f_strInsertar, f_strActualizar,
+    ''' f_strActivar and the two bulk updates recreate it when it is Nothing.
     ''' </summary>
     <NonSerialized()> _
     Private m_db As Database
@@ -122,6 +122,7 @@ Namespace capadatos.samm_datos
       Dim f_int_filasafectadas As Integer
       Dim strMSG As String = ""
       Dim cmd As Common.DbCommand
+      If m_db Is Nothing Then m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
       cmd = m_db.GetSqlStringCommand("upd_pro_actividad_factorexito")
       cmd.CommandType = CommandType.StoredProcedure
       m_db.AddInParameter(cmd, "@p_id", DbType.Int32, a_int_id)
@@ -197,6 +198,7 @@ Namespace capadatos.samm_datos
       Dim f_int_filasafectadas As Integer
       Dim strMSG As String = ""
       Dim cmd As Common.DbCommand
+      If m_db Is Nothing Then m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
       cmd = m_db.GetSqlStringCommand("act_pro_actividad_factorexito")
       cmd.CommandType = CommandType.StoredProcedure
       m_db.AddInParameter(cmd, "@p_id", DbType.Int32, a_int_id)
@@ -315,6 +317,7 @@ Namespace capadatos.samm_datos
       Dim strMSG As String = ""
       Dim f_dbConection As Common.DbConnection
       Dim f_dbTran As Common.DbTransaction
+      If m_db Is Nothing Then m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
       f_dbConection = m_db.CreateConnection
       Using f_dbConection
         ' The connection must be open before BeginTransaction. Using closes it even if an
@@ -333,8 +336,8 @@ Namespace capadatos.samm_datos
         For Each e As DataRow In f_dttResultado.Rows
           Me.a_int_id = CType(CType(e, DataRow)("id"), Integer)
           ' f_strActivar and f_strInsertar catch their own errors and return them as text. Those
-          ' errors are appended here and do not reach the Catch, so the transaction is still
-          ' committed.
+          ' errors are appended here and do not reach the Catch; any appended error makes the
+          ' transaction roll back instead of commit.
           strMSG &= f_strActivar(f_dbTran)
         Next
         For Each r As Integer In factorexito
@@ -359,7 +362,11 @@ Namespace capadatos.samm_datos
           End If
         Next
 
-          f_dbTran.Commit()
+          If strMSG = "" Then
+            f_dbTran.Commit()
+          Else
+            f_dbTran.Rollback()
+          End If
         Catch ex As Exception
           Try
             ' If the rollback itself fails, its type and message are appended to the returned text
@@ -383,6 +390,7 @@ Namespace capadatos.samm_datos
       Dim strMSG As String = ""
       Dim f_dbConection As Common.DbConnection
       Dim f_dbTran As Common.DbTransaction
+      If m_db Is Nothing Then m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
       f_dbConection = m_db.CreateConnection
       Using f_dbConection
         f_dbConection.Open()
@@ -414,7 +422,11 @@ Namespace capadatos.samm_datos
             strMSG &= f_strInsertar(p_str_uid, p_str_eid, f_dbTran)
           End If
         Next
-          f_dbTran.Commit()
+          If strMSG = "" Then
+            f_dbTran.Commit()
+          Else
+            f_dbTran.Rollback()
+          End If
         Catch ex As Exception
           Try
             f_dbTran.Rollback()
