@@ -544,9 +544,13 @@ Public Class pro_ejecutor_archivo
                     End If
                 Next
 
-                ' Only exceptions reach the rollback. Error text returned by f_strActivar or
-                ' f_strInsertar is appended to ls_msg, and the transaction still commits.
-                lobj_Tran.Commit()
+                ' Error text returned by f_strActivar or f_strInsertar is appended to ls_msg, and
+                ' any such text rolls the transaction back instead of committing it.
+                If ls_msg = "" Then
+                    lobj_Tran.Commit()
+                Else
+                    lobj_Tran.Rollback()
+                End If
 
             Catch ex As Exception
                 ' Rollback has its own Try so that a failing rollback adds its message instead of
@@ -612,7 +616,11 @@ Public Class pro_ejecutor_archivo
                     End If
                 Next
 
-                lobj_Tran.Commit()
+                If ls_msg = "" Then
+                    lobj_Tran.Commit()
+                Else
+                    lobj_Tran.Rollback()
+                End If
 
             Catch ex As Exception
                 Try
