@@ -193,6 +193,9 @@ Public Class pro_horarioProyecto
     Public Function f_strActualizar(Optional p_trn As Common.DbTransaction = Nothing) As String
         Dim lint_filasAfectadas As Integer
         Dim str_mensaje As String = ""
+        If (m_db Is Nothing) Then
+            m_db = capadatos.conexion.CrearBaseDatos(New capadatos.conexion().f_str_cadenaConexion)
+        End If
         Dim com As Common.DbCommand
         com = m_db.GetSqlStringCommand("upd_pro_horarioProyecto")
         com.CommandType = CommandType.StoredProcedure
