@@ -11,8 +11,8 @@ Namespace capadatos.samm_datos
 Public Class pro_recursoFisico
 #Region "Atributos"
     ''' <summary>
-    ''' Each public a_ field has a private m_ twin holding the value read at load. Only the loading
-    ''' constructor fills the m_ twins; inserting or updating never refreshes them.
+    ''' Each public a_ field has a private m_ twin holding the value last read or saved. The loading
+    ''' constructor fills the m_ twins, and a successful insert or update refreshes them.
     ''' </summary>
     Public a_int_id As Integer = 0
     Public a_bol_active As Boolean = True
@@ -43,8 +43,8 @@ Public Class pro_recursoFisico
     Private m_str_eid As String = ""
     Private m_int_id_usuario_modifico As Integer = 0
     ''' <summary>
-    ''' After deserialization m_db is Nothing. f_strInsertar recreates it, but the other instance
-    ''' methods use it as it stands.
+    ''' After deserialization m_db is Nothing. The instance methods recreate it when they need
+    ''' it.
     ''' </summary>
     <NonSerialized()>
     Private m_db As Database
@@ -68,7 +68,7 @@ Public Class pro_recursoFisico
 
 #Region "Constructores"
     ''' <summary>
-    ''' With no load, the m_ snapshot keeps its defaults. A later f_strActualizar then sends only
+    ''' With no load or insert, the m_ snapshot keeps its defaults. A later f_strActualizar then sends only
     ''' the fields that differ from those defaults, so setting costo to 0 or esPropio to False is
     ''' never sent.
     ''' </summary>
@@ -163,6 +163,7 @@ Public Class pro_recursoFisico
   ''' </summary>
   Public Function f_strActualizar(Optional p_trn As DbTransaction=Nothing) As String
         f_strActualizar = ""
+        If m_db Is Nothing Then m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
         Dim dbcCommand As DbCommand = m_db.GetSqlStringCommand("upd_pro_recursoFisico")
         dbcCommand.CommandType = CommandType.StoredProcedure
         m_db.AddInParameter(dbcCommand, "@p_id", DbType.Int32, a_int_id)
@@ -201,6 +202,8 @@ Public Class pro_recursoFisico
             Else
                 intResultado = m_db.ExecuteNonQuery(dbcCommand)
             End If
+            m_bol_active = a_bol_active
+            p_copiarValores()
         Catch ex As Exception
             f_strActualizar = ex.Message
         End Try
@@ -208,7 +211,7 @@ Public Class pro_recursoFisico
 
     ''' <summary>
     ''' Failures come back as text rather than exceptions. An empty string means the insert returned
-    ''' an id. The m_ snapshot is not updated here.
+    ''' an id, and then the m_ snapshot is refreshed.
     ''' </summary>
     Public Function f_strInsertar(ByVal p_str_uid As String, ByVal p_str_eid As String, Optional p_trn As DbTransaction = Nothing) As String
         If m_db Is Nothing Then m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
@@ -241,6 +244,7 @@ Public Class pro_recursoFisico
             ' returned and a_int_id is left unchanged.
             If (dr.Read()) Then
                 Me.a_int_id = CInt(dr.Item("id"))
+                p_copiarValores()
             Else
                 strResultado = "No se insertó el registro"
             End If
@@ -256,8 +260,20 @@ Public Class pro_recursoFisico
         f_strInsertar = strResultado
     End Function
 
+    Private Sub p_copiarValores()
+        m_int_id = a_int_id
+        m_str_recursoFisico = a_str_recursoFisico
+        m_str_recursoFisico_codigo = a_str_recursoFisico_codigo
+        m_dbl_costo = a_dbl_costo
+        m_str_unidadTiempo = a_str_unidadTiempo
+        m_bol_esPropio = a_bol_esPropio
+        m_int_id_equipo = a_int_id_equipo
+        m_int_id_catalogo = a_int_id_catalogo
+    End Sub
+
     Public Function f_strActivar(Optional p_trn As DbTransaction = Nothing) As String
         f_strActivar = ""
+        If m_db Is Nothing Then m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
         Dim dbcCommand As DbCommand = m_db.GetSqlStringCommand("act_pro_recursoFisico")
         dbcCommand.CommandType = CommandType.StoredProcedure
         m_db.AddInParameter(dbcCommand, "@p_id", DbType.Int32, a_int_id)
@@ -370,6 +386,7 @@ Public Class pro_recursoFisico
 #Region "Metodos Generador Complemento"
     Public Sub f_str_enlazarAuxiliares()
         Dim ds As New DataSet
+        If m_db Is Nothing Then m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
         Dim dbcCommand As DbCommand = m_db.GetSqlStringCommand("reg_pro_recursoFisico_aux")
         dbcCommand.CommandType = CommandType.StoredProcedure
         m_db.AddInParameter(dbcCommand, "@p_id", DbType.Int32, a_int_id)
@@ -379,10 +396,9 @@ Public Class pro_recursoFisico
             ' back. Otherwise they keep their earlier values.
             If (ds.Tables.Count = 1) Then
                 If (ds.Tables(0).Rows.Count = 1) Then
-                    ' A null equipo or catalogo makes CStr throw. That exception is rethrown with
-                    ' the method name.
-                    a_str_equipo_aux = CStr(ds.Tables(0).Rows(0).Item("equipo"))
-                    a_str_catalogo_aux = CStr(ds.Tables(0).Rows(0).Item("catalogo"))
+                    ' A null equipo or catalogo leaves the matching name empty.
+                    a_str_equipo_aux = ds.Tables(0).Rows(0).Item("equipo").ToString()
+                    a_str_catalogo_aux = ds.Tables(0).Rows(0).Item("catalogo").ToString()
                 End If
             End If
         Catch ex As Exception
