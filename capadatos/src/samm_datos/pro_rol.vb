@@ -3,7 +3,7 @@ Imports Microsoft.Practices.EnterpriseLibrary.Data
 #Region "pro_rol"
 Namespace capadatos.samm_datos
 ''' <summary>
-''' m_db is not serialized, so after deserialization it is Nothing; only f_strInsertar recreates it.
+''' m_db is not serialized, so after deserialization it is Nothing; the instance methods recreate it before use.
 ''' </summary>
 <Serializable()>
 Public Class pro_rol
@@ -127,6 +127,9 @@ Public Class pro_rol
         Dim l_int_filas_actualizadas As Integer
         Dim l_ddc_comando As DbCommand 'Objeto que representa parámetro a pasar a procedimiento almacenado en base de datos
 
+        If m_db Is Nothing Then
+            m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
+        End If
         l_ddc_comando = m_db.GetSqlStringCommand("upd_pro_rol")
         l_ddc_comando.CommandType = CommandType.StoredProcedure
 
@@ -232,6 +235,9 @@ Public Class pro_rol
         Dim l_str_mensaje As String = ""
         Dim l_int_filas_actualizadas As Integer
         Dim l_ddc_comando As DbCommand 'Objeto que representa parámetro a pasar a procedimiento almacenado en base de datos
+        If m_db Is Nothing Then
+            m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
+        End If
         l_ddc_comando = m_db.GetSqlStringCommand("act_pro_rol")
         l_ddc_comando.CommandType = CommandType.StoredProcedure
 
@@ -385,6 +391,9 @@ Public Class pro_rol
         Dim l_dts_pro_rol As New DataSet
         Dim l_dbc_comando As DbCommand
 
+        If m_db Is Nothing Then
+            m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
+        End If
         l_dbc_comando = m_db.GetSqlStringCommand("reg_pro_rol_aux")
         l_dbc_comando.CommandType = CommandType.StoredProcedure
 
