@@ -158,8 +158,8 @@ Namespace capadatos.samm_datos
     Private m_bol_parametroTotal As Boolean = True
     Private m_str_condicion As String = ""
     ''' <summary>
-    ''' After deserialization this member is Nothing. Only f_strInsertar re-creates it; the other
-    ''' instance methods use it as it is.
+    ''' After deserialization this member is Nothing. Each instance method re-creates it when it
+    ''' is Nothing.
     ''' </summary>
     <NonSerialized()> Private m_db As Database
 
@@ -289,6 +289,7 @@ Namespace capadatos.samm_datos
     End Sub
 
     Public Function f_strActualizar(Optional p_trn As DbTransaction = Nothing) As String
+        If m_db Is Nothing Then m_db = CrearBaseDatos(New capadatos.conexion().f_str_cadenaConexion())
         Dim l_str_msg As String = ""
         Dim l_dbc_command As DbCommand
         Dim l_int_filasAfectadas As Integer
@@ -422,6 +423,7 @@ Namespace capadatos.samm_datos
     End Function
 
     Public Function f_strActivar(Optional p_trn As DbTransaction = Nothing) As String
+        If m_db Is Nothing Then m_db = CrearBaseDatos(New capadatos.conexion().f_str_cadenaConexion())
         Dim l_str_msg As String = ""
         Dim l_dbc_command As DbCommand
         Dim l_intFilasAfectadas As Integer
@@ -539,6 +541,7 @@ Namespace capadatos.samm_datos
         End Try
     End Function
     Public Sub f_str_enlazarAuxiliares()
+        If m_db Is Nothing Then m_db = CrearBaseDatos(New capadatos.conexion().f_str_cadenaConexion())
         Dim l_dst_dataSet As New DataSet
         Dim dbCommand As DbCommand
 
@@ -574,6 +577,7 @@ Namespace capadatos.samm_datos
                                                          p_str_campoReporte_tipoCampoReporte_tipoCampoReporte As String, _
                                                          p_str_campoReporte_tipoCampoReporte_tipoCampoReporte_codigo As String
                                                          ) As String
+        If m_db Is Nothing Then m_db = CrearBaseDatos(New capadatos.conexion().f_str_cadenaConexion())
         Dim l_dst_dataSet As New DataSet
         Dim l_str_msg As String = ""
         Dim dbCommand As DbCommand
@@ -611,6 +615,7 @@ Namespace capadatos.samm_datos
                                                        p_str_campoReporte_tipoCampoReporte_tipoCampoReporte As String, _
                                                        p_str_campoReporte_tipoCampoReporte_tipoCampoReporte_codigo As String
                                                        ) As String
+        If m_db Is Nothing Then m_db = CrearBaseDatos(New capadatos.conexion().f_str_cadenaConexion())
         Dim l_dst_dataSet As New DataSet
         Dim l_str_msg As String = ""
         Dim dbCommand As DbCommand
