@@ -50,8 +50,8 @@ Public Class rep_indicador
     Private m_str_eid As String = ""
     Private m_int_id_usuario_modifico As Int32 = 0
     ''' <summary>
-    ''' Not serialized, so after deserialization this is Nothing. Only f_strInsertar recreates it;
-    ''' every other instance method uses it as is.
+    ''' Not serialized, so after deserialization this is Nothing. f_strInsertar, f_strActualizar,
+    ''' f_strActivar and the auxiliary methods recreate it when it is Nothing.
     ''' </summary>
     <NonSerialized()>
     Dim m_db As Database
@@ -194,6 +194,9 @@ Public Class rep_indicador
     End Sub
 
     Function f_strActualizar(Optional ByVal p_trn As Common.DbTransaction = Nothing) As String
+        If m_db Is Nothing Then
+            m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
+        End If
         Dim i_rowCount As Int32
         Dim str_mensaje As String = ""
         Dim cmd As Common.DbCommand = m_db.GetSqlStringCommand("upd_rep_indicador")
@@ -341,6 +344,9 @@ Public Class rep_indicador
     ''' Sends a_bol_active whether or not it changed, and leaves m_bol_active as it was.
     ''' </summary>
     Function f_strActivar(Optional ByVal p_trn As Common.DbTransaction = Nothing) As String
+        If m_db Is Nothing Then
+            m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
+        End If
         Dim i_rowCount As Int32
         Dim str_mensaje As String = ""
         Dim cmd As Common.DbCommand = m_db.GetSqlStringCommand("act_rep_indicador")
@@ -461,6 +467,9 @@ Public Class rep_indicador
     ''' Needs a_int_id to be set first.
     ''' </summary>
     Sub f_str_enlazarAuxiliares()
+        If m_db Is Nothing Then
+            m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
+        End If
 
 
         Dim ds_datos As New DataSet
@@ -491,6 +500,9 @@ Public Class rep_indicador
     ''' f_strInsertar_rep_indicador_aux.
     ''' </summary>
     Function f_strActualizar_rep_indicador_aux(ByVal p_str_uid As String, ByVal p_str_indicador As String, ByVal p_str_indicador_codigo As String, ByVal p_str_indicador_reporte_reporte As String, ByVal p_str_indicador_reporte_reporte_codigo As String) As String
+        If m_db Is Nothing Then
+            m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
+        End If
         Dim ds_datos As New DataSet
         Dim str_error_id As String = ""
         Dim cmd As Common.DbCommand = m_db.GetSqlStringCommand("ins_rep_indicador_aux")
@@ -520,6 +532,9 @@ Public Class rep_indicador
     ''' Returns v_count from the first row of the last result set, or the exception text on failure.
     ''' </summary>
     Function f_strInsertar_rep_indicador_aux(ByVal p_str_uid As String, ByVal p_str_indicador As String, ByVal p_str_indicador_codigo As String, ByVal p_str_indicador_reporte_reporte As String, ByVal p_str_indicador_reporte_reporte_codigo As String) As String
+        If m_db Is Nothing Then
+            m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
+        End If
         Dim ds_datos As New DataSet
         Dim str_error_id As String = ""
         Dim cmd As Common.DbCommand = m_db.GetSqlStringCommand("ins_rep_indicador_aux")
