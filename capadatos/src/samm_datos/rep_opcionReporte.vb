@@ -133,6 +133,9 @@ Public Class rep_opcionReporte
         Dim f_str_cadena As String = ""
         Dim cmd As DbCommand
 
+        If m_db Is Nothing Then
+            m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
+        End If
         cmd = m_db.GetSqlStringCommand("upd_rep_opcionReporte")
         cmd.CommandType = CommandType.StoredProcedure
 
@@ -180,8 +183,8 @@ Public Class rep_opcionReporte
 
         Dim m_lectorReader As SqlDataReader = Nothing
 
-		' m_db is not serialized, so it is Nothing after deserialization. Only this method
-		' rebuilds it; the other instance methods use it as is.
+		' m_db is not serialized, so it is Nothing after deserialization. Each instance method
+		' rebuilds it before use.
 		If m_db Is Nothing Then
             m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
         End If
@@ -236,6 +239,9 @@ Public Class rep_opcionReporte
         Dim cmd As DbCommand
         Dim resp As Integer
 
+        If m_db Is Nothing Then
+            m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
+        End If
         cmd = m_db.GetSqlStringCommand("act_rep_opcionReporte")
         cmd.CommandType = CommandType.StoredProcedure
         m_db.AddInParameter(cmd, "@p_id", DbType.Int32, a_int_id)
@@ -358,6 +364,9 @@ Public Class rep_opcionReporte
         Dim ds As New DataSet
         Dim cmd As DbCommand
 
+        If m_db Is Nothing Then
+            m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
+        End If
         cmd = m_db.GetSqlStringCommand("reg_rep_opcionReporte_aux")
         cmd.CommandType = CommandType.StoredProcedure
         m_db.AddInParameter(cmd, "@p_id", DbType.Int32, a_int_id)
@@ -385,6 +394,9 @@ Public Class rep_opcionReporte
         Dim p_str_resp As String = ""
 
         Dim cmd As DbCommand
+        If m_db Is Nothing Then
+            m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
+        End If
         cmd = m_db.GetSqlStringCommand("ins_rep_opcionReporte_aux")
 
         cmd.CommandType = CommandType.StoredProcedure
@@ -420,6 +432,9 @@ Public Class rep_opcionReporte
         Dim p_str_resp As String = ""
 
         Dim cmd As DbCommand
+        If m_db Is Nothing Then
+            m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
+        End If
         cmd = m_db.GetSqlStringCommand("ins_rep_opcionReporte_aux")
 
         cmd.CommandType = CommandType.StoredProcedure
