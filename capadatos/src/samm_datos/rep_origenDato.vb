@@ -29,8 +29,8 @@ Namespace capadatos.samm_datos
         Private m_int_id_usuario_modifico As Integer = 0
 
         ''' <summary>
-        ''' This is not serialized, so it is Nothing after deserialization. Only f_strInsertar
-        ''' recreates it; every other instance method uses it as is.
+        ''' This is not serialized, so it is Nothing after deserialization. f_strInsertar,
+        ''' f_strActualizar, f_strActivar and the auxiliary methods recreate it when it is Nothing.
         ''' </summary>
         <NonSerialized()> Private m_db As Microsoft.Practices.EnterpriseLibrary.Data.Database
 
@@ -129,10 +129,13 @@ Namespace capadatos.samm_datos
         End Sub
 
         ''' <summary>
-        ''' This returns "" on success, or the exception message on failure. The m_ snapshot is not
-        ''' refreshed afterwards, so calling it again resends the same changed fields.
+        ''' This returns "" on success, or the exception message on failure. On success the m_
+        ''' snapshot is refreshed, so a later call sends only fields changed since then.
         ''' </summary>
         Public Function f_strActualizar(Optional ByVal p_trn As DbTransaction = Nothing) As String
+            If m_db Is Nothing Then
+                m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
+            End If
             Dim intResultado As Integer
             Dim strMensaje As String = ""
             Dim dbcComando As DbCommand
@@ -169,6 +172,11 @@ Namespace capadatos.samm_datos
                 Else
                     intResultado = m_db.ExecuteNonQuery(dbcComando)
                 End If
+                m_bol_active = a_bol_active
+                m_str_origenDato = a_str_origenDato
+                m_str_origenDato_codigo = a_str_origenDato_codigo
+                m_int_id_reporte = a_int_id_reporte
+                m_int_duracion = a_int_duracion
             Catch ex As Exception
                 strMensaje = ex.Message
             End Try
@@ -182,7 +190,7 @@ Namespace capadatos.samm_datos
         ''' message.
         ''' </summary>
         Public Function f_strInsertar(ByVal p_str_uid As String, ByVal p_str_eid As String, Optional ByVal p_trn As DbTransaction = Nothing) As String
-            ' m_db is Nothing on a deserialized instance, so it is rebuilt before use.
+            ' m_db is rebuilt here if it is Nothing.
             If m_db Is Nothing Then
                 m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
             End If
@@ -239,6 +247,9 @@ Namespace capadatos.samm_datos
         ''' come back as text prefixed with the class and method name.
         ''' </summary>
         Public Function f_strActivar(Optional ByVal p_trn As DbTransaction = Nothing) As String
+            If m_db Is Nothing Then
+                m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
+            End If
             Dim intResultado As Integer
             Dim strMensaje = ""
 
@@ -381,6 +392,9 @@ Namespace capadatos.samm_datos
         ''' every other case it keeps its previous value.
         ''' </summary>
         Public Sub f_str_enlazarAuxiliares()
+            If m_db Is Nothing Then
+                m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
+            End If
             Dim dtsResultados As New DataSet
             Dim dbcComando As DbCommand
 
@@ -412,6 +426,9 @@ Namespace capadatos.samm_datos
         ''' f_strInsertar_rep_origenDato_aux.
         ''' </summary>
         Public Function f_strActualizar_rep_origenDato_aux(ByVal p_str_uid As String, ByVal p_str_origenDato As String, ByVal p_str_origenDato_codigo As String, ByVal p_str_origenDato_reporte_reporte As String, ByVal p_str_origenDato_reporte_reporte_codigo As String) As String
+            If m_db Is Nothing Then
+                m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
+            End If
             Dim dtsResultados As New DataSet
             Dim dbcComando As DbCommand
 
@@ -445,6 +462,9 @@ Namespace capadatos.samm_datos
         ''' so both methods behave identically.
         ''' </summary>
         Public Function f_strInsertar_rep_origenDato_aux(ByVal p_str_uid As String, ByVal p_str_origenDato As String, ByVal p_str_origenDato_codigo As String, ByVal p_str_origenDato_reporte_reporte As String, ByVal p_str_origenDato_reporte_reporte_codigo As String) As String
+            If m_db Is Nothing Then
+                m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
+            End If
             Dim dtsResultados As New DataSet
             Dim dbcComando As DbCommand
 
