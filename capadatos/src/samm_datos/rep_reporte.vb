@@ -8,8 +8,8 @@ Namespace capadatos.samm_datos
     ''' <summary>
     ''' Each column is held twice. The public a_ field is what callers edit, and the private m_
     ''' field keeps the value as loaded. f_strActualizar sends only the columns where the two
-    ''' differ. m_ fields are never refreshed after a save, so the next update resends the same
-    ''' changes.
+    ''' differ. m_ fields are refreshed after a successful update, so the next update sends
+    ''' only newer changes.
     ''' </summary>
     <Serializable> _
     Public Class rep_reporte
@@ -41,8 +41,9 @@ Namespace capadatos.samm_datos
         Private m_str_eid As String = ""
         Private m_int_id_usuario_modifico As Integer = 0
         ''' <summary>
-        ''' Not serialized, so after deserialization m_db is Nothing. Only f_strInsertar recreates
-        ''' it. Every other instance method would throw on m_db until the object is rebuilt.
+        ''' Not serialized, so after deserialization m_db is Nothing. f_strInsertar, f_strActualizar
+        ''' and the f_dtt_ list methods recreate it. Every other instance method would throw on m_db
+        ''' until the object is rebuilt.
         ''' </summary>
         <NonSerialized()> _
         Private m_db As Database
@@ -370,6 +371,9 @@ Namespace capadatos.samm_datos
         End Sub
 
         Public Function f_strActualizar(Optional ByVal p_trn As System.Data.Common.DbTransaction = Nothing) As String
+            If m_db Is Nothing Then
+                m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
+            End If
             Dim cmd As System.Data.Common.DbCommand
             Dim rowsAffected As Integer
             Dim mensaje As String = ""
@@ -393,6 +397,9 @@ Namespace capadatos.samm_datos
                 Else
                     rowsAffected = m_db.ExecuteNonQuery(cmd)
                 End If
+                m_bol_active = a_bol_active : m_str_reporte = a_str_reporte : m_str_reporte_codigo = a_str_reporte_codigo
+                m_int_id_funcionalidad = a_int_id_funcionalidad : m_bol_esFormato = a_bol_esFormato : m_bol_tieneGraficos = a_bol_tieneGraficos
+                m_str_cabecera = a_str_cabecera : m_int_orden = a_int_orden : m_bol_basica = a_bol_basica : m_str_tabla = a_str_tabla
             Catch ex As Exception
                 mensaje = ex.Message
             End Try
@@ -400,7 +407,7 @@ Namespace capadatos.samm_datos
         End Function
 
         ''' <summary>
-        ''' Recreates m_db when it is Nothing, the state left after deserialization. uid and eid are
+        ''' Recreates m_db when it is Nothing. uid and eid are
         ''' stored on the instance before the call, so they stay set even if the insert fails.
         ''' Creator and modifier are both m_int_id_usuario_modifico.
         ''' </summary>
@@ -581,6 +588,9 @@ Namespace capadatos.samm_datos
         ''' or inserted first. The result table is always named "rep_reporte".
         ''' </summary>
         Public Function f_dtt_opcionReportes(ByVal p_str_eid As String) As DataTable
+            If m_db Is Nothing Then
+                m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
+            End If
             Dim ds As New DataSet
             Dim dbCommand As System.Data.Common.DbCommand
             If p_str_eid = "" Then
@@ -601,6 +611,9 @@ Namespace capadatos.samm_datos
         End Function
 
         Public Function f_dtt_campoReportes(ByVal p_str_eid As String) As DataTable
+            If m_db Is Nothing Then
+                m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
+            End If
             Dim ds As New DataSet
             Dim dbCommand As System.Data.Common.DbCommand
             If p_str_eid = "" Then
@@ -621,6 +634,9 @@ Namespace capadatos.samm_datos
         End Function
 
         Public Function f_dtt_indicadores(ByVal p_str_eid As String) As DataTable
+            If m_db Is Nothing Then
+                m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
+            End If
             Dim ds As New DataSet
             Dim dbCommand As System.Data.Common.DbCommand
             If p_str_eid = "" Then
@@ -641,6 +657,9 @@ Namespace capadatos.samm_datos
         End Function
 
         Public Function f_dtt_origenDatos(ByVal p_str_eid As String) As DataTable
+            If m_db Is Nothing Then
+                m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
+            End If
             Dim ds As New DataSet
             Dim dbCommand As System.Data.Common.DbCommand
             If p_str_eid = "" Then
@@ -661,6 +680,9 @@ Namespace capadatos.samm_datos
         End Function
 
         Public Function f_dtt_glaEnvioCorreos(ByVal p_str_eid As String) As DataTable
+            If m_db Is Nothing Then
+                m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
+            End If
             Dim ds As New DataSet
             Dim dbCommand As System.Data.Common.DbCommand
             If p_str_eid = "" Then
@@ -681,6 +703,9 @@ Namespace capadatos.samm_datos
         End Function
 
         Public Function f_dtt_envioCorreos(ByVal p_str_eid As String) As DataTable
+            If m_db Is Nothing Then
+                m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
+            End If
             Dim ds As New DataSet
             Dim dbCommand As System.Data.Common.DbCommand
             If p_str_eid = "" Then
@@ -701,6 +726,9 @@ Namespace capadatos.samm_datos
         End Function
 
         Public Function f_dtt_reporte_categorias(ByVal p_str_eid As String) As DataTable
+            If m_db Is Nothing Then
+                m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
+            End If
             Dim ds As New DataSet
             Dim dbCommand As System.Data.Common.DbCommand
             If p_str_eid = "" Then
