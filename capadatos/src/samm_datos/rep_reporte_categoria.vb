@@ -520,11 +520,15 @@ Public Class rep_reporte_categoria
                         mensaje = mensaje & Me.f_strInsertar(p_str_uid, p_str_eid, trn)
                     End If
                 Next
-                ' Commit runs even when mensaje already holds text. f_strActivar and f_strInsertar
-                ' return their failures as messages instead of throwing, so only a thrown
-                ' exception reaches the rollback. Callers must treat any non-empty result as a
+                ' Commit runs only when mensaje is still empty. f_strActivar and f_strInsertar
+                ' return their failures as messages instead of throwing, so any text in mensaje
+                ' rolls the transaction back. Callers must treat any non-empty result as a
                 ' failure.
-                trn.Commit()
+                If mensaje = "" Then
+                    trn.Commit()
+                Else
+                    trn.Rollback()
+                End If
 
             Catch ex As Exception
                 Try
@@ -582,7 +586,11 @@ Public Class rep_reporte_categoria
                         mensaje = mensaje & Me.f_strInsertar(p_str_uid, p_str_eid, trn)
                     End If
                 Next
-                trn.Commit()
+                If mensaje = "" Then
+                    trn.Commit()
+                Else
+                    trn.Rollback()
+                End If
 
             Catch ex As Exception
                 Try
