@@ -6,7 +6,7 @@ Namespace capadatos.samm_datos
 <Serializable()> _
 Public Class rep_tipoCampoReporte
     ''' <summary>
-    ''' The a_ fields are the public working values. The m_ fields below keep the values as loaded,
+    ''' The a_ fields are the public working values. The m_ fields below keep the values as last loaded or updated,
     ''' and f_strActualizar compares the two sets to decide which columns to send.
     ''' </summary>
     Public a_int_id As Int32 = 0
@@ -23,8 +23,8 @@ Public Class rep_tipoCampoReporte
     Private m_str_eid As String = ""
     Private m_int_id_usuario_modifico As Int32 = 0
     ''' <summary>
-    ''' The Database is not serialized, so it is Nothing after deserialization. Only f_strInsertar
-    ''' recreates it; the other instance methods use m_db as it stands.
+    ''' The Database is not serialized, so it is Nothing after deserialization. f_strInsertar,
+    ''' f_strActualizar, f_strActivar and f_dtt_campoReportes recreate it when it is Nothing.
     ''' </summary>
     <NonSerialized()> Private m_db As Database
     Public Function f_str_getUid() As String
@@ -114,6 +114,9 @@ Public Class rep_tipoCampoReporte
         Dim dbcComando As DbCommand = Nothing
         Dim intRegistrosActualizados As Int32
         Dim strError As String = ""
+        If m_db Is Nothing Then
+            m_db = capadatos.conexion.CrearBaseDatos(New capadatos.conexion().f_str_cadenaConexion)
+        End If
         dbcComando = m_db.GetSqlStringCommand("upd_rep_tipoCampoReporte")
         dbcComando.CommandType = CommandType.StoredProcedure
         m_db.AddInParameter(dbcComando, "@p_id", DbType.Int32, a_int_id)
@@ -138,6 +141,9 @@ Public Class rep_tipoCampoReporte
             Else
                 intRegistrosActualizados = m_db.ExecuteNonQuery(dbcComando)
             End If
+            m_bol_active = a_bol_active
+            m_str_tipoCampoReporte = a_str_tipoCampoReporte
+            m_str_tipoCampoReporte_codigo = a_str_tipoCampoReporte_codigo
 
         Catch ex As Exception
             strError = ex.Message
@@ -202,6 +208,9 @@ Public Class rep_tipoCampoReporte
         Dim dbcComando As DbCommand = Nothing
         Dim intRegistrosActualizados As Int32
         Dim strError As String = ""
+        If m_db Is Nothing Then
+            m_db = capadatos.conexion.CrearBaseDatos(New capadatos.conexion().f_str_cadenaConexion)
+        End If
         dbcComando = m_db.GetSqlStringCommand("act_rep_tipoCampoReporte")
         dbcComando.CommandType = CommandType.StoredProcedure
         m_db.AddInParameter(dbcComando, "@p_id", DbType.Int32, a_int_id)
@@ -325,6 +334,9 @@ Public Class rep_tipoCampoReporte
     Public Function f_dtt_campoReportes(ByVal p_str_eid As String) As DataTable
         Dim dtsAux As New DataSet
         Dim dbcComando As DbCommand
+        If m_db Is Nothing Then
+            m_db = capadatos.conexion.CrearBaseDatos(New capadatos.conexion().f_str_cadenaConexion)
+        End If
         If p_str_eid = "" Then
             dbcComando = m_db.GetSqlStringCommand("sel_rep_campoReportesXtipoCampoReporte")
         Else
