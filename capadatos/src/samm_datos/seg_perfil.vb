@@ -35,8 +35,9 @@ Namespace capadatos.samm_datos
     Private m_int_id_usuario_modifico As Integer = 0
 
     ''' <summary>
-    ''' Not serialized, so a deserialized instance comes back with m_db set to Nothing. Only
-    ''' f_strInsertar rebuilds it; the other instance methods use m_db as it is.
+    ''' Not serialized, so a deserialized instance comes back with m_db set to Nothing.
+    ''' f_strInsertar, f_strActualizar, f_strActivar and the f_dtt_ list methods rebuild it; the
+    ''' other instance methods use m_db as it is.
     ''' </summary>
     <NonSerialized()>
     Private m_db As Database
@@ -127,17 +128,21 @@ Namespace capadatos.samm_datos
 
     ''' <summary>
     ''' Returns an empty string on success and the exception message on failure. Errors are not
-    ''' rethrown, so callers must test the result. The backups are not refreshed after a successful
-    ''' call, so calling again sends the same changed fields again.
+    ''' rethrown, so callers must test the result. The backups are refreshed after a successful
+    ''' call, so calling again sends only fields changed since then.
     ''' </summary>
     Public Function f_strActualizar(Optional ByVal p_trn As Common.DbTransaction = Nothing) As String
+      If Me.m_db Is Nothing Then
+        m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
+      End If
       Dim v_int_resultado As Integer
       Dim v_str_resultado As String = ""
       Dim dbCommand1 As Common.DbCommand = m_db.GetSqlStringCommand("upd_seg_perfil")
       dbCommand1.CommandType = CommandType.StoredProcedure
       m_db.AddInParameter(dbCommand1, "@p_id", DbType.Int32, Me.a_int_id)
       ' Only fields that differ from their backup copy are sent, so unchanged columns are left out
-      ' of the call. The backups are filled only by the constructor that loads by id. On an
+      ' of the call. The backups are filled by the constructor that loads by id and after each
+      ' successful update. On an
       ' instance built with just the user id they keep their defaults, so a value equal to the
       ' default (for example a_bol_active still True) is never sent.
       If Me.a_bol_active <> m_bol_active Then
@@ -172,6 +177,9 @@ Namespace capadatos.samm_datos
         Else
           v_int_resultado = m_db.ExecuteNonQuery(dbCommand1)
         End If
+        m_bol_active = a_bol_active : m_str_perfil = a_str_perfil : m_str_perfil_codigo = a_str_perfil_codigo
+        m_str_descripcion = a_str_descripcion : m_bol_mostrarBotones = a_bol_mostrarBotones
+        m_bol_paraCliente = a_bol_paraCliente : m_bol_paraProveedor = a_bol_paraProveedor
       Catch ex As Exception
         v_str_resultado = ex.Message
       End Try
@@ -237,6 +245,9 @@ Namespace capadatos.samm_datos
     ''' user. Returns "" on success or the message prefixed with the class name.
     ''' </summary>
     Public Function f_strActivar(Optional ByVal p_trn As Common.DbTransaction = Nothing) As String
+      If Me.m_db Is Nothing Then
+        m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
+      End If
       Dim v_int_resultado As Integer
       Dim v_str_resultado As String = ""
       Dim dbCommand1 As Common.DbCommand = m_db.GetSqlStringCommand("act_seg_perfil")
@@ -369,6 +380,9 @@ Namespace capadatos.samm_datos
     End Sub
 
     Public Function f_dtt_estadoTipoDocumento_perfiles(ByVal p_str_eid As String) As DataTable
+      If Me.m_db Is Nothing Then
+        m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
+      End If
       Dim dts As New DataSet
       Dim dbCommand1 As Common.DbCommand
       If p_str_eid = "" Then
@@ -395,6 +409,9 @@ Namespace capadatos.samm_datos
     End Function
 
     Public Function f_dtt_perfil_bloqueHomes(ByVal p_str_eid As String) As DataTable
+      If Me.m_db Is Nothing Then
+        m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
+      End If
       Dim dts As New DataSet
       Dim dbCommand1 As Common.DbCommand
       If p_str_eid = "" Then
@@ -418,6 +435,9 @@ Namespace capadatos.samm_datos
     End Function
 
     Public Function f_dtt_perfil_funcionalidades(ByVal p_str_eid As String) As DataTable
+      If Me.m_db Is Nothing Then
+        m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
+      End If
       Dim dts As New DataSet
       Dim dbCommand1 As Common.DbCommand
       If p_str_eid = "" Then
@@ -441,6 +461,9 @@ Namespace capadatos.samm_datos
     End Function
 
     Public Function f_dtt_usuarios(ByVal p_str_eid As String) As DataTable
+      If Me.m_db Is Nothing Then
+        m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
+      End If
       Dim dts As New DataSet
       Dim dbCommand1 As Common.DbCommand
       If p_str_eid = "" Then
