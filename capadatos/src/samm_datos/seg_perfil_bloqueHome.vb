@@ -18,8 +18,8 @@ Public Class seg_perfil_bloqueHome
     Public a_str_bloqueHome_aux As String = ""
 
     ''' <summary>
-    ''' Snapshot of the loaded values. Only the constructor that reads by id fills it, and no method
-    ''' refreshes it after a save.
+    ''' Snapshot of the loaded values. The constructor that reads by id fills it, and f_strActualizar
+    ''' refreshes it after a successful save.
     ''' </summary>
     Dim m_int_id As Integer = 0
     Dim m_bol_active As Boolean = True
@@ -37,7 +37,7 @@ Public Class seg_perfil_bloqueHome
     Dim m_int_id_usuario_modifico As Integer = 0
     ''' <summary>
     ''' The connection object is not serialized, so a deserialized instance has m_db = Nothing until
-    ''' f_strInsertar re-creates it.
+    ''' f_strInsertar, f_strActualizar, f_strActivar or one of the re-sync methods re-creates it.
     ''' </summary>
     <NonSerialized()> Dim m_db As Database
 
@@ -131,6 +131,9 @@ Public Class seg_perfil_bloqueHome
         Dim intReg As Integer
         Dim strResultado As String = ""
         Dim dbcComando As Common.DbCommand
+        If m_db Is Nothing Then
+            m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
+        End If
         dbcComando = m_db.GetSqlStringCommand("upd_seg_perfil_bloqueHome")
         dbcComando.CommandType = CommandType.StoredProcedure
 
@@ -158,6 +161,10 @@ Public Class seg_perfil_bloqueHome
             Else
                 intReg = m_db.ExecuteNonQuery(dbcComando)
             End If
+            Me.m_bol_active = Me.a_bol_active
+            Me.m_str_perfil_bloqueHome = Me.a_str_perfil_bloqueHome
+            Me.m_int_id_perfil = Me.a_int_id_perfil
+            Me.m_int_id_bloqueHome = Me.a_int_id_bloqueHome
 
         Catch ex As Exception
             strResultado = ex.Message
@@ -222,6 +229,9 @@ Public Class seg_perfil_bloqueHome
         Dim intReg As Integer
         Dim strResultado As String = ""
         Dim dbcComando As Common.DbCommand
+        If m_db Is Nothing Then
+            m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
+        End If
         dbcComando = m_db.GetSqlStringCommand("act_seg_perfil_bloqueHome")
         dbcComando.CommandType = CommandType.StoredProcedure
         m_db.AddInParameter(dbcComando, "@p_id", DbType.Int32, Me.a_int_id)
@@ -424,6 +434,9 @@ Public Class seg_perfil_bloqueHome
         ' Re-syncs one profile's blocks in one transaction. After commit, exactly the blocks in
         ' the array are active for that profile. An empty array deactivates them all. The object's
         ' a_ fields are left holding the last processed row.
+        If m_db Is Nothing Then
+            m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
+        End If
         Dim trn As Common.DbTransaction
         Dim strResultado As String = ""
         Using con As Common.DbConnection = m_db.CreateConnection()
@@ -440,7 +453,7 @@ Public Class seg_perfil_bloqueHome
                 For Each row As DataRow In dt_seg_perfil_bloqueHomes.Rows
                     Me.a_int_id = row("id")
                     ' f_strActivar and f_strInsertar report failures as text, not exceptions.
-                    ' Their messages are appended here and do not stop the commit.
+                    ' Their messages are appended here, and any message rolls the transaction back.
                     strResultado = strResultado & Me.f_strActivar(trn)
                 Next
 
@@ -464,8 +477,12 @@ Public Class seg_perfil_bloqueHome
                         strResultado = strResultado & Me.f_strInsertar(p_str_uid, p_str_eid, trn)
                     End If
                 Next
-                ' The commit is reached only when nothing threw.
-                trn.Commit()
+                ' The commit is reached only when nothing threw and no message came back.
+                If strResultado = "" Then
+                    trn.Commit()
+                Else
+                    trn.Rollback()
+                End If
             Catch ex As Exception
                 Try
                     ' A rollback failure is appended with its type instead of replacing the first
@@ -486,6 +503,9 @@ Public Class seg_perfil_bloqueHome
     Public Function f_str_actualizarXbloqueHome(ByVal perfil() As Integer, ByVal p_int_idbloqueHome As Integer, ByVal p_str_eid As String, ByVal p_str_uid As String) As String
         ' Mirror of f_str_actualizarXperfil with the roles swapped. After commit, exactly the
         ' profiles in the array are active for this block.
+        If m_db Is Nothing Then
+            m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
+        End If
         Dim trn As Common.DbTransaction
         Dim strResultado As String = ""
         Using con As Common.DbConnection = m_db.CreateConnection()
@@ -520,7 +540,11 @@ Public Class seg_perfil_bloqueHome
                         strResultado = strResultado & Me.f_strInsertar(p_str_uid, p_str_eid, trn)
                     End If
                 Next
-                trn.Commit()
+                If strResultado = "" Then
+                    trn.Commit()
+                Else
+                    trn.Rollback()
+                End If
             Catch ex As Exception
                 Try
                     trn.Rollback()
