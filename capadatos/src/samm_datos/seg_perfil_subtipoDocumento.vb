@@ -28,8 +28,8 @@ Public Class seg_perfil_subtipoDocumento
     Dim m_int_id_usuario_modifico As Integer = 0
 
     ''' <summary>
-    ''' After deserialization this field is Nothing. f_strInsertar is the only method that recreates
-    ''' it before use.
+    ''' After deserialization this field is Nothing. f_strInsertar, f_strActualizar, f_strActivar
+    ''' and the two sync methods recreate it before use.
     ''' </summary>
     <NonSerialized()>
     Dim m_db As Database
@@ -110,6 +110,9 @@ Public Class seg_perfil_subtipoDocumento
         Dim intRegistrosAfectados As Integer
         Dim strMensaje As String = ""
         Dim dbc_upd As DbCommand
+        If m_db Is Nothing Then
+            m_db = conexion.CrearBaseDatos((New conexion).f_str_cadenaConexion())
+        End If
         dbc_upd = m_db.GetSqlStringCommand("upd_seg_perfil_subtipoDocumento")
         dbc_upd.CommandType = CommandType.StoredProcedure
         m_db.AddInParameter(dbc_upd, "@p_id", DbType.Int32, a_int_id)
@@ -186,6 +189,9 @@ Public Class seg_perfil_subtipoDocumento
         Dim intRegistrosAfectados As Integer
         Dim strMensaje As String = ""
         Dim dbc_act As DbCommand
+        If m_db Is Nothing Then
+            m_db = conexion.CrearBaseDatos((New conexion).f_str_cadenaConexion())
+        End If
         dbc_act = m_db.GetSqlStringCommand("act_seg_perfil_subtipoDocumento")
         dbc_act.CommandType = CommandType.StoredProcedure
         m_db.AddInParameter(dbc_act, "@p_id", DbType.Int32, a_int_id)
@@ -318,6 +324,9 @@ Public Class seg_perfil_subtipoDocumento
 
         Dim strMensajes = ""
         Dim trn As DbTransaction
+        If m_db Is Nothing Then
+            m_db = conexion.CrearBaseDatos((New conexion).f_str_cadenaConexion())
+        End If
         Dim cnx As DbConnection = m_db.CreateConnection()
         Using (cnx)
             cnx.Open()
@@ -357,9 +366,13 @@ Public Class seg_perfil_subtipoDocumento
                     End If
                 Next
                 ' f_strActivar and f_strInsertar catch their own errors and return them as text,
-                ' so those failures never reach the Catch below. The commit still runs, and the
-                ' text comes back in strMensajes.
-                trn.Commit()
+                ' so those failures never reach the Catch below. Any such text rolls the
+                ' transaction back, and the text comes back in strMensajes.
+                If strMensajes = "" Then
+                    trn.Commit()
+                Else
+                    trn.Rollback()
+                End If
             Catch ex As Exception
                 Try
                     ' A failed rollback is reported with its exception type instead of the
@@ -389,6 +402,9 @@ Public Class seg_perfil_subtipoDocumento
 
         Dim strMensajes = ""
         Dim trn As DbTransaction
+        If m_db Is Nothing Then
+            m_db = conexion.CrearBaseDatos((New conexion).f_str_cadenaConexion())
+        End If
         Dim cnx As DbConnection = m_db.CreateConnection()
         Using (cnx)
             cnx.Open()
@@ -420,7 +436,11 @@ Public Class seg_perfil_subtipoDocumento
                         strMensajes += f_strInsertar(p_str_uid, p_str_eid, trn)
                     End If
                 Next
-                trn.Commit()
+                If strMensajes = "" Then
+                    trn.Commit()
+                Else
+                    trn.Rollback()
+                End If
             Catch ex As Exception
                 Try
                     trn.Rollback()
