@@ -81,8 +81,8 @@ Namespace capadatos.samm_datos
         Public Function f_int_diferenciaMinutos(Optional p_int_id As Integer = 0) As Integer
             Dim v_dtf_fechaCreacion As DateTime = Nothing
             Dim v_dtf_fechaActualizacion As DateTime = Nothing
-            If p_int_id = 0 Then
-                p_int_id = a_int_id
+            If p_int_id = 0 Then p_int_id = a_int_id
+            If p_int_id <> 0 Then
                 Dim dr As SqlDataReader = Nothing
                 Dim cmd As DbCommand = m_db.GetSqlStringCommand("reg_seg_sesion") 'logica almacenada
                 cmd.CommandType = CommandType.StoredProcedure
@@ -235,6 +235,9 @@ Namespace capadatos.samm_datos
                 Else
                     RowCount = m_db.ExecuteNonQuery(cmd)
                 End If
+                Me.m_bol_active = Me.a_bol_active
+                Me.m_str_sesion = Me.a_str_sesion
+                Me.m_str_sesion_codigo = Me.a_str_sesion_codigo
             Catch ex As Exception
                 return_value = ex.Message
             End Try
