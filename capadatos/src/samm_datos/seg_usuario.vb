@@ -479,9 +479,9 @@ Public Class seg_usuario
 		If a_int_id_usuario <> m_int_id_usuario Then
 			m_db.AddInParameter(l_dba_comando, "@p_id_usuario", DbType.Int32, a_int_id_usuario)
 		End If
-		' Byte arrays compare by reference, so both sides are decoded with Encoding.Default and
-		' the texts compared instead. The parameter is sent only when the decoded texts differ.
-		If System.Text.Encoding.Default.GetString(a_str_preferencias) <> System.Text.Encoding.Default.GetString(m_str_preferencias) Then
+		' Byte arrays compare by reference, so both sides are converted to Base64 and the texts
+		' compared instead. The parameter is sent only when the bytes differ.
+		If System.Convert.ToBase64String(a_str_preferencias) <> System.Convert.ToBase64String(m_str_preferencias) Then
 			m_db.AddInParameter(l_dba_comando, "@p_preferencias", DbType.Binary, a_str_preferencias)
 		End If
 		If a_bol_habilitado <> m_bol_habilitado Then
@@ -805,11 +805,11 @@ Public Class seg_usuario
 		Dim l_dba_comando As DbCommand
 
 		If p_str_eid = "" Then
-			' SQL Server reads the dot in this name as the separator between schema and procedure
-			' name.
-			l_dba_comando = m_db.GetSqlStringCommand("sel_seg_usuario_catalogo.equiposXusuario")
+			' The name is bracketed so SQL Server reads the dot as part of the procedure name
+			' rather than as a schema separator.
+			l_dba_comando = m_db.GetSqlStringCommand("[sel_seg_usuario_catalogo.equiposXusuario]")
 		Else
-			l_dba_comando = m_db.GetSqlStringCommand("sel_seg_usuario_catalogo.equiposXusuario_m")
+			l_dba_comando = m_db.GetSqlStringCommand("[sel_seg_usuario_catalogo.equiposXusuario_m]")
 
 			m_db.AddInParameter(l_dba_comando, "@p_eid", DbType.String, p_str_eid)
 		End If
