@@ -31,8 +31,8 @@ Namespace capadatos.samm_datos
 
 
         ''' <summary>
-        ''' Snapshot of the loaded row. Only the loading constructor sets these, so after an insert
-        ''' or an update they still hold their earlier values.
+        ''' Snapshot of the loaded row. Only the loading constructor and a successful update set
+        ''' these, so after an insert they still hold their earlier values.
         ''' </summary>
         Private m_int_id As Integer = 0
         Private m_bol_active As Boolean = True
@@ -58,8 +58,8 @@ Namespace capadatos.samm_datos
         Private m_int_id_usuario_modifico As Integer = 0
 
         ''' <summary>
-        ''' Not serialized, so after deserialization this is Nothing. Only f_strInsertar recreates
-        ''' it; the other instance methods use it as it stands.
+        ''' Not serialized, so after deserialization this is Nothing. f_strInsertar and f_strActualizar
+        ''' recreate it; the other instance methods use it as it stands.
         ''' </summary>
         <NonSerialized()> Private m_db As Database = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
         Public Function f_str_getUid() As String
@@ -191,11 +191,12 @@ Namespace capadatos.samm_datos
             Dim intRegistrosAfectados As Integer
             Dim strResultado As String = ""
 
+            If m_db Is Nothing Then m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
             Dim cmd As DbCommand = m_db.GetSqlStringCommand("upd_syn_campoIntegracion")
             cmd.CommandType = CommandType.StoredProcedure
             m_db.AddInParameter(cmd, "@p_id", DbType.Int32, a_int_id)
-            ' Because m_ values are not refreshed after a successful call, calling again sends the
-            ' same changed fields again.
+            ' Because m_ values are refreshed after a successful call, calling again sends only the
+            ' fields changed since then.
             If a_bol_active <> m_bol_active Then m_db.AddInParameter(cmd, "@p_active", DbType.Boolean, a_bol_active)
             If a_str_campoIntegracion <> m_str_campoIntegracion Then m_db.AddInParameter(cmd, "@p_campoIntegracion", DbType.String, a_str_campoIntegracion)
             If a_str_campoIntegracion_codigo <> m_str_campoIntegracion_codigo Then m_db.AddInParameter(cmd, "@p_campoIntegracion_codigo", DbType.String, a_str_campoIntegracion_codigo)
@@ -217,6 +218,18 @@ Namespace capadatos.samm_datos
                 Else
                     intRegistrosAfectados = m_db.ExecuteNonQuery(cmd)
                 End If
+                m_bol_active = a_bol_active
+                m_str_campoIntegracion = a_str_campoIntegracion
+                m_str_campoIntegracion_codigo = a_str_campoIntegracion_codigo
+                m_str_campoLocal = a_str_campoLocal
+                m_str_tablaAuxiliar = a_str_tablaAuxiliar
+                m_str_campoEnlace = a_str_campoEnlace
+                m_str_valorXDefecto = a_str_valorXDefecto
+                m_int_tipoDato = a_int_tipoDato
+                m_int_longitud = a_int_longitud
+                m_bol_esLlave = a_bol_esLlave
+                m_int_orden = a_int_orden
+                m_int_id_puntoIntegracion = a_int_id_puntoIntegracion
 
             Catch ex As Exception
                 strResultado = ex.Message
