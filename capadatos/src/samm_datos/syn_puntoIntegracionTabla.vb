@@ -21,8 +21,8 @@ Public Class syn_puntoIntegracionTabla
     Public a_str_puntoIntegracion_aux As String = ""
     Public a_str_tabla As String = ""
     ''' <summary>
-    ''' The m_ snapshot is set by the loading constructor. f_strActualizar and f_strActivar do not
-    ''' refresh it.
+    ''' The m_ snapshot is set by the loading constructor. f_strActualizar refreshes it after a
+    ''' successful update; f_strActivar does not refresh it.
     ''' </summary>
     Private m_int_id As Integer = 0
     Private m_bol_active As Boolean = True
@@ -139,6 +139,9 @@ Public Class syn_puntoIntegracionTabla
         Dim r_int_num As Integer
         Dim r_str_Error As String = ""
         Dim l_dbc_comando As Common.DbCommand
+        If m_db Is Nothing Then
+            m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
+        End If
         l_dbc_comando = m_db.GetSqlStringCommand("upd_syn_puntoIntegracionTabla")
         l_dbc_comando.CommandType = CommandType.StoredProcedure
 
@@ -159,6 +162,11 @@ Public Class syn_puntoIntegracionTabla
             Else
                 r_int_num = m_db.ExecuteNonQuery(l_dbc_comando)
             End If
+            m_bol_active = a_bol_active
+            m_str_puntoIntegracionTabla = a_str_puntoIntegracionTabla
+            m_str_puntoIntegracionTabla_codigo = a_str_puntoIntegracionTabla_codigo
+            m_int_id_puntoIntegracion = a_int_id_puntoIntegracion
+            m_str_tabla = a_str_tabla
         Catch ex As Exception
             r_str_Error = ex.Message
         End Try
@@ -223,6 +231,9 @@ Public Class syn_puntoIntegracionTabla
         Dim r_int_num As Integer
         Dim r_str_Error As String = ""
         Dim l_dbc_comando As Common.DbCommand
+        If m_db Is Nothing Then
+            m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
+        End If
         l_dbc_comando = m_db.GetSqlStringCommand("act_syn_puntoIntegracionTabla")
         l_dbc_comando.CommandType = CommandType.StoredProcedure
 
@@ -349,6 +360,9 @@ Public Class syn_puntoIntegracionTabla
     Public Sub f_str_enlazarAuxiliares()
         Dim l_dts_aux As New DataSet
         Dim dbc As Common.DbCommand
+        If m_db Is Nothing Then
+            m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
+        End If
         dbc = m_db.GetSqlStringCommand("reg_syn_puntoIntegracionTabla_aux")
 
         dbc.CommandType = CommandType.StoredProcedure
