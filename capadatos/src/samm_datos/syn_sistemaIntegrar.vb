@@ -36,8 +36,8 @@ Public Class syn_sistemaIntegrar
 
     ''' <summary>
     ''' These private copies hold the values as last read from the database. f_strActualizar
-    ''' compares each public field against its copy to decide what to send, so they should only be
-    ''' assigned when loading.
+    ''' compares each public field against its copy to decide what to send, so they are assigned
+    ''' when loading and after a successful insert or update.
     ''' </summary>
     Private m_int_id As Integer = 0
     Private m_bol_active As Boolean = True
@@ -215,7 +215,7 @@ Public Class syn_sistemaIntegrar
 
         m_db.AddInParameter(dbc, "@p_id", DbType.Int32, a_int_id)
 
-        ' Only fields whose public value differs from the snapshot taken at load time are sent, so
+        ' Only fields whose public value differs from the snapshot taken at load or last save are sent, so
         ' unchanged columns never get a parameter and the procedure receives just @p_id, the
         ' changed fields and the modifying user.
         If a_bol_active <> m_bol_active Then
@@ -267,6 +267,8 @@ Public Class syn_sistemaIntegrar
             Else
                 result = m_db.ExecuteNonQuery(dbc)
             End If
+            m_bol_active = a_bol_active
+            p_refrescarCopias()
 
         Catch ex As Exception
             ' Errors are returned as text and not thrown. An empty string means success, and
@@ -329,6 +331,7 @@ Public Class syn_sistemaIntegrar
             ' returned instead.
             If rdr.Read Then
                 a_int_id = CInt(rdr.Item("id"))
+                p_refrescarCopias()
             Else
                 rst = "No se insertó el registro"
             End If
@@ -344,6 +347,20 @@ Public Class syn_sistemaIntegrar
         Return rst
 
     End Function
+
+    ' Copia los valores publicos guardados a las copias privadas (excepto active)
+    Private Sub p_refrescarCopias()
+        m_int_id = a_int_id
+        m_str_sistemaIntegrar = a_str_sistemaIntegrar
+        m_str_sistemaIntegrar_codigo = a_str_sistemaIntegrar_codigo
+        m_str_usuario = a_str_usuario
+        m_str_clave = a_str_clave
+        m_str_urlAutenticar = a_str_urlAutenticar
+        m_int_id_tipoAutenticacion = a_int_id_tipoAutenticacion
+        m_str_token = a_str_token
+        m_str_metodoAutenticar = a_str_metodoAutenticar
+        m_str_estructuraResponseAutenticar = a_str_estructuraResponseAutenticar
+    End Sub
 
     ' FUNCION: f_strActivar
     ' OBJETIVO: Activa o desactiva un registro de syn_sistemaIntegrar
