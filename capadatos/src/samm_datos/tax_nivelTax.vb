@@ -52,8 +52,8 @@ Namespace capadatos.samm_datos
         'para los pantallas maestro detalle
         Private m_int_id_usuario_modifico As Int32 = 0
         ''' <summary>
-        ''' Marked NonSerialized, so a deserialized instance has this field as Nothing. Only
-        ''' f_strInsertar rebuilds it before use.
+        ''' Marked NonSerialized, so a deserialized instance has this field as Nothing. f_strInsertar,
+        ''' f_strActualizar, f_strActivar, f_dtt_nivelTaxes and f_dtt_objetoTaxes rebuild it before use.
         ''' </summary>
         <NonSerialized()> Private m_db As Database = conexion.CrearBaseDatos((New conexion).f_str_cadenaConexion)
 
@@ -156,6 +156,7 @@ Namespace capadatos.samm_datos
         End Sub
 
         Public Function f_strActualizar(Optional ByVal p_trn As DbTransaction = Nothing) As String
+            If m_db Is Nothing Then m_db = conexion.CrearBaseDatos((New conexion).f_str_cadenaConexion)
             Dim sp_int_filas_afectadas As Int32
             Dim dbcComando As DbCommand
             Dim sp_str_error As String = ""
@@ -259,6 +260,7 @@ Namespace capadatos.samm_datos
         End Function
         '--------------------------------------------------------------------------------------------------------------
         Public Function f_strActivar(Optional ByVal p_trn As DbTransaction = Nothing) As String
+            If m_db Is Nothing Then m_db = conexion.CrearBaseDatos((New conexion).f_str_cadenaConexion)
             Dim sp_int_filas_afectadas As Int32
             Dim dbcComando As DbCommand
             Dim sp_str_error As String = ""
@@ -385,6 +387,7 @@ Namespace capadatos.samm_datos
             End Try
         End Sub
         Public Function f_dtt_nivelTaxes(ByVal p_str_eid As String) As DataTable
+            If m_db Is Nothing Then m_db = conexion.CrearBaseDatos((New conexion).f_str_cadenaConexion)
             Dim sp_dtsDatos As New DataSet
             Dim sp_dbc As DbCommand
             If p_str_eid = "" Then
@@ -410,6 +413,7 @@ Namespace capadatos.samm_datos
         End Function
         '--------------------------------------------------------------------------------------------------------------
         Public Function f_dtt_objetoTaxes(ByVal p_str_eid As String) As DataTable
+            If m_db Is Nothing Then m_db = conexion.CrearBaseDatos((New conexion).f_str_cadenaConexion)
             Dim sp_dtsDatos As New DataSet
             Dim sp_dbc As DbCommand
 
