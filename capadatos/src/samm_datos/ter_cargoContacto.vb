@@ -130,15 +130,19 @@ Namespace capadatos.samm_datos
         Dim lc_int_resultado As Integer
         Dim lc_str_resultado As String = ""
 
+        If m_db Is Nothing Then
+            m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
+        End If
+
         Dim lc_dbc_comando As DbCommand
         lc_dbc_comando = m_db.GetSqlStringCommand("upd_ter_cargoContacto")
         lc_dbc_comando.CommandType = CommandType.StoredProcedure
 
         m_db.AddInParameter(lc_dbc_comando, "@p_id", DbType.Int32, Me.a_int_id)
 
-        ' Only fields whose public value differs from the snapshot taken at load are sent. An
-        ' omitted parameter leaves that column to the procedure's handling. The snapshot is not
-        ' refreshed after the update, so calling again resends the same changes.
+        ' Only fields whose public value differs from the snapshot taken at load or at the last
+        ' update are sent. An omitted parameter leaves that column to the procedure's handling.
+        ' The snapshot is refreshed after an update that affects exactly one row.
         If Me.a_bol_active <> m_bol_active Then
             m_db.AddInParameter(lc_dbc_comando, "@p_active", DbType.Boolean, Me.a_bol_active)
         End If
@@ -163,6 +167,9 @@ Namespace capadatos.samm_datos
             If Not lc_int_resultado = 1 Then
                 lc_str_resultado = "Registros actualizados: " + CStr(lc_int_resultado)
             Else
+                m_bol_active = Me.a_bol_active
+                m_str_cargoContacto = Me.a_str_cargoContacto
+                m_str_cargoContacto_codigo = Me.a_str_cargoContacto_codigo
             End If
         Catch ex As Exception
             lc_str_resultado = ex.Message
@@ -173,7 +180,7 @@ Namespace capadatos.samm_datos
     Public Function f_strInsertar(ByVal p_str_uid As String, p_str_eid As String, Optional ByVal p_trn As DbTransaction = Nothing) As String
 
         ' m_db is not serialized, so an instance restored from serialization arrives here with
-        ' Nothing. Only this method rebuilds it.
+        ' Nothing. This method, f_strActualizar, f_strActivar and f_dtt_contactos rebuild it.
         If m_db Is Nothing Then
             m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
         End If
@@ -228,6 +235,10 @@ Namespace capadatos.samm_datos
     Public Function f_strActivar(Optional ByVal p_trn As DbTransaction = Nothing) As String
         Dim lc_int_resultado As Integer
         Dim lc_str_resultado As String = ""
+
+        If m_db Is Nothing Then
+            m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
+        End If
 
         Dim lc_dbc_comando As DbCommand
         lc_dbc_comando = m_db.GetSqlStringCommand("act_ter_cargoContacto")
@@ -377,6 +388,9 @@ Namespace capadatos.samm_datos
     ''' inserted first.
     ''' </summary>
     Public Function f_dtt_contactos(p_str_eid As String) As DataTable
+        If m_db Is Nothing Then
+            m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
+        End If
         Dim lc_dst_datos As New DataSet
         Dim lc_dbc_comando As DbCommand
         If p_str_eid = "" Then
