@@ -170,6 +170,9 @@ Namespace capadatos.samm_datos
         Public Function f_strActualizar(Optional ByVal p_trn As DbTransaction = Nothing) As String
             Dim li_resultado As Integer
             Dim lstr_resultado As String = ""
+            If m_db Is Nothing Then
+                m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
+            End If
             Dim ldb_comando As Common.DbCommand = m_db.GetSqlStringCommand("upd_ter_contacto_sucursal")
             ldb_comando.CommandType = CommandType.StoredProcedure
             m_db.AddInParameter(ldb_comando, "@p_id", DbType.Int32, a_int_id)
@@ -211,8 +214,8 @@ Namespace capadatos.samm_datos
                        ByVal p_str_eid As String, _
            Optional ByVal p_trn As DbTransaction = Nothing) As String
 
-            ' m_db is not serialized, so after deserialization it is Nothing. This method is the
-            ' one place it gets rebuilt.
+            ' m_db is not serialized, so after deserialization it is Nothing. This method,
+            ' f_strActualizar and f_strActivar rebuild it.
             If m_db Is Nothing Then
                 m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
             End If
@@ -266,6 +269,9 @@ Namespace capadatos.samm_datos
         Public Function f_strActivar(Optional ByVal p_trn As DbTransaction = Nothing) As String
             Dim li_resultado As Integer
             Dim lstr_resultado As String = ""
+            If m_db Is Nothing Then
+                m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
+            End If
             Dim ldb_comando As Common.DbCommand = m_db.GetSqlStringCommand("act_ter_contacto_sucursal")
             ldb_comando.CommandType = CommandType.StoredProcedure
             m_db.AddInParameter(ldb_comando, "@p_id", DbType.Int32, a_int_id)
@@ -513,9 +519,12 @@ Namespace capadatos.samm_datos
                         End If
                     Next
                     ' f_strActivar and f_strInsertar return errors as text instead of throwing.
-                    ' The commit therefore happens even when some of those calls failed, and only
-                    ' thrown exceptions reach the rollback.
-                    ldb_transfer.Commit()
+                    ' Any returned error text rolls the transaction back instead of committing it.
+                    If lstr_resultado <> "" Then
+                        ldb_transfer.Rollback()
+                    Else
+                        ldb_transfer.Commit()
+                    End If
                 Catch ex As Exception
                     ' The rollback has its own Try, so its failure is appended to the result
                     ' instead of hiding the first error.
@@ -568,7 +577,11 @@ Namespace capadatos.samm_datos
                             lstr_resultado += f_strInsertar(p_str_uid, p_str_eid, ldb_transfer)
                         End If
                     Next
-                    ldb_transfer.Commit()
+                    If lstr_resultado <> "" Then
+                        ldb_transfer.Rollback()
+                    Else
+                        ldb_transfer.Commit()
+                    End If
                 Catch ex As Exception
                     Try
                         ldb_transfer.Rollback()
