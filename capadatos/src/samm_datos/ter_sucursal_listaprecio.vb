@@ -359,9 +359,13 @@ Public Class ter_sucursal_listaprecio
                     End If
                 Next
                 ' f_strActivar and f_strInsertar return their errors as text instead of throwing,
-                ' so the loop goes on and the commit still runs. Only thrown exceptions reach the
-                ' rollback. Callers must treat a non-empty result as failure.
-                trn.Commit()
+                ' so the loop goes on; any returned text rolls the transaction back instead of
+                ' committing it. Callers must treat a non-empty result as failure.
+                If str_msg = "" Then
+                    trn.Commit()
+                Else
+                    trn.Rollback()
+                End If
             Catch ex As Exception
                 Try
                     ' A failing rollback is reported in the returned text rather than thrown.
@@ -416,8 +420,12 @@ Public Class ter_sucursal_listaprecio
                         str_msg &= Me.f_strInsertar(p_str_uid, p_str_eid, trn)
                     End If
                 Next
-                ' Failed steps come back as text and do not prevent the commit.
-                trn.Commit()
+                ' Failed steps come back as text and make the transaction roll back.
+                If str_msg = "" Then
+                    trn.Commit()
+                Else
+                    trn.Rollback()
+                End If
             Catch ex As Exception
                 Try
                     trn.Rollback()
