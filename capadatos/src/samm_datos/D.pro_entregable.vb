@@ -23,10 +23,10 @@ Public Class pro_entregable
     Public a_int_valorReal As Integer = 0
 
     ''' <summary>
-    ''' The m_ fields are a snapshot of the values loaded from the database, and only the loading
-    ''' constructor writes them. f_strActualizar compares each one with its a_ field to decide what
-    ''' to send. Nothing here refreshes them after an update or insert, so a second f_strActualizar
-    ''' on the same instance sends the same changed fields again.
+    ''' The m_ fields are a snapshot of the values loaded from the database; the loading
+    ''' constructor writes them and a successful f_strActualizar refreshes them. f_strActualizar
+    ''' compares each one with its a_ field to decide what to send. Nothing here refreshes them
+    ''' after an insert.
     ''' </summary>
     Private m_int_id As Integer = 0
     Private m_bol_active As Boolean = True
@@ -48,7 +48,7 @@ Public Class pro_entregable
 
     ''' <summary>
     ''' This field is excluded from serialization, so a deserialized instance has no Database.
-    ''' f_strInsertar is the only method that recreates it before use.
+    ''' f_strInsertar, f_strActualizar and f_strActivar recreate it before use.
     ''' </summary>
     <System.NonSerialized()> Private m_db As Database
     Public Function f_str_getUid() As String
@@ -168,6 +168,9 @@ Public Class pro_entregable
     ''' fails; that error is not thrown.
     ''' </summary>
     Public Function f_strActualizar(Optional ByVal p_trn As DbTransaction = Nothing) As String
+        If m_db Is Nothing Then
+            m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
+        End If
         Dim intResultado As Integer
         Dim strResultado As String = ""
         Dim dbcComando As DbCommand = m_db.GetSqlStringCommand("upd_pro_entregable")
@@ -226,6 +229,19 @@ Public Class pro_entregable
             Else
                 intResultado = m_db.ExecuteNonQuery(dbcComando)
             End If
+            m_bol_active = a_bol_active
+            m_str_entregable = a_str_entregable
+            m_str_entregable_codigo = a_str_entregable_codigo
+            m_str_Nombre = a_str_Nombre
+            m_str_Producto = a_str_Producto
+            m_dat_fechaPlaneada = a_dat_fechaPlaneada
+            m_dat_fechaProyectada = a_dat_fechaProyectada
+            m_dat_fechaReal = a_dat_fechaReal
+            m_bol_esExterno = a_bol_esExterno
+            m_dbl_porcentajePlaneado = a_dbl_porcentajePlaneado
+            m_int_valorPlaneado = a_int_valorPlaneado
+            m_dbl_porcentajeReal = a_dbl_porcentajeReal
+            m_int_valorReal = a_int_valorReal
         Catch ex As Exception
             strResultado = ex.Message
         End Try
@@ -300,6 +316,9 @@ Public Class pro_entregable
     ''' already holds that value.
     ''' </summary>
     Public Function f_strActivar(Optional ByVal p_trn As DbTransaction = Nothing) As String
+        If m_db Is Nothing Then
+            m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
+        End If
         Dim intResultado As Integer
         Dim strResultado As String = ""
         Dim dbcComando As DbCommand = m_db.GetSqlStringCommand("act_pro_entregable")
