@@ -39,7 +39,7 @@ Public Class equ_overhall
     Private m_int_id_usuario_modifico As Integer = 0
     ''' <summary>
     ''' The connection is not serialized, so a deserialized instance has m_db as Nothing. Only
-    ''' f_strInsertar reopens it; the other instance methods expect it to be set.
+    ''' f_strInsertar and f_strActualizar reopen it; the other instance methods expect it to be set.
     ''' </summary>
     <NonSerialized> _
    Private m_db As Database
@@ -133,6 +133,9 @@ Public Class equ_overhall
         Dim intResultado As Integer
         Dim strError As String
         strError = ""
+        If m_db Is Nothing Then
+            m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
+        End If
         dbc_comando = m_db.GetSqlStringCommand("upd_equ_overhall")
         dbc_comando.CommandType = CommandType.StoredProcedure
         m_db.AddInParameter(dbc_comando, "@p_id", DbType.Int32, a_int_id)
