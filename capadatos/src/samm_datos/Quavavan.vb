@@ -163,6 +163,7 @@ Public Module Quavavan
 
         Catch ex As Exception
             str_mensaje = ex.Message
+            Throw New Exception("f_dbl_duracionHoras - " & str_mensaje)
         End Try
 
         Return total_horas
