@@ -5,7 +5,7 @@ Imports System.Data.SqlClient
 Namespace capadatos.samm_datos
     ''' <summary>
     ''' Data-layer record for one attribute row. The a_ fields are the editable values. The m_
-    ''' fields keep the values as loaded, and f_strActualizar compares the two sets to decide which
+    ''' fields keep the values as last loaded or updated, and f_strActualizar compares the two sets to decide which
     ''' columns to send. The class is serializable, but the database handle is not carried across.
     ''' </summary>
     <Serializable()>
@@ -36,8 +36,8 @@ Public Class cat_atributo
     Public a_bol_esObligatorio As Boolean = 0
 
     ''' <summary>
-    ''' Snapshot of the last loaded values. Only the loading constructor writes these. Insert and
-    ''' update leave them untouched.
+    ''' Snapshot of the last loaded or updated values. The loading constructor and a successful
+    ''' update write these. Insert leaves them untouched.
     ''' </summary>
     Private m_int_id As Integer = 0
     Private m_bol_active As Boolean = 1
@@ -64,8 +64,9 @@ Public Class cat_atributo
     Private m_str_eid As String = ""
     Private m_int_id_usuario_modifico As Integer = 0
     ''' <summary>
-    ''' Not serialized, so it is Nothing after deserialization. Only f_strInsertar rebuilds it.
-    ''' Every other instance method assumes it is already set.
+    ''' Not serialized, so it is Nothing after deserialization. f_strInsertar, f_strActualizar,
+    ''' f_strActivar and the f_dtt_ list methods rebuild it. Every other instance method assumes
+    ''' it is already set.
     ''' </summary>
     <NonSerialized()> Private m_db As Database
     Public Function f_str_getUid() As String
@@ -188,6 +189,9 @@ Public Class cat_atributo
     Public Function f_strActualizar(Optional ByVal p_trn As DbTransaction = Nothing) As String
         Dim v_int_numeroRegistros As Integer
         Dim v_str_retorno As String = ""
+        If m_db Is Nothing Then
+            m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
+        End If
         Dim dbcdc_Comando As DbCommand = m_db.GetSqlStringCommand("upd_cat_atributo")
         dbcdc_Comando.CommandType = CommandType.StoredProcedure
         m_db.AddInParameter(dbcdc_Comando, "@p_id", DbType.Int32, Me.a_int_id)
@@ -233,8 +237,8 @@ Public Class cat_atributo
             m_db.AddInParameter(dbcdc_Comando, "@p_esObligatorio", DbType.Boolean, Me.a_bol_esObligatorio)
         End If
         ' The id and the modifying user are always sent, even when no field changed. The m_
-        ' snapshot is not refreshed afterwards, so a second call on the same object sends the same
-        ' changed fields again.
+        ' snapshot is refreshed after a successful call, so a second call on the same object sends
+        ' only the fields changed since then.
         m_db.AddInParameter(dbcdc_Comando, "@p_id_usuario_Modifico", DbType.Int32, m_int_id_usuario_modifico)
         Try
             ' With a transaction the command joins it. Without one the library opens and closes
@@ -244,6 +248,18 @@ Public Class cat_atributo
             Else
                 v_int_numeroRegistros = m_db.ExecuteNonQuery(dbcdc_Comando)
             End If
+            m_bol_active = Me.a_bol_active
+            m_str_atributo = Me.a_str_atributo
+            m_str_atributo_codigo = Me.a_str_atributo_codigo
+            m_str_nombreControl = Me.a_str_nombreControl
+            m_bol_esVariable = Me.a_bol_esVariable
+            m_bol_resaltado = Me.a_bol_resaltado
+            m_dbl_valorMinimo = Me.a_dbl_valorMinimo
+            m_dbl_ValorMaximo = Me.a_dbl_ValorMaximo
+            m_int_id_seccionAtributo = Me.a_int_id_seccionAtributo
+            m_int_id_tipoAtributo = Me.a_int_id_tipoAtributo
+            m_int_id_unidad = Me.a_int_id_unidad
+            m_bol_esObligatorio = Me.a_bol_esObligatorio
         Catch ex As Exception
             v_str_retorno = ex.Message
         End Try
@@ -257,7 +273,7 @@ Public Class cat_atributo
     Public Function f_strInsertar(ByVal p_str_uid As String, ByVal p_str_eid As String, Optional ByVal p_trn As DbTransaction = Nothing) As String
         Dim v_str_retorno As String = ""
         Dim dtr_rec As SqlClient.SqlDataReader = Nothing
-        ' This is the only method that restores the handle, so an insert works on a deserialized
+        ' The handle is also restored here when it is missing, so an insert works on a deserialized
         ' object.
         If m_db Is Nothing Then
             m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
@@ -315,6 +331,9 @@ Public Class cat_atributo
     Public Function f_strActivar(Optional ByVal p_trn As DbTransaction = Nothing) As String
         Dim v_int_numeroRegistros As Integer
         Dim v_str_retorno As String = ""
+        If m_db Is Nothing Then
+            m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
+        End If
         Dim dbcdc_comando As DbCommand = m_db.GetSqlStringCommand("act_cat_atributo")
         dbcdc_comando.CommandType = CommandType.StoredProcedure
         m_db.AddInParameter(dbcdc_comando, "@p_id", DbType.Int32, Me.a_int_id)
@@ -459,6 +478,9 @@ Public Class cat_atributo
     Public Function f_dtt_catalogo_equipo_atributos(ByVal p_str_eid As String) As DataTable
         Dim dtsdts_datos As New DataSet
         Dim dbcdc_comando As DbCommand
+        If m_db Is Nothing Then
+            m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
+        End If
         If p_str_eid = "" Then
             dbcdc_comando = m_db.GetSqlStringCommand("sel_cat_catalogo.equipo_atributosXatributo")
         Else
@@ -482,6 +504,9 @@ Public Class cat_atributo
     Public Function f_dtt_tarifas(ByVal p_str_eid As String) As DataTable
         Dim dtsdts_datos As New DataSet
         Dim dbcdc_comando As DbCommand
+        If m_db Is Nothing Then
+            m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
+        End If
         If p_str_eid = "" Then
             dbcdc_comando = m_db.GetSqlStringCommand("sel_cat_tarifasXatributo")
         Else
@@ -502,6 +527,9 @@ Public Class cat_atributo
     Public Function f_dtt_documentoAtributos(ByVal p_str_eid As String) As DataTable
         Dim dtsdts_datos As New DataSet
         Dim dbcdc_comando As DbCommand
+        If m_db Is Nothing Then
+            m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
+        End If
         If p_str_eid = "" Then
             dbcdc_comando = m_db.GetSqlStringCommand("sel_doc_documentoAtributosXatributo")
         Else
@@ -521,6 +549,9 @@ Public Class cat_atributo
     Public Function f_dtt_subtipoDocumento_atributos(ByVal p_str_eid As String) As DataTable
         Dim dtsdts_datos As New DataSet
         Dim dbcdc_comando As DbCommand
+        If m_db Is Nothing Then
+            m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
+        End If
         If p_str_eid = "" Then
             dbcdc_comando = m_db.GetSqlStringCommand("sel_doc_subtipoDocumento_atributosXatributo")
         Else
@@ -540,6 +571,9 @@ Public Class cat_atributo
     Public Function f_dtt_equipoAtributos(ByVal p_str_eid As String) As DataTable
         Dim dtsdts_datos As New DataSet
         Dim dbcdc_comando As DbCommand
+        If m_db Is Nothing Then
+            m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
+        End If
         If p_str_eid = "" Then
             dbcdc_comando = m_db.GetSqlStringCommand("sel_equ_equipoAtributosXatributo")
         Else
@@ -559,6 +593,9 @@ Public Class cat_atributo
     Public Function f_dtt_pruebaCheckList_atributos(ByVal p_str_eid As String) As DataTable
         Dim dtsdts_datos As New DataSet
         Dim dbcdc_comando As DbCommand
+        If m_db Is Nothing Then
+            m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
+        End If
         If p_str_eid = "" Then
             dbcdc_comando = m_db.GetSqlStringCommand("sel_cat_pruebaCheckList_atributosXatributo")
         Else
@@ -578,6 +615,9 @@ Public Class cat_atributo
     Public Function f_dtt_opcionAtributos(ByVal p_str_eid As String) As DataTable
         Dim dtsdts_datos As New DataSet
         Dim dbcdc_comando As DbCommand
+        If m_db Is Nothing Then
+            m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
+        End If
         If p_str_eid = "" Then
             dbcdc_comando = m_db.GetSqlStringCommand("sel_equ_opcionAtributosXatributo")
         Else
