@@ -33,7 +33,7 @@ Namespace capadatos.samm_datos
         'ATRIBUTOS PRIVADOS
         Private m_str_catalogo_equipo As String = ""
         ''' <summary>
-        ''' Values as loaded by the constructor. f_strActualizar sends a column only when its a_
+        ''' Values as last loaded or saved. f_strActualizar sends a column only when its a_
         ''' field differs from these, so the two must start out equal after a load.
         ''' </summary>
         Private m_int_garantiaMeses As Integer = 0
@@ -63,7 +63,7 @@ Namespace capadatos.samm_datos
             ' p_str_storeProcedure, or "" when there is no row or the value is null.
             Dim l_str_valor As String = ""
             Dim l_cmm_comando As DbCommand
-            Dim l_drr_datos As SqlDataReader
+            Dim l_drr_datos As SqlDataReader = Nothing
             Dim l_db As Database
 
 
@@ -87,6 +87,8 @@ Namespace capadatos.samm_datos
                 ' Only the message is kept, prefixed with the method name. The original exception
                 ' type and stack are not carried over.
                 Throw New Exception("f_str_CMM : " & ex.Message)
+            Finally
+                If l_drr_datos IsNot Nothing AndAlso Not l_drr_datos.IsClosed Then l_drr_datos.Close()
             End Try
 
             Return l_str_valor
@@ -225,14 +227,15 @@ Namespace capadatos.samm_datos
             Dim l_int_status As Integer = 0
             Dim l_str_mensaje As String = ""
             Dim l_cmm_comando As DbCommand
+            If m_db Is Nothing Then m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
             l_cmm_comando = m_db.GetSqlStringCommand("upd_cat_catalogo_equipo")
             l_cmm_comando.CommandType = CommandType.StoredProcedure
 
             m_db.AddInParameter(l_cmm_comando, "@p_id", DbType.Int32, Me.a_int_id)
             ' Each of these six columns is sent only when its a_ value differs from the m_
             ' snapshot taken at load. An omitted parameter leaves the procedure to apply its own
-            ' default for that column. The snapshot is set only by the loading constructor, and
-            ' nothing in this class refreshes it after a save.
+            ' default for that column. The snapshot is set by the loading constructor and is
+            ' refreshed after each successful update.
             If Not Me.a_bol_active = m_bol_active Then m_db.AddInParameter(l_cmm_comando, "@p_active", DbType.Boolean, a_bol_active)
             If Not Me.a_str_catalogo_equipo = m_str_catalogo_equipo Then m_db.AddInParameter(l_cmm_comando, "@p_catalogo_equipo", DbType.String, a_str_catalogo_equipo)
             If Not Me.a_int_garantiaMeses = m_int_garantiaMeses Then m_db.AddInParameter(l_cmm_comando, "@p_garantiaMeses", DbType.Int32, a_int_garantiaMeses)
@@ -262,6 +265,12 @@ Namespace capadatos.samm_datos
                 Else
                     l_int_status = m_db.ExecuteNonQuery(l_cmm_comando)
                 End If
+                m_bol_active = a_bol_active
+                m_str_catalogo_equipo = a_str_catalogo_equipo
+                m_int_garantiaMeses = a_int_garantiaMeses
+                m_int_garantiaHoras = a_int_garantiaHoras
+                m_bol_manejaHorometro = a_bol_manejaHorometro
+                m_int_id_marca = a_int_id_marca
 
             Catch ex As Exception
                 l_str_mensaje = ex.Message
@@ -353,6 +362,7 @@ Namespace capadatos.samm_datos
             Dim l_int_status As Integer = 0
             Dim l_str_mensaje As String = ""
             Dim l_cmm_comando As DbCommand
+            If m_db Is Nothing Then m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
             l_cmm_comando = m_db.GetSqlStringCommand("act_cat_catalogo_equipo")
             l_cmm_comando.CommandType = CommandType.StoredProcedure
 
