@@ -16,9 +16,8 @@ Public Class cat_catalogo_actividad
 
 
     ''' <summary>
-    ''' Only the loading constructor sets these. Nothing here refreshes them after an update or
-    ''' insert, so a later f_strActualizar on the same object compares against the values first
-    ''' read.
+    ''' The loading constructor sets these, and a successful f_strActualizar refreshes them.
+    ''' Nothing here refreshes them after an insert.
     ''' </summary>
     Private m_str_catalogo_actividad As String = ""
     Private m_bol_esProductiva As Boolean = False
@@ -35,8 +34,9 @@ Public Class cat_catalogo_actividad
 
     Private m_int_id_usuario_modifico As Integer = 0
     ''' <summary>
-    ''' Not serialized, so after deserialization m_db is Nothing. Only f_strInsertar recreates it;
-    ''' every other instance method here uses it directly.
+    ''' Not serialized, so after deserialization m_db is Nothing. Only f_strInsertar,
+    ''' f_strActualizar and f_strActivar recreate it; every other instance method here uses it
+    ''' directly.
     ''' </summary>
     <NonSerialized()> _
     Private m_db As Database
@@ -246,6 +246,9 @@ Public Class cat_catalogo_actividad
         Dim l_int_registrosActualizados As Integer
         Dim l_str_ultimoError As String = ""
         Dim cmd As DbCommand
+        If m_db Is Nothing Then
+            m_db = (New conexion).CrearBaseDatos((New conexion).f_str_cadenaConexion)
+        End If
         cmd = m_db.GetSqlStringCommand("upd_cat_catalogo_actividad")
         cmd.CommandType = CommandType.StoredProcedure
         m_db.AddInParameter(cmd, "@p_id", DbType.Int32, Me.a_int_id)
@@ -289,6 +292,12 @@ Public Class cat_catalogo_actividad
             Else
                 l_int_registrosActualizados = m_db.ExecuteNonQuery(cmd)
             End If
+            m_bol_active = a_bol_active
+            m_str_catalogo_actividad = a_str_catalogo_actividad
+            m_bol_esProductiva = a_bol_esProductiva
+            m_dbl_duracionEstimada = a_dbl_duracionEstimada
+            m_str_procedimiento = a_str_procedimiento
+            m_int_dias_garantia = a_int_dias_garantia
         Catch ex As Exception
             l_str_ultimoError = ex.Message
         End Try
@@ -372,6 +381,9 @@ Public Class cat_catalogo_actividad
         Dim l_int_registrosActualizados As Integer
         Dim l_str_ultimoError As String = ""
         Dim cmd As DbCommand
+        If m_db Is Nothing Then
+            m_db = (New conexion).CrearBaseDatos((New conexion).f_str_cadenaConexion)
+        End If
         cmd = m_db.GetSqlStringCommand("act_cat_catalogo_actividad")
         cmd.CommandType = CommandType.StoredProcedure
         m_db.AddInParameter(cmd, "@p_id", DbType.Int32, Me.a_int_id)
