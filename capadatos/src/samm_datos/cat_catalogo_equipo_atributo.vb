@@ -64,7 +64,7 @@ Public Class cat_catalogo_equipo_atributo
                 ' example, "012,3" becomes "12,3".
                 resultado = resultado & String.Join(",", Array.ConvertAll(str_item.Split(","c), Function(v As String) CInt(v).ToString())) & ","
             Else
-                resultado = resultado & str_item & ","
+                resultado = resultado & str_item
             End If
         Next
         ' Drops the trailing comma added after the last item.
@@ -75,7 +75,10 @@ Public Class cat_catalogo_equipo_atributo
         Dim o_cat_catalogo_equipo_atributo As cat_catalogo_equipo_atributo = Nothing
         ' The fields are given in brackets because the column name contains a dot. Errors from the
         ' query propagate out of this method.
-        Dim dttcatalogo_equipo_atributo As DataTable = f_dttcat_catalogo_equipo_atributos("[id_catalogo.equipo] in(" & resultado & " ) and id_atributo=" & p_int_idAtributo, "", "id,[id_catalogo.equipo],active", p_str_eid)
+        Dim dttcatalogo_equipo_atributo As DataTable = New DataTable()
+        If resultado <> "" Then
+            dttcatalogo_equipo_atributo = f_dttcat_catalogo_equipo_atributos("[id_catalogo.equipo] in(" & resultado & " ) and id_atributo=" & p_int_idAtributo, "", "id,[id_catalogo.equipo],active", p_str_eid)
+        End If
 
         Dim b As Boolean = False
         ' From here on, resultado collects the messages returned by the calls below.
@@ -632,10 +635,13 @@ ByVal p_str_uid As String) As String
                 Next
 
 
-                ' f_strActivar and f_strInsertar return messages instead of throwing, so the
-                ' commit still happens when they report a failure. Only exceptions raised
-                ' elsewhere reach the rollback.
-                trn.Commit()
+                ' f_strActivar and f_strInsertar return messages instead of throwing, so any
+                ' returned message rolls the transaction back instead of committing it.
+                If strResultado <> "" Then
+                    trn.Rollback()
+                Else
+                    trn.Commit()
+                End If
 
             Catch ex As Exception
                 ' A failing rollback adds its type and message to the result instead of throwing.
@@ -703,7 +709,11 @@ ByVal p_str_uid As String) As String
                 Next
 
 
-                trn.Commit()
+                If strResultado <> "" Then
+                    trn.Rollback()
+                Else
+                    trn.Commit()
+                End If
 
             Catch ex As Exception
                 Try
