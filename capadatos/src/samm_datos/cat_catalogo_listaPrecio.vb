@@ -31,8 +31,9 @@ Namespace capadatos.samm_datos
     Private m_str_eid As String = ""
     Private m_int_id_usuario_modifico As Integer = 0
     ''' <summary>
-    ''' m_db is not serialized. After deserialization it is Nothing, and only f_strInsertar creates
-    ''' it again.
+    ''' m_db is not serialized. After deserialization it is Nothing, and f_strInsertar,
+    ''' f_strActualizar, f_strActivar, f_str_enlazarAuxiliares and the two f_str_actualizarX sync
+    ''' methods create it again.
     ''' </summary>
     <NonSerialized()> Private m_db As Database
 #End Region
@@ -127,13 +128,14 @@ Namespace capadatos.samm_datos
         Dim inRegistrosAfectados As Integer
         Dim strResultado As String = ""
 
+        If m_db Is Nothing Then m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
         Dim dbcComando As DbCommand = m_db.GetSqlStringCommand("upd_cat_catalogo_listaPrecio")
         dbcComando.CommandType = CommandType.StoredProcedure
 
         m_db.AddInParameter(dbcComando, "@p_id", DbType.Int32, a_int_id)
         ' Each m_ field keeps the value loaded by the constructor, and its a_ twin is the editable
         ' copy. Only fields whose a_ value differs from m_ are sent as parameters, so unchanged
-        ' columns are left out of the call. The m_ values are not updated after a successful call.
+        ' columns are left out of the call. The m_ values are updated after a successful call.
         If a_bol_active <> m_bol_active Then
             m_db.AddInParameter(dbcComando, "@p_active", DbType.Boolean, a_bol_active)
         End If
@@ -159,6 +161,8 @@ Namespace capadatos.samm_datos
             Else
                 inRegistrosAfectados = m_db.ExecuteNonQuery(dbcComando)
             End If
+            m_bol_active = a_bol_active : m_str_catalogo_listaPrecio = a_str_catalogo_listaPrecio : m_dbl_PrecioVenta = a_dbl_PrecioVenta
+            m_int_id_catalogo = a_int_id_catalogo : m_int_id_listaPrecio = a_int_id_listaPrecio : m_dbl_porcDto = a_dbl_porcDto
         Catch ex As Exception
             strResultado = ex.Message
         End Try
@@ -168,8 +172,7 @@ Namespace capadatos.samm_datos
     End Function
     Public Function f_strInsertar(ByVal p_str_uid As String, ByVal p_str_eid As String, Optional ByVal p_trn As DbTransaction = Nothing) As String
 
-        ' This is the only method that recreates m_db, which makes it usable on an instance built
-        ' by deserialization.
+        ' m_db is created here if it is still missing.
         If m_db Is Nothing Then m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
 
         Dim dtrResultado As SqlDataReader = Nothing
@@ -231,6 +234,7 @@ Namespace capadatos.samm_datos
         Dim inRegistrosAfectados As Integer
         Dim strResultado As String = ""
 
+        If m_db Is Nothing Then m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
         Dim dbcComando As DbCommand = m_db.GetSqlStringCommand("act_cat_catalogo_listaPrecio")
         dbcComando.CommandType = CommandType.StoredProcedure
         m_db.AddInParameter(dbcComando, "@p_id", DbType.Int32, a_int_id)
@@ -339,6 +343,7 @@ Namespace capadatos.samm_datos
     Public Sub f_str_enlazarAuxiliares()
 
         Dim dstResultado As New DataSet
+        If m_db Is Nothing Then m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
         Dim dbcComando As DbCommand = m_db.GetSqlStringCommand("reg_cat_catalogo_listaPrecio_aux")
         dbcComando.CommandType = CommandType.StoredProcedure
 
@@ -420,6 +425,7 @@ Namespace capadatos.samm_datos
     ''' </summary>
     Public Function f_str_actualizarXcatalogo(listaPrecio As Integer(), p_int_idcatalogo As Integer, p_str_eid As String, p_str_uid As String) As String
         Dim strResultado As String = ""
+        If m_db Is Nothing Then m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
         Dim conConexion As DbConnection = m_db.CreateConnection()
         Using conConexion
             conConexion.Open()
@@ -433,7 +439,7 @@ Namespace capadatos.samm_datos
                     a_int_id = row.Item("id")
                     ' f_strActivar and f_strInsertar catch their own errors and return them as
                     ' text. Those messages are appended here, never reach the Catch below, and the
-                    ' transaction still commits.
+                    ' transaction is then rolled back.
                     strResultado = strResultado + f_strActivar(trnTransaccion)
                 Next
                 ' a_bol_active serves two purposes here: it records whether a matching row was
@@ -461,7 +467,11 @@ Namespace capadatos.samm_datos
                         strResultado = strResultado + f_strInsertar(p_str_uid, p_str_eid, trnTransaccion)
                     End If
                 Next
-                trnTransaccion.Commit()
+                If strResultado = "" Then
+                    trnTransaccion.Commit()
+                Else
+                    trnTransaccion.Rollback()
+                End If
             Catch ex As Exception
                 Try
                     trnTransaccion.Rollback()
@@ -485,6 +495,7 @@ Namespace capadatos.samm_datos
     ''' </summary>
     Public Function f_str_actualizarXlistaPrecio(catalogo As Integer(), p_int_idlistaPrecio As Integer, p_str_eid As String, p_str_uid As String) As String
         Dim strResultado As String = ""
+        If m_db Is Nothing Then m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
         Dim conConexion As DbConnection = m_db.CreateConnection()
         Using conConexion
             conConexion.Open()
@@ -494,8 +505,8 @@ Namespace capadatos.samm_datos
                 a_bol_active = False
                 For Each row As DataRow In dtt.Rows
                     a_int_id = row.Item("id")
-                    ' Errors returned as text by f_strActivar or f_strInsertar are only appended
-                    ' and do not cause a rollback.
+                    ' Errors returned as text by f_strActivar or f_strInsertar are appended
+                    ' and cause a rollback.
                     strResultado = strResultado + f_strActivar(trnTransaccion)
                 Next
                 For Each element As Integer In catalogo
@@ -515,7 +526,11 @@ Namespace capadatos.samm_datos
                         strResultado = strResultado + f_strInsertar(p_str_uid, p_str_eid, trnTransaccion)
                     End If
                 Next
-                trnTransaccion.Commit()
+                If strResultado = "" Then
+                    trnTransaccion.Commit()
+                Else
+                    trnTransaccion.Rollback()
+                End If
             Catch ex As Exception
                 Try
                     trnTransaccion.Rollback()
