@@ -50,9 +50,9 @@ Public Class cat_catalogo_tempario
   Private m_str_eid As String = ""
   Private m_int_id_usuario_modifico As Integer = 0
   ''' <summary>
-  ''' This field is excluded from serialization, so a deserialized instance holds Nothing here. Only
-  ''' f_strInsertar rebuilds the database object before use; the other instance methods call it
-  ''' directly.
+  ''' This field is excluded from serialization, so a deserialized instance holds Nothing here.
+  ''' f_strInsertar, f_strActualizar, f_strActivar and the related-list methods rebuild the database
+  ''' object before use; f_str_enlazarAuxiliares and the _aux methods call it directly.
   ''' </summary>
   <NonSerialized()> _
   Private m_db As Database = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
@@ -235,6 +235,9 @@ Public Class cat_catalogo_tempario
     ' is not checked, so an update of zero rows still counts as success.
     Dim l_int_retorno As Integer
     Dim l_str_mensaje As String = ""
+    If m_db Is Nothing Then
+      m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
+    End If
     Dim l_dbc_CatalogoTempario As DbCommand = m_db.GetSqlStringCommand("upd_cat_catalogo_tempario")
     l_dbc_CatalogoTempario.CommandType = CommandType.StoredProcedure
     ' The id is always sent. Each task field is sent only when its a_ value differs from the m_
@@ -371,10 +374,26 @@ Public Class cat_catalogo_tempario
         l_dtr_datos = m_db.ExecuteReader(l_dbc_CatalogoTempario)
       End If
       ' The procedure must return a row with an "id" column. That value becomes a_int_id, which
-      ' the update, activate and related-list methods then use. The m_ twins are not refreshed
+      ' the update, activate and related-list methods then use. The m_ twins are refreshed
       ' here.
       If l_dtr_datos.Read Then
         a_int_id = l_dtr_datos.Item("id")
+        m_int_id = a_int_id
+        m_str_catalogo_tempario = a_str_catalogo_tempario
+        m_dbl_duracionEstimada = a_dbl_duracionEstimada
+        m_bol_enTaller = a_bol_enTaller
+        m_bol_esCiclico = a_bol_esCiclico
+        m_bol_detieneEquipos = a_bol_detieneEquipos
+        m_dbl_horasDetencion = a_dbl_horasDetencion
+        m_int_periodoHoras = a_int_periodoHoras
+        m_bol_facturaTodo = a_bol_facturaTodo
+        m_int_periodoDias = a_int_periodoDias
+        m_dbl_porcGarantia = a_dbl_porcGarantia
+        m_dbl_porcTropicalizacion = a_dbl_porcTropicalizacion
+        m_int_id_tipoServicio = a_int_id_tipoServicio
+        m_bol_proyectar = a_bol_proyectar
+        m_bol_incluirMenores = a_bol_incluirMenores
+        m_int_modoAjuste = a_int_modoAjuste
       Else
         l_message = "No se insertó el registro"
       End If
@@ -395,6 +414,9 @@ Public Class cat_catalogo_tempario
     ' prefixed with the type and method name.
     Dim l_int_retorno As Integer
     Dim l_str_mensaje As String = ""
+    If m_db Is Nothing Then
+      m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
+    End If
     Dim l_dbc_CatalogoTempario As DbCommand = m_db.GetSqlStringCommand("act_cat_catalogo_tempario")
     l_dbc_CatalogoTempario.CommandType = CommandType.StoredProcedure
     m_db.AddInParameter(l_dbc_CatalogoTempario, "@p_id", DbType.Int32, a_int_id)
@@ -524,6 +546,9 @@ Public Class cat_catalogo_tempario
   Public Function f_dtt_visitaFijas(ByVal p_str_eid As String) As DataTable
     Dim ds As New DataSet
     Dim l_dbc_CatalogoTempario As DbCommand
+    If m_db Is Nothing Then
+      m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
+    End If
     If p_str_eid = "" Then
       l_dbc_CatalogoTempario = m_db.GetSqlStringCommand("sel_cnt_visitaFijasXcatalogo_tempario")
     Else
@@ -543,6 +568,9 @@ Public Class cat_catalogo_tempario
   Public Function f_dtt_campanas(ByVal p_str_eid As String) As DataTable
     Dim ds As New DataSet
     Dim l_dbc_CatalogoTempario As DbCommand
+    If m_db Is Nothing Then
+      m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
+    End If
     If p_str_eid = "" Then
       l_dbc_CatalogoTempario = m_db.GetSqlStringCommand("sel_equ_campanasXcatalogo_tempario")
     Else
@@ -562,6 +590,9 @@ Public Class cat_catalogo_tempario
   Public Function f_dtt_detalleTemparios(ByVal p_str_eid As String) As DataTable
     Dim ds As New DataSet
     Dim l_dbc_CatalogoTempario As DbCommand
+    If m_db Is Nothing Then
+      m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
+    End If
     If p_str_eid = "" Then
       l_dbc_CatalogoTempario = m_db.GetSqlStringCommand("sel_cat_detalleTempariosXcatalogo_tempario")
     Else
@@ -581,10 +612,13 @@ Public Class cat_catalogo_tempario
   Public Function f_dtt_catalogo_equipo_catalogo_temparios(ByVal p_str_eid As String) As DataTable
     Dim ds As New DataSet
     Dim l_dbc_CatalogoTempario As DbCommand
+    If m_db Is Nothing Then
+      m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
+    End If
     If p_str_eid = "" Then
-      l_dbc_CatalogoTempario = m_db.GetSqlStringCommand("sel_cat_catalogo.equipo_catalogo.tempariosXcatalogo_tempario")
+      l_dbc_CatalogoTempario = m_db.GetSqlStringCommand("[sel_cat_catalogo.equipo_catalogo.tempariosXcatalogo_tempario]")
     Else
-      l_dbc_CatalogoTempario = m_db.GetSqlStringCommand("sel_cat_catalogo.equipo_catalogo.tempariosXcatalogo_tempario_m")
+      l_dbc_CatalogoTempario = m_db.GetSqlStringCommand("[sel_cat_catalogo.equipo_catalogo.tempariosXcatalogo_tempario_m]")
       m_db.AddInParameter(l_dbc_CatalogoTempario, "@p_eid", DbType.String, p_str_eid)
     End If
     l_dbc_CatalogoTempario.CommandType = CommandType.StoredProcedure
@@ -600,10 +634,13 @@ Public Class cat_catalogo_tempario
   Public Function f_dtt_documento_catalogo_temparios(ByVal p_str_eid As String) As DataTable
     Dim ds As New DataSet
     Dim l_dbc_CatalogoTempario As DbCommand
+    If m_db Is Nothing Then
+      m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
+    End If
     If p_str_eid = "" Then
-      l_dbc_CatalogoTempario = m_db.GetSqlStringCommand("sel_doc_documento_catalogo.tempariosXcatalogo_tempario")
+      l_dbc_CatalogoTempario = m_db.GetSqlStringCommand("[sel_doc_documento_catalogo.tempariosXcatalogo_tempario]")
     Else
-      l_dbc_CatalogoTempario = m_db.GetSqlStringCommand("sel_doc_documento_catalogo.tempariosXcatalogo_tempario_m")
+      l_dbc_CatalogoTempario = m_db.GetSqlStringCommand("[sel_doc_documento_catalogo.tempariosXcatalogo_tempario_m]")
       m_db.AddInParameter(l_dbc_CatalogoTempario, "@p_eid", DbType.String, p_str_eid)
     End If
     l_dbc_CatalogoTempario.CommandType = CommandType.StoredProcedure
