@@ -61,8 +61,8 @@ Namespace capadatos.samm_datos
     Private m_int_id_usuario_modifico As Integer = 0
 
     ''' <summary>
-    ''' This field is not serialized, so it is Nothing after deserialization. Only f_strInsertar
-    ''' recreates it, and every other instance method uses it as it is.
+    ''' This field is not serialized, so it is Nothing after deserialization. Only f_strInsertar,
+    ''' f_strActualizar and f_strActivar recreate it, and every other instance method uses it as it is.
     ''' </summary>
     <NonSerialized()> Private m_db As Database = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
 
@@ -295,6 +295,10 @@ Namespace capadatos.samm_datos
         Dim v_int_retorno As Integer
         Dim v_strRetorno As String = ""
 
+        If m_db Is Nothing Then
+            m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
+        End If
+
         Dim dbCommand As DbCommand = m_db.GetSqlStringCommand("upd_cat_detalleTempario")
 
         dbCommand.CommandType = CommandType.StoredProcedure
@@ -405,6 +409,10 @@ Namespace capadatos.samm_datos
     Public Function f_strActivar(Optional ByVal p_trn As DbTransaction = Nothing) As String
         Dim v_int_retorno As Integer
         Dim v_strRetorno As String = ""
+
+        If m_db Is Nothing Then
+            m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
+        End If
 
         Dim dbCommand As DbCommand = m_db.GetSqlStringCommand("act_cat_detalleTempario")
 
