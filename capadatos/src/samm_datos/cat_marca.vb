@@ -28,7 +28,8 @@ Namespace capadatos.samm_datos
     Private m_int_id_usuario_modifico As Integer = 0
     ''' <summary>
     ''' NonSerialized: a deserialized instance has m_db = Nothing, because field initializers do not
-    ''' run on deserialization.
+    ''' run on deserialization. f_strInsertar, f_strActualizar, f_strActivar and the f_dtt_ list
+    ''' methods re-create it.
     ''' </summary>
     <System.NonSerialized()> Private m_db As Microsoft.Practices.EnterpriseLibrary.Data.Database = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
 
@@ -109,6 +110,7 @@ Namespace capadatos.samm_datos
     Public Function f_strActualizar(Optional ByVal p_trn As DbTransaction = Nothing) As String
         Dim l_int_filas As Integer
         Dim l_str_msg As String = ""
+        If m_db Is Nothing Then m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
         Dim l_dbc As DbCommand = m_db.GetSqlStringCommand("upd_cat_marca")
         l_dbc.CommandType = CommandType.StoredProcedure
 
@@ -116,8 +118,8 @@ Namespace capadatos.samm_datos
         ' Only fields whose a_ value differs from the m_ copy taken at load are sent, so the
         ' procedure receives no parameter for unchanged columns. Example: after changing just
         ' a_str_marca, the call carries @p_id, @p_marca and @p_id_usuario_Modifico. The m_ copies
-        ' are not refreshed after a successful update, so a second call on the same instance sends
-        ' the same changes again.
+        ' are refreshed after a successful update, so a second call on the same instance sends
+        ' only later changes.
         If Not (a_bol_active = m_bol_active) Then m_db.AddInParameter(l_dbc, "@p_active", DbType.Boolean, a_bol_active)
         If a_str_marca <> m_str_marca Then m_db.AddInParameter(l_dbc, "@p_marca", DbType.String, a_str_marca)
         If a_str_marca_codigo <> m_str_marca_codigo Then m_db.AddInParameter(l_dbc, "@p_marca_codigo", DbType.String, a_str_marca_codigo)
@@ -129,6 +131,10 @@ Namespace capadatos.samm_datos
             Else
                 l_int_filas = m_db.ExecuteNonQuery(l_dbc)
             End If
+            m_bol_active = a_bol_active
+            m_str_marca = a_str_marca
+            m_str_marca_codigo = a_str_marca_codigo
+            m_int_id_tercero_fabricante = a_int_id_tercero_fabricante
         Catch ex As Exception
             l_str_msg = ex.Message
         End Try
@@ -190,6 +196,7 @@ Namespace capadatos.samm_datos
     Public Function f_strActivar(Optional ByVal p_trn As DbTransaction = Nothing) As String
         Dim l_int_filas As Integer
         Dim l_str_msg As String = ""
+        If m_db Is Nothing Then m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
         Dim l_dbc As DbCommand = m_db.GetSqlStringCommand("act_cat_marca")
         l_dbc.CommandType = CommandType.StoredProcedure
 
@@ -308,6 +315,7 @@ Namespace capadatos.samm_datos
         Dim l_ds As New DataSet()
         Dim l_dbc As DbCommand
 
+        If m_db Is Nothing Then m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
         If p_str_eid = "" Then
             ' SQL Server reads the dotted name as a schema and a procedure name.
             l_dbc = m_db.GetSqlStringCommand("sel_cat_catalogo.equiposXmarca")
@@ -333,6 +341,7 @@ Namespace capadatos.samm_datos
         Dim l_ds As New DataSet()
         Dim l_dbc As DbCommand
 
+        If m_db Is Nothing Then m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
         If p_str_eid = "" Then
             l_dbc = m_db.GetSqlStringCommand("sel_cat_tarifasXmarca")
         Else
@@ -355,6 +364,7 @@ Namespace capadatos.samm_datos
         Dim l_ds As New DataSet()
         Dim l_dbc As DbCommand
 
+        If m_db Is Nothing Then m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
         If p_str_eid = "" Then
             l_dbc = m_db.GetSqlStringCommand("sel_cat_catalogo.repuestosXmarca")
         Else
