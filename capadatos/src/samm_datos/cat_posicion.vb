@@ -55,8 +55,9 @@ Public Class cat_posicion
     Private m_str_eid As String = ""
     Private m_int_id_usuario_modifico As Integer = 0
     ''' <summary>
-    ''' This field is not serialized, so a deserialized instance has no database object. Only
-    ''' f_strInsertar recreates it before use.
+    ''' This field is not serialized, so a deserialized instance has no database object.
+    ''' f_strInsertar, f_strActualizar, f_strActivar, f_dtt_trazabilidades and the two _aux methods
+    ''' recreate it before use when it is Nothing.
     ''' </summary>
     <NonSerialized> Private m_db As Microsoft.Practices.EnterpriseLibrary.Data.Database
     Public Function f_str_getUid() As String
@@ -131,6 +132,7 @@ Public Class cat_posicion
     Public Function f_strActualizar(Optional ByVal p_trn As DbTransaction = Nothing) As String
         Dim intCount As Integer
         Dim strRespuesta As String = ""
+        If m_db Is Nothing Then m_db = capadatos.conexion.CrearBaseDatos(New capadatos.conexion().f_str_cadenaConexion)
         Dim dbcmdUpd As Common.DbCommand = m_db.GetSqlStringCommand("upd_cat_posicion")
         dbcmdUpd.CommandType = Data.CommandType.StoredProcedure
         m_db.AddInParameter(dbcmdUpd, "@p_id", DbType.Int32, a_int_id)
@@ -209,6 +211,7 @@ Public Class cat_posicion
     Public Function f_strActivar(Optional ByVal p_trn As DbTransaction = Nothing) As String
         Dim intCount As Integer
         Dim strRespuesta As String = ""
+        If m_db Is Nothing Then m_db = capadatos.conexion.CrearBaseDatos(New capadatos.conexion().f_str_cadenaConexion)
         Dim dbcmdUpd As Common.DbCommand = m_db.GetSqlStringCommand("act_cat_posicion")
         dbcmdUpd.CommandType = Data.CommandType.StoredProcedure
         m_db.AddInParameter(dbcmdUpd, "@p_id", DbType.Int32, a_int_id)
@@ -327,6 +330,7 @@ Public Class cat_posicion
     Public Function f_dtt_trazabilidades(p_str_eid As String) As DataTable
         Dim dtsDatos As New DataSet
         Dim dbcmdGetAll As DbCommand
+        If m_db Is Nothing Then m_db = capadatos.conexion.CrearBaseDatos(New capadatos.conexion().f_str_cadenaConexion)
         If p_str_eid = "" Then
             dbcmdGetAll = m_db.GetSqlStringCommand("sel_equ_trazabilidadesXposicion")
         Else
@@ -352,6 +356,7 @@ Public Class cat_posicion
     Public Function f_strActualizar_cat_posicion_aux(p_str_uid As String, p_str_posicion As String, p_str_posicion_codigo As String, p_str_posicion_catalogo_equipo_equipo_catalogo_equipo As String, p_str_posicion_catalogo_equipo_componente_catalogo_equipo As String, p_str_posicion_dimension_x_dimension As String, p_str_posicion_dimension_x_dimension_codigo As String, p_str_posicion_dimension_y_dimension As String, p_str_posicion_dimension_y_dimension_codigo As String, p_str_posicion_dimension_z_dimension As String, p_str_posicion_dimension_z_dimension_codigo As String) As String
         Dim dtsDatos As New DataSet
         Dim strReturn As String = ""
+        If m_db Is Nothing Then m_db = capadatos.conexion.CrearBaseDatos(New capadatos.conexion().f_str_cadenaConexion)
         Dim dbcmdCrear As Common.DbCommand = m_db.GetSqlStringCommand("ins_cat_posicion_aux")
         dbcmdCrear.CommandType = Data.CommandType.StoredProcedure
         m_db.AddInParameter(dbcmdCrear, "@p_uid", DbType.String, p_str_uid)
@@ -384,6 +389,7 @@ Public Class cat_posicion
     Public Function f_strInsertar_cat_posicion_aux(p_str_uid As String, p_str_posicion As String, p_str_posicion_codigo As String, p_str_posicion_catalogo_equipo_equipo_catalogo_equipo As String, p_str_posicion_catalogo_equipo_componente_catalogo_equipo As String, p_str_posicion_dimension_x_dimension As String, p_str_posicion_dimension_x_dimension_codigo As String, p_str_posicion_dimension_y_dimension As String, p_str_posicion_dimension_y_dimension_codigo As String, p_str_posicion_dimension_z_dimension As String, p_str_posicion_dimension_z_dimension_codigo As String) As String
         Dim dtsDatos As New DataSet
         Dim strReturn As String = ""
+        If m_db Is Nothing Then m_db = capadatos.conexion.CrearBaseDatos(New capadatos.conexion().f_str_cadenaConexion)
         Dim dbcmdCrear As Common.DbCommand = m_db.GetSqlStringCommand("ins_cat_posicion_aux")
         dbcmdCrear.CommandType = Data.CommandType.StoredProcedure
         m_db.AddInParameter(dbcmdCrear, "@p_uid", DbType.String, p_str_uid)
