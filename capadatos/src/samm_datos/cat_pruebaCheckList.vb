@@ -319,6 +319,7 @@ Public Class cat_pruebaCheckList
     ''' runs inside the caller's transaction; without it, the command runs on its own connection.
     ''' </summary>
     Public Function f_strActualizar(Optional p_trn As DbTransaction = Nothing) As String
+        If m_db Is Nothing Then m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
         Dim cmd As DbCommand = m_db.GetSqlStringCommand("upd_cat_pruebaCheckList")
         Dim v_int_resultado As Integer
         Dim v_str_resultado As String = ""
@@ -423,6 +424,7 @@ Public Class cat_pruebaCheckList
 
         Dim v_int_resultado As Integer
         Dim v_str_resultado As String = ""
+        If m_db Is Nothing Then m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
         Dim cmd As DbCommand = m_db.GetSqlStringCommand("act_cat_pruebaCheckList")
         cmd.CommandType = CommandType.StoredProcedure
         m_db.AddInParameter(cmd, "@p_id", DbType.Int32, a_int_id)
