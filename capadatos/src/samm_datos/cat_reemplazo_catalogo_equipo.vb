@@ -62,6 +62,7 @@ Namespace capadatos.samm_datos
         ' The column is aliased to id_equipo, so the rows below read "id_equipo", not
         ' "id_catalogo.equipo".
         Dim p_dttBDReemplazoCatalogo As DataTable = f_dttcat_reemplazo_catalogo_equipos("[id_reemplazo]=" & p_int_cat_reemplazo, "", "id,[id_catalogo.equipo] as id_equipo,id_versionequipo,active", p_str_eid)
+        Dim p_str_error As String = ""
         ' a_bol_active doubles as the value f_strActivar sends, so it must be False before this
         ' first pass.
         a_bol_active = False
@@ -70,7 +71,7 @@ Namespace capadatos.samm_datos
             ' state.
             If fila_bd.Item("id_versionequipo") <> 0 Then
                 a_int_id = CInt(fila_bd.Item("id"))
-                f_strActivar()
+                p_str_error &= f_strActivar()
             End If
         Next
 
@@ -85,7 +86,7 @@ Namespace capadatos.samm_datos
                 If version_equipo(0, i) = fila_bd.Item("id_versionequipo") And version_equipo(1, i) = fila_bd.Item("id_equipo") Then
                     a_bol_active = True
                     a_int_id = CInt(fila_bd.Item("id"))
-                    f_strActivar()
+                    p_str_error &= f_strActivar()
                     Exit For
                 End If
             Next
@@ -98,16 +99,16 @@ Namespace capadatos.samm_datos
                 a_int_id_versionEquipo = version_equipo(0, i)
                 ' Pairs with an equipment id of 0 or less are skipped and never inserted.
                 If (a_int_id_catalogo_equipo > 0) Then
-                    f_strInsertar(p_str_uid, p_str_eid)
+                    p_str_error &= f_strInsertar(p_str_uid, p_str_eid)
                 End If
             End If
 
             i += 1
         End While
 
-        ' Always returns an empty string. Messages from f_strActivar and f_strInsertar are not
-        ' gathered here.
-        Return ""
+        ' Returns the messages gathered from f_strActivar and f_strInsertar, or an empty string
+        ' when none failed.
+        Return p_str_error
     End Function
 
     Public Function f_str_getUid() As String
@@ -520,8 +521,8 @@ Namespace capadatos.samm_datos
                 For Each fila_bd As DataRow In p_dttBDReemplazoCatalogo.Rows
                     a_int_id = CInt(fila_bd.Item("id"))
                     ' f_strActivar and f_strInsertar return failures as text instead of throwing.
-                    ' Their messages are appended and do not stop the Commit, and only exceptions
-                    ' raised in this method reach the Rollback.
+                    ' Their messages are appended, and any message leads to a Rollback instead
+                    ' of the Commit.
                     p_str_error &= f_strActivar(p_trnTransaccion)
                 Next
                 ' The table is not reloaded inside the loop, so an id that appears twice in the
@@ -547,12 +548,16 @@ Namespace capadatos.samm_datos
 
 
                 '########################################################################
-                p_trnTransaccion.Commit()
+                If p_str_error = "" Then
+                    p_trnTransaccion.Commit()
+                Else
+                    p_trnTransaccion.Rollback()
+                End If
             Catch EX As Exception
                 ' A failed rollback is reported by appending its type and message instead of
                 ' throwing.
                 Try
-                    p_trnTransaccion.Rollback()
+                    If p_trnTransaccion IsNot Nothing Then p_trnTransaccion.Rollback()
                     p_str_error &= EX.Message
                 Catch exRollback As Exception
                     p_str_error &= "Rollback Exception Type: " & exRollback.GetType.ToString
@@ -607,10 +612,14 @@ Namespace capadatos.samm_datos
 
 
                 '########################################################################
-                p_trnTransaccion.Commit()
+                If p_str_error = "" Then
+                    p_trnTransaccion.Commit()
+                Else
+                    p_trnTransaccion.Rollback()
+                End If
             Catch EX As Exception
                 Try
-                    p_trnTransaccion.Rollback()
+                    If p_trnTransaccion IsNot Nothing Then p_trnTransaccion.Rollback()
                     p_str_error &= EX.Message
                 Catch exRollback As Exception
                     p_str_error &= "Rollback Exception Type: " & exRollback.GetType.ToString
