@@ -130,6 +130,10 @@ Namespace capadatos.samm_datos
             Dim intR As Int32
             Dim str_result As String = ""
 
+            If m_db Is Nothing Then
+                m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
+            End If
+
             Dim dbCommand As Common.DbCommand = m_db.GetSqlStringCommand("upd_cat_tipoCatalogo_listaPrecio")
             dbCommand.CommandType = CommandType.StoredProcedure
 
@@ -239,6 +243,10 @@ Namespace capadatos.samm_datos
         Public Function f_strActivar(Optional p_trn As Common.DbTransaction = Nothing) As String
             Dim intR As Int32
             Dim str_result As String = ""
+
+            If m_db Is Nothing Then
+                m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
+            End If
 
             Dim dbCommand As Common.DbCommand = m_db.GetSqlStringCommand("act_cat_tipoCatalogo_listaPrecio")
             dbCommand.CommandType = CommandType.StoredProcedure
@@ -460,8 +468,8 @@ Namespace capadatos.samm_datos
 
         ''' <summary>
         ''' Makes the active links of one catalog type match listaPrecio in a single transaction.
-        ''' Errors from f_strActivar and f_strInsertar come back as text, not as exceptions, so the
-        ''' transaction still commits after them; only a thrown exception rolls back. An empty
+        ''' Errors from f_strActivar and f_strInsertar come back as text, not as exceptions; any
+        ''' such text, like a thrown exception, rolls the transaction back. An empty
         ''' return means every step succeeded. Example: existing rows for list 1 (id 10) and list 2
         ''' (id 11), input {2, 3}: ids 10 and 11 are deactivated, 11 is reactivated, and a row for
         ''' list 3 is inserted. An empty array leaves every row inactive.
@@ -469,6 +477,9 @@ Namespace capadatos.samm_datos
         Public Function f_str_actualizarXtipoCatalogo(ByVal listaPrecio() As Integer, ByVal p_int_idtipoCatalogo As Integer, ByVal p_str_eid As String, ByVal p_str_uid As String) As String
             Dim cn As Common.DbConnection, trn As Common.DbTransaction
             Dim str As String = ""
+            If m_db Is Nothing Then
+                m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
+            End If
             cn = m_db.CreateConnection
 
             'Inicia la transacción
@@ -511,7 +522,11 @@ Namespace capadatos.samm_datos
                         End If
                     Next
 
-                    trn.Commit()       'Transacción finalizada satisfactoriamente
+                    If str <> "" Then
+                        trn.Rollback()
+                    Else
+                        trn.Commit()       'Transacción finalizada satisfactoriamente
+                    End If
 
                 Catch ex As Exception
                     'Cancela sólo si no se hizo el commit a la transacción
@@ -538,12 +553,15 @@ Namespace capadatos.samm_datos
 
         ''' <summary>
         ''' Mirror of f_str_actualizarXtipoCatalogo with the roles swapped: it syncs the catalog
-        ''' types linked to one price list. Returned errors from single steps still commit, and a
+        ''' types linked to one price list. Returned errors from single steps roll it back too, and a
         ''' repeated new id is still inserted once per repetition.
         ''' </summary>
         Public Function f_str_actualizarXlistaPrecio(ByVal tipoCatalogo() As Integer, ByVal p_int_idlistaPrecio As Integer, ByVal p_str_eid As String, ByVal p_str_uid As String) As String
             Dim cn As Common.DbConnection, trn As Common.DbTransaction
             Dim str As String = ""
+            If m_db Is Nothing Then
+                m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
+            End If
             cn = m_db.CreateConnection
 
             'Inicia la transacción
@@ -580,7 +598,11 @@ Namespace capadatos.samm_datos
                         End If
                     Next
 
-                    trn.Commit()       'Transacción finalizada satisfactoriamente
+                    If str <> "" Then
+                        trn.Rollback()
+                    Else
+                        trn.Commit()       'Transacción finalizada satisfactoriamente
+                    End If
 
                 Catch ex As Exception
                     'Cancela sólo si no se hizo el commit a la transacción
