@@ -31,13 +31,14 @@ Namespace capadatos.samm_datos
             Dim _dtt_versionEquipo_detalleTempario As DataTable
             Dim _dtr_versionEquipo_detalleTempario As DataRow
             Dim _int_indice, _int_idversionEquipo, _int_iddetalleTempario As Integer
+            Dim _str_mensaje As String = ""
 
             _dtt_versionEquipo_detalleTempario = f_dttcat_versionEquipo_detalleTemparios("id_versionEquipo in (select id from cat_versionequipo where active=1 and [id_catalogo.equipo]=" & p_int_id_catalogoEquipo & ") and id_detalletempario in (select id from cat_detalletempario where active=1 and [id_catalogo.tempario]=" & p_int_idTempario & ")", "", "id,id_versionEquipo,id_detalleTempario", p_str_eid)
 
             a_bol_active = False
             For Each _dtr_versionEquipo_detalleTempario In _dtt_versionEquipo_detalleTempario.Rows
                 a_int_id = _dtr_versionEquipo_detalleTempario("id")
-                f_strActivar()
+                _str_mensaje = _str_mensaje & f_strActivar()
             Next
 
             _int_indice = 0
@@ -48,20 +49,20 @@ Namespace capadatos.samm_datos
                        temparios(1, _int_indice) = _dtr_versionEquipo_detalleTempario("id_versionEquipo") Then
                         a_bol_active = True
                         a_int_id = _dtr_versionEquipo_detalleTempario("id")
-                        f_strActivar()
+                        _str_mensaje = _str_mensaje & f_strActivar()
                         Exit For
                     End If
                 Next
                 If Not a_bol_active Then
                     a_int_id_detalleTempario = temparios(0, _int_indice)
                     a_int_id_versionEquipo = temparios(1, _int_indice)
-                    f_strInsertar(p_str_uid, p_str_eid)
+                    _str_mensaje = _str_mensaje & f_strInsertar(p_str_uid, p_str_eid)
 
                 End If
                 _int_indice = _int_indice + 1
             Loop
 
-            Return ""
+            Return _str_mensaje
         End Function
 
         Public Function f_str_getUid() As String
@@ -505,7 +506,11 @@ Namespace capadatos.samm_datos
 
                         End If
                     Next
-                    _trx_versionequipo_detalleTempario.Commit()
+                    If _str_mensaje = "" Then
+                        _trx_versionequipo_detalleTempario.Commit()
+                    Else
+                        _trx_versionequipo_detalleTempario.Rollback()
+                    End If
                 Catch ex As Exception
                     Try
                         _trx_versionequipo_detalleTempario.Rollback()
@@ -566,7 +571,11 @@ Namespace capadatos.samm_datos
 
                         End If
                     Next
-                    _trx_versionequipo_detalleTempario.Commit()
+                    If _str_mensaje = "" Then
+                        _trx_versionequipo_detalleTempario.Commit()
+                    Else
+                        _trx_versionequipo_detalleTempario.Rollback()
+                    End If
                 Catch ex As Exception
                     Try
                         _trx_versionequipo_detalleTempario.Rollback()
