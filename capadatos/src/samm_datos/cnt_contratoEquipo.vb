@@ -10,7 +10,7 @@ Imports System.Security.Cryptography
 Namespace capadatos.samm_datos
 ''' <summary>
 ''' Data access for one contract equipment record. The public a_ fields hold the working values. The
-''' private m_ fields keep the values last read from the database, and f_strActualizar compares the
+''' private m_ fields keep the values last read from or written to the database, and f_strActualizar compares the
 ''' two to decide which columns to send. Every operation runs a stored procedure.
 ''' </summary>
 <Serializable()> Public Class cnt_contratoEquipo
@@ -33,8 +33,8 @@ Namespace capadatos.samm_datos
     Public a_int_id_contratoDetalleVisita As Integer = 0
     Public a_str_contratoDetalleVisita_aux As String = ""
     ''' <summary>
-    ''' The loading constructor is the only code that writes these copies. Insert and update leave
-    ''' them as they are.
+    ''' The loading constructor writes these copies, and a successful update copies the sent values
+    ''' into them. Insert leaves them as they are.
     ''' </summary>
     Private m_int_id As Integer = 0
     Private m_bol_active As Boolean = True
@@ -55,7 +55,8 @@ Namespace capadatos.samm_datos
     Private m_int_id_usuario_modifico As Integer = 0
     ''' <summary>
     ''' This is excluded from serialization, so after deserialization it is Nothing. Of the instance
-    ''' methods, only f_strInsertar rebuilds it before use.
+    ''' methods, f_strInsertar, f_strActualizar, f_strActivar and f_dtt_visitaFijas rebuild it
+    ''' before use.
     ''' </summary>
     <NonSerialized()> Private m_db As Database = CrearBaseDatos(New conexion().f_str_cadenaConexion)
 
@@ -133,6 +134,7 @@ Namespace capadatos.samm_datos
         Dim v_str_result As String = ""
         Dim v_cmd_transaccion As System.Data.Common.DbCommand
 
+        If Me.m_db Is Nothing Then Me.m_db = CrearBaseDatos(New conexion().f_str_cadenaConexion)
         v_cmd_transaccion = Me.m_db.GetSqlStringCommand("upd_cnt_contratoEquipo")
         v_cmd_transaccion.CommandType = System.Data.CommandType.StoredProcedure
         ' The id and the modifying user are always sent. Every other parameter is sent only when
@@ -162,6 +164,16 @@ Namespace capadatos.samm_datos
             Else
                 v_int_res = Me.m_db.ExecuteNonQuery(v_cmd_transaccion)
             End If
+            Me.m_bol_active = Me.a_bol_active
+            Me.m_str_contratoEquipo = Me.a_str_contratoEquipo
+            Me.m_str_contratoEquipo_codigo = Me.a_str_contratoEquipo_codigo
+            Me.m_dbl_precioVisita = Me.a_dbl_precioVisita
+            Me.m_dbl_precioServicio = Me.a_dbl_precioServicio
+            Me.m_dat_fecha_ff = Me.a_dat_fecha_ff
+            Me.m_dbl_promedio = Me.a_dbl_promedio
+            Me.m_int_id_equipo = Me.a_int_id_equipo
+            Me.m_int_id_contrato = Me.a_int_id_contrato
+            Me.m_int_id_contratoDetalleVisita = Me.a_int_id_contratoDetalleVisita
         Catch ex As Exception
             v_str_result = ex.Message()
         End Try
@@ -228,6 +240,7 @@ Namespace capadatos.samm_datos
         Dim v_str_result As String = ""
         Dim v_cmd_transaccion As System.Data.Common.DbCommand
 
+        If Me.m_db Is Nothing Then Me.m_db = CrearBaseDatos(New conexion().f_str_cadenaConexion)
         v_cmd_transaccion = Me.m_db.GetSqlStringCommand("act_cnt_contratoEquipo")
         v_cmd_transaccion.CommandType = System.Data.CommandType.StoredProcedure
         Me.m_db.AddInParameter(v_cmd_transaccion, "@p_id", DbType.Int32, Me.a_int_id)
@@ -373,6 +386,7 @@ Namespace capadatos.samm_datos
     Public Function f_dtt_visitaFijas(p_str_eid As String) As DataTable
         Dim v_dst_Datos As New DataSet
         Dim v_cmd_transaccion As Common.DbCommand
+        If Me.m_db Is Nothing Then Me.m_db = CrearBaseDatos(New conexion().f_str_cadenaConexion)
         If p_str_eid = "" Then
             v_cmd_transaccion = Me.m_db.GetSqlStringCommand("sel_cnt_visitaFijasXcontratoEquipo")
         Else
