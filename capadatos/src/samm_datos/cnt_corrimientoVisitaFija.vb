@@ -39,8 +39,8 @@ Public Class cnt_corrimientoVisitaFija
 	Private m_int_id_usuario_modifico As Integer = 0
 
 	''' <summary>
-	''' Not serialized, so after deserialization this is Nothing. Only f_strInsertar recreates it;
-	''' every other instance method uses it as it stands.
+	''' Not serialized, so after deserialization this is Nothing. f_strInsertar, f_strActualizar,
+	''' f_strActivar and the two _aux methods recreate it before use when it is Nothing.
 	''' </summary>
 	<NonSerialized()>
 	Private m_db As Database
@@ -132,6 +132,7 @@ Public Class cnt_corrimientoVisitaFija
 	Function f_strActualizar(Optional ByVal p_trn As Common.DbTransaction = Nothing) As String
 		Dim strError As String = ""
 
+		If m_db Is Nothing Then m_db = conexion.CrearBaseDatos((New conexion).f_str_cadenaConexion)
 		Dim cmdEstado As DbCommand = m_db.GetSqlStringCommand("upd_cnt_corrimientoVisitaFija")
 		cmdEstado.CommandType = System.Data.CommandType.StoredProcedure
 		m_db.AddInParameter(cmdEstado, "@p_id", DbType.Int32, a_int_id)
@@ -215,6 +216,7 @@ Public Class cnt_corrimientoVisitaFija
 	''' Sends a_bol_active as it stands, whether or not it differs from the loaded value.
 	''' </summary>
 	Function f_strActivar(Optional ByVal p_trn As Common.DbTransaction = Nothing) As String
+		If m_db Is Nothing Then m_db = conexion.CrearBaseDatos((New conexion).f_str_cadenaConexion)
 		Dim intNumReg As Integer
 		Dim strError As String = ""
 
@@ -354,6 +356,7 @@ Public Class cnt_corrimientoVisitaFija
 	''' Calls the same insert procedure as f_strInsertar_cnt_corrimientoVisitaFija_aux.
 	''' </summary>
 	Function f_strActualizar_cnt_corrimientoVisitaFija_aux(ByVal p_str_uid As String, ByVal p_str_corrimientoVisitaFija As String, ByVal p_str_corrimientoVisitaFija_codigo As String, ByVal p_str_corrimientoVisitaFija_visitaFija_visitaFija As String, ByVal p_str_corrimientoVisitaFija_visitaFija_visitaFija_codigo As String) As String
+		If m_db Is Nothing Then m_db = conexion.CrearBaseDatos((New conexion).f_str_cadenaConexion)
 		Dim dtsDatos As New DataSet
 		Dim strError As String = ""
 
@@ -379,6 +382,7 @@ Public Class cnt_corrimientoVisitaFija
 	End Function
 
 	Function f_strInsertar_cnt_corrimientoVisitaFija_aux(ByVal p_str_uid As String, ByVal p_str_corrimientoVisitaFija As String, ByVal p_str_corrimientoVisitaFija_codigo As String, ByVal p_str_corrimientoVisitaFija_visitaFija_visitaFija As String, ByVal p_str_corrimientoVisitaFija_visitaFija_visitaFija_codigo As String) As String
+		If m_db Is Nothing Then m_db = conexion.CrearBaseDatos((New conexion).f_str_cadenaConexion)
 		Dim dtsDatos As New DataSet
 		Dim strError As String = ""
 
