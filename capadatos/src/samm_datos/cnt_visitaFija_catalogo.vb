@@ -39,8 +39,8 @@ Public Class cnt_visitaFija_catalogo
     Private m_str_eid As String = ""
     Private m_int_id_usuario_modifico As Integer = 0
     ''' <summary>
-    ''' Not serialised, so a deserialised instance has no database. f_strInsertar is the only method
-    ''' that recreates it.
+    ''' Not serialised, so a deserialised instance has no database. f_strInsertar, f_strActualizar,
+    ''' f_strActivar, the two _aux methods and the two resync methods recreate it when missing.
     ''' </summary>
     <NonSerialized()> _
     Private m_db As Database
@@ -140,6 +140,9 @@ Public Class cnt_visitaFija_catalogo
         Dim intNumRegistrosActualizados As Integer
         Dim strMensaje As String = ""
         Dim cmdActualizar As DbCommand
+        If m_db Is Nothing Then
+            m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
+        End If
         cmdActualizar = m_db.GetSqlStringCommand("upd_cnt_visitaFija_catalogo")
         cmdActualizar.CommandType = CommandType.StoredProcedure
         m_db.AddInParameter(cmdActualizar, "@p_id", DbType.Int32, a_int_id)
@@ -233,6 +236,9 @@ Public Class cnt_visitaFija_catalogo
         Dim intNumRegistrosActualizados As Integer
         Dim strMensaje As String = ""
         Dim cmdActividad As DbCommand
+        If m_db Is Nothing Then
+            m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
+        End If
         cmdActividad = m_db.GetSqlStringCommand("act_cnt_visitaFija_catalogo")
         cmdActividad.CommandType = CommandType.StoredProcedure
         m_db.AddInParameter(cmdActividad, "@p_id", DbType.Int32, a_int_id)
@@ -367,6 +373,9 @@ Public Class cnt_visitaFija_catalogo
     Public Function f_strActualizar_cnt_visitaFija_catalogo_aux(p_str_uid As String, p_str_visitaFija_catalogo_visitaFija_visitaFija As String, p_str_visitaFija_catalogo_visitaFija_visitaFija_codigo As String, p_str_visitaFija_catalogo_catalogo_catalogo As String, p_str_visitaFija_catalogo_catalogo_catalogo_codigo As String) As String
         Dim dtrResultado As DataSet = New DataSet
         Dim strMensaje As String = ""
+        If m_db Is Nothing Then
+            m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
+        End If
         Dim cmdInsertar As DbCommand = m_db.GetSqlStringCommand("ins_cnt_visitaFija_catalogo_aux")
         cmdInsertar.CommandType = CommandType.StoredProcedure
         m_db.AddInParameter(cmdInsertar, "@p_uid", DbType.String, p_str_uid)
@@ -389,6 +398,9 @@ Public Class cnt_visitaFija_catalogo
     Public Function f_strInsertar_cnt_visitaFija_catalogo_aux(p_str_uid As String, p_str_visitaFija_catalogo_visitaFija_visitaFija As String, p_str_visitaFija_catalogo_visitaFija_visitaFija_codigo As String, p_str_visitaFija_catalogo_catalogo_catalogo As String, p_str_visitaFija_catalogo_catalogo_catalogo_codigo As String) As String
         Dim dtrResultado As DataSet = New DataSet
         Dim strMensaje As String = ""
+        If m_db Is Nothing Then
+            m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
+        End If
         Dim cmdInsertar As DbCommand = m_db.GetSqlStringCommand("ins_cnt_visitaFija_catalogo_aux")
         cmdInsertar.CommandType = CommandType.StoredProcedure
         m_db.AddInParameter(cmdInsertar, "@p_uid", DbType.String, p_str_uid)
@@ -416,6 +428,9 @@ Public Class cnt_visitaFija_catalogo
         Dim str_mensaje As String = "", trans As DbTransaction
         Dim dt As DataTable
 
+        If m_db Is Nothing Then
+            m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
+        End If
         Using cnx As DbConnection = m_db.CreateConnection()
             cnx.Open()
             trans = cnx.BeginTransaction()
@@ -457,9 +472,9 @@ Public Class cnt_visitaFija_catalogo
                     End If
                 Next
                 ' f_strActivar and f_strInsertar return error text instead of throwing. Their
-                ' failures are appended to str_mensaje and the transaction still commits. Only
-                ' exceptions reaching the Catch roll it back.
-                trans.Commit()
+                ' failures are appended to str_mensaje and the transaction is then rolled back
+                ' instead of committed.
+                If str_mensaje = "" Then trans.Commit() Else trans.Rollback()
             Catch ex As Exception
                 Try
                     trans.Rollback()
@@ -484,6 +499,9 @@ Public Class cnt_visitaFija_catalogo
         Dim str_mensaje As String = "", trans As DbTransaction
         Dim dt As DataTable
 
+        If m_db Is Nothing Then
+            m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
+        End If
         Using cnx As DbConnection = m_db.CreateConnection()
             cnx.Open()
             trans = cnx.BeginTransaction()
@@ -512,7 +530,7 @@ Public Class cnt_visitaFija_catalogo
                         str_mensaje += Me.f_strInsertar(p_str_uid, p_str_eid, trans)
                     End If
                 Next
-                trans.Commit()
+                If str_mensaje = "" Then trans.Commit() Else trans.Rollback()
             Catch ex As Exception
                 Try
                     trans.Rollback()
