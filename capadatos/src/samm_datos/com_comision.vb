@@ -9,7 +9,8 @@ Namespace capadatos.samm_datos
 ''' <summary>
 ''' Data access for one commission rule. The public a_ fields hold the values a caller edits. The
 ''' private m_ fields keep the values as read by the loading constructor. f_strActualizar compares
-''' the two sets to decide which columns it sends. Only that constructor fills the m_ fields.
+''' the two sets to decide which columns it sends. That constructor fills the m_ fields, and a
+''' successful f_strActualizar refreshes them with the values it sent.
 ''' </summary>
 <Serializable()> _
 Public Class com_comision
@@ -57,8 +58,8 @@ Public Class com_comision
     Private m_str_eid As String = ""
     Private m_int_id_usuario_modifico As Integer = 0
     ''' <summary>
-    ''' The connection is not serialized, so m_db is Nothing after deserialization. Only
-    ''' f_strInsertar recreates it. The other instance methods use m_db as it stands.
+    ''' The connection is not serialized, so m_db is Nothing after deserialization. f_strInsertar,
+    ''' f_strActualizar, f_strActivar and the two _aux methods recreate it when it is missing.
     ''' </summary>
     <NonSerialized()> _
     Private m_db As Database
@@ -186,6 +187,9 @@ Public Class com_comision
     Public Function f_strActualizar(Optional ByVal p_trn As DbTransaction = Nothing) As String
         Dim int_resultado_ejecucion As Integer
         Dim str_respuesta As String = ""
+        If m_db Is Nothing Then
+            m_db = conexion.CrearBaseDatos((New conexion).f_str_cadenaConexion)
+        End If
         Dim dbc_comando As DbCommand = m_db.GetSqlStringCommand("upd_com_comision")
         dbc_comando.CommandType = Data.CommandType.StoredProcedure
         m_db.AddInParameter(dbc_comando, "@p_id", Data.DbType.Int32, a_int_id)
@@ -239,6 +243,19 @@ Public Class com_comision
             Else
                 int_resultado_ejecucion = m_db.ExecuteNonQuery(dbc_comando)
             End If
+            m_bol_active = a_bol_active
+            m_str_comision = a_str_comision
+            m_str_comision_codigo = a_str_comision_codigo
+            m_dbl_descuentoMaximo = a_dbl_descuentoMaximo
+            m_dbl_descuentoMinimo = a_dbl_descuentoMinimo
+            m_int_id_cargo = a_int_id_cargo
+            m_int_id_subTipoCatalogo = a_int_id_subTipoCatalogo
+            m_bol_costear = a_bol_costear
+            m_int_nivelnegocio = a_int_nivelnegocio
+            m_dbl_porc_comision = a_dbl_porc_comision
+            m_int_id_condicion = a_int_id_condicion
+            m_int_id_opcionCondicion = a_int_id_opcionCondicion
+            m_int_id_zona = a_int_id_zona
         Catch ex As Exception
             str_respuesta = ex.Message
         End Try
@@ -312,6 +329,9 @@ Public Class com_comision
     Public Function f_strActivar(Optional ByVal p_trn As DbTransaction = Nothing) As String
         Dim int_resultado_ejecucion As Integer
         Dim str_respuesta As String = ""
+        If m_db Is Nothing Then
+            m_db = conexion.CrearBaseDatos((New conexion).f_str_cadenaConexion)
+        End If
         Dim dbc_comando As DbCommand = m_db.GetSqlStringCommand("act_com_comision")
         dbc_comando.CommandType = Data.CommandType.StoredProcedure
         m_db.AddInParameter(dbc_comando, "@p_id", Data.DbType.Int32, a_int_id)
@@ -453,6 +473,9 @@ Public Class com_comision
     Public Function f_strActualizar_com_comision_aux(ByVal p_str_uid As String, ByVal p_str_comision As String, ByVal p_str_comision_codigo As String, ByVal p_str_comision_cargo_cargo As String, ByVal p_str_comision_cargo_cargo_codigo As String, ByVal p_str_comision_subtipoCatalogo_subtipoCatalogo As String, ByVal p_str_comision_subtipoCatalogo_subtipoCatalogo_codigo As String, ByVal p_str_comision_condicion_condicion As String, ByVal p_str_comision_condicion_condicion_codigo As String, ByVal p_str_comision_opcionCondicion_opcionCondicion As String, ByVal p_str_comision_opcionCondicion_opcionCondicion_codigo As String, ByVal p_str_comision_zona_zona As String, ByVal p_str_comision_zona_zona_codigo As String) As String
         Dim dts_datos As New DataSet
         Dim str_respuesta As String = ""
+        If m_db Is Nothing Then
+            m_db = conexion.CrearBaseDatos((New conexion).f_str_cadenaConexion)
+        End If
         Dim dbc_comando As DbCommand = m_db.GetSqlStringCommand("ins_com_comision_aux")
         dbc_comando.CommandType = Data.CommandType.StoredProcedure
         m_db.AddInParameter(dbc_comando, "@p_uid", Data.DbType.String, p_str_uid)
@@ -486,6 +509,9 @@ Public Class com_comision
     Public Function f_strInsertar_com_comision_aux(ByVal p_str_uid As String, ByVal p_str_comision As String, ByVal p_str_comision_codigo As String, ByVal p_str_comision_cargo_cargo As String, ByVal p_str_comision_cargo_cargo_codigo As String, ByVal p_str_comision_subtipoCatalogo_subtipoCatalogo As String, ByVal p_str_comision_subtipoCatalogo_subtipoCatalogo_codigo As String, ByVal p_str_comision_condicion_condicion As String, ByVal p_str_comision_condicion_condicion_codigo As String, ByVal p_str_comision_opcionCondicion_opcionCondicion As String, ByVal p_str_comision_opcionCondicion_opcionCondicion_codigo As String, ByVal p_str_comision_zona_zona As String, ByVal p_str_comision_zona_zona_codigo As String) As String
         Dim dts_datos As New DataSet
         Dim str_respuesta As String = ""
+        If m_db Is Nothing Then
+            m_db = conexion.CrearBaseDatos((New conexion).f_str_cadenaConexion)
+        End If
         Dim dbc_comando As DbCommand = m_db.GetSqlStringCommand("ins_com_comision_aux")
         dbc_comando.CommandType = Data.CommandType.StoredProcedure
         m_db.AddInParameter(dbc_comando, "@p_uid", Data.DbType.String, p_str_uid)
