@@ -551,9 +551,13 @@ Namespace capadatos.samm_datos
               l_str_mensaje &= f_strInsertar(p_str_uid, p_str_eid, l_trn_transacion)
             End If
           Next
-          ' Only a thrown exception reaches the rollback. Failures that f_strActivar and
-          ' f_strInsertar return as text are appended to the message, and Commit still runs.
-          l_trn_transacion.Commit()
+          ' Failures that f_strActivar and f_strInsertar return as text are appended to the
+          ' message; any such failure rolls the transaction back instead of committing it.
+          If l_str_mensaje = "" Then
+            l_trn_transacion.Commit()
+          Else
+            l_trn_transacion.Rollback()
+          End If
         Catch ex As Exception
           Try
             l_trn_transacion.Rollback()
@@ -609,9 +613,13 @@ Namespace capadatos.samm_datos
               l_str_mensaje &= f_strInsertar(p_str_uid, p_str_eid, l_trn_transacion)
             End If
           Next
-          ' Failures returned as text by f_strActivar and f_strInsertar do not stop the commit;
-          ' only a thrown exception leads to the rollback.
-          l_trn_transacion.Commit()
+          ' Failures returned as text by f_strActivar and f_strInsertar stop the commit and
+          ' roll the transaction back, as a thrown exception does.
+          If l_str_mensaje = "" Then
+            l_trn_transacion.Commit()
+          Else
+            l_trn_transacion.Rollback()
+          End If
         Catch ex As Exception
           Try
             l_trn_transacion.Rollback()
