@@ -527,6 +527,9 @@ Namespace capadatos.samm_datos
 
 
         'Define el comando de acceso a datos con el que se actualiza el objeto
+        If m_db Is Nothing Then
+            m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
+        End If
         _com = m_db.GetSqlStringCommand("upd_doc_documento_alquiler")
         _com.CommandType = CommandType.StoredProcedure
 
@@ -676,6 +679,9 @@ Namespace capadatos.samm_datos
         Dim _int_regAfectado As Integer
 
         'Define el comando de acceso a datos con el que se actualiza el objeto
+        If m_db Is Nothing Then
+            m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
+        End If
         Dim _com As DbCommand = m_db.GetSqlStringCommand("act_doc_documento_alquiler")
         _com.CommandType = CommandType.StoredProcedure
 
