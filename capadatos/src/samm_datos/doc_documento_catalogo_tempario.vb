@@ -46,8 +46,8 @@ Namespace capadatos.samm_datos
         Private m_str_eid As String = ""
         Private m_int_id_usuario_modifico As Integer = 0
         ''' <summary>
-        ''' Not serialized, so a deserialized instance has no connection. Only f_strInsertar
-        ''' rebuilds it when it is Nothing.
+        ''' Not serialized, so a deserialized instance has no connection. f_strInsertar,
+        ''' f_strActualizar, f_strActivar and the two sync methods rebuild it when it is Nothing.
         ''' </summary>
         <NonSerialized>
         Private m_db As Database
@@ -134,6 +134,7 @@ Namespace capadatos.samm_datos
         ''' an instance built without loading, the copies hold the defaults.
         ''' </summary>
         Function f_strActualizar(Optional ByVal p_trn As DbTransaction = Nothing) As String
+            If m_db Is Nothing Then m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
             Dim rowsAffected As Integer
             Dim ls_str_Err As String = ""
             Dim cmd_update As Common.DbCommand
@@ -209,6 +210,7 @@ Namespace capadatos.samm_datos
         ''' field first.
         ''' </summary>
         Function f_strActivar(Optional ByVal p_trn As DbTransaction = Nothing) As String
+            If m_db Is Nothing Then m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
             Dim rowsAffected As Integer
             Dim ls_str_Err As String = ""
             Dim cmd_select As Common.DbCommand
@@ -403,6 +405,7 @@ Namespace capadatos.samm_datos
         ''' leaves every link of the document inactive.
         ''' </summary>
         Function f_str_actualizarXdocumento(ByVal catalogo_tempario() As Integer, ByVal p_int_iddocumento As Integer, ByVal p_str_eid As String, ByVal p_str_uid As String) As String
+            If m_db Is Nothing Then m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
             Dim ls_str_Err As String = ""
             Dim dbConnection As DbConnection
             Dim dbTransaction As DbTransaction
@@ -422,8 +425,8 @@ Namespace capadatos.samm_datos
                     For Each r As DataRow In dt_DocumentoCatalogo_tempario.Rows
                         a_int_id = CType(r.Item("id"), Integer)
                         ' Errors from f_strActivar and f_strInsertar come back as text and do not
-                        ' stop the loop, so the commit below still runs. Only an exception raised
-                        ' in this block causes the rollback.
+                        ' stop the loop; any error text or an exception raised in this block
+                        ' causes the rollback instead of the commit.
                         ls_str_Err += f_strActivar(dbTransaction)
                     Next
                     For Each i As Integer In catalogo_tempario
@@ -448,7 +451,11 @@ Namespace capadatos.samm_datos
                             ls_str_Err += f_strInsertar(p_str_uid, p_str_eid, dbTransaction)
                         End If
                     Next
-                    dbTransaction.Commit()
+                    If ls_str_Err = "" Then
+                        dbTransaction.Commit()
+                    Else
+                        dbTransaction.Rollback()
+                    End If
                 Catch ex As Exception
                     ' If the rollback itself fails, its type and message are appended and the
                     ' original exception message is not.
@@ -471,6 +478,7 @@ Namespace capadatos.samm_datos
         ''' linked to one catalogue entry with documento.
         ''' </summary>
         Function f_str_actualizarXcatalogo_tempario(ByVal documento() As Integer, ByVal p_int_idcatalogo_tempario As Integer, ByVal p_str_eid As String, ByVal p_str_uid As String) As String
+            If m_db Is Nothing Then m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
             Dim ls_str_Err As String = ""
             Dim dbConnection As DbConnection
             Dim dbTransaction As DbTransaction
@@ -506,7 +514,11 @@ Namespace capadatos.samm_datos
                             ls_str_Err += f_strInsertar(p_str_uid, p_str_eid, dbTransaction)
                         End If
                     Next
-                    dbTransaction.Commit()
+                    If ls_str_Err = "" Then
+                        dbTransaction.Commit()
+                    Else
+                        dbTransaction.Rollback()
+                    End If
                 Catch ex As Exception
                     Try
                         dbTransaction.Rollback()
