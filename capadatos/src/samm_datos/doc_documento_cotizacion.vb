@@ -69,9 +69,9 @@ Private m_str_telefono As String = ""
 Private m_str_eid As String = ""
 Private m_int_id_usuario_modifico As Integer = 0
 ''' <summary>
-''' Not serialized, so m_db is Nothing after deserialization. Only f_strInsertar rebuilds it. Every
-''' other instance method here uses m_db directly and needs an object built by a constructor in the
-''' current process.
+''' Not serialized, so m_db is Nothing after deserialization. f_strInsertar, f_strActualizar,
+''' f_strActivar and the four _aux methods rebuild it. Every other instance method here uses m_db
+''' directly and needs an object built by a constructor in the current process.
 ''' </summary>
 <NonSerialized> Private m_db As Database  
 ''' <summary>
@@ -301,6 +301,9 @@ Public Function f_strActualizar(optional p_trn As DbTransaction = nothing)As Str
 
     Dim L_cmd_comando As DbCommand
 
+    If m_db is Nothing Then
+    m_db=conexion.CrearBaseDatos(new conexion().f_str_cadenaConexion())
+    End If
     L_cmd_comando=m_db.GetSqlStringCommand("upd_doc_documento_cotizacion")
 
     L_cmd_comando.CommandType = CommandType.StoredProcedure
@@ -540,6 +543,9 @@ Public Function f_strActivar(optional p_trn As DbTransaction = Nothing)As String
 
     Dim L_cmd_comando As DbCommand
 
+    If m_db is Nothing Then
+    m_db=conexion.CrearBaseDatos(new conexion().f_str_cadenaConexion())
+    End If
     L_cmd_comando=m_db.GetSqlStringCommand("act_doc_documento_cotizacion")
 
     L_cmd_comando.CommandType = CommandType.StoredProcedure
@@ -738,6 +744,9 @@ Public Function f_strActualizar_doc_documento_cotizacion_aux(p_str_uid as String
             Dim l_dts_mantenimiento As New DataSet
             Dim p_msg As String = ""
             Dim l_cmd_comando As DbCommand
+            If m_db is Nothing Then
+            m_db=conexion.CrearBaseDatos(new conexion().f_str_cadenaConexion())
+            End If
             l_cmd_comando = m_db.GetSqlStringCommand("ins_doc_documento_cotizacion_aux")
             l_cmd_comando.CommandType = CommandType.StoredProcedure
         m_db.AddInParameter(l_cmd_comando, "@p_uid", DbType.String, p_str_uid)
@@ -767,6 +776,9 @@ Public Function f_strInsertar_doc_documento_cotizacion_aux(p_str_uid as String,p
             Dim l_dts_mantenimiento As New DataSet
             Dim p_msg As String = ""
             Dim l_cmd_comando As DbCommand
+            If m_db is Nothing Then
+            m_db=conexion.CrearBaseDatos(new conexion().f_str_cadenaConexion())
+            End If
             l_cmd_comando = m_db.GetSqlStringCommand("ins_doc_documento_cotizacion_aux")
             l_cmd_comando.CommandType = CommandType.StoredProcedure
         m_db.AddInParameter(l_cmd_comando, "@p_uid", DbType.String, p_str_uid)
@@ -853,6 +865,9 @@ Public Function f_strActualizar_doc_documento_cotizacion_condicion_aux(p_str_uid
             Dim l_dts_mantenimiento As New DataSet
             Dim p_msg As String = ""
             Dim l_cmd_comando As DbCommand
+            If m_db is Nothing Then
+            m_db=conexion.CrearBaseDatos(new conexion().f_str_cadenaConexion())
+            End If
             l_cmd_comando = m_db.GetSqlStringCommand("ins_doc_documento_cotizacion_condicion_aux")
             l_cmd_comando.CommandType = CommandType.StoredProcedure
         m_db.AddInParameter(l_cmd_comando, "@p_uid", DbType.String, p_str_uid)
@@ -874,6 +889,9 @@ Public Function f_strInsertar_doc_documento_cotizacion_condicion_aux(p_str_uid a
             Dim l_dts_mantenimiento As New DataSet
             Dim p_msg As String = ""
             Dim l_cmd_comando As DbCommand
+            If m_db is Nothing Then
+            m_db=conexion.CrearBaseDatos(new conexion().f_str_cadenaConexion())
+            End If
             l_cmd_comando = m_db.GetSqlStringCommand("ins_doc_documento_cotizacion_condicion_aux")
             l_cmd_comando.CommandType = CommandType.StoredProcedure
         m_db.AddInParameter(l_cmd_comando, "@p_uid", DbType.String, p_str_uid)
