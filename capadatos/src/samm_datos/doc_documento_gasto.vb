@@ -41,7 +41,8 @@ Namespace capadatos.samm_datos
 
         ''' <summary>
         ''' This field is not serialized, so a deserialized copy holds Nothing here until it is
-        ''' reassigned. Only f_strInsertar reassigns it.
+        ''' reassigned. f_strInsertar, f_strActualizar, f_strActivar and the two detail queries
+        ''' reassign it when it is Nothing.
         ''' </summary>
         <NonSerialized()> _
         Private m_db As Database = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
@@ -164,6 +165,7 @@ Namespace capadatos.samm_datos
             Dim Rows_Affected As Integer
             Dim l_str_resultado As String = ""
             Dim l_dbc_comando As DbCommand
+            If m_db Is Nothing Then m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
             l_dbc_comando = m_db.GetSqlStringCommand("upd_doc_documento_gasto")
             l_dbc_comando.CommandType = CommandType.StoredProcedure
             m_db.AddInParameter(l_dbc_comando, "@p_id", DbType.Int32, Me.a_int_id)
@@ -294,6 +296,7 @@ Namespace capadatos.samm_datos
             Dim Rows_Affected As Integer
             Dim l_str_resultado As New String("")
             Dim l_dbc_comando As DbCommand
+            If m_db Is Nothing Then m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
             l_dbc_comando = m_db.GetSqlStringCommand("act_doc_documento_gasto")
             l_dbc_comando.CommandType = CommandType.StoredProcedure
             m_db.AddInParameter(l_dbc_comando, "@p_id", DbType.Int32, Me.a_int_id)
@@ -443,6 +446,7 @@ Namespace capadatos.samm_datos
         Public Function f_dtt_detalleGastos(ByVal p_str_eid As String) As DataTable
             Dim l_dts_resultado As New DataSet
             Dim l_dbc_comando As DbCommand
+            If m_db Is Nothing Then m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
             If p_str_eid = "" Then
                 l_dbc_comando = m_db.GetSqlStringCommand("sel_gas_detalleGastosXdocumento_gasto")
             Else
@@ -469,6 +473,7 @@ Namespace capadatos.samm_datos
         Public Function f_dtt_documento_ot_detalleGastos(ByVal p_str_eid As String) As DataTable
             Dim l_dts_resultado As New DataSet
             Dim l_dbc_comando As DbCommand
+            If m_db Is Nothing Then m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
             If p_str_eid = "" Then
                 l_dbc_comando = m_db.GetSqlStringCommand("sel_gas_documento.ot_detalleGastosXdocumento_gasto")
             Else
