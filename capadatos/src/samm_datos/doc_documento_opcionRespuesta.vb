@@ -36,8 +36,8 @@ Public Class doc_documento_opcionRespuesta
     Private m_int_id_usuario_modifico As Integer = 0
 
     ''' <summary>
-    ''' Not serialized, so after deserialization m_db is Nothing. Only f_strInsertar recreates it;
-    ''' every other instance member uses it as is.
+    ''' Not serialized, so after deserialization m_db is Nothing. f_strInsertar, f_strActualizar and
+    ''' f_strActivar recreate it; every other instance member uses it as is.
     ''' </summary>
     <NonSerialized()> Private m_db As Database
 
@@ -149,6 +149,9 @@ Public Class doc_documento_opcionRespuesta
         Dim str_error_actualizar As String = ""
 
         Dim dbc As Common.DbCommand
+        If m_db Is Nothing Then
+            m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
+        End If
         dbc = m_db.GetSqlStringCommand("upd_doc_documento_opcionRespuesta")
         dbc.CommandType = CommandType.StoredProcedure
 
@@ -260,6 +263,9 @@ Public Class doc_documento_opcionRespuesta
 
 
         Dim dbc As Common.DbCommand
+        If m_db Is Nothing Then
+            m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
+        End If
         dbc = m_db.GetSqlStringCommand("act_doc_documento_opcionRespuesta")
         dbc.CommandType = CommandType.StoredProcedure
         m_db.AddInParameter(dbc, "@p_id", DbType.Int32, Me.a_int_id)
@@ -523,11 +529,15 @@ Public Class doc_documento_opcionRespuesta
                             str_error &= Me.f_strInsertar(p_str_uid, p_str_eid, dbtransaction)
                         End If
                     Next
-                    dbtransaction.Commit()
+                    If str_error <> "" Then
+                        dbtransaction.Rollback()
+                    Else
+                        dbtransaction.Commit()
+                    End If
                 Catch ex As Exception
                     ' Only thrown exceptions reach this rollback. f_strActivar and f_strInsertar
-                    ' return their errors as text, so those errors are appended to the result and
-                    ' the transaction still commits. If Rollback itself throws, only the rollback
+                    ' return their errors as text; those are appended to the result and roll the
+                    ' transaction back above. If Rollback itself throws, only the rollback
                     ' error is appended, not the original message.
                     Try
                         dbtransaction.Rollback()
@@ -582,7 +592,11 @@ Public Class doc_documento_opcionRespuesta
                             str_error &= Me.f_strInsertar(p_str_uid, p_str_eid, dbtransaction)
                         End If
                     Next
-                    dbtransaction.Commit()
+                    If str_error <> "" Then
+                        dbtransaction.Rollback()
+                    Else
+                        dbtransaction.Commit()
+                    End If
                 Catch ex As Exception
                     Try
                         dbtransaction.Rollback()
