@@ -147,6 +147,8 @@ Public Class doc_documento_ot
             End If
         Catch ex As Exception
             Throw New Exception("f_int_RetornaFabricante : " & ex.Message)
+        Finally
+            If dr IsNot Nothing Then If Not dr.IsClosed Then dr.Close()
         End Try
         Return 0
     End Function
@@ -232,6 +234,8 @@ Public Class doc_documento_ot
             End If
         Catch ex As Exception
             Throw New Exception("f_str_duracionOT : " & ex.Message)
+        Finally
+            If dr IsNot Nothing Then If Not dr.IsClosed Then dr.Close()
         End Try
         Return 0
     End Function
