@@ -361,9 +361,9 @@ Public Class doc_documento_proyecto
         Dim dst As New DataSet
         Dim dbc As DbCommand
         If p_str_eid = "" Then
-            dbc = m_db.GetSqlStringCommand("sel_doc_documento.proyecto_etapasXdocumento_proyecto")
+            dbc = m_db.GetSqlStringCommand("[sel_doc_documento.proyecto_etapasXdocumento_proyecto]")
         Else
-            dbc = m_db.GetSqlStringCommand("sel_doc_documento.proyecto_etapasXdocumento_proyecto_m")
+            dbc = m_db.GetSqlStringCommand("[sel_doc_documento.proyecto_etapasXdocumento_proyecto_m]")
             m_db.AddInParameter(dbc, "@p_eid", DbType.String, p_str_eid)
         End If
         dbc.CommandType = CommandType.StoredProcedure
@@ -382,9 +382,9 @@ Public Class doc_documento_proyecto
         Dim dst As New DataSet
         Dim dbc As DbCommand
         If p_str_eid = "" Then
-            dbc = m_db.GetSqlStringCommand("sel_doc_documento.proyecto_sucursalesXdocumento_proyecto")
+            dbc = m_db.GetSqlStringCommand("[sel_doc_documento.proyecto_sucursalesXdocumento_proyecto]")
         Else
-            dbc = m_db.GetSqlStringCommand("sel_doc_documento.proyecto_sucursalesXdocumento_proyecto_m")
+            dbc = m_db.GetSqlStringCommand("[sel_doc_documento.proyecto_sucursalesXdocumento_proyecto_m]")
             m_db.AddInParameter(dbc, "@p_eid", DbType.String, p_str_eid)
         End If
         dbc.CommandType = CommandType.StoredProcedure
@@ -401,9 +401,9 @@ Public Class doc_documento_proyecto
         Dim dst As New DataSet
         Dim dbc As DbCommand
         If p_str_eid = "" Then
-            dbc = m_db.GetSqlStringCommand("sel_doc_documento.proyecto_ejecutoresesXdocumento_proyecto")
+            dbc = m_db.GetSqlStringCommand("[sel_doc_documento.proyecto_ejecutoresesXdocumento_proyecto]")
         Else
-            dbc = m_db.GetSqlStringCommand("sel_doc_documento.proyecto_ejecutoresesXdocumento_proyecto_m")
+            dbc = m_db.GetSqlStringCommand("[sel_doc_documento.proyecto_ejecutoresesXdocumento_proyecto_m]")
             m_db.AddInParameter(dbc, "@p_eid", DbType.String, p_str_eid)
         End If
         dbc.CommandType = CommandType.StoredProcedure
@@ -439,9 +439,9 @@ Public Class doc_documento_proyecto
         Dim dst As New DataSet
         Dim dbc As DbCommand
         If p_str_eid = "" Then
-            dbc = m_db.GetSqlStringCommand("sel_doc_documento.proyecto_calidadesXdocumento_proyecto")
+            dbc = m_db.GetSqlStringCommand("[sel_doc_documento.proyecto_calidadesXdocumento_proyecto]")
         Else
-            dbc = m_db.GetSqlStringCommand("sel_doc_documento.proyecto_calidadesXdocumento_proyecto_m")
+            dbc = m_db.GetSqlStringCommand("[sel_doc_documento.proyecto_calidadesXdocumento_proyecto_m]")
             m_db.AddInParameter(dbc, "@p_eid", DbType.String, p_str_eid)
         End If
         dbc.CommandType = CommandType.StoredProcedure
@@ -496,9 +496,9 @@ Public Class doc_documento_proyecto
         Dim dst As New DataSet
         Dim dbc As DbCommand
         If p_str_eid = "" Then
-            dbc = m_db.GetSqlStringCommand("sel_doc_documento.proyecto_entregablesXdocumento_proyecto")
+            dbc = m_db.GetSqlStringCommand("[sel_doc_documento.proyecto_entregablesXdocumento_proyecto]")
         Else
-            dbc = m_db.GetSqlStringCommand("sel_doc_documento.proyecto_entregablesXdocumento_proyecto_m")
+            dbc = m_db.GetSqlStringCommand("[sel_doc_documento.proyecto_entregablesXdocumento_proyecto_m]")
             m_db.AddInParameter(dbc, "@p_eid", DbType.String, p_str_eid)
         End If
         dbc.CommandType = CommandType.StoredProcedure
