@@ -41,7 +41,7 @@ Public Class doc_documento_proyecto_recursoFisico
     End Function
 
     ''' <summary>
-    ''' Not serialized; only f_strInsertar recreates it when missing.
+    ''' Not serialized; the instance methods recreate it when missing.
     ''' </summary>
     <NonSerialized()>
     Dim m_db As Database
@@ -114,6 +114,9 @@ Public Class doc_documento_proyecto_recursoFisico
     End Sub
 
     Public Function f_strActualizar(Optional p_trn As Common.DbTransaction = Nothing) As String
+        If m_db Is Nothing Then
+            m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
+        End If
         Dim resultado As String = ""
         Dim cmd As DbCommand
         cmd = m_db.GetSqlStringCommand("upd_doc_documento_proyecto_recursoFisico")
@@ -189,6 +192,9 @@ Public Class doc_documento_proyecto_recursoFisico
     End Function
 
     Public Function f_strActivar(Optional p_trn As Common.DbTransaction = Nothing) As String
+        If m_db Is Nothing Then
+            m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
+        End If
         Dim resultado As String = ""
         Dim cmd As DbCommand
         cmd = m_db.GetSqlStringCommand("act_doc_documento_proyecto_recursoFisico")
@@ -289,6 +295,9 @@ Public Class doc_documento_proyecto_recursoFisico
     End Function
 
     Public Sub f_str_enlazarAuxiliares()
+        If m_db Is Nothing Then
+            m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
+        End If
         Dim lst As New DataSet
         Dim cmd As Common.DbCommand
         cmd = m_db.GetSqlStringCommand("reg_doc_documento_proyecto_recursoFisico_aux")
@@ -315,6 +324,9 @@ Public Class doc_documento_proyecto_recursoFisico
     ''' empty when every step reported none.
     ''' </summary>
     Public Function f_str_actualizarXdocumento_proyecto(ByVal recursoFisico() As Integer, ByVal p_int_iddocumento_proyecto As Integer, ByVal p_str_eid As String, ByVal p_str_uid As String) As String
+        If m_db Is Nothing Then
+            m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
+        End If
         Dim resultado As String = ""
         Dim cnx As DbConnection = m_db.CreateConnection()
         Using cnx
@@ -351,7 +363,11 @@ Public Class doc_documento_proyecto_recursoFisico
                         resultado = resultado & Me.f_strInsertar(p_str_uid, p_str_eid, trn)
                     End If
                 Next
-                trn.Commit()
+                If resultado = "" Then
+                    trn.Commit()
+                Else
+                    trn.Rollback()
+                End If
             Catch ex As Exception
                 Try
                     ' If the rollback itself fails, its exception type and message are appended
@@ -373,6 +389,9 @@ Public Class doc_documento_proyecto_recursoFisico
     ''' documents using the same deactivate, reactivate or insert steps.
     ''' </summary>
     Public Function f_str_actualizarXrecursoFisico(ByVal documento_proyecto() As Integer, ByVal p_int_idrecursoFisico As Integer, ByVal p_str_eid As String, ByVal p_str_uid As String) As String
+        If m_db Is Nothing Then
+            m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
+        End If
         Dim resultado As String = ""
         Dim cnx As DbConnection = m_db.CreateConnection()
         Using cnx
@@ -404,7 +423,11 @@ Public Class doc_documento_proyecto_recursoFisico
                         resultado = resultado & Me.f_strInsertar(p_str_uid, p_str_eid, trn)
                     End If
                 Next
-                trn.Commit()
+                If resultado = "" Then
+                    trn.Commit()
+                Else
+                    trn.Rollback()
+                End If
             Catch ex As Exception
                 Try
                     trn.Rollback()
