@@ -37,8 +37,9 @@ Public Class doc_documento_requisicion
   Private m_str_eid As String = ""
   Private m_int_id_usuario_modifico As Integer = 0
   ''' <summary>
-  ''' Not serialized, so a deserialized instance has m_db = Nothing; only f_strInsertar creates it
-  ''' again, and the other instance methods use it as it is.
+  ''' Not serialized, so a deserialized instance has m_db = Nothing; f_strInsertar, f_strActualizar,
+  ''' f_strActivar and f_str_enlazarAuxiliares create it again, and the other instance methods use
+  ''' it as it is.
   ''' </summary>
   <NonSerialized()> _
   Private m_db As Database
@@ -155,6 +156,9 @@ Public Class doc_documento_requisicion
   Public Function f_strActualizar(Optional ByVal p_trn As DbTransaction = Nothing) As String
     Dim lc_bolResultado As Integer
     Dim lc_strError As String = ""
+    If m_db Is Nothing Then
+      m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
+    End If
     'LLamado al procedimiento almacenado
     Dim lc_cmdComando As System.Data.Common.DbCommand = _
        m_db.GetSqlStringCommand("upd_doc_documento_requisicion")
@@ -305,6 +309,9 @@ Public Class doc_documento_requisicion
   Public Function f_strActivar(Optional ByVal p_trn As System.Data.Common.DbTransaction = Nothing) As String
     Dim lc_bolResultado As Integer
     Dim lc_strError As String = ""
+    If m_db Is Nothing Then
+      m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
+    End If
     'LLamado al procedimiento almacenado
     Dim lc_cmdComando As System.Data.Common.DbCommand = _
        m_db.GetSqlStringCommand("act_doc_documento_requisicion")
@@ -433,6 +440,9 @@ Public Class doc_documento_requisicion
   Public Sub f_str_enlazarAuxiliares()
     Dim lc_dtsDataset As New DataSet
     Dim lc_cmdComando As System.Data.Common.DbCommand
+    If m_db Is Nothing Then
+      m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
+    End If
     'LLamado al procedimiento almacenado
     lc_cmdComando = m_db.GetSqlStringCommand("reg_doc_documento_requisicion_aux")
     lc_cmdComando.CommandType = System.Data.CommandType.StoredProcedure
