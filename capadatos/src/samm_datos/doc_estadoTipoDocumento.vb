@@ -5,7 +5,7 @@ Imports capadatos
 Namespace capadatos.samm_datos
     ''' <summary>
     ''' Serializable data-access object for one document type state. Public a_ fields hold the
-    ''' values the caller edits. Private m_ fields hold the values last read, and that comparison
+    ''' values the caller edits. Private m_ fields hold the values last read or saved, and that comparison
     ''' drives partial updates. Shared methods open their own Database; instance methods use m_db.
     ''' </summary>
     <System.Serializable()> Public Class doc_estadoTipoDocumento
@@ -41,8 +41,9 @@ Namespace capadatos.samm_datos
 
         ''' <summary>
         ''' Snapshot of the values read by the id constructor. f_strActualizar compares against it
-        ''' to decide which a_ fields changed. Only that constructor writes these fields, and only
-        ''' for columns that are not null.
+        ''' to decide which a_ fields changed. That constructor writes these fields only for columns
+        ''' that are not null; a successful update copies the a_ values into them, and a successful
+        ''' insert all but active, which the insert does not send.
         ''' </summary>
         Dim m_int_id As Integer = 0
         Dim m_bol_active As Boolean = True
@@ -78,8 +79,8 @@ Namespace capadatos.samm_datos
         ' Shared consultas para reportes
         Public Shared Function f_str_textoEstadoTipoDocumento(ByVal p_int_idDocumento As Integer, ByVal p_int_idEstadoDocumento As Integer, ByVal p_int_idUsuario As Integer) As String
             ' Returns the first column of the first result row as text, or "" when the procedure
-            ' returns no rows. Errors are rethrown as a plain Exception prefixed with the method
-            ' name.
+            ' returns no rows or a null value. Errors are rethrown as a plain Exception prefixed
+            ' with the method name.
             Dim drt As New DataSet
             Dim cmd As DbCommand
             Dim db As Database = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
@@ -96,7 +97,7 @@ Namespace capadatos.samm_datos
                 drt.Tables(0).TableName = "doc_itemDocumento"
                 Dim dat_table As DataTable
                 dat_table = drt.Tables(0)
-                If dat_table.Rows.Count > 0 Then
+                If dat_table.Rows.Count > 0 AndAlso Not IsDBNull(dat_table.Rows(0).Item(0)) Then
                     Return dat_table.Rows(0).Item(0)
                 Else
                     Return ""
@@ -289,14 +290,17 @@ Namespace capadatos.samm_datos
             '
             ' Actualiza un registro en la base de datos
             '
+            If (m_db Is Nothing) Then
+                m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
+            End If
             Dim cmd As DbCommand = m_db.GetSqlStringCommand("upd_doc_estadoTipoDocumento")
             cmd.CommandType = CommandType.StoredProcedure
             m_db.AddInParameter(cmd, "@p_id", DbType.Int32, Me.a_int_id)
             ' Only fields whose a_ value differs from the m_ value captured at load are sent, so
             ' columns the caller did not change are never passed to the procedure. An object built
             ' with only a user id sends just @p_id and @p_id_usuario_Modifico unless fields were
-            ' assigned. The m_ copies are not refreshed after the call, so calling again resends
-            ' the same changed fields.
+            ' assigned. The m_ copies are refreshed after a successful call, so calling again
+            ' sends only the fields changed since then.
             If Me.a_bol_active <> Me.m_bol_active Then
                 m_db.AddInParameter(cmd, "@p_active", DbType.Boolean, Me.a_bol_active)
             End If
@@ -346,6 +350,8 @@ Namespace capadatos.samm_datos
                 Else
                     v_int_filasafectadas = m_db.ExecuteNonQuery(cmd)
                 End If
+                p_refrescarCopias()
+                Me.m_bol_active = Me.a_bol_active
             Catch ex As Exception
                 v_str_resultado = ex.Message
             End Try
@@ -354,13 +360,29 @@ Namespace capadatos.samm_datos
         End Function
         '  Fin del método Actualizar
 
+        Private Sub p_refrescarCopias()
+            Me.m_int_id = Me.a_int_id
+            Me.m_str_estadoTipoDocumento = Me.a_str_estadoTipoDocumento
+            Me.m_str_estadoTipoDocumento_codigo = Me.a_str_estadoTipoDocumento_codigo
+            Me.m_bol_afectaIndicador = Me.a_bol_afectaIndicador
+            Me.m_bol_editaDocumento = Me.a_bol_editaDocumento
+            Me.m_int_orden = Me.a_int_orden
+            Me.m_bol_puedeRegresar = Me.a_bol_puedeRegresar
+            Me.m_str_color = Me.a_str_color
+            Me.m_bol_afectaInventario = Me.a_bol_afectaInventario
+            Me.m_int_id_tipoDocumento = Me.a_int_id_tipoDocumento
+            Me.m_str_descripcion = Me.a_str_descripcion
+            Me.m_bol_observacionesObligatorio = Me.a_bol_observacionesObligatorio
+            Me.m_bol_motivoObligatorio = Me.a_bol_motivoObligatorio
+        End Sub
+
         ' ****************************************************************************************
         '   Insertar
         ' ****************************************************************************************
         Public Function f_strInsertar(p_str_uid As String, p_str_eid As String, Optional ByVal p_trn As DbTransaction = Nothing) As String
             ' m_db is marked NonSerialized, so an instance restored from serialization has Nothing
-            ' here. This method rebuilds it before use; the other instance methods use m_db as it
-            ' is.
+            ' here. This method, f_strActualizar, f_strActivar and the f_dtt_ related-list methods
+            ' rebuild it before use; the other instance methods use m_db as it is.
             If (m_db Is Nothing) Then
                 m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
             End If
@@ -400,10 +422,11 @@ Namespace capadatos.samm_datos
                 End If
                 ' The new id is read from column "id" of the first returned row. With no row, the
                 ' method reports "No se insertó el registro" and a_int_id keeps its previous
-                ' value. The m_ snapshot is not updated, so a later f_strActualizar on this object
-                ' still compares against the constructor defaults.
+                ' value. On success the m_ snapshot is refreshed with the values sent (active is not
+                ' sent), so a later f_strActualizar on this object compares against them.
                 If (v_drd_datos.Read) Then
                     Me.a_int_id = v_drd_datos("id")
+                    p_refrescarCopias()
                 Else
                     v_str_resultado = "No se insertó el registro"
                 End If
@@ -437,6 +460,9 @@ Namespace capadatos.samm_datos
             ' 
             ' Actualiza un registro en la base de datos
             '
+            If (m_db Is Nothing) Then
+                m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
+            End If
             Dim cmd As DbCommand = m_db.GetSqlStringCommand("act_doc_estadoTipoDocumento")
             cmd.CommandType = CommandType.StoredProcedure
             m_db.AddInParameter(cmd, "@p_id", DbType.Int32, Me.a_int_id)
@@ -594,6 +620,9 @@ Namespace capadatos.samm_datos
         Public Function f_dtt_motivoestados(ByVal p_str_eid As String) As DataTable
             Dim drt As New DataSet
             Dim cmd As DbCommand
+            If (m_db Is Nothing) Then
+                m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
+            End If
             ' The related-list methods below all follow one pattern. The eid picks the plain or
             ' the _m procedure, as in the listings above. The current a_int_id filters the rows.
             ' The returned table is always named "doc_estadoTipoDocumento", whatever it holds.
@@ -625,6 +654,9 @@ Namespace capadatos.samm_datos
         Public Function f_dtt_estadoTipoDocumento_perfiles(ByVal p_str_eid As String) As DataTable
             Dim drt As New DataSet
             Dim cmd As DbCommand
+            If (m_db Is Nothing) Then
+                m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
+            End If
             If p_str_eid = "" Then
                 cmd = m_db.GetSqlStringCommand("sel_doc_estadoTipoDocumento_perfilesXestadoTipoDocumento")
             Else
@@ -649,6 +681,9 @@ Namespace capadatos.samm_datos
         Public Function f_dtt_puntoIntegracion_estadoTipoDocumentos(ByVal p_str_eid As String) As DataTable
             Dim drt As New DataSet
             Dim cmd As DbCommand
+            If (m_db Is Nothing) Then
+                m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
+            End If
             If p_str_eid = "" Then
                 cmd = m_db.GetSqlStringCommand("sel_syn_puntoIntegracion_estadoTipoDocumentosXestadoTipoDocumento")
             Else
@@ -673,6 +708,9 @@ Namespace capadatos.samm_datos
         Public Function f_dtt_cumentosPadreAsociares(ByVal p_str_eid As String) As DataTable
             Dim drt As New DataSet
             Dim cmd As DbCommand
+            If (m_db Is Nothing) Then
+                m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
+            End If
             If p_str_eid = "" Then
                 cmd = m_db.GetSqlStringCommand("sel_esXestadoTipoDocumento")
             Else
@@ -697,6 +735,9 @@ Namespace capadatos.samm_datos
         Public Function f_dtt_estadoTipoDocumento_subtipoDocumentos(ByVal p_str_eid As String) As DataTable
             Dim drt As New DataSet
             Dim cmd As DbCommand
+            If (m_db Is Nothing) Then
+                m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
+            End If
             If p_str_eid = "" Then
                 cmd = m_db.GetSqlStringCommand("sel_doc_estadoTipoDocumento_subtipoDocumentosXestadoTipoDocumento")
             Else
@@ -721,6 +762,9 @@ Namespace capadatos.samm_datos
         Public Function f_dtt_gastos(ByVal p_str_eid As String) As DataTable
             Dim drt As New DataSet
             Dim cmd As DbCommand
+            If (m_db Is Nothing) Then
+                m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
+            End If
             If p_str_eid = "" Then
                 cmd = m_db.GetSqlStringCommand("sel_gas_gastosXestadoTipoDocumento")
             Else
@@ -745,6 +789,9 @@ Namespace capadatos.samm_datos
         Public Function f_dtt_documento_estadoTipoDocumentos(ByVal p_str_eid As String) As DataTable
             Dim drt As New DataSet
             Dim cmd As DbCommand
+            If (m_db Is Nothing) Then
+                m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
+            End If
             If p_str_eid = "" Then
                 cmd = m_db.GetSqlStringCommand("sel_doc_documento_estadoTipoDocumentosXestadoTipoDocumento")
             Else
@@ -769,6 +816,9 @@ Namespace capadatos.samm_datos
         Public Function f_dtt_documentos(ByVal p_str_eid As String) As DataTable
             Dim drt As New DataSet
             Dim cmd As DbCommand
+            If (m_db Is Nothing) Then
+                m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
+            End If
             If p_str_eid = "" Then
                 cmd = m_db.GetSqlStringCommand("sel_doc_documentosXestadoTipoDocumento")
             Else
@@ -793,6 +843,9 @@ Namespace capadatos.samm_datos
         Public Function f_dtt_envioCorreos(ByVal p_str_eid As String) As DataTable
             Dim drt As New DataSet
             Dim cmd As DbCommand
+            If (m_db Is Nothing) Then
+                m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
+            End If
             If p_str_eid = "" Then
                 cmd = m_db.GetSqlStringCommand("sel_gen_envioCorreosXestadoTipoDocumento")
             Else
