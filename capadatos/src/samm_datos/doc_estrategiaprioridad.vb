@@ -62,8 +62,9 @@ Public Class doc_estrategiaPrioridad
 #End Region
 
     ''' <summary>
-    ''' This field is not serialized, so a deserialized instance has m_db = Nothing. Only
-    ''' f_strInsertar rebuilds it; every other instance method uses it as is.
+    ''' This field is not serialized, so a deserialized instance has m_db = Nothing. f_strInsertar,
+    ''' f_strActualizar, f_strActivar and f_str_enlazarAuxiliares rebuild it; every other instance
+    ''' method uses it as is.
     ''' </summary>
     <NonSerialized> _
     Private m_db As Database = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
@@ -223,6 +224,7 @@ Public Class doc_estrategiaPrioridad
     Public Function f_strActualizar(Optional ByVal p_trn As DbTransaction = Nothing) As String
         Dim intFilasAfectadas As Integer
         Dim p_str_error As String = ""
+        If m_db Is Nothing Then m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
         Dim cmd As DbCommand = m_db.GetSqlStringCommand("upd_doc_estrategiaPrioridad")
 
 
@@ -413,6 +415,7 @@ Public Class doc_estrategiaPrioridad
     Public Function f_strActivar(Optional ByVal p_trn As DbTransaction = Nothing) As String
         Dim intFilasAfectadas As Integer
         Dim p_str_error As String = ""
+        If m_db Is Nothing Then m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
         Dim cmd As DbCommand = m_db.GetSqlStringCommand("act_doc_estrategiaPrioridad")
 
 
@@ -543,6 +546,7 @@ Public Class doc_estrategiaPrioridad
     ''' </summary>
     Public Sub f_str_enlazarAuxiliares()
         Dim l_dst_resultados As New DataSet
+        If m_db Is Nothing Then m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
         Dim cmd As DbCommand = m_db.GetSqlStringCommand("reg_doc_estrategiaPrioridad_aux")
         cmd.CommandType = CommandType.StoredProcedure
 
