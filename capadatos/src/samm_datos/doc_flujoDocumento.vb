@@ -70,8 +70,8 @@ Namespace capadatos.samm_datos
     Private m_int_id_usuario_modifico As Int32 = 0
 
     ''' <summary>
-    ''' The connection object is not serialized, so it is Nothing after deserialization. Only
-    ''' f_strInsertar recreates it, and the other instance methods call m_db directly.
+    ''' The connection object is not serialized, so it is Nothing after deserialization. Insert,
+    ''' update, activation and label lookup recreate it, and the _aux methods call m_db directly.
     ''' </summary>
     <NonSerialized()> _
     Private m_db As Microsoft.Practices.EnterpriseLibrary.Data.Database
@@ -200,6 +200,9 @@ Namespace capadatos.samm_datos
     ''' </summary>
     Public Function f_strActualizar(Optional ByVal p_trn As System.Data.Common.DbTransaction = Nothing) As String
         f_strActualizar = ""
+        If m_db Is Nothing Then
+            m_db = capadatos.conexion.CrearBaseDatos(New capadatos.conexion().f_str_cadenaConexion)
+        End If
         Dim l_cmd_doc_flujoDocumento As System.Data.Common.DbCommand = m_db.GetSqlStringCommand("upd_doc_flujoDocumento")
 
         l_cmd_doc_flujoDocumento.CommandType = CommandType.StoredProcedure
@@ -270,8 +273,8 @@ Namespace capadatos.samm_datos
     ''' </summary>
     Public Function f_strInsertar(ByVal p_str_uid As String, ByVal p_str_eid As String, Optional ByVal p_trn As System.Data.Common.DbTransaction = Nothing) As String
 
-        ' This recreates the connection for an object restored from serialization, which the other
-        ' instance methods do not do.
+        ' This recreates the connection for an object restored from serialization, as update,
+        ' activation and label lookup also do.
         If m_db Is Nothing Then
             m_db = capadatos.conexion.CrearBaseDatos(New capadatos.conexion().f_str_cadenaConexion)
         End If
@@ -337,6 +340,9 @@ Namespace capadatos.samm_datos
     ''' </summary>
     Public Function f_strActivar(Optional ByVal p_trn As System.Data.Common.DbTransaction = Nothing) As String
         f_strActivar = ""
+        If m_db Is Nothing Then
+            m_db = capadatos.conexion.CrearBaseDatos(New capadatos.conexion().f_str_cadenaConexion)
+        End If
         Dim l_cmd_doc_flujoDocumento As System.Data.Common.DbCommand = m_db.GetSqlStringCommand("act_doc_flujoDocumento")
 
         l_cmd_doc_flujoDocumento.CommandType = CommandType.StoredProcedure
@@ -462,6 +468,9 @@ Namespace capadatos.samm_datos
     ''' </summary>
     Public Sub f_str_enlazarAuxiliares()
         Dim l_dts_doc_flujoDocumento = New DataSet()
+        If m_db Is Nothing Then
+            m_db = capadatos.conexion.CrearBaseDatos(New capadatos.conexion().f_str_cadenaConexion)
+        End If
         Dim l_cmd_doc_flujoDocumento As System.Data.Common.DbCommand = m_db.GetSqlStringCommand("reg_doc_flujoDocumento_aux")
         l_cmd_doc_flujoDocumento.CommandType = CommandType.StoredProcedure
         m_db.AddInParameter(l_cmd_doc_flujoDocumento, "@p_id", DbType.Int32, a_int_id)
