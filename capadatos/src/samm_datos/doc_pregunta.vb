@@ -33,8 +33,8 @@ Public Class doc_pregunta
     Private m_str_eid As String = ""
     Private m_int_id_usuario_modifico As Integer = 0
     ''' <summary>
-    ''' After deserialization m_db is Nothing. Only f_strInsertar recreates it, so every other
-    ''' instance method throws until a new connection is set.
+    ''' After deserialization m_db is Nothing. f_strInsertar, f_strActualizar and f_strActivar
+    ''' recreate it, so every other instance method throws until a new connection is set.
     ''' </summary>
     <NonSerialized()>
     Private m_db As Database
@@ -141,6 +141,9 @@ Public Class doc_pregunta
     Public Function f_strActualizar(Optional p_trn As DbTransaction = Nothing) As String
         Dim int_regs_act As Integer
         Dim str_error As String = ""
+        If m_db Is Nothing Then
+            m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
+        End If
         Dim dbc_comando As DbCommand = m_db.GetSqlStringCommand("upd_doc_pregunta")
         dbc_comando.CommandType = CommandType.StoredProcedure
         m_db.AddInParameter(dbc_comando, "@p_id", DbType.Int32, a_int_id)
@@ -243,6 +246,9 @@ Public Class doc_pregunta
         Dim int_regs_act As Integer
         Dim str_error As String = ""
 
+        If m_db Is Nothing Then
+            m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
+        End If
         Dim dbc_comando As DbCommand = m_db.GetSqlStringCommand("act_doc_pregunta")
         dbc_comando.CommandType = CommandType.StoredProcedure
         m_db.AddInParameter(dbc_comando, "@p_id", DbType.Int32, a_int_id)
