@@ -43,9 +43,9 @@ Namespace capadatos.samm_datos
 
 
         ''' <summary>
-        ''' These m_ copies are set only by the loading constructor. Nothing else here refreshes
-        ''' them, so after an insert or an update they still hold the values first read or their
-        ''' declared defaults.
+        ''' These m_ copies are set by the loading constructor and refreshed after a successful
+        ''' update. An insert does not refresh them, so after an insert they still hold the values
+        ''' first read or their declared defaults.
         ''' </summary>
         Private m_int_id As Integer = 0
         Private m_bol_active As Boolean = True
@@ -74,8 +74,8 @@ Namespace capadatos.samm_datos
 
 
         ''' <summary>
-        ''' Excluded from serialization, so a deserialized instance has m_db = Nothing. Only
-        ''' f_strInsertar rebuilds it before use.
+        ''' Excluded from serialization, so a deserialized instance has m_db = Nothing.
+        ''' f_strInsertar, f_strActualizar and f_strActivar rebuild it before use.
         ''' </summary>
         <NonSerialized()> _
         Private m_db As Database = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
@@ -202,13 +202,14 @@ Namespace capadatos.samm_datos
         ''' propagate from here.
         ''' </summary>
         Public Function f_strActualizar(Optional ByVal p_trn As DbTransaction = Nothing) As String
+            If m_db Is Nothing Then m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
             Dim result As Integer
             Dim resErr As String = ""
             Dim cmd As DbCommand = m_db.GetSqlStringCommand("upd_equ_alquiler")
 
             cmd.CommandType = CommandType.StoredProcedure
             ' The id is always sent, but every other field goes only when its working a_ value
-            ' differs from the m_ copy taken at load. The update procedure must therefore give
+            ' differs from the m_ copy from load or the last update. The update procedure must therefore give
             ' each optional parameter a default, or SQL Server rejects the call.
             m_db.AddInParameter(cmd, "@p_id", DbType.Int32, a_int_id)
             ' VB string comparison treats Nothing as "", so changing a string between those two
@@ -237,6 +238,18 @@ Namespace capadatos.samm_datos
                 Else
                     result = m_db.ExecuteNonQuery(cmd)
                 End If
+                m_bol_active = a_bol_active
+                m_str_alquiler = a_str_alquiler
+                m_str_alquiler_codigo = a_str_alquiler_codigo
+                m_dat_fechaCompromiso_ff = a_dat_fechaCompromiso_ff
+                m_int_id_documento = a_int_id_documento
+                m_int_id_sucursal = a_int_id_sucursal
+                m_int_id_tercero = a_int_id_tercero
+                m_int_id_subtipoDocumento = a_int_id_subtipoDocumento
+                m_dat_fechaFin_ff = a_dat_fechaFin_ff
+                m_bol_mesVencido = a_bol_mesVencido
+                m_int_alquiler_numero = a_int_alquiler_numero
+                m_str_observaciones = a_str_observaciones
 
             Catch ex As Exception
                 resErr = ex.Message
@@ -316,6 +329,7 @@ Namespace capadatos.samm_datos
         ''' calling to deactivate.
         ''' </summary>
         Public Function f_strActivar(Optional ByVal p_trn As DbTransaction = Nothing) As String
+            If m_db Is Nothing Then m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
             Dim result As Integer
             Dim resErr As String = ""
 
