@@ -489,9 +489,10 @@ Public Class equ_campana_documento_OT
         Using l_cnt_connection As Common.DbConnection = m_db.CreateConnection()
             l_cnt_connection.Open()
 
-            ' Steps report failures through their returned text, not by throwing, so Commit still
-            ' runs after a failed step. Only exceptions raised here directly (the read, a cast)
-            ' reach the Rollback. Callers must treat any non-empty result as a failure.
+            ' Steps report failures through their returned text, not by throwing, so any text from
+            ' a step rolls the transaction back instead of committing. Exceptions raised here
+            ' directly (the read, a cast) also reach the Rollback. Callers must treat any non-empty
+            ' result as a failure.
             Dim l_trn_transaction = l_cnt_connection.BeginTransaction()
 
             Try
@@ -530,7 +531,11 @@ Public Class equ_campana_documento_OT
                     End If
                 Next
 
-                l_trn_transaction.Commit()
+                If l_str_resultado = "" Then
+                    l_trn_transaction.Commit()
+                Else
+                    l_trn_transaction.Rollback()
+                End If
             Catch rex As Exception
                 Try
                     l_trn_transaction.Rollback()
@@ -568,7 +573,7 @@ Public Class equ_campana_documento_OT
             l_cnt_connection.Open()
 
             ' Same sequence as f_str_actualizarXcampana with the roles swapped. Failures are
-            ' returned as text, so Commit runs even when a step reported an error.
+            ' returned as text, and any such text rolls the transaction back.
             Dim l_trn_transaction = l_cnt_connection.BeginTransaction()
 
             Try
@@ -601,7 +606,11 @@ Public Class equ_campana_documento_OT
                     End If
                 Next
 
-                l_trn_transaction.Commit()
+                If l_str_resultado = "" Then
+                    l_trn_transaction.Commit()
+                Else
+                    l_trn_transaction.Rollback()
+                End If
             Catch rex As Exception
                 Try
                     l_trn_transaction.Rollback()
