@@ -50,7 +50,7 @@ Public Class equ_certificado
 
     ''' <summary>
     ''' Left out of serialization, so a deserialized instance has m_db as Nothing. Only
-    ''' f_strInsertar recreates it.
+    ''' f_strInsertar and f_strActualizar recreate it.
     ''' </summary>
     <NonSerialized()> _
     Private m_db As Database
@@ -186,6 +186,9 @@ Public Class equ_certificado
         Dim li_resultado As Integer
         Dim msj_error As String = ""
         Dim cmd As Common.DbCommand
+        If m_db Is Nothing Then
+            m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
+        End If
         cmd = m_db.GetSqlStringCommand("upd_equ_certificado")
         cmd.CommandType = CommandType.StoredProcedure
 
