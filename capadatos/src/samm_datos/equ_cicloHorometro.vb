@@ -8,8 +8,8 @@ Namespace capadatos.samm_datos
     ''' Record for one hour-meter cycle. Callers edit the public a_ fields, while the private m_
     ''' fields keep the values last read by the loading constructor. f_strActualizar compares the
     ''' two to decide which columns to send. The Database handle is not serialized, so after
-    ''' deserialization only f_strInsertar recreates it, and every other instance method uses m_db
-    ''' directly.
+    ''' deserialization f_strInsertar, f_strActualizar and f_strActivar recreate it, and every other
+    ''' instance method uses m_db directly.
     ''' </summary>
     <System.Serializable()>
     Public Class equ_cicloHorometro
@@ -179,6 +179,9 @@ Namespace capadatos.samm_datos
             ' again sends the same changed fields.
             Dim l_int_filasAfectadas As Integer
             Dim l_str_resultado As String = ""
+            If m_db Is Nothing Then
+                m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
+            End If
             Dim l_com_comando As DbCommand = m_db.GetSqlStringCommand("upd_equ_cicloHorometro")
             l_com_comando.CommandType = CommandType.StoredProcedure
             ' Only changed fields are sent. The id and the modifying user are always sent, and any
@@ -305,6 +308,9 @@ Namespace capadatos.samm_datos
             ' deactivates. Returns "" on success or a message prefixed with the class name.
             Dim l_int_filasAfectadas As Integer
             Dim l_str_resultado As String = ""
+            If m_db Is Nothing Then
+                m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
+            End If
             Dim l_com_comando As DbCommand = m_db.GetSqlStringCommand("act_equ_cicloHorometro")
             l_com_comando.CommandType = CommandType.StoredProcedure
             m_db.AddInParameter(l_com_comando, "@p_id", DbType.Int32, a_int_id)
