@@ -127,9 +127,10 @@ Public Class equ_equipo
     ''' </summary>
     Private m_int_id_usuario_modifico As Integer = 0
     ''' <summary>
-    ''' NonSerialized, so a deserialized instance has m_db = Nothing. Only f_strInsertar recreates
-    ''' it. Every other instance method calls m_db outside its Try, so each one throws
-    ''' NullReferenceException until a new instance is built or f_strInsertar has run.
+    ''' NonSerialized, so a deserialized instance has m_db = Nothing. f_strInsertar, f_strActualizar,
+    ''' f_strActivar and the f_dtt_ instance queries recreate it. Every other instance method calls
+    ''' m_db outside its Try, so each one throws NullReferenceException until a new instance is
+    ''' built or one of those methods has run.
     ''' </summary>
     <NonSerialized()> Private m_db As Database
     ''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''
@@ -708,9 +709,12 @@ Public Class equ_equipo
         ' left out of the call. Returns "" when the database call raises no exception. The
         ' affected row count is not checked, so an id that matches no row also returns "". Any
         ' other outcome returns the exception message, and this part never throws. Errors before
-        ' the Try, such as m_db = Nothing, still throw.
+        ' the Try still throw.
         Dim int_filas_afectadas As Integer
         Dim str_resultado As String = ""
+        If m_db Is Nothing Then
+            m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
+        End If
         Dim cmd_comando As Common.DbCommand = m_db.GetSqlStringCommand("upd_equ_equipo")
         cmd_comando.CommandType = CommandType.StoredProcedure
 
@@ -955,6 +959,9 @@ Public Class equ_equipo
         ' Sends a_bol_active whether or not it differs from the loaded value, and leaves
         ' m_bol_active unchanged. Returns "" on success, or the message prefixed with the type
         ' name on failure. The row count is not checked.
+        If m_db Is Nothing Then
+            m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
+        End If
         Dim cmd_comando As Common.DbCommand = m_db.GetSqlStringCommand("act_equ_equipo")
         cmd_comando.CommandType = CommandType.StoredProcedure
 
@@ -1123,6 +1130,9 @@ Public Class equ_equipo
     Public Function f_dtt_contratoEquipos(ByVal p_str_eid As String) As DataTable
         Dim ds_datos As New DataSet
         Dim cmd_comando As Common.DbCommand
+        If m_db Is Nothing Then
+            m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
+        End If
         If p_str_eid = "" Then
             cmd_comando = m_db.GetSqlStringCommand("sel_cnt_contratoEquiposXequipo")
         Else
@@ -1148,6 +1158,9 @@ Public Class equ_equipo
     Public Function f_dtt_overhalles(ByVal p_str_eid As String) As DataTable
         Dim ds_datos As New DataSet
         Dim cmd_comando As Common.DbCommand
+        If m_db Is Nothing Then
+            m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
+        End If
         If p_str_eid = "" Then
             cmd_comando = m_db.GetSqlStringCommand("sel_equ_overhallesXequipo")
         Else
@@ -1170,6 +1183,9 @@ Public Class equ_equipo
     Public Function f_dtt_documento_otes(ByVal p_str_eid As String) As DataTable
         Dim ds_datos As New DataSet
         Dim cmd_comando As Common.DbCommand
+        If m_db Is Nothing Then
+            m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
+        End If
         If p_str_eid = "" Then
             cmd_comando = m_db.GetSqlStringCommand("sel_doc_documento.otesXequipo")
         Else
@@ -1192,6 +1208,9 @@ Public Class equ_equipo
     Public Function f_dtt_prestamo_equipos(ByVal p_str_eid As String) As DataTable
         Dim ds_datos As New DataSet
         Dim cmd_comando As Common.DbCommand
+        If m_db Is Nothing Then
+            m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
+        End If
         If p_str_eid = "" Then
             cmd_comando = m_db.GetSqlStringCommand("sel_equ_prestamo_equiposXequipo")
         Else
@@ -1214,6 +1233,9 @@ Public Class equ_equipo
     Public Function f_dtt_documento_solicitudes(ByVal p_str_eid As String) As DataTable
         Dim ds_datos As New DataSet
         Dim cmd_comando As Common.DbCommand
+        If m_db Is Nothing Then
+            m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
+        End If
         If p_str_eid = "" Then
             cmd_comando = m_db.GetSqlStringCommand("sel_doc_documento.solicitudesXequipo")
         Else
@@ -1236,6 +1258,9 @@ Public Class equ_equipo
     Public Function f_dtt_cicloHorometros(ByVal p_str_eid As String) As DataTable
         Dim ds_datos As New DataSet
         Dim cmd_comando As Common.DbCommand
+        If m_db Is Nothing Then
+            m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
+        End If
         If p_str_eid = "" Then
             cmd_comando = m_db.GetSqlStringCommand("sel_equ_cicloHorometrosXequipo")
         Else
@@ -1258,6 +1283,9 @@ Public Class equ_equipo
     Public Function f_dtt_trazabilidades(ByVal p_str_eid As String) As DataTable
         Dim ds_datos As New DataSet
         Dim cmd_comando As Common.DbCommand
+        If m_db Is Nothing Then
+            m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
+        End If
         If p_str_eid = "" Then
             cmd_comando = m_db.GetSqlStringCommand("sel_equ_trazabilidadesXequipo")
         Else
@@ -1280,6 +1308,9 @@ Public Class equ_equipo
     Public Function f_dtt_eventos(ByVal p_str_eid As String) As DataTable
         Dim ds_datos As New DataSet
         Dim cmd_comando As Common.DbCommand
+        If m_db Is Nothing Then
+            m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
+        End If
         If p_str_eid = "" Then
             cmd_comando = m_db.GetSqlStringCommand("sel_dis_eventosXequipo")
         Else
@@ -1302,6 +1333,9 @@ Public Class equ_equipo
     Public Function f_dtt_detalleAlquileres(ByVal p_str_eid As String) As DataTable
         Dim ds_datos As New DataSet
         Dim cmd_comando As Common.DbCommand
+        If m_db Is Nothing Then
+            m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
+        End If
         If p_str_eid = "" Then
             cmd_comando = m_db.GetSqlStringCommand("sel_equ_detalleAlquileresXequipo")
         Else
@@ -1324,6 +1358,9 @@ Public Class equ_equipo
     Public Function f_dtt_detallePagoAlquileres(ByVal p_str_eid As String) As DataTable
         Dim ds_datos As New DataSet
         Dim cmd_comando As Common.DbCommand
+        If m_db Is Nothing Then
+            m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
+        End If
         If p_str_eid = "" Then
             cmd_comando = m_db.GetSqlStringCommand("sel_equ_detallePagoAlquileresXequipo")
         Else
@@ -1346,6 +1383,9 @@ Public Class equ_equipo
     Public Function f_dtt_obra_equipos(ByVal p_str_eid As String) As DataTable
         Dim ds_datos As New DataSet
         Dim cmd_comando As Common.DbCommand
+        If m_db Is Nothing Then
+            m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
+        End If
         If p_str_eid = "" Then
             cmd_comando = m_db.GetSqlStringCommand("sel_dis_obra_equiposXequipo")
         Else
@@ -1368,6 +1408,9 @@ Public Class equ_equipo
     Public Function f_dtt_equipos(ByVal p_str_eid As String) As DataTable
         Dim ds_datos As New DataSet
         Dim cmd_comando As Common.DbCommand
+        If m_db Is Nothing Then
+            m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
+        End If
         If p_str_eid = "" Then
             cmd_comando = m_db.GetSqlStringCommand("sel_equ_equiposXequipo")
         Else
@@ -1390,6 +1433,9 @@ Public Class equ_equipo
     Public Function f_dtt_recursoFisicos(ByVal p_str_eid As String) As DataTable
         Dim ds_datos As New DataSet
         Dim cmd_comando As Common.DbCommand
+        If m_db Is Nothing Then
+            m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
+        End If
         If p_str_eid = "" Then
             cmd_comando = m_db.GetSqlStringCommand("sel_pro_recursoFisicosXequipo")
         Else
@@ -1412,6 +1458,9 @@ Public Class equ_equipo
     Public Function f_dtt_equipoAtributos(ByVal p_str_eid As String) As DataTable
         Dim ds_datos As New DataSet
         Dim cmd_comando As Common.DbCommand
+        If m_db Is Nothing Then
+            m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
+        End If
         If p_str_eid = "" Then
             cmd_comando = m_db.GetSqlStringCommand("sel_equ_equipoAtributosXequipo")
         Else
@@ -1434,6 +1483,9 @@ Public Class equ_equipo
     Public Function f_dtt_documento_cotizaciones(ByVal p_str_eid As String) As DataTable
         Dim ds_datos As New DataSet
         Dim cmd_comando As Common.DbCommand
+        If m_db Is Nothing Then
+            m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
+        End If
         If p_str_eid = "" Then
             cmd_comando = m_db.GetSqlStringCommand("sel_doc_documento.cotizacionesXequipo")
         Else
