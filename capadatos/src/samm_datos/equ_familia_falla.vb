@@ -6,7 +6,7 @@ Namespace capadatos.samm_datos
 
 ''' <summary>
 ''' Data-access object for one equipment family to fault link. The public a_ fields hold the values
-''' to write, and the private m_ fields hold the values as they were last read from the database.
+''' to write, and the private m_ fields hold the values as they were last read from or updated in the database.
 ''' </summary>
 <System.Serializable()> _
 Public Class equ_familia_falla
@@ -22,8 +22,8 @@ Public Class equ_familia_falla
     Public a_int_id_falla As Integer = 0
     Public a_str_falla_aux As String = ""
     ''' <summary>
-    ''' f_strActualizar compares against these fields. They change only in the loading constructor,
-    ''' so after an insert or update they still hold the loaded or default values.
+    ''' f_strActualizar compares against these fields. They change in the loading constructor and
+    ''' after a successful f_strActualizar, so after an insert they still hold the loaded or default values.
     ''' </summary>
     Private m_int_id As Integer = 0
     Private m_bol_active As Boolean = True
@@ -168,6 +168,10 @@ Public Class equ_familia_falla
             Else
                 v_int_resultado = m_db.ExecuteNonQuery(l_dbcComando)
             End If
+            m_bol_active = Me.a_bol_active
+            m_str_familia_falla = Me.a_str_familia_falla
+            m_int_id_familia = Me.a_int_id_familia
+            m_int_id_falla = Me.a_int_id_falla
         Catch ex As Exception
             v_str_resultado = ex.Message
         End Try
@@ -504,10 +508,14 @@ Public Class equ_familia_falla
                         v_str_resultado &= f_strInsertar(p_str_uid, p_str_eid, trn)
                     End If
                 Next
-                ' Only an exception thrown inside this Try causes a rollback. f_strActivar and
+                ' An exception thrown inside this Try causes a rollback. f_strActivar and
                 ' f_strInsertar catch their own errors and return them as text, which is appended
-                ' here, and the transaction still commits.
-                trn.Commit()
+                ' here, and any such text also rolls the transaction back.
+                If v_str_resultado = "" Then
+                    trn.Commit()
+                Else
+                    trn.Rollback()
+                End If
             Catch ex As Exception
                 Try
                     ' If Rollback itself throws, ex.Message is not appended and only the rollback
@@ -563,7 +571,11 @@ Public Class equ_familia_falla
                         v_str_resultado &= f_strInsertar(p_str_uid, p_str_eid, trn)
                     End If
                 Next
-                trn.Commit()
+                If v_str_resultado = "" Then
+                    trn.Commit()
+                Else
+                    trn.Rollback()
+                End If
             Catch ex As Exception
                 Try
                     trn.Rollback()
