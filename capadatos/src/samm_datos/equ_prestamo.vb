@@ -67,8 +67,8 @@ Namespace capadatos.samm_datos
 		Return m_int_id_usuario_modifico
 	End Function
 	''' <summary>
-	''' Not serialized, so a deserialized instance has m_db = Nothing. Only f_strInsertar recreates
-	''' it; the other instance methods use it as it is.
+	''' Not serialized, so a deserialized instance has m_db = Nothing. f_strInsertar, f_strActualizar
+	''' and f_strActivar recreate it; the other instance methods use it as it is.
 	''' </summary>
 	<NonSerialized()> Dim m_db As Database
 #End Region
@@ -144,6 +144,7 @@ Namespace capadatos.samm_datos
 	Function f_strActualizar(Optional ByVal p_trn As Common.DbTransaction = Nothing) As String
 		Dim v_int_registrosActualizados As Integer
 		Dim v_str_resultado As String = ""
+		If m_db Is Nothing Then m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
 		Dim v_cmm_comando As Common.DbCommand = m_db.GetSqlStringCommand("upd_equ_prestamo")
 
 		v_cmm_comando.CommandType = CommandType.StoredProcedure
@@ -251,6 +252,7 @@ Namespace capadatos.samm_datos
 	Function f_strActivar(Optional ByVal p_trn As Common.DbTransaction = Nothing) As String
 		Dim v_int_registrosActualizados As Integer
 		Dim v_str_resultado As String = ""
+		If m_db Is Nothing Then m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
 		Dim v_cmm_comando As Common.DbCommand = m_db.GetSqlStringCommand("act_equ_prestamo")
 
 		v_cmm_comando.CommandType = CommandType.StoredProcedure
