@@ -33,8 +33,8 @@ Public Class gas_documento_ot_detalleGasto
     Private m_str_eid As String = ""
     Private m_int_id_usuario_modifico As Integer = 0
     ''' <summary>
-    ''' The database handle is not serialized, so it is Nothing after deserialization. Only
-    ''' f_strInsertar re-creates it; every other instance method uses it directly.
+    ''' The database handle is not serialized, so it is Nothing after deserialization. The insert,
+    ''' update, activate and sync methods re-create it; the other instance methods use it directly.
     ''' </summary>
     <NonSerialized()> _
     Private m_db As Database
@@ -126,6 +126,7 @@ Public Class gas_documento_ot_detalleGasto
     ''' Returns an empty string on success, or the database message on failure. Nothing is thrown.
     ''' </summary>
     Public Function f_strActualizar(Optional ByVal p_trn As Common.DbTransaction = Nothing) As String
+        If m_db Is Nothing Then m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
         Dim res As Integer
         Dim cmm As Common.DbCommand
         Dim str_error As String = ""
@@ -215,6 +216,7 @@ Public Class gas_documento_ot_detalleGasto
     ''' prefixed with the class name.
     ''' </summary>
     Public Function f_strActivar(Optional ByVal p_trn As Common.DbTransaction = Nothing) As String
+        If m_db Is Nothing Then m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
         Dim res As Integer
         Dim cmm As Common.DbCommand
         Dim str_error As String = ""
@@ -410,6 +412,7 @@ Public Class gas_documento_ot_detalleGasto
     ''' or gets a new row. Instance fields are left set to the last row processed.
     ''' </summary>
     Public Function f_str_actualizarXdocumento_ot(ByVal detalleGasto() As Integer, ByVal p_int_iddocumento_ot As Integer, ByVal p_str_eid As String, ByVal p_str_uid As String) As String
+        If m_db Is Nothing Then m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
         Dim str_error As String = ""
         Dim cnn As Common.DbConnection
         cnn = m_db.CreateConnection
@@ -482,6 +485,7 @@ Public Class gas_documento_ot_detalleGasto
     ''' rules apply for repeats, empty input and commit.
     ''' </summary>
     Public Function f_str_actualizarXdetalleGasto(ByVal documento_ot() As Integer, ByVal p_int_iddetalleGasto As Integer, ByVal p_str_eid As String, ByVal p_str_uid As String) As String
+        If m_db Is Nothing Then m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
         Dim str_error As String = ""
         Dim cnn As Common.DbConnection
         cnn = m_db.CreateConnection
