@@ -37,7 +37,8 @@ Public Class gen_bodega_usuario
     Private m_int_id_usuario_modifico As Integer = 0
     ''' <summary>
     ''' NonSerialized keeps the Database object out of the serialized instance. After
-    ''' deserialization it is Nothing until f_strInsertar rebuilds it.
+    ''' deserialization it is Nothing until f_strInsertar, f_strActualizar, f_strActivar, the _aux
+    ''' methods or the sync methods f_str_actualizarXbodega and f_str_actualizarXusuario rebuild it.
     ''' </summary>
     <NonSerialized()> _
     Private m_db As Database = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
@@ -164,6 +165,9 @@ Public Class gen_bodega_usuario
         ' del item ExecuteNonQuery.
         Dim v_int_registrosAfectados As Integer 'Almacena el número de registros afectados
         Dim v_str_mensaje As String = ""
+        If m_db Is Nothing Then
+            m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
+        End If
         Dim cmdUpdate As DbCommand = m_db.GetSqlStringCommand("upd_gen_bodega_usuario")
         cmdUpdate.CommandType = CommandType.StoredProcedure
 
@@ -287,6 +291,9 @@ Public Class gen_bodega_usuario
         ' del item ExecuteNonQuery.
         Dim v_int_registrosAfectados As Integer 'Almacena el número de registros afectados
         Dim v_str_mensaje As String = ""
+        If m_db Is Nothing Then
+            m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
+        End If
         Dim cmdUpdate As DbCommand = m_db.GetSqlStringCommand("act_gen_bodega_usuario")
         cmdUpdate.CommandType = CommandType.StoredProcedure
 
@@ -472,6 +479,9 @@ Public Class gen_bodega_usuario
     Public Function f_strActualizar_gen_bodega_usuario_aux(ByVal p_str_uid As String, ByVal p_str_bodega_usuario_usuario_usuario As String, ByVal p_str_bodega_usuario_usuario_usuario_codigo As String, ByVal p_str_bodega_usuario_bodega_bodega As String, ByVal p_str_bodega_usuario_bodega_bodega_codigo As String) As String
         Dim dtsResultado As New DataSet()
         Dim v_str_mensaje As String = ""
+        If m_db Is Nothing Then
+            m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
+        End If
         ' Crear una instancia de la clase que se usará para llamar a los métodos del Application Block.
         Dim cmdInsertar As DbCommand = m_db.GetSqlStringCommand("ins_gen_bodega_usuario_aux")
         cmdInsertar.CommandType = CommandType.StoredProcedure
@@ -501,6 +511,9 @@ Public Class gen_bodega_usuario
     Public Function f_strInsertar_gen_bodega_usuario_aux(ByVal p_str_uid As String, ByVal p_str_bodega_usuario_usuario_usuario As String, ByVal p_str_bodega_usuario_usuario_usuario_codigo As String, ByVal p_str_bodega_usuario_bodega_bodega As String, ByVal p_str_bodega_usuario_bodega_bodega_codigo As String) As String
         Dim dtsResultado As New DataSet()
         Dim v_str_mensaje As String = ""
+        If m_db Is Nothing Then
+            m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
+        End If
         Dim cmdInsertar As DbCommand = m_db.GetSqlStringCommand("ins_gen_bodega_usuario_aux")
         cmdInsertar.CommandType = CommandType.StoredProcedure
         ' Agregar parámetros de Input para el ADO
@@ -526,6 +539,9 @@ Public Class gen_bodega_usuario
 
     Public Function f_str_actualizarXbodega(ByVal usuario() As Integer, ByVal p_int_idbodega As Integer, ByVal p_str_eid As String, ByVal p_str_uid As String) As String
         Dim p_str_mensaje As String = ""
+        If m_db Is Nothing Then
+            m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
+        End If
 
         ' CreateConnection: permite crear una conexión
         ' Crear la conexión para la transacción
@@ -586,6 +602,12 @@ Public Class gen_bodega_usuario
 
                 Next
 
+                If p_str_mensaje <> "" Then
+                    Dim v_str_error As String = p_str_mensaje
+                    p_str_mensaje = ""
+                    Throw New Exception(v_str_error)
+                End If
+
                 ' Aprobar la transacción
                 dbTrn.Commit()
             Catch ex As Exception
@@ -611,6 +633,9 @@ Public Class gen_bodega_usuario
 
     Public Function f_str_actualizarXusuario(ByVal bodega() As Integer, ByVal p_int_idusuario As Integer, ByVal p_str_eid As String, ByVal p_str_uid As String) As String
         Dim p_str_mensaje As String = ""
+        If m_db Is Nothing Then
+            m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
+        End If
 
         ' CreateConnection: permite crear una conexión
         ' Crear la conexión para la transacción
@@ -663,6 +688,12 @@ Public Class gen_bodega_usuario
                     End If
 
                 Next
+
+                If p_str_mensaje <> "" Then
+                    Dim v_str_error As String = p_str_mensaje
+                    p_str_mensaje = ""
+                    Throw New Exception(v_str_error)
+                End If
 
                 ' Aprobar la transacción
                 dbTrn.Commit()
