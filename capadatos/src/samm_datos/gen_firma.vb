@@ -1,6 +1,7 @@
 Imports System.Data.SqlClient
 Imports System.Data
 Imports System.Data.Common
+Imports System.Linq
 Imports Microsoft.Practices.EnterpriseLibrary.Data
 
 Namespace capadatos.samm_datos
@@ -31,8 +32,8 @@ Namespace capadatos.samm_datos
 	Private m_str_eid As String = ""
 	Private m_int_id_usuario_modifico As Int32 = 0
 	''' <summary>
-	''' Not serialized, so after deserialization this is Nothing; only f_strInsertar rebuilds it
-	''' before use.
+	''' Not serialized, so after deserialization this is Nothing; f_strInsertar, f_strActualizar,
+	''' f_strActivar and the _aux methods rebuild it before use.
 	''' </summary>
 	<NonSerialized()>
 	Private m_db As Database = conexion.CrearBaseDatos((New conexion).f_str_cadenaConexion)
@@ -126,6 +127,9 @@ Namespace capadatos.samm_datos
 	Function f_strActualizar(Optional ByVal p_trn As DbTransaction = Nothing) As String
 		Dim v_int_affected_rows As Int32
 		Dim v_str_Error As String = ""
+		If m_db Is Nothing Then
+			m_db = conexion.CrearBaseDatos((New conexion).f_str_cadenaConexion)
+		End If
 		Dim cmd As DbCommand = m_db.GetSqlStringCommand("upd_gen_firma")
 		cmd.CommandType = Data.CommandType.StoredProcedure
 		m_db.AddInParameter(cmd, "@p_id", DbType.Int32, a_int_id)
@@ -146,7 +150,7 @@ Namespace capadatos.samm_datos
 		If Not a_int_idobjeto = m_int_idobjeto Then
 			m_db.AddInParameter(cmd, "@p_idobjeto", DbType.Int32, a_int_idobjeto)
 		End If
-		If Not a_str_archivobinario.Length = m_str_archivobinario.Length Then
+		If Not (a_str_archivobinario Is m_str_archivobinario OrElse (a_str_archivobinario IsNot Nothing AndAlso m_str_archivobinario IsNot Nothing AndAlso a_str_archivobinario.SequenceEqual(m_str_archivobinario))) Then
 			m_db.AddInParameter(cmd, "@p_archivobinario", DbType.Binary, a_str_archivobinario)
 		End If
 		If Not Date.Compare(a_dat_fecha_fh, m_dat_fecha_fh) = 0 Then
@@ -216,6 +220,9 @@ Namespace capadatos.samm_datos
 	Public Function f_strActivar(Optional ByVal p_trn As DbTransaction = Nothing) As String
 		Dim v_int_affected_rows As Int32
 		Dim v_str_Error As String = ""
+		If m_db Is Nothing Then
+			m_db = conexion.CrearBaseDatos((New conexion).f_str_cadenaConexion)
+		End If
 		Dim cmd As DbCommand = m_db.GetSqlStringCommand("act_gen_firma")
 		cmd.CommandType = Data.CommandType.StoredProcedure
 		m_db.AddInParameter(cmd, "@p_id", DbType.Int32, a_int_id)
@@ -330,6 +337,9 @@ Namespace capadatos.samm_datos
 	Public Function f_strActualizar_gen_firma_aux(p_str_uid As String, p_str_firma As String, p_str_firma_codigo As String) As String
 		Dim ds As New DataSet
 		Dim p_str_Error As String = ""
+		If m_db Is Nothing Then
+			m_db = conexion.CrearBaseDatos((New conexion).f_str_cadenaConexion)
+		End If
 		Dim cmd As DbCommand = m_db.GetSqlStringCommand("ins_gen_firma_aux")
 		cmd.CommandType = Data.CommandType.StoredProcedure
 		m_db.AddInParameter(cmd, "@p_uid", DbType.String, p_str_uid)
@@ -355,6 +365,9 @@ Namespace capadatos.samm_datos
 	Public Function f_strInsertar_gen_firma_aux(p_str_uid As String, p_str_firma As String, p_str_firma_codigo As String) As String
 		Dim ds As New DataSet
 		Dim p_str_Error As String = ""
+		If m_db Is Nothing Then
+			m_db = conexion.CrearBaseDatos((New conexion).f_str_cadenaConexion)
+		End If
 		Dim cmd As DbCommand = m_db.GetSqlStringCommand("ins_gen_firma_aux")
 		cmd.CommandType = Data.CommandType.StoredProcedure
 		m_db.AddInParameter(cmd, "@p_uid", DbType.String, p_str_uid)
