@@ -3,7 +3,7 @@ Imports Microsoft.Practices.EnterpriseLibrary.Data
 Namespace capadatos.samm_datos
 ''' <summary>
 ''' Serializable; the database handle is excluded from serialization, so it is Nothing after a
-''' deserialize. Only f_strInsertar re-creates it when missing.
+''' deserialize. Only f_strInsertar and f_strActualizar re-create it when missing.
 ''' </summary>
 <Serializable()> _
 Public Class gen_remitenteCorreo
@@ -25,8 +25,8 @@ Public Class gen_remitenteCorreo
     Public a_bol_esGSuite As Boolean = False
 
     ''' <summary>
-    ''' Snapshot of the loaded row. Only the loading constructor fills it, and nothing here
-    ''' refreshes it after an update or activation.
+    ''' Snapshot of the loaded row. The loading constructor fills it, f_strActualizar refreshes it
+    ''' after a successful update, and nothing here refreshes it after an activation.
     ''' </summary>
     Private m_int_id As Integer = 0
     Private m_bol_active As Boolean = True
@@ -165,6 +165,9 @@ Public Class gen_remitenteCorreo
     Public Function f_strActualizar(Optional ByVal p_trn As Common.DbTransaction = Nothing) As String
         Dim intNumRegAfec As Integer
         Dim strError As String = ""
+        If m_db Is Nothing Then
+            m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)  'instanciar la base 
+        End If
         Dim dbcmd As Common.DbCommand = m_db.GetSqlStringCommand("upd_gen_remitenteCorreo")
         dbcmd.CommandType = CommandType.StoredProcedure
         m_db.AddInParameter(dbcmd, "@p_id", DbType.Int32, Me.a_int_id)
@@ -209,6 +212,16 @@ Public Class gen_remitenteCorreo
             Else
                 intNumRegAfec = m_db.ExecuteNonQuery(dbcmd)
             End If
+            m_bol_active = Me.a_bol_active
+            m_str_remitenteCorreo = Me.a_str_remitenteCorreo
+            m_str_remitenteCorreo_codigo = Me.a_str_remitenteCorreo_codigo
+            m_str_servidor = Me.a_str_servidor
+            m_bol_certificado = Me.a_bol_certificado
+            m_str_puerto = Me.a_str_puerto
+            m_str_credenciales = Me.a_str_credenciales
+            m_str_cuentaCertificado = Me.a_str_cuentaCertificado
+            m_str_archivoCertificado = Me.a_str_archivoCertificado
+            m_bol_esGSuite = Me.a_bol_esGSuite
         Catch ex As Exception
             strError = ex.Message
         End Try
