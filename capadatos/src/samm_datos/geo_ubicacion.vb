@@ -4,7 +4,7 @@ Imports Microsoft.Practices.EnterpriseLibrary.Data
 Namespace capadatos.samm_datos
 ''' <summary>
 ''' Serializable, but the database handle is excluded, so a deserialized instance has no connection
-''' until f_strInsertar recreates it.
+''' until f_strInsertar, f_strActualizar or f_strActivar recreates it.
 ''' </summary>
 <Serializable()> _
 Public Class geo_ubicacion
@@ -174,6 +174,7 @@ Public Class geo_ubicacion
     Public Function f_strActualizar(Optional ByVal p_trn As Common.DbTransaction = Nothing) As String
         Dim _int_rows_afected As Integer
         Dim _str_msg_error As String = ""
+        If m_db Is Nothing Then m_db = conexion.CrearBaseDatos((New conexion).f_str_cadenaConexion())
         Dim _dbCommand As Common.DbCommand = _
             m_db.GetSqlStringCommand("upd_geo_ubicacion")
         _dbCommand.CommandType = CommandType.StoredProcedure
@@ -327,6 +328,7 @@ Public Class geo_ubicacion
     Public Function f_strActivar(Optional ByVal p_trn As Common.DbTransaction = Nothing) As String
         Dim _int_rows_afected As Integer
         Dim _str_msg_error As String = ""
+        If m_db Is Nothing Then m_db = conexion.CrearBaseDatos((New conexion).f_str_cadenaConexion())
         Dim _dbCommand As Common.DbCommand = _
             m_db.GetSqlStringCommand("act_geo_ubicacion")
         _dbCommand.CommandType = CommandType.StoredProcedure
