@@ -449,8 +449,8 @@ Public Class lic_catalogo_parametro
                 For Each v_dtrrelacion As DataRow In v_dttParametros.Rows
                     Me.a_int_id = v_dtrrelacion("id")
                     ' f_strActivar and f_strInsertar return their errors as text instead of
-                    ' throwing. Those errors are appended here and the loop goes on. Only an
-                    ' exception that reaches the Catch causes a rollback.
+                    ' throwing. Those errors are appended here and the loop goes on. Any such
+                    ' error, or an exception that reaches the Catch, causes a rollback.
                     v_str_resp = v_str_resp & f_strActivar(v_trn)
                 Next
 
@@ -477,7 +477,11 @@ Public Class lic_catalogo_parametro
                     End If
                 Next
 
-                v_trn.Commit()
+                If v_str_resp = "" Then
+                    v_trn.Commit()
+                Else
+                    v_trn.Rollback()
+                End If
             Catch ex As Exception
                 Try
                     ' If the rollback itself fails, its type and message are appended instead of
