@@ -3,8 +3,9 @@ Imports Microsoft.Practices.EnterpriseLibrary.Data
 
 Namespace capadatos.samm_datos
     ''' <summary>
-    ''' Serializable, but m_db is NonSerialized, so a deserialized instance has no connection. Only
-    ''' f_strInsertar rebuilds it; the other instance methods need it already set.
+    ''' Serializable, but m_db is NonSerialized, so a deserialized instance has no connection.
+    ''' f_strInsertar, f_strActualizar and f_strActivar rebuild it; the other instance methods need
+    ''' it already set.
     ''' </summary>
     <Serializable()>
     Public Class ort_canalAtencion
@@ -116,6 +117,10 @@ Namespace capadatos.samm_datos
         ''' Returns "" on success or the error message. Execution errors are returned, not thrown.
         ''' </summary>
         Public Function f_strActualizar(Optional ByVal p_trn As System.Data.Common.DbTransaction = Nothing) As String
+            If m_db Is Nothing Then
+                ' CREAMOS ACCESO A LOS DATOS DE LA BASE
+                m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
+            End If
             Dim v_int_valor As Integer
             Dim v_str_ErrMSG As String = ""
             Dim v_cmm_comando As System.Data.Common.DbCommand
@@ -144,8 +149,8 @@ Namespace capadatos.samm_datos
         ''' "id" column of the first returned row.
         ''' </summary>
         Public Function f_strInsertar(ByVal p_str_uid As String, ByVal p_str_eid As String, Optional ByVal p_trn As System.Data.Common.DbTransaction = Nothing) As String
-            ' This is the only method that recreates the connection, which covers instances that
-            ' were deserialized.
+            ' Like f_strActualizar and f_strActivar, this method recreates the connection, which
+            ' covers instances that were deserialized.
             If m_db Is Nothing Then
                 ' CREAMOS ACCESO A LOS DATOS DE LA BASE
                 m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
@@ -196,6 +201,10 @@ Namespace capadatos.samm_datos
         ''' updated.
         ''' </summary>
         Public Function f_strActivar(Optional ByVal p_trn As System.Data.Common.DbTransaction = Nothing) As String
+            If m_db Is Nothing Then
+                ' CREAMOS ACCESO A LOS DATOS DE LA BASE
+                m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
+            End If
             Dim v_int_valor As Integer
             Dim v_str_ErrMSG As String = ""
             Dim v_cmm_comando As System.Data.Common.DbCommand
