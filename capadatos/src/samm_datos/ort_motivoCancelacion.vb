@@ -6,7 +6,7 @@ Imports System.Data.Common
 Namespace capadatos.samm_datos
 ''' <summary>
 ''' One cancellation reason. Callers edit the public fields; the private copies hold what was
-''' loaded.
+''' loaded or last saved.
 ''' </summary>
 <System.Serializable()> Public Class ort_motivoCancelacion
     Public a_int_id As Integer = 0
@@ -18,7 +18,8 @@ Namespace capadatos.samm_datos
 
     ''' <summary>
     ''' Values as last loaded from the database, kept apart from the public fields so
-    ''' f_strActualizar can tell which fields changed. Only the loading constructor sets them.
+    ''' f_strActualizar can tell which fields changed. The loading constructor sets them, and a
+    ''' successful insert or update refreshes them.
     ''' </summary>
     Private m_int_id As Integer = 0
     Private m_bol_active As Boolean = True
@@ -31,8 +32,8 @@ Namespace capadatos.samm_datos
     Private m_str_eid As String = ""
     Private m_int_id_usuario_modifico As Integer = 0
     ''' <summary>
-    ''' This is not serialized, so it is Nothing after deserialization; only f_strInsertar rebuilds
-    ''' it, and the other instance methods need it set.
+    ''' This is not serialized, so it is Nothing after deserialization; f_strInsertar, f_strActualizar
+    ''' and f_strActivar rebuild it, and the other instance methods need it set.
     ''' </summary>
     <NonSerialized()> Private m_db As Database
 
@@ -87,14 +88,15 @@ Namespace capadatos.samm_datos
     ''' Returns "" on success or the exception message; it does not throw on database errors.
     ''' </summary>
     Public Function f_strActualizar(Optional ByVal p_trn As DbTransaction = Nothing) As String
+        If m_db Is Nothing Then m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
         Dim resupd As Integer, str_err As String = ""
         Dim sql_cmd As DbCommand = m_db.GetSqlStringCommand("upd_ort_motivoCancelacion")
         sql_cmd.CommandType = CommandType.StoredProcedure
         m_db.AddInParameter(sql_cmd, "@p_id", DbType.Int32, a_int_id)
-        ' A field is sent only when its public value differs from the private copy taken at load,
+        ' A field is sent only when its public value differs from the private copy taken at load or last save,
         ' so an update carries @p_id, the user id and just the fields the caller changed. With the
-        ' one-argument constructor the copies equal the defaults, so only fields moved off their
-        ' defaults are sent.
+        ' one-argument constructor the copies equal the defaults until an insert, so only fields
+        ' moved off their defaults are sent.
         If a_bol_active <> m_bol_active Then m_db.AddInParameter(sql_cmd, "@p_active", DbType.Boolean, a_bol_active)
         If a_str_motivoCancelacion <> m_str_motivoCancelacion Then m_db.AddInParameter(sql_cmd, "@p_motivoCancelacion", DbType.String, a_str_motivoCancelacion)
         If a_str_motivoCancelacion_codigo <> m_str_motivoCancelacion_codigo Then m_db.AddInParameter(sql_cmd, "@p_motivoCancelacion_codigo", DbType.String, a_str_motivoCancelacion_codigo)
@@ -106,6 +108,10 @@ Namespace capadatos.samm_datos
             Else
                 resupd = m_db.ExecuteNonQuery(sql_cmd, p_trn)
             End If
+            m_bol_active = a_bol_active
+            m_str_motivoCancelacion = a_str_motivoCancelacion
+            m_str_motivoCancelacion_codigo = a_str_motivoCancelacion_codigo
+            m_bol_responsableServicio = a_bol_responsableServicio
         Catch ex As Exception
             str_err = ex.Message
         End Try
@@ -140,6 +146,10 @@ Namespace capadatos.samm_datos
             ' a_int_id, which the update, activation and linked-data calls then send.
             If dr.Read Then
                 a_int_id = dr.Item("id")
+                m_int_id = a_int_id
+                m_str_motivoCancelacion = a_str_motivoCancelacion
+                m_str_motivoCancelacion_codigo = a_str_motivoCancelacion_codigo
+                m_bol_responsableServicio = a_bol_responsableServicio
             Else
                 str_err = "No se insertó el registro"
             End If
@@ -155,6 +165,7 @@ Namespace capadatos.samm_datos
     ''' Sends a_bol_active as it stands, whether or not it changed, together with a_int_id.
     ''' </summary>
     Public Function f_strActivar(Optional ByVal p_trn As DbTransaction = Nothing) As String
+        If m_db Is Nothing Then m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
         Dim resupd As Integer, str_err As String = ""
         Dim sql_cmd As DbCommand = m_db.GetSqlStringCommand("act_ort_motivoCancelacion")
         sql_cmd.CommandType = CommandType.StoredProcedure
