@@ -68,8 +68,9 @@ Public Class ort_reporteTecnico
     Dim m_str_eid As String = ""
     Dim m_int_id_usuario_modifico As Integer = 0
     ''' <summary>
-    ''' Not serialized, so a deserialized instance has no Database. Only f_strInsertar recreates it;
-    ''' every other instance method uses m_db directly.
+    ''' Not serialized, so a deserialized instance has no Database. f_strInsertar, f_strActualizar,
+    ''' f_strActivar, the aux methods and the list methods recreate it when it is missing; the
+    ''' _falla and _ot methods use m_db as it is.
     ''' </summary>
     <NonSerialized()>
     Dim m_db As Database
@@ -264,6 +265,9 @@ Public Class ort_reporteTecnico
     ''' rethrown. A call that affects no rows also returns an empty string.
     ''' </summary>
     Public Function f_strActualizar(Optional ByVal p_trn As DbTransaction = Nothing) As String
+        If m_db Is Nothing Then
+            m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
+        End If
         Dim lint_filasAfectadas As Integer
         Dim lstr_Error As String = ""
         Dim lcmd_Comando As DbCommand
@@ -370,6 +374,9 @@ Public Class ort_reporteTecnico
     ''' when it changed.
     ''' </summary>
     Public Function f_strActivar(Optional ByVal p_trn As DbTransaction = Nothing) As String
+        If m_db Is Nothing Then
+            m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
+        End If
         Dim lint_filasAfectadas As Integer
         Dim lstr_Error As String = ""
         Dim lcmd_Comando As DbCommand
@@ -486,6 +493,9 @@ Public Class ort_reporteTecnico
     ''' a_int_id.
     ''' </summary>
     Public Sub f_str_enlazarAuxiliares()
+        If m_db Is Nothing Then
+            m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
+        End If
         Dim ldts_Datos As New DataSet
         Dim lcmd_Comando As DbCommand
 
@@ -506,6 +516,9 @@ Public Class ort_reporteTecnico
         End Try
     End Sub
     Public Function f_dtt_pendienteDocumentos(ByVal p_str_eid As String) As DataTable
+        If m_db Is Nothing Then
+            m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
+        End If
         Dim ldts_Datos As New DataSet
         Dim lcmd_Comando As DbCommand
 
@@ -532,6 +545,9 @@ Public Class ort_reporteTecnico
     ''' a_int_id.
     ''' </summary>
     Public Function f_dtt_trazabilidades(ByVal p_str_eid As String) As DataTable
+        If m_db Is Nothing Then
+            m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
+        End If
         Dim ldts_Datos As New DataSet
         Dim lcmd_Comando As DbCommand
         If p_str_eid = "" Then
@@ -551,6 +567,9 @@ Public Class ort_reporteTecnico
         End Try
     End Function
     Public Function f_dtt_documentoComentarios(ByVal p_str_eid As String) As DataTable
+        If m_db Is Nothing Then
+            m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
+        End If
         Dim ldts_Datos As New DataSet
         Dim lcmd_Comando As DbCommand
         If p_str_eid = "" Then
@@ -570,6 +589,9 @@ Public Class ort_reporteTecnico
         End Try
     End Function
     Public Function f_dtt_programaciones(ByVal p_str_eid As String) As DataTable
+        If m_db Is Nothing Then
+            m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
+        End If
         Dim ldts_Datos As New DataSet
         Dim lcmd_Comando As DbCommand
         If p_str_eid = "" Then
@@ -593,6 +615,9 @@ Public Class ort_reporteTecnico
     ''' report.
     ''' </summary>
     Public Function f_dtt_reporteTecnico_fallas(ByVal p_str_eid As String) As DataTable
+        If m_db Is Nothing Then
+            m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
+        End If
         Dim ldts_Datos As New DataSet
         Dim lcmd_Comando As DbCommand
         If p_str_eid = "" Then
@@ -612,6 +637,9 @@ Public Class ort_reporteTecnico
         End Try
     End Function
     Public Function f_dtt_equipoAtributos(ByVal p_str_eid As String) As DataTable
+        If m_db Is Nothing Then
+            m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
+        End If
         Dim ldts_Datos As New DataSet
         Dim lcmd_Comando As DbCommand
         If p_str_eid = "" Then
@@ -634,6 +662,9 @@ Public Class ort_reporteTecnico
     ''' Keyed by the current a_int_id. Same eid rule as the other related lists.
     ''' </summary>
     Public Function f_dtt_reporteTecnico_otes(ByVal p_str_eid As String) As DataTable
+        If m_db Is Nothing Then
+            m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
+        End If
         Dim ldts_Datos As New DataSet
         Dim lcmd_Comando As DbCommand
         If p_str_eid = "" Then
@@ -658,6 +689,9 @@ Public Class ort_reporteTecnico
     ''' or an exception message. Callers must tell the two apart by content.
     ''' </summary>
     Public Function f_strActualizar_ort_reporteTecnico_aux(ByVal p_str_uid As String, ByVal p_str_reporteTecnico As String, ByVal p_str_reporteTecnico_codigo As String, ByVal p_str_reporteTecnico_gasto_gasto As String, ByVal p_str_reporteTecnico_gasto_gasto_codigo As String) As String
+        If m_db Is Nothing Then
+            m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
+        End If
         Dim ldts_Datos As New DataSet
         Dim lstr_Error As String = ""
         Dim lcmd_Comando As DbCommand
@@ -681,6 +715,9 @@ Public Class ort_reporteTecnico
     End Function
 
     Public Function f_strInsertar_ort_reporteTecnico_aux(ByVal p_str_uid As String, ByVal p_str_reporteTecnico As String, ByVal p_str_reporteTecnico_codigo As String, ByVal p_str_reporteTecnico_gasto_gasto As String, ByVal p_str_reporteTecnico_gasto_gasto_codigo As String) As String
+        If m_db Is Nothing Then
+            m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
+        End If
         Dim ldts_Datos As New DataSet
         Dim lstr_Error As String = ""
         Dim lcmd_Comando As DbCommand
@@ -769,6 +806,9 @@ Public Class ort_reporteTecnico
     ''' the instance fields.
     ''' </summary>
     Public Function f_strActualizar_ort_reporteTecnico_falla_aux(ByVal p_str_uid As String, ByVal p_str_reporteTecnico_falla_reporteTecnico_reporteTecnico As String, ByVal p_str_reporteTecnico_falla_reporteTecnico_reporteTecnico_codigo As String, ByVal p_str_reporteTecnico_falla_falla_falla As String, ByVal p_str_reporteTecnico_falla_falla_falla_codigo As String) As String
+        If m_db Is Nothing Then
+            m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
+        End If
         Dim ldts_Datos As New DataSet
         Dim lstr_Error As String = ""
         Dim lcmd_Comando As DbCommand
@@ -792,6 +832,9 @@ Public Class ort_reporteTecnico
     ''' Same contract as the other aux methods: v_count on success, exception text on failure.
     ''' </summary>
     Public Function f_strInsertar_ort_reporteTecnico_falla_aux(ByVal p_str_uid As String, ByVal p_str_reporteTecnico_falla_reporteTecnico_reporteTecnico As String, ByVal p_str_reporteTecnico_falla_reporteTecnico_reporteTecnico_codigo As String, ByVal p_str_reporteTecnico_falla_falla_falla As String, ByVal p_str_reporteTecnico_falla_falla_falla_codigo As String) As String
+        If m_db Is Nothing Then
+            m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
+        End If
         Dim ldts_Datos As New DataSet
         Dim lstr_Error As String = ""
         Dim lcmd_Comando As DbCommand
