@@ -38,8 +38,8 @@ Public Class pro_actividadPredecesora
     Private m_int_id_usuario_modifico As Integer = 0
 
     ''' <summary>
-    ''' Not serialized. A deserialized instance keeps m_db as Nothing until f_strInsertar rebuilds
-    ''' it.
+    ''' Not serialized. A deserialized instance keeps m_db as Nothing until a method that uses it
+    ''' rebuilds it.
     ''' </summary>
     <NonSerialized()> Private m_db As Database
 
@@ -144,6 +144,10 @@ Public Class pro_actividadPredecesora
     Public Function f_strActualizar(Optional ByVal p_trn As DbTransaction = Nothing) As String
         Dim n_registrosAfectados As Integer
         Dim v_mensaje As String = ""
+        If (Me.m_db Is Nothing) Then
+            Dim o_conexion As New conexion
+            Me.m_db = conexion.CrearBaseDatos(o_conexion.f_str_cadenaConexion())
+        End If
         Dim sql As DbCommand = Me.m_db.GetSqlStringCommand("upd_pro_actividadPredecesora")
         sql.CommandType = CommandType.StoredProcedure
         Me.m_db.AddInParameter(sql, "@p_id", DbType.Int32, Me.a_int_id)
@@ -236,6 +240,10 @@ Public Class pro_actividadPredecesora
     Public Function f_strActivar(Optional ByVal p_trn As DbTransaction = Nothing) As String
         Dim n_registrosAfectados As Integer
         Dim v_mensaje As String = ""
+        If (Me.m_db Is Nothing) Then
+            Dim o_conexion As New conexion
+            Me.m_db = conexion.CrearBaseDatos(o_conexion.f_str_cadenaConexion())
+        End If
         Dim sql As DbCommand = Me.m_db.GetSqlStringCommand("act_pro_actividadPredecesora")
         sql.CommandType = CommandType.StoredProcedure
         Me.m_db.AddInParameter(sql, "@p_id", DbType.Int32, Me.a_int_id)
@@ -347,6 +355,10 @@ Public Class pro_actividadPredecesora
     ''' </summary>
     Public Sub f_str_enlazarAuxiliares()
         Dim ods_datosAuxiliares As New DataSet
+        If (Me.m_db Is Nothing) Then
+            Dim o_conexion As New conexion
+            Me.m_db = conexion.CrearBaseDatos(o_conexion.f_str_cadenaConexion())
+        End If
         Dim sql As DbCommand = Me.m_db.GetSqlStringCommand("reg_pro_actividadPredecesora_aux")
         sql.CommandType = CommandType.StoredProcedure
         Me.m_db.AddInParameter(sql, "@p_id", DbType.Int32, Me.a_int_id)
