@@ -27,8 +27,8 @@ Namespace capadatos.samm_datos
     Private m_str_eid As String = ""
     Private m_int_id_usuario_modifico As Integer = -Nothing
     ''' <summary>
-    ''' This field is not serialized, so it is Nothing after deserialization. Of the shown methods,
-    ''' only f_strInsertar creates it again.
+    ''' This field is not serialized, so it is Nothing after deserialization. f_strInsertar,
+    ''' f_strActualizar, f_strActivar and f_str_enlazarAuxiliares create it again.
     ''' </summary>
     <NonSerialized()> _
     Private m_db As Database
@@ -131,6 +131,9 @@ Namespace capadatos.samm_datos
         '''''''''''''''''''''
         Dim v_int_conteo_ejec As Integer
         Dim v_str_error As String = ""
+        If Me.m_db Is Nothing Then
+            Me.m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
+        End If
         Dim cmd_comando As DbCommand = Me.m_db.GetSqlStringCommand("upd_pro_actividad_ejecutor")
         cmd_comando.CommandType = CommandType.StoredProcedure
         ' @p_id and the user id are always sent. The other columns are sent only when the a_ value
@@ -223,6 +226,9 @@ Namespace capadatos.samm_datos
         '''''''''''''''''''''''
         Dim v_int_conteo_elem As Integer
         Dim v_str_error As String = ""
+        If Me.m_db Is Nothing Then
+            Me.m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
+        End If
         Dim cmd_comando As DbCommand = Me.m_db.GetSqlStringCommand("act_pro_actividad_ejecutor")
         cmd_comando.CommandType = CommandType.StoredProcedure
         Me.m_db.AddInParameter(cmd_comando, "@p_id", DbType.Int32, Me.a_int_id)
@@ -337,6 +343,9 @@ Namespace capadatos.samm_datos
 
     Public Sub f_str_enlazarAuxiliares()
         Dim dts_auxiliares As New DataSet
+        If Me.m_db Is Nothing Then
+            Me.m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
+        End If
         Dim cmd_comando As DbCommand = m_db.GetSqlStringCommand("reg_pro_actividad_ejecutor_aux")
         cmd_comando.CommandType = CommandType.StoredProcedure
         m_db.AddInParameter(cmd_comando, "@p_id", DbType.Int32, Me.a_int_id)
@@ -409,9 +418,13 @@ Namespace capadatos.samm_datos
                         End If
                     Next
                     ' f_strActivar and f_strInsertar return their errors as text instead of
-                    ' throwing. The commit therefore still happens when some steps failed, and the
+                    ' throwing. The transaction is rolled back when some steps failed, and the
                     ' caller must check the returned string. Empty means every step succeeded.
-                    trn_transaccion.Commit()
+                    If v_str_error = "" Then
+                        trn_transaccion.Commit()
+                    Else
+                        trn_transaccion.Rollback()
+                    End If
                 Catch excepcion As Exception
                     Try
                         trn_transaccion.Rollback()
@@ -484,9 +497,13 @@ Namespace capadatos.samm_datos
                             v_str_error = v_str_error & Me.f_strInsertar(p_str_uid, p_str_eid, trn_transaccion)
                         End If
                     Next
-                    ' Errors returned by the steps do not prevent the commit, so the caller must
+                    ' Errors returned by the steps roll the transaction back, so the caller must
                     ' check the returned string.
-                    trn_transaccion.Commit()
+                    If v_str_error = "" Then
+                        trn_transaccion.Commit()
+                    Else
+                        trn_transaccion.Rollback()
+                    End If
                 Catch excepcion As Exception
                     Try
                         trn_transaccion.Rollback()
