@@ -384,9 +384,13 @@ Public Class pro_actividad_etapa
                     End If
                 Next
                 ' f_strActivar and f_strInsertar catch their own exceptions and return text, so
-                ' their failures never reach the Catch below and Commit still runs. Callers must
-                ' check the returned string.
-                trn.Commit()
+                ' their failures never reach the Catch below; Commit runs only when no text was
+                ' collected. Callers must check the returned string.
+                If lstr_Error = "" Then
+                    trn.Commit()
+                Else
+                    trn.Rollback()
+                End If
 
             Catch ex As Exception
                 Try
@@ -442,7 +446,11 @@ Public Class pro_actividad_etapa
                         lstr_Error &= f_strInsertar(p_str_uid, p_str_eid, trn)
                     End If
                 Next
-                trn.Commit()
+                If lstr_Error = "" Then
+                    trn.Commit()
+                Else
+                    trn.Rollback()
+                End If
 
             Catch ex As Exception
                 Try
