@@ -9,8 +9,8 @@ Imports Microsoft.Practices.EnterpriseLibrary.Data
 Namespace capadatos.samm_datos
 ''' <summary>
 ''' Data access for one quality grade. Public a_ fields hold the values being edited. Private m_
-''' fields hold the values last read by the loading constructor, so an update can tell which fields
-''' changed.
+''' fields hold the values last read by the loading constructor or saved by an update, so an update
+''' can tell which fields changed.
 ''' </summary>
 <Serializable> Public Class pro_calidad
     Public a_int_id As Integer = 0
@@ -19,8 +19,8 @@ Namespace capadatos.samm_datos
     Public a_str_calidad_codigo As String = ""
 
     ''' <summary>
-    ''' Snapshot of the loaded row. Only the loading constructor sets these, so after an update or
-    ''' insert they no longer match the a_ fields.
+    ''' Snapshot of the loaded row. The loading constructor sets these and a successful update
+    ''' refreshes them; after an insert they no longer match the a_ fields.
     ''' </summary>
     Private m_int_id As Integer = 0
     Private m_bol_active As Boolean = True
@@ -122,11 +122,15 @@ Namespace capadatos.samm_datos
         Dim lo_cmd As DbCommand
         Dim li_regeEfectados As Integer
         Dim lo_str_error As String = ""
+        If m_db Is Nothing Then
+            Dim lo_conexion As New conexion
+            m_db = conexion.CrearBaseDatos(lo_conexion.f_str_cadenaConexion())
+        End If
         lo_cmd = m_db.GetSqlStringCommand("upd_pro_calidad")
         lo_cmd.CommandType = CommandType.StoredProcedure
 
         ' The id and the modifying user are always sent. Each other parameter is sent only when
-        ' its a_ value differs from the loaded m_ value. For example, if only a_str_calidad
+        ' its a_ value differs from the m_ snapshot. For example, if only a_str_calidad
         ' changed, @p_active and @p_calidad_codigo are left out of the call.
         m_db.AddInParameter(lo_cmd, "@p_id", DbType.Int32, a_int_id)
         If a_bol_active <> m_bol_active Then
@@ -149,6 +153,9 @@ Namespace capadatos.samm_datos
             Else
                 li_regeEfectados = m_db.ExecuteNonQuery(lo_cmd)
             End If
+            m_bol_active = a_bol_active
+            m_str_calidad = a_str_calidad
+            m_str_calidad_codigo = a_str_calidad_codigo
         Catch ex As Exception
             lo_str_error = ex.Message
         End Try
