@@ -322,8 +322,8 @@ Public Class pro_ejecutores_archivo
                 For Each DRR As DataRow In dttData.Rows
                     a_int_id = CType(DRR("id"), Integer)
                     ' f_strActivar and f_strInsertar return failures as text instead of throwing.
-                    ' Their messages pile up here, and the transaction still commits. Only a
-                    ' thrown exception, such as one from the query, reaches the rollback.
+                    ' Their messages pile up here, and any message makes the transaction roll
+                    ' back instead of committing.
                     l_strMessage = l_strMessage & f_strActivar(trnTransaccion)
                 Next
                 ' The instance's public fields serve as scratch space, so after the call they hold
@@ -348,7 +348,11 @@ Public Class pro_ejecutores_archivo
                         l_strMessage = l_strMessage & f_strInsertar(p_str_uid, p_str_eid, trnTransaccion)
                     End If
                 Next
-                trnTransaccion.Commit()
+                If l_strMessage = "" Then
+                    trnTransaccion.Commit()
+                Else
+                    trnTransaccion.Rollback()
+                End If
             Catch ex As Exception
                 Try
                     ' A failed rollback is reported as text rather than thrown.
@@ -379,7 +383,7 @@ Public Class pro_ejecutores_archivo
                 Dim dttData As DataTable = capadatos.samm_datos.pro_ejecutores_archivo.f_dttpro_ejecutores_archivos("[id_archivo]=" & p_int_idarchivo, "", "id,[id_ejecutores],active", p_str_eid)
                 ' This mirrors f_str_actualizarXejecutores, keyed by file instead of person.
                 ' Existing links are deactivated, those in ejecutores are reactivated, and the
-                ' rest are inserted. Errors returned as text also do not stop the commit here.
+                ' rest are inserted. Errors returned as text also roll the transaction back here.
                 a_bol_active = False
                 For Each DRR As DataRow In dttData.Rows
                     a_int_id = CType(DRR("id"), Integer)
@@ -402,7 +406,11 @@ Public Class pro_ejecutores_archivo
                         l_strMessage = l_strMessage & f_strInsertar(p_str_uid, p_str_eid, trnTransaccion)
                     End If
                 Next
-                trnTransaccion.Commit()
+                If l_strMessage = "" Then
+                    trnTransaccion.Commit()
+                Else
+                    trnTransaccion.Rollback()
+                End If
             Catch ex As Exception
                 Try
                     trnTransaccion.Rollback()
