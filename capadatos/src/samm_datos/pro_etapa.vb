@@ -27,9 +27,9 @@ Public Class pro_etapa
     Public a_dat_fechaFinReal_ff As Date = #1/1/1900#
 
     ''' <summary>
-    ''' m_ values are set only by the loading constructor. Neither f_strInsertar nor f_strActualizar
-    ''' refreshes them, so after an insert, a_str_etapa = "Obra" against m_str_etapa = "" makes the
-    ''' next update resend etapa, and a second update resends the same changes.
+    ''' m_ values are set by the loading constructor and refreshed by a successful f_strActualizar.
+    ''' f_strInsertar does not refresh them, so after an insert, a_str_etapa = "Obra" against
+    ''' m_str_etapa = "" makes the next update resend etapa.
     ''' </summary>
     Private m_int_id As Integer = 0
     Private m_bol_active As Boolean = True
@@ -50,8 +50,8 @@ Public Class pro_etapa
     Private m_str_eid As String = ""
     Private m_int_id_usuario_modifico As Integer = 0
     ''' <summary>
-    ''' Not serialized, so a deserialized object has m_db = Nothing. f_strInsertar rebuilds it; the
-    ''' other instance methods use it as it is.
+    ''' Not serialized, so a deserialized object has m_db = Nothing. f_strInsertar, f_strActualizar
+    ''' and f_strActivar rebuild it; the other instance methods use it as it is.
     ''' </summary>
     <NonSerialized()>
     Private m_db As Database = conexion.CrearBaseDatos((New conexion).f_str_cadenaConexion)
@@ -178,6 +178,9 @@ Public Class pro_etapa
     Public Function f_strActualizar(Optional ByVal p_trn As DbTransaction = Nothing) As String
         Dim v_int_filas As Integer
         Dim v_str_error As String = ""
+        If m_db Is Nothing Then
+            m_db = conexion.CrearBaseDatos((New conexion).f_str_cadenaConexion)
+        End If
         Dim cmdTransaccionSQL As DbCommand = m_db.GetSqlStringCommand("upd_pro_etapa")
         cmdTransaccionSQL.CommandType = CommandType.StoredProcedure
         m_db.AddInParameter(cmdTransaccionSQL, "@p_id", DbType.Int32, a_int_id)
@@ -239,6 +242,20 @@ Public Class pro_etapa
             Else
                 v_int_filas = m_db.ExecuteNonQuery(cmdTransaccionSQL)
             End If
+            m_bol_active = a_bol_active
+            m_str_etapa = a_str_etapa
+            m_str_etapa_codigo = a_str_etapa_codigo
+            m_str_descripcion = a_str_descripcion
+            m_int_orden = a_int_orden
+            m_int_completado = a_int_completado
+            m_dbl_porcentajePresupuesto = a_dbl_porcentajePresupuesto
+            m_dbl_valorPresupuesto = a_dbl_valorPresupuesto
+            m_dat_fechaInicioPlaneada_ff = a_dat_fechaInicioPlaneada_ff
+            m_dat_fechaInicioProyectada_ff = a_dat_fechaInicioProyectada_ff
+            m_dat_fechaInicioReal_ff = a_dat_fechaInicioReal_ff
+            m_dat_fechaFinPlaneada_ff = a_dat_fechaFinPlaneada_ff
+            m_dat_fechaFinProyectada_ff = a_dat_fechaFinProyectada_ff
+            m_dat_fechaFinReal_ff = a_dat_fechaFinReal_ff
         Catch ex As Exception
             v_str_error = ex.Message
         Finally
@@ -308,6 +325,9 @@ Public Class pro_etapa
     Public Function f_strActivar(Optional ByVal p_trn As DbTransaction = Nothing) As String
         Dim v_int_filas As Integer
         Dim v_str_error As String = ""
+        If m_db Is Nothing Then
+            m_db = conexion.CrearBaseDatos((New conexion).f_str_cadenaConexion)
+        End If
         Dim cmdTransaccionSQL As DbCommand = m_db.GetSqlStringCommand("act_pro_etapa")
         cmdTransaccionSQL.CommandType = CommandType.StoredProcedure
         m_db.AddInParameter(cmdTransaccionSQL, "@p_id", DbType.Int32, a_int_id)
