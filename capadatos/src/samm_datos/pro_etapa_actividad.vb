@@ -35,8 +35,8 @@ Namespace capadatos.samm_datos
 
 
         ''' <summary>
-        ''' Not serialized, so it is Nothing after deserialization. Of the instance methods, only
-        ''' f_strInsertar recreates it before use.
+        ''' Not serialized, so it is Nothing after deserialization. The instance methods recreate it
+        ''' before use.
         ''' </summary>
         <NonSerialized> Private m_db As Database
 #End Region
@@ -184,6 +184,9 @@ Namespace capadatos.samm_datos
             Dim dbProcedimiento As System.Data.Common.DbCommand
 
 
+            If m_db Is Nothing Then
+                Me.m_db = conexion.CrearBaseDatos((New conexion).f_str_cadenaConexion())
+            End If
             dbProcedimiento = m_db.GetSqlStringCommand("upd_pro_etapa_actividad")
             dbProcedimiento.CommandType = System.Data.CommandType.StoredProcedure
 
@@ -281,6 +284,9 @@ Namespace capadatos.samm_datos
             Dim intResultado As Integer
             Dim dbProcedimiento As System.Data.Common.DbCommand
 
+            If m_db Is Nothing Then
+                Me.m_db = conexion.CrearBaseDatos((New conexion).f_str_cadenaConexion())
+            End If
             dbProcedimiento = m_db.GetSqlStringCommand("act_pro_etapa_actividad")
             dbProcedimiento.CommandType = System.Data.CommandType.StoredProcedure
 
@@ -407,6 +413,9 @@ Namespace capadatos.samm_datos
             Dim dstDatos As New DataSet
             Dim dbProcedimiento As System.Data.Common.DbCommand
 
+            If m_db Is Nothing Then
+                Me.m_db = conexion.CrearBaseDatos((New conexion).f_str_cadenaConexion())
+            End If
             dbProcedimiento = Me.m_db.GetSqlStringCommand("reg_pro_etapa_actividad_aux")
             dbProcedimiento.CommandType = CommandType.StoredProcedure
             Me.m_db.AddInParameter(dbProcedimiento, "@p_id", DbType.Int32, Me.a_int_id)
@@ -433,6 +442,9 @@ Namespace capadatos.samm_datos
         ''' </summary>
         Public Function f_str_actualizarXetapa(actividad() As Integer, p_int_idetapa As Integer, p_str_eid As String, p_str_uid As String) As String
             Dim strResultado As String = ""
+            If m_db Is Nothing Then
+                Me.m_db = conexion.CrearBaseDatos((New conexion).f_str_cadenaConexion())
+            End If
             Using cnxConexion As System.Data.Common.DbConnection = Me.m_db.CreateConnection
                 cnxConexion.Open()
                 Dim trnTransaccion As System.Data.Common.DbTransaction = cnxConexion.BeginTransaction
@@ -467,14 +479,18 @@ Namespace capadatos.samm_datos
                             Me.a_int_id_etapa = p_int_idetapa
                             Me.a_int_id_actividad = item
                             ' f_strActivar and f_strInsertar report failures as text, not
-                            ' exceptions. Their messages are appended here and do not prevent the
-                            ' commit.
+                            ' exceptions. Their messages are appended here and any message
+                            ' prevents the commit.
                             strResultado += Me.f_strInsertar(p_str_uid, p_str_eid, trnTransaccion)
                         End If
                     Next
-                    trnTransaccion.Commit()
+                    If strResultado = "" Then
+                        trnTransaccion.Commit()
+                    Else
+                        trnTransaccion.Rollback()
+                    End If
                 Catch eOrigen As Exception
-                    ' Rollback happens only when an exception escapes, for example from the
+                    ' Rollback also happens when an exception escapes, for example from the
                     ' listing or a cast. If the rollback itself fails, its type and message are
                     ' added to the result.
                     Try
@@ -498,6 +514,9 @@ Namespace capadatos.samm_datos
         ''' </summary>
         Public Function f_str_actualizarXactividad(etapa() As Integer, p_int_idactividad As Integer, p_str_eid As String, p_str_uid As String) As String
             Dim strResultado As String = ""
+            If m_db Is Nothing Then
+                Me.m_db = conexion.CrearBaseDatos((New conexion).f_str_cadenaConexion())
+            End If
             Using cnxConexion As System.Data.Common.DbConnection = Me.m_db.CreateConnection
                 cnxConexion.Open()
                 Dim trnTransaccion As System.Data.Common.DbTransaction = cnxConexion.BeginTransaction
@@ -528,7 +547,11 @@ Namespace capadatos.samm_datos
                             strResultado += Me.f_strInsertar(p_str_uid, p_str_eid, trnTransaccion)
                         End If
                     Next
-                    trnTransaccion.Commit()
+                    If strResultado = "" Then
+                        trnTransaccion.Commit()
+                    Else
+                        trnTransaccion.Rollback()
+                    End If
                 Catch eOrigen As Exception
                     Try
                         trnTransaccion.Rollback()
