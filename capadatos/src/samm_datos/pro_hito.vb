@@ -21,7 +21,7 @@ Namespace capadatos.samm_datos
         Public a_dat_fecha_planeada As Date = #1/1/1900#
         Public a_dat_fecha_proyectada As Date = #1/1/1900#
         Public a_dat_fecha_real As Date = #1/1/1900#
-        Public a_str_Descripcion As String = "1/1/1900"
+        Public a_str_Descripcion As String = ""
         Public a_bol_Completado As Boolean = False
 
         Dim m_int_id As Integer = 0
@@ -33,7 +33,7 @@ Namespace capadatos.samm_datos
         Dim m_dat_fecha_planeada As Date = #1/1/1900#
         Dim m_dat_fecha_proyectada As Date = #1/1/1900#
         Dim m_dat_fecha_real As Date = #1/1/1900#
-        Dim m_str_Descripcion As String = "1/1/1900"
+        Dim m_str_Descripcion As String = ""
         Dim m_bol_Completado As Boolean = False
         Dim m_str_uid As String = ""
         Dim m_str_eid As String = ""
@@ -41,8 +41,8 @@ Namespace capadatos.samm_datos
         Dim m_int_id_usuario_modifico As Integer = 0
 
         ''' <summary>
-        ''' Not serialized, so a deserialized copy has m_db = Nothing. Only f_strInsertar creates it
-        ''' again. The other instance methods use m_db as it is.
+        ''' Not serialized, so a deserialized copy has m_db = Nothing. f_strInsertar, f_strActualizar,
+        ''' f_strActivar and the aux methods create it again when it is missing.
         ''' </summary>
         <NonSerialized()> Private m_db As Database
 
@@ -165,6 +165,9 @@ Namespace capadatos.samm_datos
         Public Function f_strActualizar(Optional p_trn As DbTransaction = Nothing) As String
             Dim f_int_regAfec As Integer
             Dim f_str_resultado As String = ""
+            If m_db Is Nothing Then
+                m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
+            End If
             Dim com_update As DbCommand = m_db.GetSqlStringCommand("upd_pro_hito")
             com_update.CommandType = CommandType.StoredProcedure
             'PARAMETROS DE ENTRADA
@@ -289,6 +292,9 @@ Namespace capadatos.samm_datos
         Public Function f_strActivar(Optional p_trn As DbTransaction = Nothing) As String
             Dim f_int_regAfec As Integer
             Dim f_str_resultado As String = ""
+            If m_db Is Nothing Then
+                m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
+            End If
             Dim com_update As DbCommand = m_db.GetSqlStringCommand("act_pro_hito")
             com_update.CommandType = CommandType.StoredProcedure
             'PARAMETROS DE ENTRADA
@@ -430,6 +436,9 @@ Namespace capadatos.samm_datos
         Public Sub f_str_enlazarAuxiliares()
 
             Dim f_dts_datos As New DataSet
+            If m_db Is Nothing Then
+                m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
+            End If
             Dim com_select As DbCommand = m_db.GetSqlStringCommand("reg_pro_hito_aux")
             com_select.CommandType = CommandType.StoredProcedure
 
@@ -463,6 +472,9 @@ Namespace capadatos.samm_datos
             Dim f_dts_datos As New DataSet
             Dim f_str_v_count As String = ""
 
+            If m_db Is Nothing Then
+                m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
+            End If
             Dim com_insert As DbCommand = m_db.GetSqlStringCommand("ins_pro_hito_aux")
 
             com_insert.CommandType = CommandType.StoredProcedure
@@ -501,6 +513,9 @@ Namespace capadatos.samm_datos
             Dim f_dts_datos As New DataSet
             Dim f_str_v_count As String = ""
 
+            If m_db Is Nothing Then
+                m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
+            End If
             Dim com_insert As DbCommand = m_db.GetSqlStringCommand("ins_pro_hito_aux")
 
             com_insert.CommandType = CommandType.StoredProcedure
