@@ -38,8 +38,8 @@ Namespace capadatos.samm_datos
         Private m_str_eid As String = ""
         Private m_int_id_usuario_modifico As Integer = 0
         ''' <summary>
-        ''' Not serialized, so it is Nothing after deserialization. Only f_strInsertar recreates it;
-        ''' the other instance methods use it as is.
+        ''' Not serialized, so it is Nothing after deserialization. The instance methods recreate it
+        ''' when it is missing.
         ''' </summary>
         <NonSerialized()> Private m_db As Database
 
@@ -166,6 +166,10 @@ Namespace capadatos.samm_datos
             Dim strMensajeError As String = ""
 
 
+            If m_db Is Nothing Then
+                m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
+            End If
+
             dbcComando = m_db.GetSqlStringCommand("upd_pro_presupuesto")
             dbcComando.CommandType = CommandType.StoredProcedure
 
@@ -283,6 +287,10 @@ Namespace capadatos.samm_datos
             Dim intFilasAfectadas As Integer
             Dim strMensajeError As String = ""
 
+
+            If m_db Is Nothing Then
+                m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
+            End If
 
             dbcComando = m_db.GetSqlStringCommand("act_pro_presupuesto")
             dbcComando.CommandType = CommandType.StoredProcedure
@@ -422,6 +430,10 @@ Namespace capadatos.samm_datos
 
             Dim dstDatos As New DataSet
             Dim dbComando As Common.DbCommand
+
+            If m_db Is Nothing Then
+                m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
+            End If
 
             dbComando = m_db.GetSqlStringCommand("reg_pro_presupuesto_aux")
             dbComando.CommandType = CommandType.StoredProcedure
