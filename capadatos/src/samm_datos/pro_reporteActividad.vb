@@ -6,7 +6,7 @@ Imports System.Data.Common
 Namespace capadatos.samm_datos
 ''' <summary>
 ''' Each editable value exists twice: the public a_ field holds the current value and the private m_
-''' field keeps the value as loaded, so f_strActualizar can send only the fields that differ.
+''' field keeps the value as loaded or last updated, so f_strActualizar can send only the fields that differ.
 ''' </summary>
 <Serializable()>
 Public Class pro_reporteActividad
@@ -28,8 +28,8 @@ Public Class pro_reporteActividad
     Public a_dbl_porcentaje_avance As Double = 0.0
 
     ''' <summary>
-    ''' These snapshot fields change only in the loading constructor. Insert, update and activate
-    ''' never refresh them, so a second f_strActualizar call sends the same changed fields again.
+    ''' These snapshot fields change in the loading constructor and after a successful
+    ''' f_strActualizar. Insert and activate never refresh them.
     ''' </summary>
     Private m_int_id As Integer = 0
     Private m_bol_active As Boolean = True
@@ -52,8 +52,8 @@ Public Class pro_reporteActividad
     Private m_int_id_usuario_modifico As Integer = 0
 
     ''' <summary>
-    ''' Not serialized, so after deserialization m_db is Nothing. Only f_strInsertar recreates it;
-    ''' the other instance methods use it as it is.
+    ''' Not serialized, so after deserialization m_db is Nothing. The instance methods recreate it
+    ''' when it is missing.
     ''' </summary>
     <NonSerialized()> Private m_db As Database = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
     Public Shared Function f_dtt_reportesXidProyecto(p_int_idproyecto As Integer) As DataTable
@@ -186,12 +186,15 @@ Public Class pro_reporteActividad
     Public Function f_strActualizar(Optional ByVal p_trn As DbTransaction = Nothing) As String
         Dim filasAfectadas As Integer
         Dim str_error As String = ""
+        If m_db Is Nothing Then
+            m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
+        End If
         Dim cmdTransaccionFactory As DbCommand = m_db.GetSqlStringCommand("upd_pro_reporteActividad")
         cmdTransaccionFactory.CommandType = CommandType.StoredProcedure
         m_db.AddInParameter(cmdTransaccionFactory, "@p_id", DbType.Int32, a_int_id)
         ' Each optional parameter is added only when the value differs from the snapshot. For
-        ' example, a_dbl_duracion = 2.5 with m_dbl_duracion = 0.0 sends @p_duracion = 2.5. Setting
-        ' it back to 0.0 sends nothing for that field.
+        ' example, a_dbl_duracion = 2.5 with m_dbl_duracion = 0.0 sends @p_duracion = 2.5. After a
+        ' successful update the snapshot holds 2.5, so setting it back to 0.0 sends 0.0.
         If a_bol_active <> m_bol_active Then
             m_db.AddInParameter(cmdTransaccionFactory, "@p_active", DbType.Boolean, a_bol_active)
         End If
@@ -233,6 +236,17 @@ Public Class pro_reporteActividad
             Else
                 filasAfectadas = m_db.ExecuteNonQuery(cmdTransaccionFactory)
             End If
+            m_bol_active = a_bol_active
+            m_str_reporteActividad = a_str_reporteActividad
+            m_str_reporteActividad_codigo = a_str_reporteActividad_codigo
+            m_int_id_actividad = a_int_id_actividad
+            m_int_id_SesionActividad = a_int_id_SesionActividad
+            m_int_id_ejecutores = a_int_id_ejecutores
+            m_int_id_sucursal = a_int_id_sucursal
+            m_dat_fecha_inicio = a_dat_fecha_inicio
+            m_dbl_duracion = a_dbl_duracion
+            m_str_texto = a_str_texto
+            m_dbl_porcentaje_avance = a_dbl_porcentaje_avance
         Catch ex As Exception
             str_error = ex.Message
         End Try
@@ -297,6 +311,9 @@ Public Class pro_reporteActividad
     Public Function f_strActivar(Optional ByVal p_trn As DbTransaction = Nothing) As String
         Dim filasAfectadas As Integer
         Dim str_error As String = ""
+        If m_db Is Nothing Then
+            m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
+        End If
         Dim cmdTransaccionFactory As DbCommand = m_db.GetSqlStringCommand("act_pro_reporteActividad")
         cmdTransaccionFactory.CommandType = CommandType.StoredProcedure
         ' Sends the current a_bol_active whether or not it changed, and leaves m_bol_active
@@ -405,6 +422,9 @@ Public Class pro_reporteActividad
     '/Enlazar
     Public Sub f_str_enlazarAuxiliares()
         Dim dtsLista As New DataSet
+        If m_db Is Nothing Then
+            m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
+        End If
         Dim cmdTransaccionFactory As DbCommand = m_db.GetSqlStringCommand("reg_pro_reporteActividad_aux")
         cmdTransaccionFactory.CommandType = CommandType.StoredProcedure
         ' Uses a_int_id, so on a new instance this works only after f_strInsertar has set the id.
