@@ -1,7 +1,7 @@
 Namespace capadatos.samm_datos
 ''' <summary>
 ''' Data access for one security group row. Public a_ fields hold the values being edited. The
-''' matching private m_ fields keep the values last read from the database, so updates can send only
+''' matching private m_ fields keep the values last read or saved, so updates can send only
 ''' what changed.
 ''' </summary>
 <Serializable()> Public Class seg_grupo
@@ -24,8 +24,8 @@ Namespace capadatos.samm_datos
 
 
     ''' <summary>
-    ''' Not serialized, so it is Nothing after deserialization until a method recreates it. Only
-    ''' f_strInsertar checks for that.
+    ''' Not serialized, so it is Nothing after deserialization until a method recreates it.
+    ''' f_strInsertar, f_strActualizar, f_strActivar and f_dtt_usuarios check for that.
     ''' </summary>
     <NonSerialized()> Private m_db As Microsoft.Practices.EnterpriseLibrary.Data.Database
 #Region "Public Function"
@@ -108,14 +108,15 @@ Namespace capadatos.samm_datos
     Public Function f_strActualizar(Optional ByVal p_trn As Common.DbTransaction = Nothing) As String
         Dim l_rtn_filas As Integer
         Dim l_str_resultado As String = ""
+        If Me.m_db Is Nothing Then Me.m_db = conexion.CrearBaseDatos((New conexion).f_str_cadenaConexion)
         Dim cmdTransac As Common.DbCommand = m_db.GetSqlStringCommand("upd_seg_grupo")
         cmdTransac.CommandType = CommandType.StoredProcedure
         ' The id and the modifying user are always sent. They identify the row and record who
         ' changed it.
         m_db.AddInParameter(cmdTransac, "@p_id", DbType.Int32, Me.a_int_id)
-        ' A field is sent only when its a_ value differs from the m_ value read at load time.
+        ' A field is sent only when its a_ value differs from the m_ value loaded or last updated.
         ' Unchanged fields are left out, so the procedure receives no value for them. The m_
-        ' values are not refreshed after a successful update.
+        ' values are refreshed after a successful update.
         If Not Me.a_bol_active = Me.m_bol_active Then m_db.AddInParameter(cmdTransac, "@p_active", DbType.Boolean, Me.a_bol_active)
         If Not Me.a_str_grupo = Me.m_str_grupo Then m_db.AddInParameter(cmdTransac, "@p_grupo", DbType.String, Me.a_str_grupo)
         If Not Me.a_str_grupo_codigo = Me.m_str_grupo_codigo Then m_db.AddInParameter(cmdTransac, "@p_grupo_codigo", DbType.String, Me.a_str_grupo_codigo)
@@ -128,6 +129,10 @@ Namespace capadatos.samm_datos
             Else
                 l_rtn_filas = Me.m_db.ExecuteNonQuery(cmdTransac)
             End If
+            Me.m_bol_active = Me.a_bol_active
+            Me.m_str_grupo = Me.a_str_grupo
+            Me.m_str_grupo_codigo = Me.a_str_grupo_codigo
+            Me.m_bol_activo = Me.a_bol_activo
         Catch ex As Exception
             l_str_resultado = ex.Message
         End Try
@@ -176,6 +181,7 @@ Namespace capadatos.samm_datos
     Public Function f_strActivar(Optional ByVal p_trn As Common.DbTransaction = Nothing) As String
         Dim l_rtn_filas As Integer
         Dim l_str_resultado As String = ""
+        If Me.m_db Is Nothing Then Me.m_db = conexion.CrearBaseDatos((New conexion).f_str_cadenaConexion)
         Dim l_cmd_comando As Common.DbCommand = m_db.GetSqlStringCommand("act_seg_grupo")
         l_cmd_comando.CommandType = CommandType.StoredProcedure
         m_db.AddInParameter(l_cmd_comando, "@p_id", DbType.Int32, Me.a_int_id)
@@ -297,6 +303,7 @@ Namespace capadatos.samm_datos
     ''' set, before calling.
     ''' </summary>
     Public Function f_dtt_usuarios(ByVal p_str_eid As String) As DataTable
+        If Me.m_db Is Nothing Then Me.m_db = conexion.CrearBaseDatos((New conexion).f_str_cadenaConexion)
         Dim l_dts_datos As DataSet = New DataSet
         Dim l_cmd_comando As Common.DbCommand
         If p_str_eid = "" Then
