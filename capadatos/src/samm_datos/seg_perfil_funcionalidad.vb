@@ -222,6 +222,10 @@ Public Class seg_perfil_funcionalidad
 		Dim p_int_resultado As Integer
 		Dim p_str_resultado As String = ""
 
+		If m_db Is Nothing Then
+			m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
+		End If
+
 		Dim p_dbc_Comando As DbCommand
 		p_dbc_Comando = m_db.GetSqlStringCommand("upd_seg_perfil_funcionalidad")
 
@@ -312,6 +316,10 @@ Public Class seg_perfil_funcionalidad
 	Public Function f_strActivar(Optional ByVal p_trn As DbTransaction = Nothing) As String
 		Dim p_int_resultado As Integer
 		Dim p_str_resultado As String = ""
+
+		If m_db Is Nothing Then
+			m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
+		End If
 
 		Dim p_dbc_Comando As DbCommand
 		p_dbc_Comando = m_db.GetSqlStringCommand("act_seg_perfil_funcionalidad")
@@ -503,8 +511,12 @@ Public Class seg_perfil_funcionalidad
 	Public Function f_str_actualizarXperfil(ByVal [funcionalidad] As Integer(), ByVal p_int_idperfil As Integer, ByVal p_str_eid As String, ByVal p_str_uid As String) As String
 		Dim p_str_resultado As String = ""
 
+		If m_db Is Nothing Then
+			m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
+		End If
+
 		' One connection and one transaction cover every activation and insert. The transaction is
-		' committed only if the whole loop ends without an exception.
+		' committed only if the whole loop ends without an exception or error text.
 		Using p_cnx_conexion = m_db.CreateConnection()
 			p_cnx_conexion.Open()
 			Dim p_trn_transaccion As DbTransaction = p_cnx_conexion.BeginTransaction()
@@ -545,7 +557,11 @@ Public Class seg_perfil_funcionalidad
 						p_str_resultado &= Me.f_strInsertar(p_str_uid, p_str_eid, p_trn_transaccion)
 					End If
 				Next
-				p_trn_transaccion.Commit()
+				If p_str_resultado = "" Then
+					p_trn_transaccion.Commit()
+				Else
+					p_trn_transaccion.Rollback()
+				End If
 			Catch ex As Exception
 				Try
 					' If Rollback itself fails, its error is appended in place of the original
@@ -564,6 +580,10 @@ Public Class seg_perfil_funcionalidad
 	End Function
 	Public Function f_str_actualizarXfuncionalidad(ByVal [perfil] As Integer(), ByVal p_int_idfuncionalidad As Integer, ByVal p_str_eid As String, ByVal p_str_uid As String) As String
 		Dim p_str_resultado As String = ""
+
+		If m_db Is Nothing Then
+			m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
+		End If
 
 		Using p_cnx_conexion = m_db.CreateConnection()
 			p_cnx_conexion.Open()
@@ -595,7 +615,11 @@ Public Class seg_perfil_funcionalidad
 						p_str_resultado &= Me.f_strInsertar(p_str_uid, p_str_eid, p_trn_transaccion)
 					End If
 				Next
-				p_trn_transaccion.Commit()
+				If p_str_resultado = "" Then
+					p_trn_transaccion.Commit()
+				Else
+					p_trn_transaccion.Rollback()
+				End If
 			Catch ex As Exception
 				Try
 					p_trn_transaccion.Rollback()
