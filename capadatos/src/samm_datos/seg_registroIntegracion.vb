@@ -3,7 +3,7 @@ Imports Microsoft.Practices.EnterpriseLibrary.Data
 Namespace capadatos.samm_datos
 ''' <summary>
 ''' Integration log record. Each public a_ field has a private m_ twin holding the value last read
-''' from the database, so an update sends only the fields whose a_ value differs.
+''' from or saved to the database, so an update sends only the fields whose a_ value differs.
 ''' </summary>
 <Serializable>
 Public Class seg_registroIntegracion
@@ -23,8 +23,8 @@ Public Class seg_registroIntegracion
     Public a_str_puntoIntegracion_aux As String = ""
     Public a_int_numeroReintento As Integer = 0
     ''' <summary>
-    ''' Snapshot of the loaded values, compared against the a_ fields in f_strActualizar. Only the
-    ''' loading constructor fills it.
+    ''' Snapshot of the loaded values, compared against the a_ fields in f_strActualizar. The
+    ''' loading constructor fills it, and a successful update or insert refreshes it.
     ''' </summary>
     Private m_int_id As Integer = 0
     Private m_bol_active As Boolean = True
@@ -199,11 +199,25 @@ Public Class seg_registroIntegracion
             Else
                 reg = m_db.ExecuteNonQuery(cmd)
             End If
+            p_copiarInstantanea()
+            m_bol_active = a_bol_active
         Catch ex As Exception
             str_error = ex.Message
         End Try
         Return str_error
     End Function
+
+    Private Sub p_copiarInstantanea()
+        m_int_id = a_int_id
+        m_str_registroIntegracion = a_str_registroIntegracion
+        m_str_registroIntegracion_codigo = a_str_registroIntegracion_codigo
+        m_str_mensaje = a_str_mensaje
+        m_str_respuesta = a_str_respuesta
+        m_str_codigoRespuesta = a_str_codigoRespuesta
+        m_int_idObjeto = a_int_idObjeto
+        m_int_id_puntoIntegracion = a_int_id_puntoIntegracion
+        m_int_numeroReintento = a_int_numeroReintento
+    End Sub
 
     ''' <summary>
     ''' Inserts all a_ values. The new id is read from the first row's "id" column into a_int_id.
@@ -239,6 +253,7 @@ Public Class seg_registroIntegracion
             End If
             If lector.Read Then
                 a_int_id = lector("id")
+                p_copiarInstantanea()
             Else
                 str_error = "No se insertó el registro"
             End If
