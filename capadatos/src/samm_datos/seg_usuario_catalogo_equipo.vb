@@ -40,8 +40,9 @@ Namespace capadatos.samm_datos
 
         Private m_int_id_usuario_modifico As Integer = 0
         ''' <summary>
-        ''' m_db is not serialized and is Nothing after deserialization. Only f_strInsertar
-        ''' recreates it; every other instance method uses it directly.
+        ''' m_db is not serialized and is Nothing after deserialization. f_strInsertar,
+        ''' f_strActualizar, f_strActivar, f_str_enlazarAuxiliares, f_str_actualizarXusuario and
+        ''' f_str_actualizarXcatalogo_equipo recreate it; the _aux methods use it directly.
         ''' </summary>
         <NonSerialized()> _
         Private m_db As Database
@@ -58,13 +59,14 @@ Namespace capadatos.samm_datos
             ' procedure without the eid parameter.
             Dim dt As DataTable = Me.f_dttseg_usuario_catalogo_equipos("id_usuario = " & p_int_idusuario & " and [cat_catalogo_equipo_id_familia]=" & p_int_idfamilia, "", "", "")
             Dim dr As DataRow
+            Dim str_resultado As String = ""
             ' f_strActivar sends the current a_bol_active, so setting it to False first makes this
             ' loop deactivate every existing link. The loop below sets it back to True only for
             ' matches.
             a_bol_active = False
             For Each dr In dt.Rows
                 a_int_id = dr("id")
-                Me.f_strActivar()
+                str_resultado = str_resultado & Me.f_strActivar()
             Next
             Dim intAux As Integer
 
@@ -86,7 +88,7 @@ Namespace capadatos.samm_datos
                         a_bol_active = True
 
                         a_int_id = dr("id")
-                        Me.f_strActivar()
+                        str_resultado = str_resultado & Me.f_strActivar()
                         Exit For
                     End If
                 Next
@@ -96,13 +98,13 @@ Namespace capadatos.samm_datos
                     a_int_id_catalogo_equipo = catalogo_equipo(0, intAux)
                     a_int_id_tipoServicio = catalogo_equipo(1, intAux)
                     'crear el registro.
-                    Me.f_strInsertar(p_str_uid, p_str_eid)
+                    str_resultado = str_resultado & Me.f_strInsertar(p_str_uid, p_str_eid)
                 End If
             Next
 
-            ' The results of f_strActivar and f_strInsertar are not collected, so this always
-            ' returns an empty string.
-            Return ""
+            ' The results of f_strActivar and f_strInsertar are collected, so an empty string
+            ' means every step ran without error.
+            Return str_resultado
         End Function
 
 
@@ -115,10 +117,11 @@ Namespace capadatos.samm_datos
             ' deactivates all of them first. Only pairs listed in tecnicos end up active.
             Dim dt As DataTable = Me.f_dttseg_usuario_catalogo_equipos("[id_catalogo.equipo]=" & p_int_idModeloEquipo, "", "", "")
             Dim dr As DataRow
+            Dim str_resultado As String = ""
             a_bol_active = False
             For Each dr In dt.Rows
                 a_int_id = dr("id")
-                Me.f_strActivar()
+                str_resultado = str_resultado & Me.f_strActivar()
             Next
             Dim intAux As Integer
 
@@ -133,7 +136,7 @@ Namespace capadatos.samm_datos
                         a_bol_active = True
 
                         a_int_id = dr("id")
-                        Me.f_strActivar()
+                        str_resultado = str_resultado & Me.f_strActivar()
                         Exit For
                     End If
                 Next
@@ -143,11 +146,11 @@ Namespace capadatos.samm_datos
                     a_int_id_catalogo_equipo = p_int_idModeloEquipo
                     a_int_id_tipoServicio = tecnicos(1, intAux)
                     'crear el registro.
-                    Me.f_strInsertar(p_str_uid, p_str_eid)
+                    str_resultado = str_resultado & Me.f_strInsertar(p_str_uid, p_str_eid)
                 End If
             Next
 
-            Return ""
+            Return str_resultado
         End Function
         ''' <summary>
         ''' Retorna el codigo único identificador
@@ -255,6 +258,9 @@ Namespace capadatos.samm_datos
             Dim dbcmd As DbCommand
             Dim int_resultado As Integer
             Dim str_resultado As String = ""
+            If m_db Is Nothing Then
+                m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
+            End If
 
             'Recupera el comando a ejecutar
             dbcmd = m_db.GetSqlStringCommand("upd_seg_usuario_catalogo_equipo")
@@ -380,6 +386,9 @@ Namespace capadatos.samm_datos
             Dim dbcmd As DbCommand
             Dim int_resultado As Integer
             Dim str_resultado As String = ""
+            If m_db Is Nothing Then
+                m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
+            End If
 
             'Recupera el comando a ejecutar
             dbcmd = m_db.GetSqlStringCommand("act_seg_usuario_catalogo_equipo")
@@ -520,6 +529,9 @@ Namespace capadatos.samm_datos
         Public Sub f_str_enlazarAuxiliares()
             Dim dbcmd As DbCommand
             Dim ds As DataSet = New DataSet
+            If m_db Is Nothing Then
+                m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
+            End If
 
             'Recupera el comando a ejecutar
             dbcmd = m_db.GetSqlStringCommand("reg_seg_usuario_catalogo_equipo_aux")
@@ -628,6 +640,9 @@ Namespace capadatos.samm_datos
             Dim cnx As Common.DbConnection
             Dim trn As Common.DbTransaction
             Dim str_resultado As String = ""
+            If m_db Is Nothing Then
+                m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
+            End If
 
 
             'Abre la conexión con la base de datos
@@ -651,9 +666,9 @@ Namespace capadatos.samm_datos
                     For Each dr In dt.Rows
                         a_int_id = dr("id")
                         ' f_strActivar and f_strInsertar report failures as returned text rather
-                        ' than exceptions, so a failed step is only appended to the result and the
-                        ' transaction is still committed. Rollback runs only when an exception
-                        ' escapes this block, such as a failed conversion of a DataRow value.
+                        ' than exceptions, so a failed step is appended to the result and the
+                        ' transaction is rolled back instead of committed when the result is not
+                        ' empty. Rollback also runs when an exception escapes this block.
                         str_resultado = str_resultado & Me.f_strActivar(trn)
                     Next
                     'Recorre los catalogo_equipoes que se desea asociar al perfil, si uno de estos no está en la lista agregarlo.
@@ -684,8 +699,12 @@ Namespace capadatos.samm_datos
                         End If
                     Next
 
-                    'Confirmación y cierre de la transacción
-                    trn.Commit()
+                    If str_resultado <> "" Then
+                        trn.Rollback()
+                    Else
+                        'Confirmación y cierre de la transacción
+                        trn.Commit()
+                    End If
                 Catch ex As Exception
                     ' The original message is appended only when Rollback succeeds; when Rollback
                     ' itself fails, its type and message are appended instead.
@@ -718,6 +737,9 @@ Namespace capadatos.samm_datos
             Dim cnx As Common.DbConnection
             Dim trn As Common.DbTransaction
             Dim str_resultado As String = ""
+            If m_db Is Nothing Then
+                m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
+            End If
 
 
             'Abre la conexión con la base de datos
@@ -763,8 +785,12 @@ Namespace capadatos.samm_datos
                         End If
                     Next
 
-                    'Confirmación y cierre de la transacción
-                    trn.Commit()
+                    If str_resultado <> "" Then
+                        trn.Rollback()
+                    Else
+                        'Confirmación y cierre de la transacción
+                        trn.Commit()
+                    End If
                 Catch ex As Exception
                     Try
                         'Asigna el mensaje de error
