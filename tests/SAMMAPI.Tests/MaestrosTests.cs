@@ -58,6 +58,14 @@ namespace SAMMAPI.Tests
             Assert.Equal("No existe el maestro noexiste", (string)t_jar[0]["descripcion"]);
         }
 
+        [Fact]
+        public void Buscar_con_un_procedimiento_fil_que_no_existe_lo_nombra()
+        {
+            JArray t_jar = Llamar(HttpMethod.Get, "api/buscar/sucursal/fil_noexiste", s_admin);
+
+            Assert.Equal("f_dtt_consultaTablaFiltrada - No se pudo ejecutar fil_noexiste", (string)t_jar[0]["descripcion"]);
+        }
+
         /// <summary>A user who is a contact of the tercero, so the API treats it as that client.</summary>
         private static string UsuarioCliente(string p_str_usuario, int p_int_tercero)
         {

@@ -165,7 +165,7 @@ Public Module tablas
 
         baseDatos.AddInParameter(cmd, "@p_campos", DbType.String, p_str_campos)
         baseDatos.AddInParameter(cmd, "@p_tabla", DbType.String, p_str_tabla)
-        baseDatos.AddInParameter(cmd, "@p_filtro ", DbType.String, p_str_filtro)
+        baseDatos.AddInParameter(cmd, "@p_filtro", DbType.String, p_str_filtro)
 
         Try
             ds = baseDatos.ExecuteDataSet(cmd)
@@ -299,6 +299,7 @@ Public Module tablas
                                          New KeyValuePair(Of String, String)("@p_eid", p_str_eid)})
         Try
             ds = f_dts_ejecutarDataSet(p_str_storeProcedure, p_lst_filtrosDinamicos)
+            If ds Is Nothing Then Throw New Exception("No se pudo ejecutar " & p_str_storeProcedure)
             dt = ds.Tables(0)
         Catch ex As Exception
             Throw New Exception("f_dtt_consultaTablaFiltrada - " & ex.Message)
