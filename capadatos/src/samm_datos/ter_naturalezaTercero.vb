@@ -4,8 +4,8 @@ Imports System.Data.SqlClient
 
 Namespace capadatos.samm_datos
     ''' <summary>
-    ''' Public a_ fields hold the editable values. Private m_ fields hold the values as read from
-    ''' the database, which f_strActualizar uses to detect changes.
+    ''' Public a_ fields hold the editable values. Private m_ fields hold the values as last read
+    ''' from or saved to the database, which f_strActualizar uses to detect changes.
     ''' </summary>
     <Serializable()> _
     Public Class ter_naturalezaTercero
@@ -26,8 +26,8 @@ Namespace capadatos.samm_datos
 
 
         ''' <summary>
-        ''' This is excluded from serialization, so it is Nothing after deserializing. Only
-        ''' f_strInsertar recreates it, and every other instance method calls m_db directly.
+        ''' This is excluded from serialization, so it is Nothing after deserializing. f_strInsertar,
+        ''' f_strActualizar, f_strActivar and f_dtt_terceros recreate it when it is Nothing.
         ''' </summary>
         <NonSerialized()> _
         Dim m_db As Database
@@ -131,6 +131,7 @@ Namespace capadatos.samm_datos
         Public Function f_strActualizar(Optional ByVal p_trn As System.Data.Common.DbTransaction = Nothing) As String
             Dim v_int_resultado As Integer
             Dim v_str_resultado As String = ""
+            If m_db Is Nothing Then m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
             Dim dbm_comando As Common.DbCommand = m_db.GetSqlStringCommand("upd_ter_naturalezaTercero")
             dbm_comando.CommandType = CommandType.StoredProcedure
             ' For an object built with the first constructor this is 0 until f_strInsertar sets
@@ -139,8 +140,7 @@ Namespace capadatos.samm_datos
 
             ' Only fields that differ from their loaded values are sent. For example, changing
             ' only a_str_naturalezaTercero_codigo sends @p_id, @p_naturalezaTercero_codigo and
-            ' @p_id_usuario_Modifico. The m_ values are never refreshed here, so a second call
-            ' resends the same changes.
+            ' @p_id_usuario_Modifico. The m_ values are refreshed after a successful call.
             If a_bol_active <> m_bol_active Then
                 m_db.AddInParameter(dbm_comando, "@p_active", DbType.Boolean, a_bol_active)
             End If
@@ -163,6 +163,9 @@ Namespace capadatos.samm_datos
                 Else
                     v_int_resultado = m_db.ExecuteNonQuery(dbm_comando)
                 End If
+                m_bol_active = a_bol_active
+                m_str_naturalezaTercero = a_str_naturalezaTercero
+                m_str_naturalezaTercero_codigo = a_str_naturalezaTercero_codigo
             Catch ex As Exception
                 v_str_resultado = ex.Message
             End Try
@@ -206,11 +209,12 @@ Namespace capadatos.samm_datos
                     dtr_lector = m_db.ExecuteReader(dbm_comando)
                 End If
 
-                ' Only a_int_id is set from the returned row. The m_ fields keep their initial
-                ' values, so a later f_strActualizar compares against "" and True. A name of "X"
-                ' set before the insert is therefore sent again.
+                ' a_int_id is set from the returned row, and the m_ name and code take the
+                ' inserted values, so a later f_strActualizar compares against them.
                 If dtr_lector.Read Then
                     Me.a_int_id = dtr_lector.Item("id")
+                    m_str_naturalezaTercero = a_str_naturalezaTercero
+                    m_str_naturalezaTercero_codigo = a_str_naturalezaTercero_codigo
                 Else
                     v_str_resultado = "No se insertó el registro"
                 End If
@@ -233,6 +237,7 @@ Namespace capadatos.samm_datos
             Dim v_int_resultado As Integer
             Dim v_str_resultado As String = ""
 
+            If m_db Is Nothing Then m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
             Dim dbm_comando As Common.DbCommand = m_db.GetSqlStringCommand("act_ter_naturalezaTercero")
             dbm_comando.CommandType = CommandType.StoredProcedure
             m_db.AddInParameter(dbm_comando, "@p_id", DbType.Int32, a_int_id)
@@ -245,6 +250,7 @@ Namespace capadatos.samm_datos
                 Else
                     v_int_resultado = m_db.ExecuteNonQuery(dbm_comando)
                 End If
+                m_bol_active = a_bol_active
 
             Catch ex As Exception
                 v_str_resultado = Me.GetType().Name + " - f_strActivar : " + ex.Message
@@ -373,6 +379,7 @@ Namespace capadatos.samm_datos
         Public Function f_dtt_terceros(ByVal p_str_eid As String) As DataTable
             Dim dts_datos As New DataSet
             Dim dbm_comando As Common.DbCommand
+            If m_db Is Nothing Then m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
             If p_str_eid = "" Then
                 dbm_comando = m_db.GetSqlStringCommand("sel_ter_tercerosXnaturalezaTercero")
             Else
