@@ -106,7 +106,7 @@ REM ATRIBUTOS
 
     ''' <summary>
     ''' Left out of serialization, so a deserialized instance holds Nothing here. Only f_strInsertar
-    ''' recreates it before use; the other instance methods call m_db directly.
+    ''' and f_strActualizar recreate it before use; the other instance methods call m_db directly.
     ''' </summary>
     <NonSerialized()> _
     Private m_db As Database
@@ -617,6 +617,10 @@ REM METODOS
         Dim l_int_resultado As Integer = 0
         Dim l_str_error As String = ""
         Dim l_dbc_comando As DbCommand
+
+        If m_db Is Nothing Then
+            Me.m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
+        End If
 
         l_dbc_comando = m_db.GetSqlStringCommand("upd_ter_tercero")
         l_dbc_comando.CommandType = CommandType.StoredProcedure
