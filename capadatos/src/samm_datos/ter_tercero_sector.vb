@@ -317,8 +317,8 @@ Namespace capadatos.samm_datos
                 For Each row As DataRow In tbl.Rows
                     a_int_id = row("id")
                     ' f_strActivar and f_strInsertar return failures as text rather than throwing,
-                    ' so these are appended to str_Error and do not by themselves reach the
-                    ' rollback below.
+                    ' so these are appended to str_Error; any text there rolls the transaction
+                    ' back instead of committing it.
                     str_Error += Me.f_strActivar(trn)
                 Next
                 ' An empty array leaves every link of the partner inactive and inserts nothing.
@@ -340,7 +340,11 @@ Namespace capadatos.samm_datos
                         str_Error += f_strInsertar(p_str_uid, p_str_eid, trn)
                     End If
                 Next
-                trn.Commit()
+                If str_Error = "" Then
+                    trn.Commit()
+                Else
+                    trn.Rollback()
+                End If
             Catch ex As Exception
                 ' A failing rollback adds its own type and message after the original error.
                 Try
@@ -395,7 +399,11 @@ Namespace capadatos.samm_datos
                         str_Error += f_strInsertar(p_str_uid, p_str_eid, trn)
                     End If
                 Next
-                trn.Commit()
+                If str_Error = "" Then
+                    trn.Commit()
+                Else
+                    trn.Rollback()
+                End If
             Catch ex As Exception
                 Try
                     trn.Rollback()
