@@ -164,7 +164,7 @@ Public Class doc_estadoTipoDocumento_perfil
         Dim lc_cmmdoc_estadoTipoDocumento_perfil As DbCommand = m_db.GetSqlStringCommand("upd_doc_estadoTipoDocumento_perfil")
         lc_cmmdoc_estadoTipoDocumento_perfil.CommandType = System.Data.CommandType.StoredProcedure
 
-        m_db.AddInParameter(lc_cmmdoc_estadoTipoDocumento_perfil, "@p_id", DbType.Int32, CInt(Me.a_int_id))
+        m_db.AddInParameter(lc_cmmdoc_estadoTipoDocumento_perfil, "@p_id", DbType.Int32, Me.a_int_id)
 
         ' An unchanged field adds no parameter, so the procedure receives only the differences.
         ' Example: only a_int_id_perfil changed from 3 to 8 → @p_id, @p_id_perfil and
@@ -191,9 +191,9 @@ Public Class doc_estadoTipoDocumento_perfil
             ' With a transaction the command joins the caller's connection; otherwise it runs on
             ' its own.
             If Not p_trn Is Nothing Then
-                i = CInt(m_db.ExecuteNonQuery(lc_cmmdoc_estadoTipoDocumento_perfil, p_trn))
+                i = m_db.ExecuteNonQuery(lc_cmmdoc_estadoTipoDocumento_perfil, p_trn)
             Else
-                i = CInt(m_db.ExecuteNonQuery(lc_cmmdoc_estadoTipoDocumento_perfil))
+                i = m_db.ExecuteNonQuery(lc_cmmdoc_estadoTipoDocumento_perfil)
 
             End If
 
@@ -280,9 +280,9 @@ Public Class doc_estadoTipoDocumento_perfil
         Try
 
             If Not p_trn Is Nothing Then
-                i = CInt(m_db.ExecuteNonQuery(lc_cmmdoc_estadoTipoDocumento_perfil, p_trn))
+                i = m_db.ExecuteNonQuery(lc_cmmdoc_estadoTipoDocumento_perfil, p_trn)
             Else
-                i = CInt(m_db.ExecuteNonQuery(lc_cmmdoc_estadoTipoDocumento_perfil))
+                i = m_db.ExecuteNonQuery(lc_cmmdoc_estadoTipoDocumento_perfil)
             End If
 
         Catch ex As Exception
@@ -311,9 +311,9 @@ Public Class doc_estadoTipoDocumento_perfil
         Try
 
             If Not p_trn Is Nothing Then
-                i = CInt(lc_db.ExecuteNonQuery(lc_cmmdoc_estadoTipoDocumento_perfil, p_trn))
+                i = lc_db.ExecuteNonQuery(lc_cmmdoc_estadoTipoDocumento_perfil, p_trn)
             Else
-                i = CInt(lc_db.ExecuteNonQuery(lc_cmmdoc_estadoTipoDocumento_perfil))
+                i = lc_db.ExecuteNonQuery(lc_cmmdoc_estadoTipoDocumento_perfil)
             End If
 
         Catch ex As Exception
