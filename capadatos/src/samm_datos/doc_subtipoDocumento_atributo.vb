@@ -35,7 +35,7 @@ Public Class doc_subtipoDocumento_atributo
         '--Eliminando la última coma del último subtipoDocumento del @
         If resultado <> "" Then
             ' For items "5,1" and "7,2" the text "5,1,7,2," becomes "5,1,7,2".
-            resultado = CType(resultado.Remove(resultado.LastIndexOf(","), 1), String)
+            resultado = resultado.Remove(resultado.LastIndexOf(","), 1)
         Else
             resultado = "NULL"
         End If
