@@ -390,7 +390,7 @@ Namespace capadatos.samm_datos
             If a_int_orden <> m_int_orden Then m_db.AddInParameter(cmd, "@p_orden", DbType.Int32, Me.a_int_orden)
             If a_bol_basica <> m_bol_basica Then m_db.AddInParameter(cmd, "@p_basica", DbType.Boolean, Me.a_bol_basica)
             If a_str_tabla <> m_str_tabla Then m_db.AddInParameter(cmd, "@p_tabla", DbType.String, Me.a_str_tabla)
-            m_db.AddInParameter(cmd, "@p_id_usuario_Modifico", DbType.Int32, CInt(m_int_id_usuario_modifico))
+            m_db.AddInParameter(cmd, "@p_id_usuario_Modifico", DbType.Int32, m_int_id_usuario_modifico)
             Try
                 If p_trn IsNot Nothing Then
                     rowsAffected = m_db.ExecuteNonQuery(cmd, p_trn)
@@ -433,8 +433,8 @@ Namespace capadatos.samm_datos
             m_db.AddInParameter(cmd, "@p_orden", DbType.Int32, Me.a_int_orden)
             m_db.AddInParameter(cmd, "@p_basica", DbType.Boolean, Me.a_bol_basica)
             m_db.AddInParameter(cmd, "@p_tabla", DbType.String, Me.a_str_tabla)
-            m_db.AddInParameter(cmd, "@p_id_usuario_creo", DbType.Int32, CInt(Me.m_int_id_usuario_modifico))
-            m_db.AddInParameter(cmd, "@p_id_usuario_modifico", DbType.Int32, CInt(Me.m_int_id_usuario_modifico))
+            m_db.AddInParameter(cmd, "@p_id_usuario_creo", DbType.Int32, Me.m_int_id_usuario_modifico)
+            m_db.AddInParameter(cmd, "@p_id_usuario_modifico", DbType.Int32, Me.m_int_id_usuario_modifico)
             Try
                 If p_trn IsNot Nothing Then
                     dr = CType(m_db.ExecuteReader(cmd, p_trn), SqlDataReader)
@@ -471,7 +471,7 @@ Namespace capadatos.samm_datos
             cmd.CommandType = CommandType.StoredProcedure
             m_db.AddInParameter(cmd, "@p_id", DbType.Int32, Me.a_int_id)
             m_db.AddInParameter(cmd, "@p_active", DbType.Boolean, Me.a_bol_active)
-            m_db.AddInParameter(cmd, "@p_id_usuario_modifico", DbType.Int32, CInt(m_int_id_usuario_modifico))
+            m_db.AddInParameter(cmd, "@p_id_usuario_modifico", DbType.Int32, m_int_id_usuario_modifico)
             Try
                 If p_trn IsNot Nothing Then
                     rowsAffected = m_db.ExecuteNonQuery(cmd, p_trn)
