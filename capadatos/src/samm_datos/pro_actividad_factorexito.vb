@@ -334,7 +334,7 @@ Namespace capadatos.samm_datos
         ' empty array leaves all of them inactive.
         Me.a_bol_active = False
         For Each e As DataRow In f_dttResultado.Rows
-          Me.a_int_id = CType(CType(e, DataRow)("id"), Integer)
+          Me.a_int_id = CType(e("id"), Integer)
           ' f_strActivar and f_strInsertar catch their own errors and return them as text. Those
           ' errors are appended here and do not reach the Catch; any appended error makes the
           ' transaction roll back instead of commit.
@@ -347,7 +347,7 @@ Namespace capadatos.samm_datos
             ' value f_strActivar sends for that row.
             If r = e("id_factorexito") Then
               Me.a_bol_active = True
-              Me.a_int_id = CType(CType(e, DataRow)("id"), Integer)
+              Me.a_int_id = CType(e("id"), Integer)
               strMSG &= f_strActivar(f_dbTran)
               Exit For
             End If
@@ -403,7 +403,7 @@ Namespace capadatos.samm_datos
         ' end up active, reactivated or inserted.
         Me.a_bol_active = False
         For Each e As DataRow In f_dttResultado.Rows
-          Me.a_int_id = CType(CType(e, DataRow)("id"), Integer)
+          Me.a_int_id = CType(e("id"), Integer)
           strMSG &= f_strActivar(f_dbTran)
         Next
         For Each r As Integer In actividad
@@ -411,7 +411,7 @@ Namespace capadatos.samm_datos
           For Each e As DataRow In f_dttResultado.Rows
             If r = e("id_actividad") Then
               Me.a_bol_active = True
-              Me.a_int_id = CType(CType(e, DataRow)("id"), Integer)
+              Me.a_int_id = CType(e("id"), Integer)
               strMSG &= f_strActivar(f_dbTran)
               Exit For
             End If
