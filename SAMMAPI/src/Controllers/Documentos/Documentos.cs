@@ -787,7 +787,7 @@ namespace Controllers.Documentos
             // key or fewer is reported as a missing quotation.
             if (auxRes.Count > 1)
             {
-                auxRes.Add("doc_documentoAtributo", JArray.FromObject(((JToken)interfazCot.f_job_atributosCotizacion(p_int_idCot.ToString())).SelectToken("doc_documentoAtributo")));
+                auxRes.Add("doc_documentoAtributo", JArray.FromObject(interfazCot.f_job_atributosCotizacion(p_int_idCot.ToString()).SelectToken("doc_documentoAtributo")));
                 result.Add("doc_documento_cotizacion", auxRes);
             }
             else
