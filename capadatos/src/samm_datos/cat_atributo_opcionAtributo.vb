@@ -544,9 +544,12 @@ Namespace capadatos.samm_datos
                     Next
 
                     ' f_strActivar and f_strInsertar report failures as text, not exceptions.
-                    ' Those failures never reach the Catch and the transaction still commits, so
-                    ' callers have to check the returned text.
-                    dbTran.Commit()
+                    ' Any such text rolls the transaction back instead of committing it.
+                    If str_error = "" Then
+                        dbTran.Commit()
+                    Else
+                        dbTran.Rollback()
+                    End If
 
                 Catch ex As Exception
 
@@ -627,9 +630,13 @@ Namespace capadatos.samm_datos
 
                     Next
 
-                    ' Errors from the calls above are collected as text and do not prevent this
-                    ' commit.
-                    dbTran.Commit()
+                    ' Errors from the calls above are collected as text; any of them rolls the
+                    ' transaction back instead of committing it.
+                    If str_error = "" Then
+                        dbTran.Commit()
+                    Else
+                        dbTran.Rollback()
+                    End If
 
                 Catch ex As Exception
 
