@@ -1,6 +1,7 @@
 Imports Microsoft.VisualBasic
 Imports Microsoft.Practices.EnterpriseLibrary.Data.Sql
 Imports System.Data
+Imports System.Linq
 Imports Microsoft.Practices.EnterpriseLibrary.Data
 
 Namespace capadatos.samm_datos
@@ -134,11 +135,9 @@ Namespace capadatos.samm_datos
         If a_str_firmaContacto_codigo <> m_str_firmaContacto_codigo Then m_db.AddInParameter(dbcComando, "@p_firmaContacto_codigo", DbType.String, a_str_firmaContacto_codigo)
         If a_int_id_contacto <> m_int_id_contacto Then m_db.AddInParameter(dbcComando, "@p_id_contacto", DbType.Int32, a_int_id_contacto)
         If a_str_codigoacceso <> m_str_codigoacceso Then m_db.AddInParameter(dbcComando, "@p_codigoacceso", DbType.String, a_str_codigoacceso)
-        ' The parameter is sent only when exactly one side is Nothing or the lengths differ.
-        ' OrElse matters here: the length test runs only when both arrays have the same nullness,
-        ' so m_str_archivobinario is never Nothing there. An array with the loaded length is not
-        ' sent.
-        If (a_str_archivobinario Is Nothing) <> (m_str_archivobinario Is Nothing) OrElse (a_str_archivobinario IsNot Nothing AndAlso a_str_archivobinario.Length <> m_str_archivobinario.Length) Then m_db.AddInParameter(dbcComando, "@p_archivobinario", DbType.Binary, a_str_archivobinario)
+        ' The parameter is sent unless both arrays are the same one, both Nothing, or hold the
+        ' same bytes, so new content of the loaded length is sent too.
+        If Not (a_str_archivobinario Is m_str_archivobinario OrElse (a_str_archivobinario IsNot Nothing AndAlso m_str_archivobinario IsNot Nothing AndAlso a_str_archivobinario.SequenceEqual(m_str_archivobinario))) Then m_db.AddInParameter(dbcComando, "@p_archivobinario", DbType.Binary, a_str_archivobinario)
         m_db.AddInParameter(dbcComando, "@p_id_usuario_Modifico", DbType.Int32, m_int_id_usuario_modifico)
 
         Try
