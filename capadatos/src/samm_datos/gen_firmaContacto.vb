@@ -6,7 +6,8 @@ Imports Microsoft.Practices.EnterpriseLibrary.Data
 
 Namespace capadatos.samm_datos
 ''' <summary>
-''' The class is Serializable, but the database object is excluded and must be recreated.
+''' The class is Serializable, but the database object is excluded; the instance methods recreate
+''' it before use.
 ''' </summary>
 <Serializable()> Public Class gen_firmaContacto
     'atributos que se componen de la tabla y campos solicitados
@@ -116,6 +117,7 @@ Namespace capadatos.samm_datos
     'metodo para actualizar el registro
     Public Function f_strActualizar(Optional ByVal p_trn As Common.DbTransaction = Nothing) As String
         'se crean las variables necesarias para la ejecución de las tareas
+        If m_db Is Nothing Then m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
         Dim dbcComando As Common.DbCommand = m_db.GetSqlStringCommand("upd_gen_firmaContacto")
         'se crea la variables que almacena al número de registros afectados por la consulta
         Dim intRegistrosAfectados As Integer
@@ -202,6 +204,7 @@ Namespace capadatos.samm_datos
     'para esto la llave primaria de la base se debe sustituir por un identity
     'que se incluye para esto.
     Public Function f_strActivar(Optional ByVal p_trn As Common.DbTransaction = Nothing) As String
+        If m_db Is Nothing Then m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
         Dim dbcComando As Common.DbCommand = m_db.GetSqlStringCommand("act_gen_firmaContacto")
         Dim intRegistrosAfectados As Integer
         Dim strMensaje As String = ""
@@ -305,6 +308,7 @@ Namespace capadatos.samm_datos
     Public Sub f_str_enlazarAuxiliares()
         'se crean las variables necesarias para la ejecución de las tareas
         Dim dts As New DataSet
+        If m_db Is Nothing Then m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
         Dim dbcComando As Common.DbCommand = m_db.GetSqlStringCommand("reg_gen_firmaContacto_aux")
 
         dbcComando.CommandType = CommandType.StoredProcedure
