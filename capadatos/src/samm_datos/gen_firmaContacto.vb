@@ -129,9 +129,8 @@ Namespace capadatos.samm_datos
         'se crean los diferentes parámetros
         m_db.AddInParameter(dbcComando, "@p_id", DbType.Int32, a_int_id)
 
-        ' Each field is compared with the copy taken when the record was loaded, and only
-        ' differing fields become parameters. The copies are never refreshed after a save, so a
-        ' second call on the same instance sends the same changes again.
+        ' Each field is compared with the copy taken when the record was loaded or last updated,
+        ' and only differing fields become parameters. A successful update refreshes the copies.
         If a_bol_active <> m_bol_active Then m_db.AddInParameter(dbcComando, "@p_active", DbType.Boolean, a_bol_active)
         If a_str_firmaContacto <> m_str_firmaContacto Then m_db.AddInParameter(dbcComando, "@p_firmaContacto", DbType.String, a_str_firmaContacto)
         If a_str_firmaContacto_codigo <> m_str_firmaContacto_codigo Then m_db.AddInParameter(dbcComando, "@p_firmaContacto_codigo", DbType.String, a_str_firmaContacto_codigo)
@@ -145,6 +144,12 @@ Namespace capadatos.samm_datos
         Try
             'si hubiese una transacción abierta se usa. 
             If p_trn IsNot Nothing Then intRegistrosAfectados = m_db.ExecuteNonQuery(dbcComando, p_trn) Else intRegistrosAfectados = m_db.ExecuteNonQuery(dbcComando)
+            m_bol_active = a_bol_active
+            m_str_firmaContacto = a_str_firmaContacto
+            m_str_firmaContacto_codigo = a_str_firmaContacto_codigo
+            m_int_id_contacto = a_int_id_contacto
+            m_str_codigoacceso = a_str_codigoacceso
+            m_str_archivobinario = a_str_archivobinario
         Catch ex As Exception
             strMensaje = ex.Message
         End Try
