@@ -7,8 +7,8 @@ Imports System.Data.SqlClient
 Namespace capadatos.samm_datos
 ''' <summary>
 ''' One holiday record. The a_ fields are the values the caller edits. The m_ fields keep the last
-''' loaded values so f_strActualizar can send only what changed. m_db is not serialized, so after
-''' deserialization it is Nothing.
+''' loaded or updated values so f_strActualizar can send only what changed. m_db is not serialized,
+''' so after deserialization it is Nothing.
 ''' </summary>
 <Serializable()> Public Class gen_diaFestivo
     'Propiedades Basicas
@@ -127,6 +127,10 @@ Namespace capadatos.samm_datos
             Else
                 lint_rows = m_db.ExecuteNonQuery(Cmd_Comando, p_trn)
             End If
+            m_bol_active = a_bol_active
+            m_str_diaFestivo = a_str_diaFestivo
+            m_str_diaFestivo_codigo = a_str_diaFestivo_codigo
+            m_dat_fecha_ff = a_dat_fecha_ff
         Catch ex As Exception
             Str_Mensaje = ex.Message
         End Try
