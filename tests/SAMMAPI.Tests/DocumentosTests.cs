@@ -68,6 +68,20 @@ namespace SAMMAPI.Tests
         }
 
         [Fact]
+        public void Crear_OT_cuyo_procedimiento_final_falla_la_responde_creada()
+        {
+            int t_int_sub = Subtipo("FIN", s_int_tipoOt);
+            Sql("INSERT INTO doc_estadoTipoDocumento_subtipoDocumento (eid, estadoTipoDocumento_subtipoDocumento, id_estadoTipoDocumento, id_subtipoDocumento, id_estadoTipoDocumento_destino, sp_ejecucionFinal) VALUES ('01', '', 0, @p0, @p1, @p2); SELECT LAST_INSERT_ID()",
+                t_int_sub, s_int_nueOt, "fin_no_existe_" + s_sufijo);
+
+            JToken t_jtk = Llamar(HttpMethod.Post, "api/docs/ot", Cuerpo("doc_documento_ot", new JObject { { "id_subtipoDocumento", t_int_sub } }))[0];
+
+            Assert.Equal(200, (int)t_jtk["respuesta"]);
+            Assert.StartsWith("F" + s_sufijo + "-", (string)t_jtk["descripcion"]);
+            Assert.Equal(1, Sql("SELECT COUNT(*) FROM doc_documento WHERE id = @p0 AND id_subtipoDocumento = @p1", (int)t_jtk["id"], t_int_sub));
+        }
+
+        [Fact]
         public void Crear_salida_escribe_el_documento_y_su_tabla_de_salida()
         {
             JToken t_jtk = Llamar(HttpMethod.Post, "api/docs/salida", Cuerpo("doc_documento_salida", new JObject { { "id_subtipoDocumento", s_int_subSol }, { "asunto", "Despacho" } }))[0];

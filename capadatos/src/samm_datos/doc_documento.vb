@@ -203,12 +203,21 @@ Namespace capadatos.samm_datos
                     ' updated here.
                     If l_rdr.Read() Then
                         Me.a_int_id = l_rdr("id")
-                        ' The text returned by the end procedure is discarded, so a message it
-                        ' reports never reaches the caller. If it throws instead, the row is
-                        ' already inserted and a_int_id already set, yet the catch below still
-                        ' returns the exception message as if creation had failed. It also runs
-                        ' outside p_trn, while the insert reader is still open.
-                        f_str_procesoFinalCrearDocumento(a_int_id)
+                        ' The reader is closed first, so that with p_trn the end procedure runs on
+                        ' the same connection and transaction and sees the new row.
+                        l_rdr.Close()
+                        If p_trn Is Nothing Then
+                            ' Without a transaction the row is already saved: the end procedure's
+                            ' text or error cannot undo it, so it does not report it as failed.
+                            Try
+                                f_str_procesoFinalCrearDocumento(a_int_id)
+                            Catch
+                            End Try
+                        Else
+                            ' Inside p_trn its text, or its error through the catch below, is
+                            ' returned, so the caller rolls the whole creation back.
+                            l_res = f_str_procesoFinalCrearDocumento(a_int_id, p_trn)
+                        End If
                     Else
 
                         ' An insert command that returns no row is reported as this text, and
@@ -322,10 +331,10 @@ Namespace capadatos.samm_datos
         ''' Looks up the end procedure configured for this subtype and state, using the same filter
         ''' as the start procedure but the column sp_ejecucionFinal. It hands that procedure to
         ''' doc_estadoTipoDocumento_subtipoDocumento.f_str_ejecutarSPFinal with the new id, the eid
-        ''' of this object ("01" when it has none) and the modifying user. Returns an empty string
-        ''' when no row matches or the name is blank.
+        ''' of this object ("01" when it has none), the modifying user and p_trn, if any. Returns an
+        ''' empty string when no row matches or the name is blank.
         ''' </summary>
-        Protected Friend Function f_str_procesoFinalCrearDocumento(p_int_id As Integer) As String
+        Protected Friend Function f_str_procesoFinalCrearDocumento(p_int_id As Integer, Optional p_trn As DbTransaction = Nothing) As String
 
             Dim l_db As Database = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion)
             Dim l_dts As New DataSet
@@ -345,7 +354,7 @@ Namespace capadatos.samm_datos
                     l_procedimiento = l_dttDestino.Rows(0)("sp_ejecucionFinal")
                     If l_procedimiento <> "" Then
 
-                        Return doc_estadoTipoDocumento_subtipoDocumento.f_str_ejecutarSPFinal(l_procedimiento, p_int_id, m_str_eid, m_int_id_usuario_modifico)
+                        Return doc_estadoTipoDocumento_subtipoDocumento.f_str_ejecutarSPFinal(l_procedimiento, p_int_id, m_str_eid, m_int_id_usuario_modifico, 0, p_trn)
 
                     End If
                 End If

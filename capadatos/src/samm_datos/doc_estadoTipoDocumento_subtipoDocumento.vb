@@ -185,7 +185,7 @@ Namespace capadatos.samm_datos
 			Return f_str_ejecutarSPFinal(p_str_procedimiento, p_int_idDocumento, p_str_eid, p_int_idUsuario, 0)
 		End Function
 
-		Public Shared Function f_str_ejecutarSPFinal(ByVal p_str_procedimiento As String, ByVal p_int_idDocumento As Integer, ByVal p_str_eid As String, ByVal p_int_idUsuario As Integer, ByVal p_int_tiempoEjecucion As Integer) As String
+		Public Shared Function f_str_ejecutarSPFinal(ByVal p_str_procedimiento As String, ByVal p_int_idDocumento As Integer, ByVal p_str_eid As String, ByVal p_int_idUsuario As Integer, ByVal p_int_tiempoEjecucion As Integer, Optional ByVal p_trn As DbTransaction = Nothing) As String
 			Dim v_dtss_doc_estadoTipoDocumento_subtipoDocumento As New DataSet
 			Dim v_cmm_comando As DbCommand
 			Dim v_db_base As Database = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
@@ -210,7 +210,12 @@ Namespace capadatos.samm_datos
 			End If
 
 			Try
-				v_dtss_doc_estadoTipoDocumento_subtipoDocumento = v_db_base.ExecuteDataSet(v_cmm_comando)
+				' With p_trn the procedure runs on its connection and inside it.
+				If p_trn Is Nothing Then
+					v_dtss_doc_estadoTipoDocumento_subtipoDocumento = v_db_base.ExecuteDataSet(v_cmm_comando)
+				Else
+					v_dtss_doc_estadoTipoDocumento_subtipoDocumento = v_db_base.ExecuteDataSet(v_cmm_comando, p_trn)
+				End If
                 v_dtss_doc_estadoTipoDocumento_subtipoDocumento.Tables(0).TableName = "doc_estadoTipoDocumento_subtipoDocumento"
 
                 Dim v_dtt_doc_estadoTipoDocumento_subtipoDocumento As DataTable = v_dtss_doc_estadoTipoDocumento_subtipoDocumento.Tables(0)
