@@ -1024,7 +1024,8 @@ REM METODOS
     REM =======================================================================================
     Public Function f_dtt_sivos(ByVal p_str_eid As String) As DataTable
 
-        ' Equipment status rows for this partner from sel_esXtercero, first result set only.
+        ' Rows of sel_esXtercero for this partner, first result set only; f_dtt_st_errormasivos
+        ' runs the same procedure with the same parameters.
         Dim l_dts_terceros As New DataSet
         Dim l_dbc_comando As DbCommand
         If p_str_eid = "" Then
@@ -1232,6 +1233,7 @@ REM METODOS
     REM =======================================================================================
     Public Function f_dtt_st_errormasivos(ByVal p_str_eid As String) As DataTable
 
+        ' Same procedure and parameters as f_dtt_sivos, so both return the same table.
         Dim l_dts_terceros As New DataSet
         Dim l_dbc_comando As DbCommand
         If p_str_eid = "" Then
