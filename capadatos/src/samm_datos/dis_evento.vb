@@ -4,9 +4,9 @@ Imports System.Data.Common
 Namespace capadatos.samm_datos
 ''' <summary>
 ''' Data access for one downtime event row. Each a_ field is the editable value, and the matching m_
-''' field holds the value as loaded, so the update can tell which columns changed. The class is
-''' serializable but m_db is not, so after deserialization the connection is Nothing. Of the
-''' instance methods, only f_strInsertar rebuilds it; the others need an instance built by a
+''' field holds the value as loaded or last saved, so the update can tell which columns changed.
+''' The class is serializable but m_db is not, so after deserialization the connection is Nothing.
+''' Of the instance methods, only f_strInsertar rebuilds it; the others need an instance built by a
 ''' constructor.
 ''' </summary>
 <Serializable()> Public Class dis_evento
@@ -271,10 +271,8 @@ Namespace capadatos.samm_datos
         l_cmd.CommandType = CommandType.StoredProcedure
         m_db.AddInParameter(l_cmd, "@p_id", DbType.Int32, a_int_id)
         ' Only fields whose a_ value differs from the m_ snapshot become parameters, so an
-        ' unchanged column is never sent. The m_ snapshot is not refreshed after a successful
-        ' update, so calling this again sends the same fields again. After f_strInsertar the
-        ' snapshot still holds the class defaults, so a later update compares against those
-        ' defaults and not against the inserted values.
+        ' unchanged column is never sent. A successful update or insert refreshes the snapshot,
+        ' so a later update compares against the values last saved.
         If a_bol_active <> m_bol_active Then
             m_db.AddInParameter(l_cmd, "@p_active", DbType.Boolean, a_bol_active)
         End If
@@ -343,11 +341,35 @@ Namespace capadatos.samm_datos
             Else
                 lint_numReg = m_db.ExecuteNonQuery(l_cmd)
             End If
+            p_copiarInstantanea()
+            m_bol_active = a_bol_active
         Catch e As Exception
             lstr_limpiar = e.Message
         End Try
         Return lstr_limpiar
     End Function
+
+    Private Sub p_copiarInstantanea()
+        m_int_id = a_int_id
+        m_str_evento = a_str_evento
+        m_str_evento_codigo = a_str_evento_codigo
+        m_dat_fechaHoraInicio_ff = a_dat_fechaHoraInicio_ff
+        m_dat_duracion_hh = a_dat_duracion_hh
+        m_bol_afectaProduccion = a_bol_afectaProduccion
+        m_str_notas = a_str_notas
+        m_int_id_equipo = a_int_id_equipo
+        m_int_id_motivoEvento = a_int_id_motivoEvento
+        m_int_id_usuario = a_int_id_usuario
+        m_int_id_estadoEquipo = a_int_id_estadoEquipo
+        m_int_id_falla = a_int_id_falla
+        m_int_id_falla_causa = a_int_id_falla_causa
+        m_int_id_metodoDeteccion = a_int_id_metodoDeteccion
+        m_dat_fechaHoraEstimada_fh = a_dat_fechaHoraEstimada_fh
+        m_int_eventoTipo = a_int_eventoTipo
+        m_bol_afectaCliente = a_bol_afectaCliente
+        m_int_id_estadoEvento = a_int_id_estadoEvento
+        m_str_codigo = a_str_codigo
+    End Sub
 
     ' Insertar un registro en la base de datos
     '
@@ -396,12 +418,13 @@ Namespace capadatos.samm_datos
             Else
                 lgtr_dtr = m_db.ExecuteReader(l_cmd)
             End If
-            ' The new id is taken from column "id" of the first row returned. With no row,
-            ' a_int_id keeps its previous value and the fixed message below is returned. m_int_id
-            ' is not updated either way.
+            ' The new id is taken from column "id" of the first row returned, and the snapshot
+            ' takes the inserted values. With no row, a_int_id and the snapshot keep their previous
+            ' values and the fixed message below is returned.
             If lgtr_dtr.Read Then
                 lint_id = lgtr_dtr("id")
                 a_int_id = lint_id
+                p_copiarInstantanea()
             Else
                 lstr_limpiar = "No se insertó el registro"
             End If
