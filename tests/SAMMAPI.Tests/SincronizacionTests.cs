@@ -143,6 +143,25 @@ namespace SAMMAPI.Tests
             }
         }
 
+        [Fact]
+        public void SELVIRO_envia_un_campo_booleano_con_su_tipo()
+        {
+            using (var externo = new SistemaExterno())
+            {
+                int tercero = Tercero("300" + s_sufijo);
+                int sistema = Ayudas.Sql("INSERT INTO syn_sistemaIntegrar (eid, sistemaIntegrar, sistemaIntegrar_codigo, usuario, clave) VALUES ('01', 'SELVIRO', 'jalvevia_selviro', 'erp', 'clave.erp'); SELECT LAST_INSERT_ID()");
+                int punto = Ayudas.Sql("INSERT INTO syn_puntoIntegracion (eid, puntoIntegracion, puntoIntegracion_codigo, id_puntoIntegracion, id_sistemaIntegrar, tablaLocal, condicion, urlConsumir) " +
+                                       "VALUES ('01', @p0, 'casos', 0, @p1, 'ter_tercero', '', @p2); SELECT LAST_INSERT_ID()", "selviro_" + s_sufijo, sistema, externo.Url + "/casos");
+                Ayudas.Sql("INSERT INTO syn_campoIntegracion (eid, campoIntegracion, campoLocal, tipoDato, esLlave, orden, id_puntoIntegracion) VALUES ('01', 'activo', 'active', 4, 0, 1, @p0)", punto);
+
+                Llamar("api/syn/sincronizar", new JArray(new JObject { ["idObjeto"] = tercero, ["id_puntoIntegracion"] = punto }));
+
+                JToken activo = externo.Recibidos()[0]["cuerpo"]["activo"];
+                Assert.Equal(JTokenType.Boolean, activo.Type);
+                Assert.True((bool)activo);
+            }
+        }
+
         // ---------------------------------------------------------------------------------------
         // Click inbound
         // ---------------------------------------------------------------------------------------

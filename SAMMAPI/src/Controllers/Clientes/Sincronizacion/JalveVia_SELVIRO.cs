@@ -283,8 +283,8 @@ namespace Controllers.Clientes.Sincronizacion
         public override JProperty f_jpt_valorDato(DataColumn p_dtc_dato, DataRow p_dtr_valor)
         {
             string t_str_valor = p_dtr_valor[p_dtc_dato.ColumnName].ToString();
-            // The switch tests the type of the DataColumn object itself, not its DataType.
-            switch (Type.GetTypeCode(p_dtc_dato.GetType()))
+            // The switch tests the column's DataType; a NULL cell goes as an empty string.
+            switch (p_dtr_valor.IsNull(p_dtc_dato.ColumnName) ? TypeCode.String : Type.GetTypeCode(p_dtc_dato.DataType))
             {
                 case TypeCode.Boolean:
                     return new JProperty(p_dtc_dato.ColumnName, Boolean.Parse(t_str_valor));
