@@ -83,6 +83,19 @@ namespace SAMMAPI.Tests
         }
 
         [Fact]
+        public void OT_unificada_deja_su_OT_a_una_visita_seleccionada_que_ya_la_tenia()
+        {
+            int t_int_equipo = ContratoEquipo(s_int_subOt);
+            int t_int_v1 = Visita(t_int_equipo, "2032-04-01"), t_int_v2 = Visita(t_int_equipo, "2032-04-15");
+            int t_int_otV2 = (int)Llamar("api/cnt/ot/visita", "{\"unificar\":false,\"visitas\":[" + t_int_v2 + "],\"allVisitas\":[]}")["ots"][0]["id"];
+
+            JToken t_jtk = Llamar("api/cnt/ot/visita", "{\"unificar\":true,\"visitas\":[" + t_int_v1 + "],\"allVisitas\":[" + t_int_v1 + "," + t_int_v2 + "]}");
+
+            Assert.Equal(200, (int)t_jtk["ots"][0]["respuesta"]);
+            Assert.Equal(t_int_otV2, Sql("SELECT id_documento_ot FROM cnt_visitaFija WHERE id = @p0", t_int_v2));
+        }
+
+        [Fact]
         public void OTs_mensuales_una_por_contrato_y_equipo_con_las_visitas_del_mes()
         {
             int t_int_equipo = ContratoEquipo(s_int_subOt);

@@ -73,7 +73,7 @@ namespace Controllers.Mantenimiento
                 // inject text, but an empty array yields "id in ()".
                 var ids = string.Join(",", JArray.Parse(jso_visita["allVisitas"].ToString()).ToObject<int[]>().ToArray());
                 
-                var visitas = cnt_visitaFija.f_dttcnt_visitaFijas("id in (" + ids + ")", "", "id, cnt_contratoEquipo_id_equipo id_equipo, cnt_contratoEquipo_id_contrato id_contrato", m_str_eid);
+                var visitas = cnt_visitaFija.f_dttcnt_visitaFijas("id in (" + ids + ")", "", "id, cnt_contratoEquipo_id_equipo id_equipo, cnt_contratoEquipo_id_contrato id_contrato, [id_documento.ot] id_ot", m_str_eid);
                 viewVisitas = new DataView(visitas, "", "", DataViewRowState.CurrentRows);
             }
             var jar_respuestas = new JArray();
@@ -103,19 +103,19 @@ namespace Controllers.Mantenimiento
                                     
                                     // The first filter narrows the view to the current visit so
                                     // its equipment and contract can be read; the second replaces
-                                    // it with every selected visit sharing that pair. If the visit
+                                    // it with every selected visit sharing that pair that had no
+                                    // work order when the request came. If the visit
                                     // id is not among allVisitas, Rows[0] throws and the visit is
                                     // reported as an error.
-                                    viewVisitas.RowFilter = string.Format("id_equipo = {0} and id_contrato = {1}", viewVisitas.ToTable().Rows[0]["id_equipo"], viewVisitas.ToTable().Rows[0]["id_contrato"]);
+                                    viewVisitas.RowFilter = string.Format("id_equipo = {0} and id_contrato = {1} and id_ot = 0", viewVisitas.ToTable().Rows[0]["id_equipo"], viewVisitas.ToTable().Rows[0]["id_contrato"]);
                                     if (viewVisitas.ToTable().Rows.Count > 0)
                                     {
                                         string[] dr = viewVisitas.ToTable().Select().Select(row => row["id"].ToString()).ToArray();
                                         
-                                        // All visits with the same equipment and contract get the
-                                        // one new work order, including visits that already had
-                                        // one or appear later in the visits list; a later matching
-                                        // visit then reports "info" with this order instead of
-                                        // creating another.
+                                        // Those visits get the one new work order, including
+                                        // visits that appear later in the visits list; a later
+                                        // matching visit then reports "info" with this order
+                                        // instead of creating another.
                                         cnt_visitaFija.f_str_asignarOTVisitasFijas(obj_ot.a_int_id, string.Join(",", dr) ?? "", m_int_idUsuario);
                                     }
                                 }
