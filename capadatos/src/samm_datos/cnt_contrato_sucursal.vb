@@ -120,6 +120,11 @@ Public Class cnt_contrato_sucursal
                     a_int_id_sucursal = CType(a_drd_Leer("id_sucursal"), Integer)
                     m_int_id_sucursal = a_int_id_sucursal
                 End If
+
+                If a_drd_Leer("presupuesto").GetType().ToString <> "System.DBNull" Then
+                    a_dbl_presupuesto = CType(a_drd_Leer("presupuesto"), Double)
+                    m_dbl_presupuesto = a_dbl_presupuesto
+                End If
             End If
         Catch ex As Exception
             ' Finally also closes the reader, and the IsClosed check keeps it from being closed
