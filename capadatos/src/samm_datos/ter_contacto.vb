@@ -27,9 +27,9 @@ Namespace capadatos.samm_datos
 
 		''' <summary>
 		''' The m_ fields hold the values last read from the database. f_strActualizar compares each
-		''' a_ field against its m_ twin to decide which parameters to send. No method here copies
-		''' a_ into m_ after a successful update or insert, so the snapshot keeps the values read at
-		''' load time.
+		''' a_ field against its m_ twin to decide which parameters to send. A successful
+		''' f_strActualizar copies the sent a_ fields into m_, so a later update compares against
+		''' the values last written.
 		''' </summary>
 		Private m_int_id As Integer = 0 'identifica la ultima llave usada
 		Private m_bol_active As Boolean = True
@@ -146,8 +146,8 @@ Namespace capadatos.samm_datos
 			'Parámetros de búsqueda
 			m_db.AddInParameter(v_db_comando, "@p_id", DbType.Int32, a_int_id)
 
-			' Only fields whose current value differs from the snapshot taken by the loading
-			' constructor are sent. Omitted parameters are left to the procedure's defaults. On an
+			' Only fields whose current value differs from the snapshot (as loaded or last updated)
+			' are sent. Omitted parameters are left to the procedure's defaults. On an
 			' instance built with the user-only constructor the snapshot holds the field defaults,
 			' so a field set back to "", 0 or True is not sent.
 			If a_bol_active = m_bol_active Then
@@ -221,6 +221,21 @@ Namespace capadatos.samm_datos
 				Else
 					v_int = m_db.ExecuteNonQuery(v_db_comando)
 				End If
+				m_int_id = a_int_id
+				m_bol_active = a_bol_active
+				m_str_contacto = a_str_contacto
+				m_str_contacto_codigo = a_str_contacto_codigo
+				m_str_telefono = a_str_telefono
+				m_str_Fax = a_str_Fax
+				m_str_Email = a_str_Email
+				m_str_Direccion = a_str_Direccion
+				m_str_telefonoMovil = a_str_telefonoMovil
+				m_int_id_tercero = a_int_id_tercero
+				m_int_id_usuario = a_int_id_usuario
+				m_str_cargo = a_str_cargo
+				m_str_codigoAcceso = a_str_codigoAcceso
+				m_int_id_cargoContacto = a_int_id_cargoContacto
+				m_bol_accesoActivo = a_bol_accesoActivo
 			Catch ex As Exception
 				v_str_return = ex.Message
 			End Try
