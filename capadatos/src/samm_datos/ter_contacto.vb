@@ -54,9 +54,8 @@ Namespace capadatos.samm_datos
 		Private m_int_id_usuario_modifico As Integer = 0
 
 		''' <summary>
-		''' Not serialized, so an instance rebuilt from serialization has m_db set to Nothing. Only
-		''' f_strInsertar recreates it. Every other instance method needs the instance to have been
-		''' built by a constructor in this process.
+		''' Not serialized, so an instance rebuilt from serialization has m_db set to Nothing. The
+		''' instance methods recreate it before use.
 		''' </summary>
 		<NonSerialized()> Private m_db As Microsoft.Practices.EnterpriseLibrary.Data.Database 'representa la base
 
@@ -137,6 +136,7 @@ Namespace capadatos.samm_datos
 		End Sub
 
 		Public Function f_strActualizar(Optional ByVal p_trn As DbTransaction = Nothing) As String
+			If m_db Is Nothing Then : m_db = conexion.CrearBaseDatos((New conexion).f_str_cadenaConexion) : End If
 			Dim v_int As Integer
 			Dim v_str_return As String = ""
 			Dim v_db_comando As DbCommand = m_db.GetSqlStringCommand("upd_ter_contacto")
@@ -312,6 +312,7 @@ Namespace capadatos.samm_datos
 		End Function
 
 		Public Function f_strActivar(Optional ByVal p_trn As DbTransaction = Nothing) As String
+			If m_db Is Nothing Then : m_db = conexion.CrearBaseDatos((New conexion).f_str_cadenaConexion) : End If
 			Dim v_int As Integer
 			Dim v_str_return As String = ""
 			Dim v_db_comando As DbCommand = m_db.GetSqlStringCommand("act_ter_contacto")
@@ -452,6 +453,7 @@ Namespace capadatos.samm_datos
 		''' their previous values.
 		''' </summary>
 		Public Sub f_str_enlazarAuxiliares()
+			If m_db Is Nothing Then : m_db = conexion.CrearBaseDatos((New conexion).f_str_cadenaConexion) : End If
 			Dim v_ds As New DataSet
 			Dim v_db_comando As DbCommand = m_db.GetSqlStringCommand("reg_ter_contacto_aux")
 
@@ -483,6 +485,7 @@ Namespace capadatos.samm_datos
 		''' the procedure is asked for contact 0.
 		''' </summary>
 		Public Function f_dtt_documento_contactos(ByVal p_str_eid As String) As DataTable
+			If m_db Is Nothing Then : m_db = conexion.CrearBaseDatos((New conexion).f_str_cadenaConexion) : End If
 
 			Dim v_ds As New DataSet
 			Dim v_db_comando As DbCommand
@@ -511,6 +514,7 @@ Namespace capadatos.samm_datos
 
 		End Function
 		Public Function f_dtt_contacto_sucursales(ByVal p_str_eid As String) As DataTable
+			If m_db Is Nothing Then : m_db = conexion.CrearBaseDatos((New conexion).f_str_cadenaConexion) : End If
 
 			Dim v_ds As New DataSet
 			Dim v_db_comando As DbCommand
@@ -539,6 +543,7 @@ Namespace capadatos.samm_datos
 
 		End Function
 		Public Function f_dtt_documentoComentarios(ByVal p_str_eid As String) As DataTable
+			If m_db Is Nothing Then : m_db = conexion.CrearBaseDatos((New conexion).f_str_cadenaConexion) : End If
 
 			Dim v_ds As New DataSet
 			Dim v_db_comando As DbCommand
@@ -571,6 +576,7 @@ Namespace capadatos.samm_datos
 		''' the same.
 		''' </summary>
 		Public Function f_strActualizar_ter_contacto_aux(ByVal p_str_uid As String, ByVal p_str_contacto As String, ByVal p_str_contacto_codigo As String, ByVal p_str_contacto_tercero_tercero As String, ByVal p_str_contacto_tercero_tercero_codigo As String, ByVal p_str_contacto_tercero_tercero_nit As String, ByVal p_str_contacto_tercero_tercero_nombreCorto As String, ByVal p_str_contacto_usuario_usuario As String, ByVal p_str_contacto_usuario_usuario_codigo As String) As String
+			If m_db Is Nothing Then : m_db = conexion.CrearBaseDatos((New conexion).f_str_cadenaConexion) : End If
 
 			Dim v_ds As New DataSet
 			Dim v_num_proxCodigo As String = ""
@@ -610,6 +616,7 @@ Namespace capadatos.samm_datos
 		End Function
 
 		Public Function f_strInsertar_ter_contacto_aux(ByVal p_str_uid As String, ByVal p_str_contacto As String, ByVal p_str_contacto_codigo As String, ByVal p_str_contacto_tercero_tercero As String, ByVal p_str_contacto_tercero_tercero_codigo As String, ByVal p_str_contacto_tercero_tercero_nit As String, ByVal p_str_contacto_tercero_tercero_nombreCorto As String, ByVal p_str_contacto_usuario_usuario As String, ByVal p_str_contacto_usuario_usuario_codigo As String) As String
+			If m_db Is Nothing Then : m_db = conexion.CrearBaseDatos((New conexion).f_str_cadenaConexion) : End If
 
 			Dim v_ds As New DataSet
 			Dim v_num_proxCodigo As String = ""
@@ -648,6 +655,7 @@ Namespace capadatos.samm_datos
 		''' parameters.
 		''' </summary>
 		Public Function f_strActualizar_ter_contacto_sucursal(ByVal p_int_id As Integer, ByVal p_str_uid As String, ByVal p_str_eid As String, ByVal p_int_id_usuario_modifico As Integer, ByVal p_int_id_usuario_creo As Integer, ByVal p_str_fechaCreacion As String, ByVal p_str_contacto_sucursal As String, ByVal p_int_id_contacto As Integer, ByVal p_int_id_sucursal As Integer) As String
+			If m_db Is Nothing Then : m_db = conexion.CrearBaseDatos((New conexion).f_str_cadenaConexion) : End If
 
 			Dim v_ds As New DataSet
 			Dim v_num_proxCodigo As String = ""
@@ -685,6 +693,7 @@ Namespace capadatos.samm_datos
 		End Function
 
 		Public Function f_strInsertar_ter_contacto_sucursal(ByVal p_int_id As Integer, ByVal p_str_uid As String, ByVal p_str_eid As String, ByVal p_int_id_usuario_modifico As Integer, ByVal p_int_id_usuario_creo As Integer, ByVal p_str_fechaCreacion As String, ByVal p_str_contacto_sucursal As String, ByVal p_int_id_contacto As Integer, ByVal p_int_id_sucursal As Integer) As String
+			If m_db Is Nothing Then : m_db = conexion.CrearBaseDatos((New conexion).f_str_cadenaConexion) : End If
 
 			Dim v_ds As New DataSet
 			Dim v_num_proxCodigo As String = ""
@@ -722,6 +731,7 @@ Namespace capadatos.samm_datos
 		''' Calls the same procedure as f_strInsertar_ter_contacto_sucursal_aux.
 		''' </summary>
 		Public Function f_strActualizar_ter_contacto_sucursal_aux(ByVal p_str_uid As String, ByVal p_str_contacto_sucursal_contacto_contacto As String, ByVal p_str_contacto_sucursal_contacto_contacto_codigo As String, ByVal p_str_contacto_sucursal_sucursal_sucursal As String, ByVal p_str_contacto_sucursal_sucursal_sucursal_codigo As String) As String
+			If m_db Is Nothing Then : m_db = conexion.CrearBaseDatos((New conexion).f_str_cadenaConexion) : End If
 
 			Dim v_ds As New DataSet
 			Dim v_num_proxCodigo As String = ""
@@ -755,6 +765,7 @@ Namespace capadatos.samm_datos
 		End Function
 
 		Public Function f_strInsertar_ter_contacto_sucursal_aux(ByVal p_str_uid As String, ByVal p_str_contacto_sucursal_contacto_contacto As String, ByVal p_str_contacto_sucursal_contacto_contacto_codigo As String, ByVal p_str_contacto_sucursal_sucursal_sucursal As String, ByVal p_str_contacto_sucursal_sucursal_sucursal_codigo As String) As String
+			If m_db Is Nothing Then : m_db = conexion.CrearBaseDatos((New conexion).f_str_cadenaConexion) : End If
 
 			Dim v_ds As New DataSet
 			Dim v_num_proxCodigo As String = ""
