@@ -103,9 +103,9 @@ Public Class ter_sector
 
         m_db.AddInParameter(dbComando, "@p_id", DbType.Int32, a_int_id)
 
-        ' Only fields that differ from the loaded snapshot become parameters, so the procedure
-        ' must treat absent ones as unchanged. The snapshot is not refreshed afterwards, so a
-        ' second call resends the same changes.
+        ' Only fields that differ from the snapshot (as loaded or last updated) become parameters,
+        ' so the procedure must treat absent ones as unchanged. A successful update refreshes the
+        ' snapshot.
         If a_bol_active <> m_bol_active Then m_db.AddInParameter(dbComando, "@p_active", DbType.Boolean, a_bol_active)
         If a_str_sector <> m_str_sector Then m_db.AddInParameter(dbComando, "@p_sector", DbType.String, a_str_sector)
         If a_str_sector_codigo <> m_str_sector_codigo Then m_db.AddInParameter(dbComando, "@p_sector_codigo", DbType.String, a_str_sector_codigo)
@@ -120,6 +120,10 @@ Public Class ter_sector
             Else
                 row = m_db.ExecuteNonQuery(dbComando)
             End If
+            m_int_id = a_int_id
+            m_bol_active = a_bol_active
+            m_str_sector = a_str_sector
+            m_str_sector_codigo = a_str_sector_codigo
         Catch ex As Exception
             strError = ex.Message
         End Try
