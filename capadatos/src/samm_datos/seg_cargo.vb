@@ -7,8 +7,8 @@ Imports Microsoft.Practices.EnterpriseLibrary.Data.Sql
 Imports System.Data.SqlClient
 Namespace capadatos.samm_datos
 ''' <summary>
-''' Public a_ fields hold the editable values. Private m_ fields keep the values as last read, so
-''' f_strActualizar can send only the differences.
+''' Public a_ fields hold the editable values. Private m_ fields keep the values as last read or
+''' updated, so f_strActualizar can send only the differences.
 ''' </summary>
 <Serializable()>    Public Class seg_cargo
 
@@ -153,7 +153,7 @@ Namespace capadatos.samm_datos
             _sqlCmdComando = m_db.GetSqlStringCommand("upd_seg_cargo")
             _sqlCmdComando.CommandType = CommandType.StoredProcedure
             m_db.AddInParameter(_sqlCmdComando, "@p_id", DbType.Int32, a_int_id)
-            ' Only fields whose edited value differs from the value loaded by the constructor are
+            ' Only fields whose edited value differs from the value loaded or last updated are
             ' sent. Unchanged fields are left out of the command, so the procedure has to accept
             ' their absence. Example: if only a_str_cargo changed, the command carries @p_id,
             ' @p_cargo and @p_id_usuario_Modifico.
@@ -191,6 +191,15 @@ Namespace capadatos.samm_datos
                 Else
                     _int_filasAfectadas = m_db.ExecuteNonQuery(_sqlCmdComando)
                 End If
+                m_int_id = a_int_id
+                m_bol_active = a_bol_active
+                m_str_cargo = a_str_cargo
+                m_str_cargo_codigo = a_str_cargo_codigo
+                m_bol_esTecnico = a_bol_esTecnico
+                m_bol_esComercial = a_bol_esComercial
+                m_bol_esCoordinador = a_bol_esCoordinador
+                m_dbl_valorHora = a_dbl_valorHora
+                m_bol_esAdministrativo = a_bol_esAdministrativo
             Catch ex As Exception
                 _str_res = ex.Message()
             End Try
