@@ -105,6 +105,7 @@ Namespace capadatos.samm_datos
     ''' checked, so an id that matches no row still returns "".
     ''' </summary>
     Public Function f_strActualizar(Optional ByVal p_trn As DbTransaction = Nothing) As String
+        If m_db Is Nothing Then m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
         Dim lint_rows As Integer                               'Filas afectadas en la actualizacion 
         Dim Str_Mensaje As String = ""
         Dim Cmd_Comando As DbCommand = m_db.GetSqlStringCommand("upd_gen_diaFestivo")
@@ -194,6 +195,7 @@ Namespace capadatos.samm_datos
     ''' decides activation or deactivation.
     ''' </summary>
     Public Function f_strActivar(Optional ByVal p_trn As DbTransaction = Nothing) As String
+        If m_db Is Nothing Then m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
         Dim lint_rows As Integer                               'Filas afectadas en la actualizacion 
         Dim Str_Mensaje As String = ""
         Dim Cmd_Comando As DbCommand = m_db.GetSqlStringCommand("act_gen_diaFestivo")
@@ -297,6 +299,7 @@ Namespace capadatos.samm_datos
         End Try
     End Function
     Public Sub f_str_enlazarAuxiliares()
+        If m_db Is Nothing Then m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
         Dim mdst_dataset As New DataSet         'Declaracion de variables de datos
         Dim Cmd_Comando As DbCommand = m_db.GetSqlStringCommand("reg_gen_diaFestivo_aux")
         Cmd_Comando.CommandType = CommandType.StoredProcedure
@@ -319,6 +322,7 @@ Namespace capadatos.samm_datos
     ''' Both come back as a string, so callers must tell them apart by content.
     ''' </summary>
     Public Function f_strActualizar_gen_diaFestivo_aux(ByVal p_str_uid As String, ByVal p_str_diaFestivo As String, ByVal p_str_diaFestivo_codigo As String) As String
+        If m_db Is Nothing Then m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
         Dim mdst_dataset As New DataSet     'Declaracion de variables de datos
         Dim Str_mensaje As String = ""
         Dim Cmd_Comando As DbCommand = m_db.GetSqlStringCommand("ins_gen_diaFestivo_aux") 'Recibe el comando del SP
@@ -340,6 +344,7 @@ Namespace capadatos.samm_datos
     ''' row, or the error text.
     ''' </summary>
     Public Function f_strInsertar_gen_diaFestivo_aux(ByVal p_str_uid As String, ByVal p_str_diaFestivo As String, ByVal p_str_diaFestivo_codigo As String) As String
+        If m_db Is Nothing Then m_db = conexion.CrearBaseDatos(New conexion().f_str_cadenaConexion())
         Dim mdst_dataset As New DataSet     'Declaracion de variables de datos
         Dim Str_mensaje As String = ""
         Dim Cmd_Comando As DbCommand = m_db.GetSqlStringCommand("ins_gen_diaFestivo_aux") 'Recibe el comando del SP
