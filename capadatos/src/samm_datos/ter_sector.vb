@@ -93,6 +93,7 @@ Public Class ter_sector
     ''' the Try.
     ''' </summary>
     Public Overloads Function f_strActualizar(Optional ByVal p_trn As Common.DbTransaction = Nothing) As String
+        If m_db Is Nothing Then m_db = capadatos.conexion.CrearBaseDatos(New capadatos.conexion().f_str_cadenaConexion)
 
         Dim row As Integer
         Dim dbComando As Common.DbCommand
@@ -134,8 +135,8 @@ Public Class ter_sector
     Public Function f_strInsertar(ByVal p_str_uid As String,
                                   ByVal p_str_eid As String,
                                   Optional ByVal p_trn As Common.DbTransaction = Nothing) As String
-        ' m_db is marked NonSerialized, so after deserialization it is Nothing. Only this method
-        ' recreates it.
+        ' m_db is marked NonSerialized, so after deserialization it is Nothing. Each instance
+        ' method recreates it before use.
         If m_db Is Nothing Then m_db = capadatos.conexion.CrearBaseDatos(New capadatos.conexion().f_str_cadenaConexion)
 
         Dim drDatos As SqlClient.SqlDataReader = Nothing
@@ -187,6 +188,7 @@ Public Class ter_sector
     End Function
 
     Public Overloads Function f_strActivar(Optional ByVal p_trn As Common.DbTransaction = Nothing) As String
+        If m_db Is Nothing Then m_db = capadatos.conexion.CrearBaseDatos(New capadatos.conexion().f_str_cadenaConexion)
 
         Dim row As Integer
         Dim dbComando As Common.DbCommand
@@ -309,6 +311,7 @@ Public Class ter_sector
     End Function
 
     Sub f_str_enlazarAuxiliares()
+        If m_db Is Nothing Then m_db = capadatos.conexion.CrearBaseDatos(New capadatos.conexion().f_str_cadenaConexion)
         Dim v_dts_datos As New DataSet
         Dim v_dbc_cmd As Common.DbCommand
         v_dbc_cmd = m_db.GetSqlStringCommand("reg_ter_sector_aux")
