@@ -36,9 +36,8 @@ Namespace capadatos.samm_datos
         Private m_str_eid As String = ""
         Private m_int_id_usuario_modifico As Int32 = 0
         ''' <summary>
-        ''' Not serialized, so after deserialization this is Nothing. Only f_strInsertar recreates
-        ''' it. The other instance methods expect a constructor in the current process to have set
-        ''' it.
+        ''' Not serialized, so after deserialization this is Nothing. The instance methods recreate
+        ''' it before use.
         ''' </summary>
         <NonSerialized()> Private m_db As Microsoft.Practices.EnterpriseLibrary.Data.Database
 
@@ -147,6 +146,7 @@ Namespace capadatos.samm_datos
         ''' p_trn is given, the command runs on that transaction's connection.
         ''' </summary>
         Public Function f_strActualizar(Optional ByVal p_trn As System.Data.Common.DbTransaction = Nothing) As String
+            If m_db Is Nothing Then m_db = capadatos.conexion.CrearBaseDatos(New capadatos.conexion().f_str_cadenaConexion())
             Dim _int_filasAfectadas As Int32
             Dim _str_res As String = ""
             Dim _sqlCmdComando As System.Data.Common.DbCommand
@@ -265,6 +265,7 @@ Namespace capadatos.samm_datos
         ''' Returns "" on success or a prefixed error message.
         ''' </summary>
         Public Function f_strActivar(Optional ByVal p_trn As System.Data.Common.DbTransaction = Nothing) As String
+            If m_db Is Nothing Then m_db = capadatos.conexion.CrearBaseDatos(New capadatos.conexion().f_str_cadenaConexion())
             Dim _int_filasAfectadas As Int32
             Dim _str_res As String = ""
             Dim _sqlCmdComando As System.Data.Common.DbCommand
@@ -372,6 +373,7 @@ Namespace capadatos.samm_datos
             End Try
         End Function
         Public Sub f_str_enlazarAuxiliares()
+            If m_db Is Nothing Then m_db = capadatos.conexion.CrearBaseDatos(New capadatos.conexion().f_str_cadenaConexion())
             Dim _sqlDtsDatos As New DataSet
             Dim _sqlCmdComando As System.Data.Common.DbCommand
             _sqlCmdComando = m_db.GetSqlStringCommand("reg_seg_cargo_aux")
@@ -388,6 +390,7 @@ Namespace capadatos.samm_datos
         End Sub
 
         Public Function f_dtt_soporteActividades(ByVal p_str_eid As String) As System.Data.DataTable
+            If m_db Is Nothing Then m_db = capadatos.conexion.CrearBaseDatos(New capadatos.conexion().f_str_cadenaConexion())
             Dim _sqlDtsDatos As New DataSet
             Dim _sqlCmdComando As System.Data.Common.DbCommand
             If p_str_eid = "" Then
@@ -411,6 +414,7 @@ Namespace capadatos.samm_datos
         ''' selecting the unscoped procedure.
         ''' </summary>
         Public Function f_dtt_usuarios(ByVal p_str_eid As String) As System.Data.DataTable
+            If m_db Is Nothing Then m_db = capadatos.conexion.CrearBaseDatos(New capadatos.conexion().f_str_cadenaConexion())
             Dim _sqlDtsDatos As New DataSet
             Dim _sqlCmdComando As System.Data.Common.DbCommand
             If p_str_eid = "" Then
@@ -434,6 +438,7 @@ Namespace capadatos.samm_datos
         ''' selecting the unscoped procedure.
         ''' </summary>
         Public Function f_dtt_soporteItemDocumentos(ByVal p_str_eid As String) As System.Data.DataTable
+            If m_db Is Nothing Then m_db = capadatos.conexion.CrearBaseDatos(New capadatos.conexion().f_str_cadenaConexion())
             Dim _sqlDtsDatos As New DataSet
             Dim _sqlCmdComando As System.Data.Common.DbCommand
             If p_str_eid = "" Then
@@ -457,6 +462,7 @@ Namespace capadatos.samm_datos
         ''' selecting the unscoped procedure.
         ''' </summary>
         Public Function f_dtt_tarifas(ByVal p_str_eid As String) As System.Data.DataTable
+            If m_db Is Nothing Then m_db = capadatos.conexion.CrearBaseDatos(New capadatos.conexion().f_str_cadenaConexion())
             Dim _sqlDtsDatos As New DataSet
             Dim _sqlCmdComando As System.Data.Common.DbCommand
             If p_str_eid = "" Then
@@ -480,6 +486,7 @@ Namespace capadatos.samm_datos
         ''' selecting the unscoped procedure.
         ''' </summary>
         Public Function f_dtt_comisiones(ByVal p_str_eid As String) As System.Data.DataTable
+            If m_db Is Nothing Then m_db = capadatos.conexion.CrearBaseDatos(New capadatos.conexion().f_str_cadenaConexion())
             Dim _sqlDtsDatos As New DataSet
             Dim _sqlCmdComando As System.Data.Common.DbCommand
             If p_str_eid = "" Then
@@ -503,6 +510,7 @@ Namespace capadatos.samm_datos
         ''' selecting the unscoped procedure.
         ''' </summary>
         Public Function f_dtt_cargo_envioCorreos(ByVal p_str_eid As String) As System.Data.DataTable
+            If m_db Is Nothing Then m_db = capadatos.conexion.CrearBaseDatos(New capadatos.conexion().f_str_cadenaConexion())
             Dim _sqlDtsDatos As New DataSet
             Dim _sqlCmdComando As System.Data.Common.DbCommand
             If p_str_eid = "" Then
@@ -526,6 +534,7 @@ Namespace capadatos.samm_datos
         ''' tell the two apart themselves.
         ''' </summary>
         Public Function f_strActualizar_seg_cargo_aux(p_str_uid As String, p_str_cargo As String, p_str_cargo_codigo As String) As String
+            If m_db Is Nothing Then m_db = capadatos.conexion.CrearBaseDatos(New capadatos.conexion().f_str_cadenaConexion())
             Dim _sqlDtsDatos As New DataSet
             Dim _str_error As String = ""
             Dim _sqlCmdComando As System.Data.Common.DbCommand
@@ -552,6 +561,7 @@ Namespace capadatos.samm_datos
         ''' the two behave identically.
         ''' </summary>
         Public Function f_strInsertar_seg_cargo_aux(p_str_uid As String, p_str_cargo As String, p_str_cargo_codigo As String) As String
+            If m_db Is Nothing Then m_db = capadatos.conexion.CrearBaseDatos(New capadatos.conexion().f_str_cadenaConexion())
             Dim _sqlDtsDatos As New DataSet
             Dim _str_error As String = ""
             Dim _sqlCmdComando As System.Data.Common.DbCommand
@@ -575,6 +585,7 @@ Namespace capadatos.samm_datos
         ''' its database object.
         ''' </summary>
         Public Function f_strActualizar_seg_cargo_envioCorreo(p_int_id As Int32, p_str_uid As String, p_str_eid As String, p_int_id_usuario_modifico As Int32, p_int_id_usuario_creo As Int32, p_str_fechaCreacion As String, p_str_cargo_envioCorreo As String, p_int_id_cargo As Integer, p_int_id_envioCorreo As Integer) As String
+            If m_db Is Nothing Then m_db = capadatos.conexion.CrearBaseDatos(New capadatos.conexion().f_str_cadenaConexion())
             Dim _sqlDtsDatos As New DataSet
             Dim _str_error As String = ""
             Dim _sqlCmdComando As System.Data.Common.DbCommand
@@ -606,6 +617,7 @@ Namespace capadatos.samm_datos
         ''' run the same code path on the server.
         ''' </summary>
         Public Function f_strInsertar_seg_cargo_envioCorreo(p_int_id As Int32, p_str_uid As String, p_str_eid As String, p_int_id_usuario_modifico As Int32, p_int_id_usuario_creo As Int32, p_str_fechaCreacion As String, p_str_cargo_envioCorreo As String, p_int_id_cargo As Integer, p_int_id_envioCorreo As Integer) As String
+            If m_db Is Nothing Then m_db = capadatos.conexion.CrearBaseDatos(New capadatos.conexion().f_str_cadenaConexion())
             Dim _sqlDtsDatos As New DataSet
             Dim _str_error As String = ""
             Dim _sqlCmdComando As System.Data.Common.DbCommand
@@ -635,6 +647,7 @@ Namespace capadatos.samm_datos
         ''' exception message.
         ''' </summary>
         Public Function f_strActualizar_seg_cargo_envioCorreo_aux(p_str_uid As String, p_str_cargo_envioCorreo_cargo_cargo As String, p_str_cargo_envioCorreo_cargo_cargo_codigo As String, p_str_cargo_envioCorreo_envioCorreo_envioCorreo As String, p_str_cargo_envioCorreo_envioCorreo_envioCorreo_codigo As String) As String
+            If m_db Is Nothing Then m_db = capadatos.conexion.CrearBaseDatos(New capadatos.conexion().f_str_cadenaConexion())
             Dim _sqlDtsDatos As New DataSet
             Dim _str_error As String = ""
             Dim _sqlCmdComando As System.Data.Common.DbCommand
@@ -660,6 +673,7 @@ Namespace capadatos.samm_datos
         ''' parameters.
         ''' </summary>
         Public Function f_strInsertar_seg_cargo_envioCorreo_aux(p_str_uid As String, p_str_cargo_envioCorreo_cargo_cargo As String, p_str_cargo_envioCorreo_cargo_cargo_codigo As String, p_str_cargo_envioCorreo_envioCorreo_envioCorreo As String, p_str_cargo_envioCorreo_envioCorreo_envioCorreo_codigo As String) As String
+            If m_db Is Nothing Then m_db = capadatos.conexion.CrearBaseDatos(New capadatos.conexion().f_str_cadenaConexion())
             Dim _sqlDtsDatos As New DataSet
             Dim _str_error As String = ""
             Dim _sqlCmdComando As System.Data.Common.DbCommand
