@@ -5,8 +5,8 @@ Imports System.Data.Common
 Namespace capadatos.samm_datos
     ''' <summary>
     ''' Link between an attribute and one of its options. The a_ fields are the working values
-    ''' callers edit. The m_ fields keep the values as last loaded, so f_strActualizar can send only
-    ''' what changed.
+    ''' callers edit. The m_ fields keep the values as last loaded or updated, so f_strActualizar can
+    ''' send only what changed.
     ''' </summary>
     <Serializable()> _
     Public Class cat_atributo_opcionAtributo
@@ -28,8 +28,9 @@ Namespace capadatos.samm_datos
         '=============================================================================
         Private m_int_id As Integer = 0
         ''' <summary>
-        ''' Snapshot fields. Only the load-by-id constructor fills them, so on an object built empty
-        ''' they stay at these defaults.
+        ''' Snapshot fields. The load-by-id constructor fills them and a successful f_strActualizar
+        ''' refreshes the ones it can send, so on an object built empty they stay at these defaults
+        ''' until then.
         ''' </summary>
         Private m_bol_active As Boolean = True
         Private m_str_atributo_opcionAtributo As String = ""
@@ -227,6 +228,10 @@ Namespace capadatos.samm_datos
                     int_res = m_db.ExecuteNonQuery(dbCommand)
 
                 End If
+                m_bol_active = a_bol_active
+                m_str_atributo_opcionAtributo = a_str_atributo_opcionAtributo
+                m_int_id_atributo = a_int_id_atributo
+                m_int_id_opcionAtributo = a_int_id_opcionAtributo
             Catch ex As Exception
                 str_error = ex.Message
             End Try
