@@ -6,8 +6,8 @@ Imports Microsoft.Practices.EnterpriseLibrary.Data
 Namespace capadatos.samm_datos
 ''' <summary>
 ''' Serializable order record. Each public a_ field is the value being edited, and each private m_
-''' field holds that value as last read from the database. f_strActualizar compares the two sets and
-''' sends only the order columns that differ.
+''' field holds that value as last read from the database or sent by a successful f_strActualizar.
+''' f_strActualizar compares the two sets and sends only the order columns that differ.
 ''' </summary>
 <Serializable()>
 Public Class doc_documento_ot
@@ -481,8 +481,9 @@ Public Class doc_documento_ot
 
         m_db.AddInParameter(cmd, "@p_id", DbType.Int32, a_int_id)
         ' Each comparison is an exact equality, Double and Date included. A field that was changed
-        ' and then set back to its loaded value counts as unchanged and is left out. A parameter
-        ' that is left out takes whatever default upd_doc_documento_ot declares for it.
+        ' and then set back to its loaded or last updated value counts as unchanged and is left
+        ' out. A parameter that is left out takes whatever default upd_doc_documento_ot declares
+        ' for it.
         If Not (a_bol_active = m_bol_active) Then m_db.AddInParameter(cmd, "@p_active", DbType.Boolean, a_bol_active)
         If Not (a_str_documento_ot = m_str_documento_ot) Then m_db.AddInParameter(cmd, "@p_documento_ot", DbType.String, a_str_documento_ot)
         If Not (a_str_motivoServicio = m_str_motivoServicio) Then m_db.AddInParameter(cmd, "@p_motivoServicio", DbType.String, a_str_motivoServicio)
@@ -556,6 +557,68 @@ Public Class doc_documento_ot
             Else
                 m_int_row = m_db.ExecuteNonQuery(cmd)
             End If
+            m_int_id = a_int_id
+            m_bol_active = a_bol_active
+            m_str_documento_ot = a_str_documento_ot
+            m_str_motivoServicio = a_str_motivoServicio
+            m_bol_enTaller = a_bol_enTaller
+            m_str_diagnosticoInicial = a_str_diagnosticoInicial
+            m_str_contacto = a_str_contacto
+            m_str_cargo = a_str_cargo
+            m_str_telefono = a_str_telefono
+            m_str_fax = a_str_fax
+            m_str_email = a_str_email
+            m_str_direccionUbicacion = a_str_direccionUbicacion
+            m_dbl_duracionEstimada = a_dbl_duracionEstimada
+            m_dat_fechaGarantia_ff = a_dat_fechaGarantia_ff
+            m_dat_fechaCompromiso_fh = a_dat_fechaCompromiso_fh
+            m_str_trabajos = a_str_trabajos
+            m_str_recomendaciones = a_str_recomendaciones
+            m_str_compromisos = a_str_compromisos
+            m_str_reclamacionFabrica = a_str_reclamacionFabrica
+            m_dbl_porcentajeCliente = a_dbl_porcentajeCliente
+            m_dbl_porcentajeDistribuidor = a_dbl_porcentajeDistribuidor
+            m_dbl_porcentajeFabricante = a_dbl_porcentajeFabricante
+            m_bol_segunTempario = a_bol_segunTempario
+            m_bol_distribuyeCentros = a_bol_distribuyeCentros
+            m_int_id_tipoServicio = a_int_id_tipoServicio
+            m_int_id_equipo = a_int_id_equipo
+            m_int_id_usuario_coordinador = a_int_id_usuario_coordinador
+            m_int_id_motivoCancelacion = a_int_id_motivoCancelacion
+            m_int_id_sucursal = a_int_id_sucursal
+            m_int_id_sistema = a_int_id_sistema
+            m_int_id_departamentoSolicitud = a_int_id_departamentoSolicitud
+            m_int_id_contrato = a_int_id_contrato
+            m_int_id_zona = a_int_id_zona
+            m_str_documento_codigo = a_str_documento_codigo
+            m_int_documento_numero = a_int_documento_numero
+            m_str_prefijo = a_str_prefijo
+            m_dbl_subtotal = a_dbl_subtotal
+            m_dbl_descuento = a_dbl_descuento
+            m_dbl_iva = a_dbl_iva
+            m_dbl_total = a_dbl_total
+            m_dbl_costo = a_dbl_costo
+            m_dbl_rentabilidad = a_dbl_rentabilidad
+            m_dbl_trm = a_dbl_trm
+            m_dat_fecha_fh = a_dat_fecha_fh
+            m_dat_fechaSugerida_fh = a_dat_fechaSugerida_fh
+            m_dat_fechaCierre_ff = a_dat_fechaCierre_ff
+            m_dat_fechaLimite_fh = a_dat_fechaLimite_fh
+            m_int_id_subtipoDocumento = a_int_id_subtipoDocumento
+            m_int_id_tercero_cliente = a_int_id_tercero_cliente
+            m_int_id_documento = a_int_id_documento
+            m_int_id_tercero_proveedor = a_int_id_tercero_proveedor
+            m_int_id_prioridadDocumento = a_int_id_prioridadDocumento
+            m_int_id_moneda = a_int_id_moneda
+            m_int_id_estadoTipoDocumento = a_int_id_estadoTipoDocumento
+            m_int_id_motivoestado = a_int_id_motivoestado
+            m_dbl_subtotalPlaneado = a_dbl_subtotalPlaneado
+            m_dbl_descuentoPlaneado = a_dbl_descuentoPlaneado
+            m_dbl_ivaPlaneado = a_dbl_ivaPlaneado
+            m_dbl_totalPlaneado = a_dbl_totalPlaneado
+            m_dbl_costoPlaneado = a_dbl_costoPlaneado
+            m_int_id_usuario_asignado = a_int_id_usuario_asignado
+            m_int_id_usuario_enUso = a_int_id_usuario_enUso
 
         Catch ex As Exception
             ' The message is returned as is, with no method or type prefix.
