@@ -902,9 +902,9 @@ Public Class doc_documento_ot
         Dim ds As New DataSet
         Dim cmd As DbCommand
         If p_str_eid = "" Then
-            cmd = m_db.GetSqlStringCommand("sel_doc_documento.ot_centroCostosXdocumento_ot")
+            cmd = m_db.GetSqlStringCommand("[sel_doc_documento.ot_centroCostosXdocumento_ot]")
         Else
-            cmd = m_db.GetSqlStringCommand("sel_doc_documento.ot_centroCostosXdocumento_ot_m")
+            cmd = m_db.GetSqlStringCommand("[sel_doc_documento.ot_centroCostosXdocumento_ot_m]")
             m_db.AddInParameter(cmd, "@p_eid", DbType.String, p_str_eid)
         End If
         cmd.CommandType = CommandType.StoredProcedure
@@ -922,9 +922,9 @@ Public Class doc_documento_ot
         Dim ds As New DataSet
         Dim cmd As DbCommand
         If p_str_eid = "" Then
-            cmd = m_db.GetSqlStringCommand("sel_doc_documento.ot_pruebaCheckListesXdocumento_ot")
+            cmd = m_db.GetSqlStringCommand("[sel_doc_documento.ot_pruebaCheckListesXdocumento_ot]")
         Else
-            cmd = m_db.GetSqlStringCommand("sel_doc_documento.ot_pruebaCheckListesXdocumento_ot_m")
+            cmd = m_db.GetSqlStringCommand("[sel_doc_documento.ot_pruebaCheckListesXdocumento_ot_m]")
             m_db.AddInParameter(cmd, "@p_eid", DbType.String, p_str_eid)
         End If
         cmd.CommandType = CommandType.StoredProcedure
@@ -962,9 +962,9 @@ Public Class doc_documento_ot
         Dim ds As New DataSet
         Dim cmd As DbCommand
         If p_str_eid = "" Then
-            cmd = m_db.GetSqlStringCommand("sel_gas_documento.ot_detalleGastosXdocumento_ot")
+            cmd = m_db.GetSqlStringCommand("[sel_gas_documento.ot_detalleGastosXdocumento_ot]")
         Else
-            cmd = m_db.GetSqlStringCommand("sel_gas_documento.ot_detalleGastosXdocumento_ot_m")
+            cmd = m_db.GetSqlStringCommand("[sel_gas_documento.ot_detalleGastosXdocumento_ot_m]")
             m_db.AddInParameter(cmd, "@p_eid", DbType.String, p_str_eid)
         End If
         cmd.CommandType = CommandType.StoredProcedure
@@ -982,9 +982,9 @@ Public Class doc_documento_ot
         Dim ds As New DataSet
         Dim cmd As DbCommand
         If p_str_eid = "" Then
-            cmd = m_db.GetSqlStringCommand("sel_equ_campana_documento.OTesXdocumento_ot")
+            cmd = m_db.GetSqlStringCommand("[sel_equ_campana_documento.OTesXdocumento_ot]")
         Else
-            cmd = m_db.GetSqlStringCommand("sel_equ_campana_documento.OTesXdocumento_ot_m")
+            cmd = m_db.GetSqlStringCommand("[sel_equ_campana_documento.OTesXdocumento_ot_m]")
             m_db.AddInParameter(cmd, "@p_eid", DbType.String, p_str_eid)
         End If
         cmd.CommandType = CommandType.StoredProcedure

@@ -282,9 +282,9 @@ Namespace capadatos.samm_datos
     Public Function f_dtt_documento_otes(ByVal p_str_eid As String) As DataTable
         Dim ds As New DataSet, sql_cmd As DbCommand
         If p_str_eid = "" Then
-            sql_cmd = m_db.GetSqlStringCommand("sel_doc_documento.otesXmotivoCancelacion")
+            sql_cmd = m_db.GetSqlStringCommand("[sel_doc_documento.otesXmotivoCancelacion]")
         Else
-            sql_cmd = m_db.GetSqlStringCommand("sel_doc_documento.otesXmotivoCancelacion_m")
+            sql_cmd = m_db.GetSqlStringCommand("[sel_doc_documento.otesXmotivoCancelacion_m]")
             m_db.AddInParameter(sql_cmd, "@p_eid", DbType.String, p_str_eid)
         End If
         sql_cmd.CommandType = CommandType.StoredProcedure
