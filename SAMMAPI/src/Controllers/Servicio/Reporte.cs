@@ -1887,14 +1887,15 @@ namespace Controllers.Servicio
         {
             string t_str_mensaje = "";
             JObject t_job_request = JObject.Parse(p_str_request);
-            if (t_job_request.SelectToken("id_reportes") == null && t_job_request.SelectToken("id_reportes").ToString() == "")
+            if (t_job_request.SelectToken("id_reportes") == null || t_job_request.SelectToken("id_reportes").ToString() == "")
             {
                 t_str_mensaje = "schema|No existe el campo id_reportes";
             }
-            if (t_job_request.SelectToken("imagen") == null && t_job_request.SelectToken("imagen").ToString() == "")
+            if (t_job_request.SelectToken("imagen") == null || t_job_request.SelectToken("imagen").ToString() == "")
             {
                 t_str_mensaje = "schema|No existe el campo imagen";
             }
+            if (t_str_mensaje != "") return m_miscelanea.f_job_armarRespuesta(null, t_str_mensaje, 0).ToString();
             string t_str_id_reportes = t_job_request["id_reportes"].ToString();
             string t_str_base64 = t_job_request["imagen"].ToString();
             string[] t_str_Reportes = t_str_id_reportes.Split(',');
@@ -1908,7 +1909,8 @@ namespace Controllers.Servicio
                     byte[] byteArray = Convert.FromBase64String(t_str_base64);
 
                     IFirmas t_obj_firma = FabricaFirmas.f_obj_obtenerFirma(m_str_eid, m_int_idUsuario);
-                    t_obj_firma.f_str_firmarObjeto(t_id_reporte, t_str_tabla, "", byteArray);
+                    string t_str_rta = t_obj_firma.f_str_firmarObjeto(t_id_reporte, t_str_tabla, "", byteArray);
+                    if (t_str_rta.StartsWith("error|")) return m_miscelanea.f_job_armarRespuesta(null, t_str_rta, t_id_reporte).ToString();
                 }
             }
             return p_str_request;
