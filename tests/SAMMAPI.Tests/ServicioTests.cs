@@ -253,12 +253,14 @@ namespace SAMMAPI.Tests
             JToken t_jtk_detalle = Ayudas.Llamar(HttpMethod.Get, "api/servicio/detalleCli/" + t_int_reporte, s_usuario);
             JToken t_jtk_noExiste = Ayudas.Llamar(HttpMethod.Get, "api/servicio/detalleCli/0", s_usuario);
             Ayudas.Llamar(HttpMethod.Post, "api/servicio/recibirFirmas", s_usuario, new JObject { { "id_reportes", t_int_reporte.ToString() }, { "imagen", c_str_imagen } }.ToString());
+            JToken t_jtk_sinImagen = Ayudas.Llamar(HttpMethod.Post, "api/servicio/recibirFirmas", s_usuario, new JObject { { "id_reportes", t_int_reporte.ToString() } }.ToString());
 
             Assert.Contains(t_jtk_servicios["doc_documento"], x => (int)x["id_programacion"] == t_int_visita && (int)x["id_ot"] == t_int_ot);
             Assert.DoesNotContain(t_jtk_servicios["doc_documento"], x => (int)x["id_programacion"] == t_int_prog);
             Assert.Equal("rep-" + t_int_reporte, (string)t_jtk_detalle["reporte"]["reporteTecnico_codigo"]);
             Assert.Equal(t_int_ot, (int)t_jtk_detalle["programaciones"][0]["id_documento.ot"]);
             Assert.Equal(402, (int)t_jtk_noExiste["respuesta"]);
+            Assert.Contains("imagen", (string)t_jtk_sinImagen["descripcion"]);
             Assert.Equal(2, Ayudas.Sql("SELECT COUNT(*) FROM gen_firma WHERE tabla = 'ort_reporteTecnico' AND idObjeto = @p0", t_int_reporte));
         }
 
